@@ -1,0 +1,198 @@
+Namespace FenlaNia
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmETG_FlowAccD8
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmETG_FlowAccD8))
+        Me.MainWizard = New ETwizard.Wizard
+        Me.FirstPage = New ETwizard.WizardPage
+        Me.cmbFormat = New System.Windows.Forms.ComboBox
+        Me.labS4 = New System.Windows.Forms.Label
+        Me.cmdResultShape = New System.Windows.Forms.Button
+        Me.txtResult = New System.Windows.Forms.TextBox
+        Me.cmbLay = New System.Windows.Forms.ComboBox
+        Me.labS1 = New System.Windows.Forms.Label
+        Me.labS0 = New System.Windows.Forms.Label
+        Me.MainWizard.SuspendLayout()
+        Me.FirstPage.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'MainWizard
+        '
+        Me.MainWizard.Controls.Add(Me.FirstPage)
+        Me.MainWizard.HelpTitle = "FlowAccD8"
+        Me.MainWizard.Location = New System.Drawing.Point(12, 12)
+        Me.MainWizard.MaximumSize = New System.Drawing.Size(460, 290)
+        Me.MainWizard.MinimumSize = New System.Drawing.Size(460, 290)
+        Me.MainWizard.Name = "MainWizard"
+        Me.MainWizard.Pages.Add(Me.FirstPage)
+        Me.MainWizard.Size = New System.Drawing.Size(460, 290)
+        Me.MainWizard.StartItemIndex = 0
+        Me.MainWizard.TabIndex = 0
+        '
+        'FirstPage
+        '
+        Me.FirstPage.BackEnabled = True
+        Me.FirstPage.Controls.Add(Me.cmbFormat)
+        Me.FirstPage.Controls.Add(Me.labS4)
+        Me.FirstPage.Controls.Add(Me.cmdResultShape)
+        Me.FirstPage.Controls.Add(Me.txtResult)
+        Me.FirstPage.Controls.Add(Me.cmbLay)
+        Me.FirstPage.Controls.Add(Me.labS1)
+        Me.FirstPage.Controls.Add(Me.labS0)
+        Me.FirstPage.FinishEnabled = False
+        Me.FirstPage.HelpText = "The output from the Flow Accumulation function is the weighted accumulation of fl" & _
+            "ow from all cells flowing into each down slope cell in the output raster. The in" & _
+            "put weight raster may contain integer or floating point values."
+        Me.FirstPage.Location = New System.Drawing.Point(0, 50)
+        Me.FirstPage.Name = "FirstPage"
+        Me.FirstPage.NextEnabled = False
+        Me.FirstPage.Size = New System.Drawing.Size(285, 200)
+        Me.FirstPage.TabIndex = 21
+        Me.FirstPage.TabStop = False
+        '
+        'cmbFormat
+        '
+        Me.cmbFormat.BackColor = System.Drawing.SystemColors.Window
+        Me.cmbFormat.Cursor = System.Windows.Forms.Cursors.Default
+        Me.cmbFormat.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbFormat.ForeColor = System.Drawing.SystemColors.WindowText
+        Me.cmbFormat.Location = New System.Drawing.Point(175, 154)
+        Me.cmbFormat.Name = "cmbFormat"
+        Me.cmbFormat.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.cmbFormat.Size = New System.Drawing.Size(104, 22)
+        Me.cmbFormat.TabIndex = 21
+        Me.cmbFormat.Visible = False
+        '
+        'labS4
+        '
+        Me.labS4.BackColor = System.Drawing.SystemColors.Control
+        Me.labS4.Cursor = System.Windows.Forms.Cursors.Default
+        Me.labS4.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.labS4.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.labS4.Location = New System.Drawing.Point(7, 157)
+        Me.labS4.Name = "labS4"
+        Me.labS4.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.labS4.Size = New System.Drawing.Size(162, 19)
+        Me.labS4.TabIndex = 20
+        Me.labS4.Text = "Output Format:"
+        Me.labS4.Visible = False
+        '
+        'cmdResultShape
+        '
+        Me.cmdResultShape.BackColor = System.Drawing.SystemColors.Control
+        Me.cmdResultShape.Cursor = System.Windows.Forms.Cursors.Default
+        Me.cmdResultShape.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmdResultShape.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.cmdResultShape.Image = CType(resources.GetObject("cmdResultShape.Image"), System.Drawing.Image)
+        Me.cmdResultShape.Location = New System.Drawing.Point(238, 100)
+        Me.cmdResultShape.Name = "cmdResultShape"
+        Me.cmdResultShape.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.cmdResultShape.Size = New System.Drawing.Size(25, 21)
+        Me.cmdResultShape.TabIndex = 19
+        Me.cmdResultShape.TextAlign = System.Drawing.ContentAlignment.BottomCenter
+        Me.cmdResultShape.UseVisualStyleBackColor = False
+        Me.cmdResultShape.Visible = False
+        '
+        'txtResult
+        '
+        Me.txtResult.AcceptsReturn = True
+        Me.txtResult.BackColor = System.Drawing.SystemColors.Window
+        Me.txtResult.Cursor = System.Windows.Forms.Cursors.IBeam
+        Me.txtResult.Enabled = False
+        Me.txtResult.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtResult.ForeColor = System.Drawing.SystemColors.WindowText
+        Me.txtResult.Location = New System.Drawing.Point(9, 101)
+        Me.txtResult.MaxLength = 0
+        Me.txtResult.Name = "txtResult"
+        Me.txtResult.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.txtResult.Size = New System.Drawing.Size(223, 20)
+        Me.txtResult.TabIndex = 18
+        Me.txtResult.Visible = False
+        '
+        'cmbLay
+        '
+        Me.cmbLay.BackColor = System.Drawing.SystemColors.Window
+        Me.cmbLay.Cursor = System.Windows.Forms.Cursors.Default
+        Me.cmbLay.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmbLay.ForeColor = System.Drawing.SystemColors.WindowText
+        Me.cmbLay.Location = New System.Drawing.Point(10, 36)
+        Me.cmbLay.Name = "cmbLay"
+        Me.cmbLay.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.cmbLay.Size = New System.Drawing.Size(222, 22)
+        Me.cmbLay.TabIndex = 17
+        '
+        'labS1
+        '
+        Me.labS1.BackColor = System.Drawing.SystemColors.Control
+        Me.labS1.Cursor = System.Windows.Forms.Cursors.Default
+        Me.labS1.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.labS1.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.labS1.Location = New System.Drawing.Point(6, 81)
+        Me.labS1.Name = "labS1"
+        Me.labS1.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.labS1.Size = New System.Drawing.Size(254, 17)
+        Me.labS1.TabIndex = 16
+        Me.labS1.Text = "Name and location of the flow accumulation raster dataset"
+        Me.labS1.Visible = False
+        '
+        'labS0
+        '
+        Me.labS0.BackColor = System.Drawing.SystemColors.Control
+        Me.labS0.Cursor = System.Windows.Forms.Cursors.Default
+        Me.labS0.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.labS0.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.labS0.Location = New System.Drawing.Point(6, 16)
+        Me.labS0.Name = "labS0"
+        Me.labS0.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.labS0.Size = New System.Drawing.Size(177, 17)
+        Me.labS0.TabIndex = 15
+        Me.labS0.Text = "Input Flow Direction Raster Layer"
+        '
+        'frmETG_FlowAccD8
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(484, 308)
+        Me.Controls.Add(Me.MainWizard)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.KeyPreview = True
+        Me.Name = "frmETG_FlowAccD8"
+        Me.Text = "Flow Accumulation (D8)"
+        Me.MainWizard.ResumeLayout(False)
+        Me.FirstPage.ResumeLayout(False)
+        Me.FirstPage.PerformLayout()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents MainWizard As ETwizard.Wizard
+    Friend WithEvents FirstPage As ETwizard.WizardPage
+    Public WithEvents cmdResultShape As System.Windows.Forms.Button
+    Public WithEvents txtResult As System.Windows.Forms.TextBox
+    Public WithEvents cmbLay As System.Windows.Forms.ComboBox
+    Public WithEvents labS1 As System.Windows.Forms.Label
+    Public WithEvents labS0 As System.Windows.Forms.Label
+    Public WithEvents cmbFormat As System.Windows.Forms.ComboBox
+    Public WithEvents labS4 As System.Windows.Forms.Label
+End Class
+End Namespace

@@ -1,0 +1,662 @@
+Namespace FenlaNia
+Partial Class frmETS_Profile
+    Inherits System.Windows.Forms.Form
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmETS_Profile))
+        Me.MainMenu = New System.Windows.Forms.MenuStrip
+        Me.FileMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ViewMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ProfileSeparator = New System.Windows.Forms.ToolStripSeparator
+        Me.CloseMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.AboutMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.HelpMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.SeparatorFour2 = New System.Windows.Forms.ToolStripSeparator
+        Me.AdvancedMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ColorsMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.SeparatorFive2 = New System.Windows.Forms.ToolStripSeparator
+        Me.SnapMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.GridMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.AxisMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.DataMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ExportMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ProfileSettingsMenu = New System.Windows.Forms.ToolStripMenuItem
+        Me.LosSettingsMenu = New System.Windows.Forms.ToolStripMenuItem
+        Me.PrintMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ZoomMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ResetMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ScaleMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.UnitsMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.LegendMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.MarkersMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.TitleMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.HideMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ShowHiddenMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.OpenFileDialog = New System.Windows.Forms.OpenFileDialog
+        Me.SaveProfileDialog = New System.Windows.Forms.SaveFileDialog
+        Me.ChartContextMenu = New System.Windows.Forms.ContextMenuStrip(Me.components)
+        Me.ShowGridMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ShowDataPointsMenu = New System.Windows.Forms.ToolStripMenuItem
+        Me.PrintPreviewMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.PageSetupMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.FontMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.MainToolStrip = New System.Windows.Forms.ToolStrip
+        Me.ZoomInButton = New System.Windows.Forms.ToolStripButton
+        Me.ZoomOutButton = New System.Windows.Forms.ToolStripButton
+        Me.PanLeftButton = New System.Windows.Forms.ToolStripButton
+        Me.PanRightButton = New System.Windows.Forms.ToolStripButton
+        Me.ContextSeparator = New System.Windows.Forms.ToolStripSeparator
+        Me.ZoomInFixedButton = New System.Windows.Forms.ToolStripButton
+        Me.ZoomOutFixedButton = New System.Windows.Forms.ToolStripButton
+        Me.SeparatorTwo = New System.Windows.Forms.ToolStripSeparator
+        Me.RefreshButton = New System.Windows.Forms.ToolStripButton
+        Me.MeasureButton = New System.Windows.Forms.ToolStripButton
+        Me.MeasureTextBox = New System.Windows.Forms.ToolStripTextBox
+        Me.SaveButton = New System.Windows.Forms.ToolStripButton
+        Me.LoadButton = New System.Windows.Forms.ToolStripButton
+        Me.ToolbarSeparator = New System.Windows.Forms.ToolStripSeparator
+        Me.StatusLabel = New System.Windows.Forms.ToolStripLabel
+        Me.SecondaryToolStrip = New System.Windows.Forms.ToolStrip
+        Me.RedoButton = New System.Windows.Forms.ToolStripButton
+        Me.PasteButton = New System.Windows.Forms.ToolStripButton
+        Me.DeleteButton = New System.Windows.Forms.ToolStripButton
+        Me.CopyButton = New System.Windows.Forms.ToolStripButton
+        Me.UndoButton = New System.Windows.Forms.ToolStripButton
+        Me.VisExtentButton = New System.Windows.Forms.ToolStripButton
+        Me.TreeToolStrip = New System.Windows.Forms.ToolStrip
+        Me.AddPointButton = New System.Windows.Forms.ToolStripButton
+        Me.RemovePointButton = New System.Windows.Forms.ToolStripButton
+        Me.MoveUpButton = New System.Windows.Forms.ToolStripButton
+        Me.MoveDownButton = New System.Windows.Forms.ToolStripButton
+        Me.SelectAllButton = New System.Windows.Forms.ToolStripButton
+        Me.ClearButton = New System.Windows.Forms.ToolStripButton
+        Me.AniExtentButton = New System.Windows.Forms.ToolStripButton
+        Me.ExportFileDialog = New System.Windows.Forms.SaveFileDialog
+        Me.ProfileTreeList = New BrightIdeasSoftware.TreeListView
+        Me.ProfileColumn = New BrightIdeasSoftware.OLVColumn
+        Me.ExportStatisticsMenu = New System.Windows.Forms.ToolStripMenuItem
+        Me.MainMenu.SuspendLayout()
+        Me.ChartContextMenu.SuspendLayout()
+        Me.MainToolStrip.SuspendLayout()
+        Me.SecondaryToolStrip.SuspendLayout()
+        Me.TreeToolStrip.SuspendLayout()
+        CType(Me.ProfileTreeList, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'MainMenu
+        '
+        Me.MainMenu.Dock = System.Windows.Forms.DockStyle.None
+        Me.MainMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileMenuItem, Me.ExportMenuItem, Me.ZoomMenuItem, Me.UnitsMenuItem})
+        Me.MainMenu.Location = New System.Drawing.Point(200, 0)
+        Me.MainMenu.Name = "MenuStrip1"
+        Me.MainMenu.Size = New System.Drawing.Size(284, 24)
+        Me.MainMenu.TabIndex = 1
+        Me.MainMenu.Text = "MenuStrip1"
+        '
+        'FileMenuItem
+        '
+        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ViewMenuItem, Me.ProfileSeparator, Me.CloseMenuItem, Me.AboutMenuItem, Me.HelpMenuItem, Me.SeparatorFour2, Me.AdvancedMenuItem, Me.ColorsMenuItem, Me.SeparatorFive2, Me.SnapMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.ExportStatisticsMenu, Me.DataMenuItem})
+        Me.FileMenuItem.Name = "FileToolStripMenuItem"
+        Me.FileMenuItem.Size = New System.Drawing.Size(35, 20)
+        Me.FileMenuItem.Text = "File"
+        '
+        'ViewMenuItem
+        '
+        Me.ViewMenuItem.Name = "LoadProfileToolStripMenuItem"
+        Me.ViewMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ViewMenuItem.Text = "Load Profile Values from file..."
+        '
+        'ProfileSeparator
+        '
+        Me.ProfileSeparator.Name = "ToolStripSeparator1"
+        Me.ProfileSeparator.Size = New System.Drawing.Size(256, 6)
+        '
+        'CloseMenuItem
+        '
+        Me.CloseMenuItem.Name = "UpdateTableToolStripMenuItem"
+        Me.CloseMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.CloseMenuItem.Text = "Update Table Attributes"
+        '
+        'AboutMenuItem
+        '
+        Me.AboutMenuItem.Name = "SaveProfileToolStripMenuItem"
+        Me.AboutMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.AboutMenuItem.Text = "Save Profile..."
+        '
+        'HelpMenuItem
+        '
+        Me.HelpMenuItem.Name = "ExportToTXTToolStripMenuItem"
+        Me.HelpMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.HelpMenuItem.Text = "Export Profile table to TXT..."
+        '
+        'SeparatorFour2
+        '
+        Me.SeparatorFour2.Name = "ToolStripSeparator2"
+        Me.SeparatorFour2.Size = New System.Drawing.Size(256, 6)
+        '
+        'AdvancedMenuItem
+        '
+        Me.AdvancedMenuItem.Name = "PrintCurrentViewToolStripMenuItem"
+        Me.AdvancedMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.AdvancedMenuItem.Text = "Print"
+        '
+        'ColorsMenuItem
+        '
+        Me.ColorsMenuItem.Name = "SaveProfileSymbologyToolStripMenuItem"
+        Me.ColorsMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ColorsMenuItem.Text = "Save current layers"
+        '
+        'SeparatorFive2
+        '
+        Me.SeparatorFive2.Name = "ToolStripSeparator4"
+        Me.SeparatorFive2.Size = New System.Drawing.Size(256, 6)
+        '
+        'SnapMenuItem
+        '
+        Me.SnapMenuItem.Name = "LoadProfileSymbologyToolStripMenuItem"
+        Me.SnapMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SnapMenuItem.Text = "Load profile symbology and layers to ArcMap"
+        '
+        'GridMenuItem
+        '
+        Me.GridMenuItem.Name = "GridMenuItem"
+        Me.GridMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.GridMenuItem.Text = "GridMenuItem"
+        '
+        'AxisMenuItem
+        '
+        Me.AxisMenuItem.Name = "AxisMenuItem"
+        Me.AxisMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.AxisMenuItem.Text = "AxisMenuItem"
+        '
+        'DataMenuItem
+        '
+        Me.DataMenuItem.Name = "ExitToolStripMenuItem"
+        Me.DataMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.DataMenuItem.Text = "Exit"
+        '
+        'ExportMenuItem
+        '
+        Me.ExportMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ProfileSettingsMenu, Me.LosSettingsMenu, Me.PrintMenuItem})
+        Me.ExportMenuItem.Name = "ExportMenuItem"
+        Me.ExportMenuItem.Size = New System.Drawing.Size(58, 20)
+        Me.ExportMenuItem.Text = "ExportMenuItem"
+        '
+        'ProfileSettingsMenu
+        '
+        Me.ProfileSettingsMenu.Name = "ProfileSettingsMenu"
+        Me.ProfileSettingsMenu.Size = New System.Drawing.Size(184, 22)
+        Me.ProfileSettingsMenu.Text = "ProfileSettingsMenu"
+        '
+        'LosSettingsMenu
+        '
+        Me.LosSettingsMenu.Name = "LosSettingsMenu"
+        Me.LosSettingsMenu.Size = New System.Drawing.Size(184, 22)
+        Me.LosSettingsMenu.Text = "LosSettingsMenu"
+        '
+        'PrintMenuItem
+        '
+        Me.PrintMenuItem.Name = "PrintMenuItem"
+        Me.PrintMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.PrintMenuItem.Text = "PrintMenuItem"
+        '
+        'ZoomMenuItem
+        '
+        Me.ZoomMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ResetMenuItem, Me.ScaleMenuItem})
+        Me.ZoomMenuItem.Name = "ViewToolStripMenuItem"
+        Me.ZoomMenuItem.Size = New System.Drawing.Size(42, 20)
+        Me.ZoomMenuItem.Text = "View"
+        '
+        'ResetMenuItem
+        '
+        Me.ResetMenuItem.Name = "ShowCrossHairsToolStripMenuItem"
+        Me.ResetMenuItem.Size = New System.Drawing.Size(186, 22)
+        Me.ResetMenuItem.Text = "Show Crosshairs"
+        '
+        'ScaleMenuItem
+        '
+        Me.ScaleMenuItem.Name = "CrosshairColorToolStripMenuItem"
+        Me.ScaleMenuItem.Size = New System.Drawing.Size(186, 22)
+        Me.ScaleMenuItem.Text = "Crosshair Color..."
+        '
+        'UnitsMenuItem
+        '
+        Me.UnitsMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.LegendMenuItem, Me.MarkersMenuItem, Me.TitleMenuItem, Me.HideMenuItem, Me.ShowHiddenMenuItem})
+        Me.UnitsMenuItem.Name = "UnitsMenuItem"
+        Me.UnitsMenuItem.Size = New System.Drawing.Size(49, 20)
+        Me.UnitsMenuItem.Text = "UnitsMenuItem"
+        '
+        'LegendMenuItem
+        '
+        Me.LegendMenuItem.Name = "LegendMenuItem"
+        Me.LegendMenuItem.Size = New System.Drawing.Size(250, 22)
+        Me.LegendMenuItem.Text = "LegendMenuItem"
+        '
+        'MarkersMenuItem
+        '
+        Me.MarkersMenuItem.Name = "MarkersMenuItem"
+        Me.MarkersMenuItem.Size = New System.Drawing.Size(250, 22)
+        Me.MarkersMenuItem.Text = "MarkersMenuItem"
+        '
+        'TitleMenuItem
+        '
+        Me.TitleMenuItem.Name = "TitleMenuItem"
+        Me.TitleMenuItem.Size = New System.Drawing.Size(250, 22)
+        Me.TitleMenuItem.Text = "TitleMenuItem"
+        '
+        'HideMenuItem
+        '
+        Me.HideMenuItem.Name = "HideMenuItem"
+        Me.HideMenuItem.Size = New System.Drawing.Size(250, 22)
+        Me.HideMenuItem.Text = "HideMenuItem"
+        '
+        'ShowHiddenMenuItem
+        '
+        Me.ShowHiddenMenuItem.Name = "ShowHiddenMenuItem"
+        Me.ShowHiddenMenuItem.Size = New System.Drawing.Size(250, 22)
+        Me.ShowHiddenMenuItem.Text = "ShowHiddenMenuItem"
+        '
+        'OpenFileDialog
+        '
+        Me.OpenFileDialog.Filter = "Ems or txt File (*.txt,*.ems )|*.txt;*.ems"
+        '
+        'SaveProfileDialog
+        '
+        Me.SaveProfileDialog.Filter = "Ems or txt File (*.txt,*.ems )|*.txt;*.ems"
+        '
+        'ChartContextMenu
+        '
+        Me.ChartContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ShowGridMenuItem, Me.ShowDataPointsMenu, Me.PrintPreviewMenuItem, Me.PageSetupMenuItem, Me.FontMenuItem})
+        Me.ChartContextMenu.Name = "cmuDisplay"
+        Me.ChartContextMenu.Size = New System.Drawing.Size(185, 114)
+        '
+        'ShowGridMenuItem
+        '
+        Me.ShowGridMenuItem.Name = "cmuAddFeatureToLayer"
+        Me.ShowGridMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.ShowGridMenuItem.Text = "Add Feature to Layer"
+        '
+        'ShowDataPointsMenu
+        '
+        Me.ShowDataPointsMenu.CheckOnClick = True
+        Me.ShowDataPointsMenu.Name = "ToolStripMenuItem1"
+        Me.ShowDataPointsMenu.Size = New System.Drawing.Size(184, 22)
+        Me.ShowDataPointsMenu.Text = "Toggle Edit Attributes"
+        '
+        'PrintPreviewMenuItem
+        '
+        Me.PrintPreviewMenuItem.Name = "cmuZoomIn"
+        Me.PrintPreviewMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.PrintPreviewMenuItem.Text = "Zoom In"
+        '
+        'PageSetupMenuItem
+        '
+        Me.PageSetupMenuItem.Checked = True
+        Me.PageSetupMenuItem.CheckOnClick = True
+        Me.PageSetupMenuItem.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.PageSetupMenuItem.Name = "cmuZoomOut"
+        Me.PageSetupMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.PageSetupMenuItem.Text = "Zoom Out"
+        '
+        'FontMenuItem
+        '
+        Me.FontMenuItem.Name = "cmuPan"
+        Me.FontMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.FontMenuItem.Text = "Pan"
+        '
+        'MainToolStrip
+        '
+        Me.MainToolStrip.Dock = System.Windows.Forms.DockStyle.None
+        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ZoomInButton, Me.ZoomOutButton, Me.PanLeftButton, Me.PanRightButton, Me.ContextSeparator, Me.ZoomInFixedButton, Me.ZoomOutFixedButton, Me.SeparatorTwo, Me.RefreshButton, Me.MeasureButton, Me.MeasureTextBox, Me.SaveButton, Me.LoadButton, Me.ToolbarSeparator, Me.StatusLabel})
+        Me.MainToolStrip.Location = New System.Drawing.Point(392, 0)
+        Me.MainToolStrip.Name = "ToolStripMain_blended"
+        Me.MainToolStrip.Size = New System.Drawing.Size(350, 25)
+        Me.MainToolStrip.TabIndex = 18
+        Me.MainToolStrip.Text = "ToolStrip1"
+        '
+        'ZoomInButton
+        '
+        Me.ZoomInButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ZoomInButton.Image = Global.RasterTools.ImageResources.ZoomInTool_B_16
+        Me.ZoomInButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.ZoomInButton.Name = "btnZoomIn"
+        Me.ZoomInButton.Size = New System.Drawing.Size(23, 22)
+        Me.ZoomInButton.Text = "Zoom In"
+        '
+        'ZoomOutButton
+        '
+        Me.ZoomOutButton.CheckOnClick = True
+        Me.ZoomOutButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ZoomOutButton.Image = Global.RasterTools.ImageResources.ZoomOutTool_B_16
+        Me.ZoomOutButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.ZoomOutButton.Name = "btnZoomOut"
+        Me.ZoomOutButton.Size = New System.Drawing.Size(23, 22)
+        Me.ZoomOutButton.Text = "Zoom Out"
+        '
+        'PanLeftButton
+        '
+        Me.PanLeftButton.CheckOnClick = True
+        Me.PanLeftButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.PanLeftButton.Image = Global.RasterTools.ImageResources.PanTool16
+        Me.PanLeftButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.PanLeftButton.Name = "btnPan"
+        Me.PanLeftButton.Size = New System.Drawing.Size(23, 22)
+        Me.PanLeftButton.Text = "Pan"
+        '
+        'PanRightButton
+        '
+        Me.PanRightButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.PanRightButton.Image = Global.RasterTools.ImageResources.ZoomFullExtent16
+        Me.PanRightButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.PanRightButton.Name = "btnZoomToFullExtent"
+        Me.PanRightButton.Size = New System.Drawing.Size(23, 22)
+        Me.PanRightButton.Text = "Zoom to Full Extent"
+        '
+        'ContextSeparator
+        '
+        Me.ContextSeparator.Name = "ToolStripSeparator6"
+        Me.ContextSeparator.Size = New System.Drawing.Size(6, 25)
+        '
+        'ZoomInFixedButton
+        '
+        Me.ZoomInFixedButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ZoomInFixedButton.Image = Global.RasterTools.ImageResources.ZoomFixedZoomIn_B_16
+        Me.ZoomInFixedButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.ZoomInFixedButton.Name = "btnFixedZoomIn"
+        Me.ZoomInFixedButton.Size = New System.Drawing.Size(23, 22)
+        Me.ZoomInFixedButton.Text = "Fixed Zoom In"
+        Me.ZoomInFixedButton.ToolTipText = "Fixed Zoom In"
+        '
+        'ZoomOutFixedButton
+        '
+        Me.ZoomOutFixedButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ZoomOutFixedButton.Image = Global.RasterTools.ImageResources.ZoomFixedZoomOut_B_16
+        Me.ZoomOutFixedButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.ZoomOutFixedButton.Name = "btnFixedZoomOut"
+        Me.ZoomOutFixedButton.Size = New System.Drawing.Size(23, 22)
+        Me.ZoomOutFixedButton.Text = "Fixed Zoom out"
+        '
+        'SeparatorTwo
+        '
+        Me.SeparatorTwo.Name = "ToolStripSeparator9"
+        Me.SeparatorTwo.Size = New System.Drawing.Size(6, 25)
+        '
+        'RefreshButton
+        '
+        Me.RefreshButton.CheckOnClick = True
+        Me.RefreshButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.RefreshButton.Image = Global.RasterTools.ImageResources.IdentifyTool16
+        Me.RefreshButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.RefreshButton.Name = "btnIdentify"
+        Me.RefreshButton.Size = New System.Drawing.Size(23, 22)
+        Me.RefreshButton.Text = "Identify"
+        '
+        'MeasureButton
+        '
+        Me.MeasureButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.MeasureButton.Image = Global.RasterTools.ImageResources.MeasureTool16
+        Me.MeasureButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.MeasureButton.Name = "btnMeasure"
+        Me.MeasureButton.Size = New System.Drawing.Size(23, 22)
+        Me.MeasureButton.Text = "Measure"
+        '
+        'MeasureTextBox
+        '
+        Me.MeasureTextBox.Name = "tbxMeasureResults"
+        Me.MeasureTextBox.Size = New System.Drawing.Size(60, 25)
+        Me.MeasureTextBox.TextBoxTextAlign = System.Windows.Forms.HorizontalAlignment.Right
+        Me.MeasureTextBox.Visible = False
+        '
+        'SaveButton
+        '
+        Me.SaveButton.CheckOnClick = True
+        Me.SaveButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.SaveButton.Image = Global.RasterTools.ImageResources.LabelPoint
+        Me.SaveButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.SaveButton.Name = "btnLabel"
+        Me.SaveButton.Size = New System.Drawing.Size(23, 22)
+        Me.SaveButton.Text = "Label"
+        '
+        'LoadButton
+        '
+        Me.LoadButton.CheckOnClick = True
+        Me.LoadButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.LoadButton.Image = Global.RasterTools.ImageResources.RemoveLabel
+        Me.LoadButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.LoadButton.Name = "btnRemoveLabel"
+        Me.LoadButton.Size = New System.Drawing.Size(23, 22)
+        Me.LoadButton.Text = "Remove Label"
+        '
+        'ToolbarSeparator
+        '
+        Me.ToolbarSeparator.Name = "ToolStripSeparator13"
+        Me.ToolbarSeparator.Size = New System.Drawing.Size(6, 25)
+        '
+        'StatusLabel
+        '
+        Me.StatusLabel.AutoSize = False
+        Me.StatusLabel.BackColor = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer))
+        Me.StatusLabel.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
+        Me.StatusLabel.Name = "lblExaggeration"
+        Me.StatusLabel.Size = New System.Drawing.Size(90, 22)
+        Me.StatusLabel.Text = "Exaggeration"
+        '
+        'SecondaryToolStrip
+        '
+        Me.SecondaryToolStrip.Dock = System.Windows.Forms.DockStyle.None
+        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RedoButton, Me.PasteButton, Me.DeleteButton, Me.CopyButton, Me.UndoButton, Me.VisExtentButton})
+        Me.SecondaryToolStrip.Location = New System.Drawing.Point(742, 0)
+        Me.SecondaryToolStrip.Name = "ToolStripMain_3D"
+        Me.SecondaryToolStrip.Size = New System.Drawing.Size(150, 25)
+        Me.SecondaryToolStrip.TabIndex = 19
+        Me.SecondaryToolStrip.Text = "ToolStrip1"
+        '
+        'RedoButton
+        '
+        Me.RedoButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.RedoButton.Image = Global.RasterTools.ImageResources.RotB360
+        Me.RedoButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.RedoButton.Name = "btnRotateCW"
+        Me.RedoButton.Size = New System.Drawing.Size(23, 22)
+        Me.RedoButton.Text = "Rotate clockwise"
+        '
+        'PasteButton
+        '
+        Me.PasteButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.PasteButton.Image = CType(resources.GetObject("btnRotateCCW.Image"), System.Drawing.Image)
+        Me.PasteButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.PasteButton.Name = "btnRotateCCW"
+        Me.PasteButton.Size = New System.Drawing.Size(23, 22)
+        Me.PasteButton.Text = "Rotate counterclockwise"
+        '
+        'DeleteButton
+        '
+        Me.DeleteButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.DeleteButton.Image = Global.RasterTools.ImageResources.imgPause
+        Me.DeleteButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.DeleteButton.Name = "btnTiltForward"
+        Me.DeleteButton.Size = New System.Drawing.Size(23, 22)
+        Me.DeleteButton.Text = "Pause"
+        '
+        'CopyButton
+        '
+        Me.CopyButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.CopyButton.Image = CType(resources.GetObject("btnTiltBack.Image"), System.Drawing.Image)
+        Me.CopyButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.CopyButton.Name = "btnTiltBack"
+        Me.CopyButton.Size = New System.Drawing.Size(23, 22)
+        Me.CopyButton.Text = "Tilt back"
+        '
+        'UndoButton
+        '
+        Me.UndoButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.UndoButton.Image = Global.RasterTools.ImageResources.RotF360
+        Me.UndoButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.UndoButton.Name = "btnRotateFixedCW"
+        Me.UndoButton.Size = New System.Drawing.Size(23, 22)
+        Me.UndoButton.Text = "Rotate fixed clockwise"
+        '
+        'VisExtentButton
+        '
+        Me.VisExtentButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.VisExtentButton.Image = Global.RasterTools.ImageResources.RecalcExtent
+        Me.VisExtentButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.VisExtentButton.Name = "btnSun"
+        Me.VisExtentButton.Size = New System.Drawing.Size(23, 22)
+        Me.VisExtentButton.Text = "Recalculate Full Extent"
+        '
+        'TreeToolStrip
+        '
+        Me.TreeToolStrip.Dock = System.Windows.Forms.DockStyle.None
+        Me.TreeToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.AddPointButton, Me.RemovePointButton, Me.MoveUpButton, Me.MoveDownButton, Me.SelectAllButton, Me.ClearButton, Me.AniExtentButton})
+        Me.TreeToolStrip.Location = New System.Drawing.Point(770, 0)
+        Me.TreeToolStrip.Name = "ToolStripMovie"
+        Me.TreeToolStrip.Size = New System.Drawing.Size(173, 25)
+        Me.TreeToolStrip.TabIndex = 22
+        Me.TreeToolStrip.Text = "ToolStrip1"
+        '
+        'AddPointButton
+        '
+        Me.AddPointButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.AddPointButton.Image = Global.RasterTools.ImageResources.imgMoveFirst
+        Me.AddPointButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.AddPointButton.Name = "btnMoveFirst"
+        Me.AddPointButton.Size = New System.Drawing.Size(23, 22)
+        Me.AddPointButton.Text = "Move first"
+        '
+        'RemovePointButton
+        '
+        Me.RemovePointButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.RemovePointButton.Image = Global.RasterTools.ImageResources.imgMovePrevious
+        Me.RemovePointButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.RemovePointButton.Name = "btnMovePrevious"
+        Me.RemovePointButton.Size = New System.Drawing.Size(23, 22)
+        Me.RemovePointButton.Text = "Move previous"
+        '
+        'MoveUpButton
+        '
+        Me.MoveUpButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.MoveUpButton.Image = Global.RasterTools.ImageResources.imgPause
+        Me.MoveUpButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.MoveUpButton.Name = "btnPause"
+        Me.MoveUpButton.Size = New System.Drawing.Size(23, 22)
+        Me.MoveUpButton.Text = "Pause"
+        '
+        'MoveDownButton
+        '
+        Me.MoveDownButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.MoveDownButton.Image = Global.RasterTools.ImageResources.imgMoveNext
+        Me.MoveDownButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.MoveDownButton.Name = "btnMoveNext"
+        Me.MoveDownButton.Size = New System.Drawing.Size(23, 22)
+        Me.MoveDownButton.Text = "Move next"
+        '
+        'SelectAllButton
+        '
+        Me.SelectAllButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.SelectAllButton.Image = Global.RasterTools.ImageResources.imgMoveLast
+        Me.SelectAllButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.SelectAllButton.Name = "btnMoveLast"
+        Me.SelectAllButton.Size = New System.Drawing.Size(23, 22)
+        Me.SelectAllButton.Text = "Move last"
+        '
+        'ClearButton
+        '
+        Me.ClearButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ClearButton.Image = Global.RasterTools.ImageResources.imgStop
+        Me.ClearButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.ClearButton.Name = "btnStop"
+        Me.ClearButton.Size = New System.Drawing.Size(23, 22)
+        Me.ClearButton.Text = "ToolStripButton1"
+        '
+        'AniExtentButton
+        '
+        Me.AniExtentButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.AniExtentButton.Image = Global.RasterTools.ImageResources.RecalcExtent
+        Me.AniExtentButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.AniExtentButton.Name = "btnRecalcExtent"
+        Me.AniExtentButton.Size = New System.Drawing.Size(23, 22)
+        Me.AniExtentButton.Text = "Recalculate Full Extent"
+        '
+        'ExportFileDialog
+        '
+        Me.ExportFileDialog.Title = "Save optional profile symbology and map layers file (.lyr)"
+        '
+        'ProfileTreeList
+        '
+        Me.ProfileTreeList.AllColumns.Add(Me.ProfileColumn)
+        Me.ProfileTreeList.CheckBoxes = True
+        Me.ProfileTreeList.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ProfileColumn})
+        Me.ProfileTreeList.Dock = System.Windows.Forms.DockStyle.Left
+        Me.ProfileTreeList.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.ProfileTreeList.FullRowSelect = True
+        Me.ProfileTreeList.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
+        Me.ProfileTreeList.Location = New System.Drawing.Point(0, 0)
+        Me.ProfileTreeList.MultiSelect = False
+        Me.ProfileTreeList.Name = "trlvLayers"
+        Me.ProfileTreeList.OwnerDraw = True
+        Me.ProfileTreeList.RowHeight = 25
+        Me.ProfileTreeList.SelectColumnsOnRightClick = False
+        Me.ProfileTreeList.ShowGroups = False
+        Me.ProfileTreeList.ShowImagesOnSubItems = True
+        Me.ProfileTreeList.ShowItemToolTips = True
+        Me.ProfileTreeList.ShowSortIndicators = False
+        Me.ProfileTreeList.Size = New System.Drawing.Size(200, 517)
+        Me.ProfileTreeList.TabIndex = 20
+        Me.ProfileTreeList.TriStateCheckBoxes = True
+        Me.ProfileTreeList.UseCompatibleStateImageBehavior = False
+        Me.ProfileTreeList.UseTranslucentSelection = True
+        Me.ProfileTreeList.View = System.Windows.Forms.View.Details
+        Me.ProfileTreeList.VirtualMode = True
+        '
+        'ProfileColumn
+        '
+        Me.ProfileColumn.AspectName = "obj.Text"
+        Me.ProfileColumn.FillsFreeSpace = True
+        Me.ProfileColumn.IsEditable = False
+        Me.ProfileColumn.MaximumWidth = 196
+        Me.ProfileColumn.MinimumWidth = 196
+        Me.ProfileColumn.Text = "Name"
+        Me.ProfileColumn.Width = 196
+        '
+        'ExportStatisticsMenu
+        '
+        Me.ExportStatisticsMenu.Name = "SaveProfileSymbology"
+        Me.ExportStatisticsMenu.Size = New System.Drawing.Size(259, 22)
+        Me.ExportStatisticsMenu.Text = "Save Profile Symbology and Layers"
+        '
+        'frmETS_Profile
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.BackColor = System.Drawing.SystemColors.ActiveCaptionText
+        Me.ClientSize = New System.Drawing.Size(1050, 517)
+        Me.Controls.Add(Me.ProfileTreeList)
+        Me.Controls.Add(Me.MainMenu)
+        Me.Controls.Add(Me.MainToolStrip)
+        Me.Controls.Add(Me.SecondaryToolStrip)
+        Me.Controls.Add(Me.TreeToolStrip)
+        Me.Name = "frmETS_Profile"
+        Me.Text = "Enhanced Terrain Surface Profile"
+        Me.MainMenu.ResumeLayout(False)
+        Me.MainMenu.PerformLayout()
+        Me.ChartContextMenu.ResumeLayout(False)
+        Me.MainToolStrip.ResumeLayout(False)
+        Me.MainToolStrip.PerformLayout()
+        Me.SecondaryToolStrip.ResumeLayout(False)
+        Me.SecondaryToolStrip.PerformLayout()
+        Me.TreeToolStrip.ResumeLayout(False)
+        Me.TreeToolStrip.PerformLayout()
+        CType(Me.ProfileTreeList, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+
+End Class
+End Namespace
