@@ -4127,7 +4127,7 @@ Public Module gCommon
         Dim hFileName As frmRun = Nothing
         Dim iRet As Integer
         Dim bRet As Boolean
-        Dim oTinIn As TinModel
+        Dim oTinIn As clsTin
 
         Try
             If bP = True Then
@@ -4157,7 +4157,7 @@ Public Module gCommon
             'INPUT READ
             '1) Read the input tin
 
-            oTinIn = New TinModel
+            oTinIn = New clsTin
             ' The bRet from readTin is replaced by the createRaster result below before anything
             ' checks it.
             bRet = oTinIn.readTin(sInTinName, hFileName)

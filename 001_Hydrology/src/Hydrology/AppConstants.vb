@@ -43,5 +43,46 @@ Module AppConstants
                                       EmbeddedResources.fa(15692), EmbeddedResources.fa(15707), EmbeddedResources.fa(15710), _
                                       EmbeddedResources.fa(15650), EmbeddedResources.fa(15713), EmbeddedResources.fa(15674), _
                                       EmbeddedResources.fa(15716), EmbeddedResources.fa(15680), EmbeddedResources.fa(15719)}
+
+    ''' <summary>
+    ''' Reloads IndexTableB from the licence key. No key exists, so every entry reads 0 and the
+    ''' callers' sum test (2 * B(5) + B(2) + B(9) = 10) refuses.
+    ''' </summary>
+    Public Sub RefreshIndexTable()
+        Array.Clear(IndexTableB, 0, IndexTableB.Length)
+    End Sub
+    Public Sub ETR_FileListSetup()
+        RefreshIndexTable()
+    End Sub
+
+    ''' <summary>
+    ''' The licence state: 0, unlicensed, since no key exists.
+    ''' </summary>
+    Public Function giGetLicenseState() As Integer
+        Return 0
+    End Function
+    Public Function ETR_GetFileList() As Integer
+        Return giGetLicenseState()
+    End Function
+
+    ''' <summary>
+    ''' Whether a licence state is licensed. Without a key no state is, so this refuses.
+    ''' </summary>
+    Public Function giCheckLicense(ByVal iState As Integer) As Boolean
+        Return False
+    End Function
+    Public Function ETR_CheckList(ByVal iState As Integer) As Boolean
+        Return giCheckLicense(iState)
+    End Function
+
+    ''' <summary>
+    ''' Developer mode is never on in a release build.
+    ''' </summary>
+    Public Function GetDebugFlag() As Integer
+        Return 0
+    End Function
+    Public Function IsDebuggingActivated(ByVal iFlag As Integer) As Boolean
+        Return False
+    End Function
 End Module
 End Namespace

@@ -109,6 +109,43 @@ Module MathFunctions
         xor1 = 0
     End Function
 
+    ''' <summary>
+    ''' A parser for raster expressions with the decimal sign sDecimal (the argument separator is
+    ''' ";" where the decimal sign is ",") and the functions of this module under their names
+    ''' without the 1.
+    ''' </summary>
+    Public Function InitialiseParser(ByVal sDecimal As String) As muParser.Parser
+        Dim p As New muParser.Parser
+        p.SetDecSep(CChar(sDecimal))
+        If sDecimal = "," Then p.SetArgSep(";"c)
+        p.DefineFun("ceiling", AddressOf ceiling1)
+        p.DefineFun("round", AddressOf round1)
+        p.DefineFun("floor", AddressOf floor1)
+        p.DefineFun("not", AddressOf not1)
+        p.DefineFun("sqr", AddressOf sqr1)
+        p.DefineFun("sqrt", AddressOf sqrt1)
+        p.DefineFun("rad", AddressOf rad1)
+        p.DefineFun("if", AddressOf if1)
+        p.DefineFun("and", AddressOf and1)
+        p.DefineFun("or", AddressOf or1)
+        p.DefineFun("xor", AddressOf xor1)
+        Return p
+    End Function
 
+    ''' <summary>
+    ''' Evaluates the parser's expression as a Single. A failed evaluation gives fDefault and its
+    ''' message in sError; a result that is not a finite Single gives fDefault.
+    ''' </summary>
+    Public Function ETR_MathParserResultFloat(ByRef pParser As muParser.Parser, ByVal fDefault As Single, ByRef sError As String, _
+                                              ByRef sCalc As String, ByRef sInfo As String, ByRef sB2 As String) As Single
+        Try
+            Dim fVal As Single = CSng(pParser.Eval())
+            If Single.IsNaN(fVal) OrElse Single.IsInfinity(fVal) Then Return fDefault
+            Return fVal
+        Catch ex As Exception
+            sError = ex.Message
+            Return fDefault
+        End Try
+    End Function
 End Module
 End Namespace

@@ -1543,7 +1543,7 @@ Partial Module RasterCellOps
                 Return outNoData
             End If
 
-            retVal = Median(valueArrayList)
+            retVal = ETR_GetStats(valueArrayList).dMedian
 
             Return retVal
 

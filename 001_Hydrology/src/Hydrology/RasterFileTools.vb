@@ -352,5 +352,54 @@ Jump:
         End Try
     End Function
 
+    ''' <summary>
+    ''' Ends a run that the licence check refused: logs sMessage and closes the progress window.
+    ''' Returns False, the run's state.
+    ''' </summary>
+    Public Function GeneralTerminateProcess(ByVal sMessage As String, ByRef frmProg As frmRun) As Boolean
+        ETR_WriteLogEntry(sMessage, "GeneralTerminateProcess", True)
+        If frmProg IsNot Nothing Then frmProg.Close()
+        Return False
+    End Function
+    Public Function ETR_ReportCheckFailure(ByVal sMessage As String, ByRef frmProg As frmRun) As Boolean
+        Return GeneralTerminateProcess(sMessage, frmProg)
+    End Function
+
+    ''' <summary>
+    ''' Scanline step of the zone flood: from column i of row j, the run of cells equal to iValue
+    ''' is widened left and right, set to iZone and returned as a range; Nothing when cell (i, j)
+    ''' does not hold iValue. maskGrid is indexed (column, row).
+    ''' </summary>
+    Public Function ETR_SetCells(ByRef maskGrid(,) As Short, ByVal i As Integer, ByVal j As Integer, ByVal iZone As Short, ByVal iValue As Integer) As clsRange
+        If maskGrid(i, j) <> iValue Then Return Nothing
+        Dim x1 As Integer = i, x2 As Integer = i
+        Do While x1 > 0 AndAlso maskGrid(x1 - 1, j) = iValue
+            x1 -= 1
+        Loop
+        Do While x2 < UBound(maskGrid, 1) AndAlso maskGrid(x2 + 1, j) = iValue
+            x2 += 1
+        Loop
+        For k As Integer = x1 To x2
+            maskGrid(k, j) = iZone
+        Next
+        Return New clsRange(j, x1, x2)
+    End Function
+
+    ''' <summary>
+    ''' The cells of the square ring at distance r around (x, y) that lie on a w by h grid, ordered
+    ''' by their angle from the x axis (0 to 2 pi). Empty when the ring lies wholly off the grid.
+    ''' </summary>
+    Public Function ds(ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer, ByVal r As Integer) As List(Of clsXY)
+        Dim ring As New List(Of clsXY)
+        For dy As Integer = -r To r
+            For dx As Integer = -r To r
+                If Math.Max(Math.Abs(dx), Math.Abs(dy)) = r AndAlso x + dx >= 0 AndAlso x + dx < w AndAlso y + dy >= 0 AndAlso y + dy < h Then
+                    ring.Add(New clsXY(x + dx, y + dy))
+                End If
+            Next
+        Next
+        Dim angle = Function(p As clsXY) (Math.Atan2(p.y - y, p.x - x) + 2 * Math.PI) Mod (2 * Math.PI)
+        Return ring.OrderBy(angle).ToList()
+    End Function
 End Module
 End Namespace

@@ -9,6 +9,10 @@ Namespace Hydrology
 ''' Cell (i, j) of any flat buffer sits at i + j * numX, in row-major order.
 ''' </summary>
 Module RasterOperations
+    ''' <summary>
+    ''' The resampling used when two rasters must be brought onto one grid.
+    ''' </summary>
+    Private Const CONST_DEFSAMP As String = "Nearest Neighbour"
 #Region "Slope functions"
     '' function ETR_Slope
     '' creates a slope raster for given terrain
