@@ -14,50 +14,30 @@ Public Class SlopeTests
 
     <SetUp>
     Public Sub MakeFolder()
-        sDir = Path.Combine(Path.GetTempPath(), "slope_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(sDir)
-        Gdal.AllRegister()
+        sDir = NewFolder("slope")
     End Sub
 
     <TearDown>
     Public Sub RemoveFolder()
-        Directory.Delete(sDir, True)
+        TestData.RemoveFolder(sDir)
     End Sub
-
-    ' A one-band Float32 GeoTIFF on the test grid, holding values when given.
-    Private Function WriteTif(ByVal sName As String, ByVal values() As Single, ByVal dNoData As Double) As String
-        Dim sPath As String = Path.Combine(sDir, sName)
-        Using ds As Dataset = Gdal.GetDriverByName("GTiff").Create(sPath, 6, 6, 1, DataType.GDT_Float32, Nothing)
-            ds.SetGeoTransform(New Double() {1000, 10, 0, 2000, 0, -10})
-            ds.GetRasterBand(1).SetNoDataValue(dNoData)
-            If values IsNot Nothing Then ds.GetRasterBand(1).WriteRaster(0, 0, 6, 6, values, 6, 6, 0, 0)
-        End Using
-        Return sPath
-    End Function
 
     Private Function Slope(ByVal bDegrees As Boolean) As Single()
         Dim dem(35) As Single
         For i As Integer = 0 To 35
             dem(i) = 2 * (i Mod 6)
         Next
-        Dim oRasterA As New clsRaster(WriteTif("dem.tif", dem, -9999))
+        Dim oRasterA As clsRaster = FloatRaster(Path.Combine(sDir, "dem.tif"), 6, 6, dem, 10)
         ' giSlopeRaster makes its output with createFromRaster, which finds the GDAL driver by a
         ' hidden name and so fails here; the same Float32 output is made through GDAL instead.
-        Dim sOut As String = WriteTif("slope.tif", Nothing, Single.MinValue)
-        Dim oRasterB As New clsRaster(sOut)
-        oRasterB.CloseDataset()
-        oRasterB.dataset = Gdal.Open(sOut, Access.GA_Update)
-        oRasterB.bandList = New List(Of clsBand) From {New clsBand(oRasterB.dataset.GetRasterBand(1))}
+        Dim sOut As String = Path.Combine(sDir, "slope.tif")
+        Dim oRasterB As clsRaster = OutputLike(sOut, oRasterA, DataType.GDT_Float32, Single.MinValue)
 
         Assert.IsTrue(RasterOperations.ETR_Slope(oRasterA, oRasterB, bDegrees, Nothing))
         oRasterB.CloseDataset()
         oRasterA.CloseDataset()
 
-        Dim result(35) As Single
-        Using ds As Dataset = Gdal.Open(sOut, Access.GA_ReadOnly)
-            ds.GetRasterBand(1).ReadRaster(0, 0, 6, 6, result, 6, 6, 0, 0)
-        End Using
-        Return result
+        Return ReadSingles(sOut)
     End Function
 
     <Test>

@@ -226,9 +226,12 @@ Partial Module RasterCellOps
                     ' between 0 and 180. Example: xComp 0 with yComp > 0 gives 270, and with yComp
                     ' < 0 gives 90.
                     aspectValue = 180 - System.Math.Atan(xComp / yComp) * valueFlag + 90 * (yComp / Math.Abs(yComp))
+                ElseIf xComp <> 0 Then
+                    ' A slope straight north or south: 180 when it rises northwards, else 0.
+                    aspectValue = If(xComp > 0, 180, 0)
                 Else
-                    ' The value -1 is returned whenever yComp is exactly zero, and this includes
-                    ' flat cells. Callers must tell it apart from a real aspect.
+                    ' The value -1 is returned for flat cells. Callers must tell it apart from a
+                    ' real aspect.
                     aspectValue = -1
                 End If
             Else
@@ -466,7 +469,7 @@ Partial Module RasterCellOps
                     ' x+1, and yy runs from y+1 to y-1.
                     xx = (valueArray(1) - valueArray(5)) / subCellSize
                     yy = (valueArray(7) - valueArray(3)) / subCellSize
-                    yyPlusxxSqr = xx + yy
+                    yyPlusxxSqr = xx * xx + yy * yy
 
                     If (yyPlusxxSqr = 0) Then
                         'value will be infinity here so assign as 0
@@ -491,7 +494,7 @@ Partial Module RasterCellOps
                     If LCase(sOp) = "tangential" Then
                         xx = (valueArray(1) - valueArray(5)) / subCellSize
                         yy = (valueArray(7) - valueArray(3)) / subCellSize
-                        yyPlusxxSqr = xx + yy
+                        yyPlusxxSqr = xx * xx + yy * yy
 
                         If (yyPlusxxSqr = 0) Then
                             'value will be infinity here so assign as 0
@@ -507,15 +510,15 @@ Partial Module RasterCellOps
                         xx = (valueArray(1) - valueArray(5)) / subCellSize
                         yy = (valueArray(7) - valueArray(3)) / subCellSize
 
-                        'set default Function value, which is used when dx + dy is zero.
+                        'set default Function value, which is used on a flat cell (dx and dy both zero).
                         ETR_CellCurvature = 0
-                        yyPlusxxSqr2 = xx + yy
+                        yyPlusxxSqr2 = xx * xx + yy * yy
 
                         If yyPlusxxSqr2 <> 0 Then
                             xxCurv = ((valueArray(5) + valueArray(1)) / 2 - curVal) / subCellSizeSqr
                             yyCurv = ((valueArray(7) + valueArray(3)) / 2 - curVal) / subCellSizeSqr
                             ' Plan uses only the sum of the two second differences. It returns the
-                            ' default 0 when xx + yy is zero.
+                            ' default 0 on a flat cell.
                             ETR_CellCurvature = -200 * (xxCurv + yyCurv)
                         End If
                     End If

@@ -181,19 +181,21 @@ Friend Module VectorRasterizer
     End Function
 
     ''' <summary>
-    ''' The cells on the straight line from cell (x0, y0) to cell (x1, y1), the start first. z is
-    ''' each cell's distance from the start in map units and t half the line's length within one
-    ''' cell.
+    ''' The cells on the straight line from cell (x0, y0) to cell (x1, y1), the start cell twice
+    ''' first: the viewshed walk skips element 0, takes element 1 (z 0) as level and starts its
+    ''' horizon at element 2. z is each cell's distance from the start in map units and t half the
+    ''' line's length within one cell.
     ''' </summary>
     Public Function ETG_DrawCellLine(ByVal x0 As Integer, ByVal y0 As Integer, ByVal x1 As Integer, ByVal y1 As Integer, ByVal dCellsize As Double) As clsXYZt()
         Dim n As Integer = Math.Max(Math.Abs(x1 - x0), Math.Abs(y1 - y0))
         If n = 0 Then Return New clsXYZt() {New clsXYZt(x0, y0, 0, CSng(dCellsize / 2))}
         Dim tHalf As Single = CSng(Math.Sqrt((x1 - x0) ^ 2 + (y1 - y0) ^ 2) / n * dCellsize / 2)
-        Dim cells(n) As clsXYZt
+        Dim cells(n + 1) As clsXYZt
+        cells(0) = New clsXYZt(x0, y0, 0, tHalf)
         For i As Integer = 0 To n
             Dim x As Integer = x0 + CInt(Math.Round(i * (x1 - x0) / n))
             Dim y As Integer = y0 + CInt(Math.Round(i * (y1 - y0) / n))
-            cells(i) = New clsXYZt(x, y, CSng(Math.Sqrt((x - x0) ^ 2 + (y - y0) ^ 2) * dCellsize), tHalf)
+            cells(i + 1) = New clsXYZt(x, y, CSng(Math.Sqrt((x - x0) ^ 2 + (y - y0) ^ 2) * dCellsize), tHalf)
         Next
         Return cells
     End Function
