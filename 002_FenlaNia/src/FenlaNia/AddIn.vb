@@ -5,7 +5,7 @@ Imports ESRI.ArcGIS.Framework
 Imports System.Runtime.InteropServices
 
 Namespace FenlaNia
-    <ProgId("FenlaNia.ETSSettings"), Guid("e88961e9-42d5-4931-b11a-958b375a5902"), ClassInterface(ClassInterfaceType.None), ComClass(ETSSettings.ClassId, ETSSettings.InterfaceId, ETSSettings.EventsId)> _
+    <ProgId("FenlaNia.ETSSettings"), ComClass(ETSSettings.ClassId, ETSSettings.InterfaceId, ETSSettings.EventsId)> _
     Public NotInheritable Class ETSSettings
         Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 
@@ -108,8 +108,6 @@ lEnabled:
     End Class
 
     <ComClass(FenlaNiaToolbar3.ClassId, FenlaNiaToolbar3.InterfaceId, FenlaNiaToolbar3.EventsId)> _
-<Guid("fed437a1-27fd-4249-9591-220da72a719c")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <ProgId("FenlaNia.FenlaNiaToolbar3")> _
     Public NotInheritable Class FenlaNiaToolbar3
         Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseToolbar

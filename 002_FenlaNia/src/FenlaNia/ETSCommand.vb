@@ -10,7 +10,7 @@ Imports RasterTools
 
 Namespace FenlaNia
 #Region "COMMAND"
-<ClassInterface(ClassInterfaceType.None), Guid("25210a21-f6c5-4604-bab6-d6b361e0a184"), ComClass(ETSCommand.ClassId, ETSCommand.InterfaceId, ETSCommand.EventsId), ProgId("FenlaNia.ETSCommand")> _
+<ComClass(ETSCommand.ClassId, ETSCommand.InterfaceId, ETSCommand.EventsId), ProgId("FenlaNia.ETSCommand")> _
 Public NotInheritable Class ETSCommand
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
     Implements ESRI.ArcGIS.SystemUI.IToolControl
@@ -160,7 +160,7 @@ End Class
 
 
 #Region "COMMAND ALTERNATIVE"
-<ClassInterface(ClassInterfaceType.None), Guid("89986619-ded5-4e74-ab7d-8fe8a07d4f45"), ComClass(ETSCommandAlternative.ClassId, ETSCommandAlternative.InterfaceId, ETSCommandAlternative.EventsId), ProgId("FenlaNia.ETSCommandAlternative")> _
+<ComClass(ETSCommandAlternative.ClassId, ETSCommandAlternative.InterfaceId, ETSCommandAlternative.EventsId), ProgId("FenlaNia.ETSCommandAlternative")> _
 Public NotInheritable Class ETSCommandAlternative
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
 

@@ -18,7 +18,6 @@ Namespace FenlaNia
 ''' as the profile line, and saved.
 ''' </summary>
 <System.Runtime.InteropServices.ProgId("FenlaNia.ETS_DrawCrossSecLine"), _
- System.Runtime.InteropServices.Guid("4771015D-CCCA-4366-863D-72ABEC9EA789"), _
  Microsoft.VisualBasic.ComClass("4771015D-CCCA-4366-863D-72ABEC9EA789", _
     "D82A0DA2-1C1A-4290-9283-7226C3EFE4F0", _
     "2495DDDB-B3DE-489e-AB4A-0263903C70AE")> _

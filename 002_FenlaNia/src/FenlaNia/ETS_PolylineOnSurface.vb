@@ -19,8 +19,7 @@ Namespace FenlaNia
 ''' The GUID here must stay equal to ClassId below, because both identify the same COM class that
 ''' ArcMap has registered.
 ''' </summary>
-<Guid("27E01936-6AEF-47cb-A670-5FB2068E2131"), _
- ProgId("FenlaNia.ETS_PolylineOnSurface"), _
+<ProgId("FenlaNia.ETS_PolylineOnSurface"), _
  ComClass(ETS_PolylineOnSurface.ClassId, ETS_PolylineOnSurface.InterfaceId, ETS_PolylineOnSurface.EventsId)> _
 Public NotInheritable Class ETS_PolylineOnSurface
 	Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool

@@ -353,14 +353,14 @@ Public Class IXLABEXContoursFromRaster
     End Property
 
 
-    Public ReadOnly Property ToolboxName() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.ToolboxName
+    Public ReadOnly Property ToolboxName() As String
         Get
             Return Nothing
         End Get
     End Property
 
 
-    Public ReadOnly Property HasRenderer(ByVal pParam As ESRI.ArcGIS.Geoprocessing.IGPParameter) As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HasRenderer
+    Public ReadOnly Property HasRenderer(ByVal pParam As ESRI.ArcGIS.Geoprocessing.IGPParameter) As Boolean
         Get
             Return False
         End Get

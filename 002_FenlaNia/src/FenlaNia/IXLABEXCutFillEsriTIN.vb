@@ -12,6 +12,7 @@ Imports ESRI.ArcGIS.DataSourcesFile
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Geoprocessing
+Imports RasterTools
 
 Namespace FenlaNia
 

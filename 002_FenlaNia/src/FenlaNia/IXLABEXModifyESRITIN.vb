@@ -13,7 +13,7 @@ Public Class IXLABEXModifyESRITIN
     ''' The setter ignores its value. Background support is always decided by
     ''' ArcGisHelpers.ET_CheckBackgroundCapability on each read.
     ''' </summary>
-    Public Property CanRunInBackground() As Boolean
+    Public Property CanRunInBackground() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPToolBackground.CanRunInBackground
         Get
             Return ArcGisHelpers.ET_CheckBackgroundCapability()
         End Get

@@ -4,6 +4,7 @@ Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geoprocessing
 Imports ESRI.ArcGIS.Geometry
+Imports RasterTools
 
 
 Namespace FenlaNia

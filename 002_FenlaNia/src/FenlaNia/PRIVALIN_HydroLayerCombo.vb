@@ -22,7 +22,7 @@ Imports ESRI.ArcGIS.DataManagementTools
 Imports RasterTools
 
 Namespace FenlaNia
-<Guid("a3e31c02-b62f-4365-bafc-39780b1953e8"), ProgId("FenlaNia.PRIVALIN_HydroLayerCombo"), ClassInterface(ClassInterfaceType.None), ComClass(PRIVALIN_HydroLayerCombo.ClassId, PRIVALIN_HydroLayerCombo.InterfaceId, PRIVALIN_HydroLayerCombo.EventsId)> _
+<ProgId("FenlaNia.PRIVALIN_HydroLayerCombo"), ComClass(PRIVALIN_HydroLayerCombo.ClassId, PRIVALIN_HydroLayerCombo.InterfaceId, PRIVALIN_HydroLayerCombo.EventsId)> _
 Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
     Inherits BaseTool
     Implements IToolControl

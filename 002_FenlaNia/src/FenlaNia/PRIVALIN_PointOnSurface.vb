@@ -12,7 +12,7 @@ Imports System.Runtime.InteropServices  ' needed so that some special properties
 Imports RasterTools
 
 Namespace FenlaNia
-<Guid("B8CD02EE-80CC-4ef9-ABDC-B64166175C68"), ClassInterface(ClassInterfaceType.None), ComClass(PRIVALIN_PointOnSurface.ClassId, PRIVALIN_PointOnSurface.InterfaceId, PRIVALIN_PointOnSurface.EventsId), ProgId("FenlaNia.PRIVALIN_PointOnSurface")> _
+<ComClass(PRIVALIN_PointOnSurface.ClassId, PRIVALIN_PointOnSurface.InterfaceId, PRIVALIN_PointOnSurface.EventsId), ProgId("FenlaNia.PRIVALIN_PointOnSurface")> _
 Public NotInheritable Class PRIVALIN_PointOnSurface
     Inherits BaseTool
 

@@ -263,7 +263,7 @@ Public Class frmETG_FeaturesTo3D
             ' The existing class is deleted before any input check below, so a later early exit
             ' leaves neither the old class nor a new one.
             If (uiFC.classReplace) Then 'Replace existing FC
-                If Not (ET_DeleteFC(uiFC.locationPath, uiFC.baseName, uiFC.locationCategory)) Then
+                If Not (ElevationTools.ET_DeleteFC(uiFC.locationPath, uiFC.baseName, uiFC.locationCategory)) Then
                     MainWizard.labDescription.Text = String_FC & uiFC.fullName & String_exists
                     MainWizard.labDescription.ForeColor = Color.Red
                     Me.txtResult.Text = ""

@@ -61,5 +61,41 @@ Partial Class frmETS_Profile
     Friend WithEvents ShowHiddenMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ProfileSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents AboutMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AddLabelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BackwardButtonFullLeftToRight As System.Windows.Forms.ToolStripButton
+    Friend WithEvents BackwardButtonFullRightToLeft As System.Windows.Forms.ToolStripButton
+    Friend WithEvents CleanUpAxisToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditSymbologyMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ForwardButtonFullLeftToRight As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ForwardButtonFullRightToLeft As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LineDownFullButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LineLeftButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LineRightButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LineUpFullButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents OpenProjectMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProfileToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RemoveProfileMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveAsButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SaveFileButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SetActiveProfileMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShowCrossSectionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShowOnLayoutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShowOverheadToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StopButtonFullReset As System.Windows.Forms.ToolStripButton
+    Friend WithEvents StopCompleteCircleButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents UpdateVisButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ZoomAllButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gwa As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gwr As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gxa As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gxj As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gxt As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gxu As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gxv As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gxw As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gye As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gyf As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gyo As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ssExtents As System.Windows.Forms.ToolStripButton
 End Class
 End Namespace

@@ -155,7 +155,7 @@ Public Class frmETS_VolumeForPolygons
         Try
             'Delete
             If m_FCDetails.classReplace Then
-                If ET_DeleteFC(m_FCDetails.locationPath, m_FCDetails.baseName, m_FCDetails.locationCategory) = False Then
+                If ElevationTools.ET_DeleteFC(m_FCDetails.locationPath, m_FCDetails.baseName, m_FCDetails.locationCategory) = False Then
                     WizardHost.labDescription.Text = g_str_ShapeExists1 & m_FCDetails.fullName & g_str_ShapeExists2
                     WizardHost.labDescription.ForeColor = Color.Red
                     txtResult.Text = ""

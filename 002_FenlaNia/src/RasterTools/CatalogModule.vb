@@ -2,7 +2,7 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geoprocessing
 
 Namespace RasterTools
-    Module CatalogModule
+    Partial Module CatalogModule
         ''' <summary>
         ''' The path is built as a workspace data element before the catalog refresh.
         ''' </summary>

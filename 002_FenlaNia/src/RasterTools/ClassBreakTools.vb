@@ -2,7 +2,7 @@ Imports System.IO
 
 Namespace RasterTools
 
-    Module ClassBreakTools
+    Partial Module ClassBreakTools
 
 
 #Region "Property Helper Functions"

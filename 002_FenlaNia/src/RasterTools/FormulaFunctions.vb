@@ -97,5 +97,83 @@ Module FormulaFunctions
         End If
     End Function
 
+    ' Raster variables A to D of the expressions and the NoData value (variable 0).
+    Private ReadOnly ParserRasterNames As String() = {"a", "b", "c", "d"}
+    Private Const ParserNoDataName As String = "nodata"
+
+    ' A parser reading numbers with sDecSep as decimal sign, knowing the rasters A to D, NoData and
+    ' the functions of this module.
+    Public Function ET_InitParser(ByVal sDecSep As String) As Parser
+        Dim pParser As New Parser
+        If Not String.IsNullOrEmpty(sDecSep) Then pParser.SetDecSep(sDecSep.Chars(0))
+        pParser.SetArgSep(If(sDecSep = ",", ";"c, ","c))
+        pParser.DefineVar(ParserNoDataName, ParserExtraVariable0)
+        pParser.DefineVar(ParserRasterNames(0), ParserExtraVariable1)
+        pParser.DefineVar(ParserRasterNames(1), ParserExtraVariable2)
+        pParser.DefineVar(ParserRasterNames(2), ParserExtraVariable3)
+        pParser.DefineVar(ParserRasterNames(3), ParserExtraVariable4)
+        pParser.DefineFun("ceil", AddressOf ceiling1)
+        pParser.DefineFun("round", AddressOf round1)
+        pParser.DefineFun("floor", AddressOf floor1)
+        pParser.DefineFun("not", AddressOf [Not])
+        pParser.DefineFun("sqr", AddressOf Square)
+        pParser.DefineFun("rad", AddressOf ToRadians)
+        pParser.DefineFun("if", AddressOf IfThen)
+        pParser.DefineFun("and", AddressOf [And])
+        pParser.DefineFun("or", AddressOf [Or])
+        pParser.DefineFun("xor", AddressOf [Xor])
+        Return pParser
+    End Function
+
+    Public Function ET_Parser(ByVal sDecSep As String) As Parser
+        Return ET_InitParser(sDecSep)
+    End Function
+
+    ' Sets the raster variables and NoData, then evaluates sExpr (lower case). Gives the value as
+    ' text, or "Error" with the parser's message in sErr and sErrMsg.
+    Public Function ET_ParseRasterCalcExp(ByVal pParser As Parser, ByVal dA As Double, ByVal dB As Double, ByVal dC As Double,
+                                          ByVal dD As Double, ByVal dNoData As Double, ByVal sExpr As String, ByRef sOut As String,
+                                          ByRef sErr As String, ByRef sErrMsg As String, ByRef sWarning As String) As String
+        Try
+            ParserExtraVariable1.Value = dA
+            ParserExtraVariable2.Value = dB
+            ParserExtraVariable3.Value = dC
+            ParserExtraVariable4.Value = dD
+            ParserExtraVariable0.Value = dNoData
+            pParser.SetExpr(LCase(sExpr))
+            sOut = pParser.Eval().ToString()
+            Return sOut
+        Catch ex As Exception
+            sErr = ex.Message
+            sErrMsg = ex.Message
+            Return "Error"
+        End Try
+    End Function
+
+    ' Checks an expression of the raster calculator tool: bHasN tells whether raster N is given.
+    ' A raster variable without its raster gives "Error" with that name in sVarName; no raster
+    ' variable at all gives c_NoOperands; otherwise the value for all rasters at 1, as text.
+    Public Function ET_ParseExpression(ByVal pParser As Parser, ByVal bHas1 As Boolean, ByVal bHas2 As Boolean,
+                                       ByVal bHas3 As Boolean, ByVal bHas4 As Boolean, ByVal sExpr As String,
+                                       ByRef sValue As String, ByRef sVarName As String, ByRef sThirdName As String,
+                                       ByRef sFourthName As String) As String
+        Dim bHas As Boolean() = {bHas1, bHas2, bHas3, bHas4}
+        Dim bUsed As Boolean = False
+        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(LCase(sExpr), "[a-z_][a-z0-9_]*")
+            Dim i As Integer = Array.IndexOf(ParserRasterNames, m.Value)
+            If i < 0 Then Continue For
+            If Not bHas(i) Then
+                sVarName = m.Value
+                Return "Error"
+            End If
+            bUsed = True
+        Next
+        If Not bUsed Then Return muParser.c_NoOperands
+        Dim sErr As String = String.Empty
+        sValue = ET_ParseRasterCalcExp(pParser, 1, 1, 1, 1, 0, sExpr, sValue, sErr, sErr, sErr)
+        If Not IsNumeric(sValue) Then sVarName = sErr
+        Return sValue
+    End Function
+
 End Module
 End Namespace

@@ -186,5 +186,12 @@ Module LogFile
 
     End Function
 
+    ' Folder of ETLog.txt: the product's folder in the user's application data, made when missing.
+    Private Function ET_GetAppAdminDir() As String
+        Dim sPath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "FenlaNia")
+        Directory.CreateDirectory(sPath)
+        Return sPath
+    End Function
+
 End Module
 End Namespace

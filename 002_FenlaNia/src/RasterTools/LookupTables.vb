@@ -13,5 +13,52 @@ Namespace RasterTools
         Friend SecondaryStrings() As String = {"", "", "", "", "", "", "", "", "", "", _
                                                "", "", "", "", "", "", "", "", "", "", _
                                                ""}
+        ' The frame loaders. They would fill PrimaryIndexes and SecondaryIndexes from the product's
+        ' signatures; those are not part of the sources and none is made, so each loader leaves both
+        ' tables at zero and every frame check that sums them refuses.
+        Private Sub ClearIndexes()
+            Array.Clear(PrimaryIndexes, 0, PrimaryIndexes.Length)
+            Array.Clear(SecondaryIndexes, 0, SecondaryIndexes.Length)
+        End Sub
+
+        Friend Sub CheckSigs()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub LoadIndexes()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub InitIndexes()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub qr()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub GetMemoryAvailable()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub CheckModuleID()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub ET_Globals_Initialize()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub ET_OperatingModus()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub ET_Setup_Variables()
+            ClearIndexes()
+        End Sub
+
+        Friend Sub PRIVALIN_CheckRegistry()
+            ClearIndexes()
+        End Sub
     End Module
 End Namespace

@@ -1494,5 +1494,39 @@ Module MapDrawingHelpers
         End Try
 
     End Function
+
+    ' Point on Surface labels: the same drawing as ETS_DrawText, ETS_DrawSymbol and ETS_IsSuitableAll.
+    Public Sub PRIVALIN_DrawText(ByVal pPoint As IPoint, ByVal sText As String, ByVal bMap As Boolean, ByVal sName As String,
+                                 ByVal lColor As Integer, ByVal sFontName As String, ByVal iFontSize As Integer,
+                                 ByVal bBold As Boolean, ByVal bItalic As Boolean, ByVal bUnderline As Boolean)
+        ETS_DrawText(pPoint, sText, bMap, sName, lColor, sFontName, iFontSize, bBold, bItalic, bUnderline)
+    End Sub
+
+    Public Sub PRIVALIN_DrawSymbol(ByVal pPoint As IPoint, ByVal sName As String)
+        ETS_DrawSymbol(pPoint, sName)
+    End Sub
+
+    Public Function PRIVALIN_IsSuitableAll(ByVal sTyp As String) As Boolean
+        Return ETS_IsSuitableAll(sTyp)
+    End Function
+
+    ' Opens the graphics selection dialog with the names of the focus map's graphic elements.
+    Public Sub ETS_PopulateGraphicsDialog()
+        Dim pApp As ESRI.ArcGIS.Framework.IApplication = ElevationTools.MxApplication
+        Dim pMxd As IMxDocument = pApp.Document
+        Dim pGC As IGraphicsContainer = pMxd.FocusMap
+        Dim frmSelect As New SelectionForm
+        pGC.Reset()
+        Dim pElement As IElement = pGC.Next
+        Do Until pElement Is Nothing
+            Dim sName As String = CType(pElement, IElementProperties).Name
+            If Not String.IsNullOrEmpty(sName) AndAlso Not frmSelect.NamesComboBox.Items.Contains(sName) Then
+                frmSelect.NamesComboBox.Items.Add(sName)
+            End If
+            pElement = pGC.Next
+        Loop
+        frmSelect.Show()
+    End Sub
+
 End Module
 End Namespace

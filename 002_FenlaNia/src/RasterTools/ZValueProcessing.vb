@@ -471,5 +471,202 @@ Friend Module ZValueProcessing
 
     End Function
 
+    ' Output class with the fields of the input class (see FieldConverter).
+    Private Function ET_CreateFeatureClass(ByVal pInFC As IFeatureClass, ByVal sOutFName As String, ByVal sShapeType As String, ByVal sStatus As String, _
+                                           ByVal fieldDic As Dictionary(Of String, String), ByVal pSRef As ISpatialReference, ByVal bZ As Boolean, ByVal bM As Boolean) As IFeatureClass
+        Return FieldConverter.ET_CreateFeatureClassByTemplate(pInFC, sOutFName, sShapeType, sStatus, fieldDic, pSRef, bZ, bM)
+    End Function
+
+    Private Sub ET_InsertFeature(ByVal pCursor As IFeatureCursor, ByVal pBuffer As IFeatureBuffer, ByVal pFeature As IFeature, ByVal pGeo As IGeometry, _
+                                 ByVal nStatusField As Integer, ByVal fieldDic As Dictionary(Of String, String), ByVal sStatus As String, ByVal pExtra As Object)
+        FieldConverter.ET_InsertAsNewFeature(pCursor, pBuffer, pFeature, pGeo, nStatusField, fieldDic, sStatus, pExtra)
+    End Sub
+
+    ' Joins contour lines across gaps: an end of one line is joined to the nearest end of another
+    ' line of the same height (field sHeightField, else the Z of its first vertex) when they are at
+    ' most dGap apart; a line whose own ends are that close is closed. Joined lines keep the
+    ' attributes of the first of them.
+    Public Function ET_CleanContourGaps(ByVal pInFC As IFeatureClass, ByVal sOutFName As String, ByVal sHeightField As String, _
+                                        ByVal dGap As Double) As IFeatureClass
+        Dim pCursor As IFeatureCursor = Nothing
+        Dim pInsert As IFeatureCursor = Nothing
+        Try
+            Dim bZ As Boolean = ET_FCHasZ(pInFC)
+            Dim iHeight As Integer = pInFC.FindField(sHeightField)
+            Dim lines As New List(Of List(Of IPoint)), heights As New List(Of Double), owners As New List(Of IFeature)
+            pCursor = pInFC.Search(Nothing, False)
+            Dim pFeature As IFeature = pCursor.NextFeature
+            Do Until pFeature Is Nothing
+                Dim pParts As IGeometryCollection = TryCast(pFeature.ShapeCopy, IGeometryCollection)
+                For i As Integer = 0 To If(pParts Is Nothing, -1, pParts.GeometryCount - 1)
+                    Dim pPath As IPointCollection = CType(pParts.Geometry(i), IPointCollection)
+                    Dim pts As New List(Of IPoint)
+                    For j As Integer = 0 To pPath.PointCount - 1
+                        pts.Add(pPath.Point(j))
+                    Next
+                    If pts.Count < 2 Then Continue For
+                    lines.Add(pts)
+                    heights.Add(If(iHeight >= 0, CDbl(pFeature.Value(iHeight)), If(bZ, pts(0).Z, 0)))
+                    owners.Add(pFeature)
+                Next
+                pFeature = pCursor.NextFeature
+            Loop
+            ' Join ends until no pair of ends of equal height is within dGap.
+            Dim bJoined As Boolean = True
+            Do While bJoined
+                bJoined = False
+                For i As Integer = 0 To lines.Count - 1
+                    Dim pEnd As IPoint = lines(i)(lines(i).Count - 1)
+                    Dim iBest As Integer = -1, bBestAtStart As Boolean, dBest As Double = dGap
+                    For j As Integer = 0 To lines.Count - 1
+                        If j = i OrElse Math.Abs(heights(j) - heights(i)) > 0.000000001 Then Continue For
+                        For Each bAtStart As Boolean In {True, False}
+                            Dim pOther As IPoint = If(bAtStart, lines(j)(0), lines(j)(lines(j).Count - 1))
+                            Dim d As Double = Math.Sqrt((pOther.X - pEnd.X) ^ 2 + (pOther.Y - pEnd.Y) ^ 2)
+                            If d <= dBest Then iBest = j : bBestAtStart = bAtStart : dBest = d
+                        Next
+                    Next
+                    If iBest < 0 Then
+                        ' Try the start of line i by turning it round once.
+                        Dim pStart As IPoint = lines(i)(0)
+                        For j As Integer = 0 To lines.Count - 1
+                            If j = i OrElse Math.Abs(heights(j) - heights(i)) > 0.000000001 Then Continue For
+                            For Each pOther As IPoint In {lines(j)(0), lines(j)(lines(j).Count - 1)}
+                                If Math.Sqrt((pOther.X - pStart.X) ^ 2 + (pOther.Y - pStart.Y) ^ 2) <= dGap Then iBest = j
+                            Next
+                        Next
+                        If iBest >= 0 Then lines(i).Reverse() : bJoined = True
+                        Continue For
+                    End If
+                    Dim pNext As List(Of IPoint) = lines(iBest)
+                    If Not bBestAtStart Then pNext.Reverse()
+                    lines(i).AddRange(pNext)
+                    lines.RemoveAt(iBest) : heights.RemoveAt(iBest) : owners.RemoveAt(iBest)
+                    bJoined = True
+                    Exit For
+                Next
+            Loop
+            ' Close lines whose ends lie within dGap of each other.
+            For Each pts As List(Of IPoint) In lines
+                Dim p0 As IPoint = pts(0), p1 As IPoint = pts(pts.Count - 1)
+                Dim d As Double = Math.Sqrt((p1.X - p0.X) ^ 2 + (p1.Y - p0.Y) ^ 2)
+                If pts.Count > 2 AndAlso d > 0 AndAlso d <= dGap Then pts.Add(CType(CType(p0, ESRI.ArcGIS.esriSystem.IClone).Clone, IPoint))
+            Next
+
+            Dim fieldDic As New Dictionary(Of String, String)
+            Dim pOutFC As IFeatureClass = ET_CreateFeatureClass(pInFC, sOutFName, "Polyline", "", fieldDic, CType(pInFC, IGeoDataset).SpatialReference, bZ, False)
+            If pOutFC Is Nothing Then Return Nothing
+            pInsert = pOutFC.Insert(True)
+            Dim pBuffer As IFeatureBuffer = pOutFC.CreateFeatureBuffer
+            For k As Integer = 0 To lines.Count - 1
+                Dim pLine As IPointCollection = New Polyline
+                CType(pLine, IZAware).ZAware = bZ
+                For Each pt As IPoint In lines(k)
+                    pLine.AddPoint(pt)
+                Next
+                ET_InsertFeature(pInsert, pBuffer, owners(k), CType(pLine, IGeometry), -1, fieldDic, "", Nothing)
+            Next
+            pInsert.Flush()
+            Return pOutFC
+        Catch ex As Exception
+            ET_WriteLogEntry(ex.Message & ET_GetVerString(), "ET_CleanContourGaps", False)
+            Return Nothing
+        Finally
+            ET_ReleaseObject(pCursor)
+            ET_ReleaseObject(pInsert)
+        End Try
+    End Function
+
+    Public Function CleanContourGapsAndComplete(ByVal pInFC As IFeatureClass, ByVal sOutFName As String, ByVal sHeightField As String, _
+                                                ByVal dGap As Double) As IFeatureClass
+        Return ET_CleanContourGaps(pInFC, sOutFName, sHeightField, dGap)
+    End Function
+
+    ' One point per vertex of the polylines of pInFC, with its Z ("ZVALUE"), the slope in degrees
+    ' to the next vertex ("ZSLOPE") and the plan distance from the start of the line
+    ' ("ZDISTANCE"), rounded to iLinPrec / iAngPrec decimals; dNoData where a value is missing.
+    ' bZ makes the points Z-aware; bKeepFields adds the line's attributes. sTag labels log entries.
+    Public Function ET_Polyline_Z_Chars(ByVal pInFC As IFeatureClass, ByVal bZ As Boolean, ByVal sOutFName As String, _
+                                        ByRef pOutFC As IFeatureClass, ByVal sTag As String, ByVal iLinPrec As Integer, _
+                                        ByVal iAngPrec As Integer, ByVal dNoData As Double, ByVal bKeepFields As Boolean) As Boolean
+        Dim pCursor As IFeatureCursor = Nothing
+        Dim pInsert As IFeatureCursor = Nothing
+        Try
+            Dim fieldDic As New Dictionary(Of String, String)
+            Dim pSRef As ISpatialReference = CType(pInFC, IGeoDataset).SpatialReference
+            If bKeepFields Then
+                pOutFC = ET_CreateFeatureClass(pInFC, sOutFName, "Point", "", fieldDic, pSRef, bZ, False)
+            Else
+                pOutFC = FieldConverter.CreateFeatureClass(sOutFName, "", "Point", pSRef, "", bZ, False)
+            End If
+            If pOutFC Is Nothing Then Return False
+            For Each sField As String In {"ZVALUE", "ZSLOPE", "ZDISTANCE"}
+                WorkspaceTypeResolver.ET_AddField(pOutFC, sField, "Double", 16, 5, "", 0)
+            Next
+            Dim iZ As Integer = pOutFC.FindField("ZVALUE"), iSlope As Integer = pOutFC.FindField("ZSLOPE")
+            Dim iDist As Integer = pOutFC.FindField("ZDISTANCE")
+            pInsert = pOutFC.Insert(True)
+            Dim pBuffer As IFeatureBuffer = pOutFC.CreateFeatureBuffer
+            pCursor = pInFC.Search(Nothing, False)
+            Dim pFeature As IFeature = pCursor.NextFeature
+            Do Until pFeature Is Nothing
+                Dim pParts As IGeometryCollection = TryCast(pFeature.ShapeCopy, IGeometryCollection)
+                For i As Integer = 0 To If(pParts Is Nothing, -1, pParts.GeometryCount - 1)
+                    Dim pPath As IPointCollection = CType(pParts.Geometry(i), IPointCollection)
+                    Dim dAlong As Double = 0
+                    For j As Integer = 0 To pPath.PointCount - 1
+                        Dim pt As IPoint = pPath.Point(j)
+                        If j > 0 Then dAlong += Math.Sqrt((pt.X - pPath.Point(j - 1).X) ^ 2 + (pt.Y - pPath.Point(j - 1).Y) ^ 2)
+                        Dim dSlope As Double = dNoData
+                        If j < pPath.PointCount - 1 Then
+                            Dim pNext As IPoint = pPath.Point(j + 1)
+                            Dim dRun As Double = Math.Sqrt((pNext.X - pt.X) ^ 2 + (pNext.Y - pt.Y) ^ 2)
+                            If dRun > 0 AndAlso Not Double.IsNaN(pt.Z) AndAlso Not Double.IsNaN(pNext.Z) Then
+                                dSlope = Math.Round(Math.Atan((pNext.Z - pt.Z) / dRun) * 180 / Math.PI, iAngPrec)
+                            End If
+                        End If
+                        Dim pOut As IPoint = New PointClass
+                        pOut.PutCoords(pt.X, pt.Y)
+                        If bZ Then CType(pOut, IZAware).ZAware = True : pOut.Z = pt.Z
+                        If bKeepFields Then
+                            ET_InsertFeatureValues(pBuffer, pFeature, fieldDic)
+                        End If
+                        pBuffer.Shape = pOut
+                        pBuffer.Value(iZ) = If(Double.IsNaN(pt.Z), dNoData, Math.Round(pt.Z, iLinPrec))
+                        pBuffer.Value(iSlope) = dSlope
+                        pBuffer.Value(iDist) = Math.Round(dAlong, iLinPrec)
+                        pInsert.InsertFeature(pBuffer)
+                    Next
+                Next
+                pFeature = pCursor.NextFeature
+            Loop
+            pInsert.Flush()
+            Return True
+        Catch ex As Exception
+            ET_WriteLogEntry(ex.Message & ET_GetVerString(), sTag, False)
+            Return False
+        Finally
+            ET_ReleaseObject(pCursor)
+            ET_ReleaseObject(pInsert)
+        End Try
+    End Function
+
+    ' The line's attributes into the buffer, mapped through fieldDic.
+    Private Sub ET_InsertFeatureValues(ByVal pBuffer As IFeatureBuffer, ByVal pFeature As IFeature, ByVal fieldDic As Dictionary(Of String, String))
+        Dim pInFields As IFields = pFeature.Fields
+        For i As Integer = 0 To pInFields.FieldCount - 1
+            Dim sName As String = pInFields.Field(i).Name
+            If Not fieldDic.ContainsKey(sName) Then Continue For
+            Dim j As Integer = pBuffer.Fields.FindField(fieldDic(sName))
+            If j >= 0 AndAlso pBuffer.Fields.Field(j).Editable Then pBuffer.Value(j) = pFeature.Value(i)
+        Next
+    End Sub
+
+    Public Function ET_CreatePolylineCenterPoint(ByVal pInFC As IFeatureClass, ByVal bZ As Boolean, ByVal sOutFName As String, _
+                                                 ByRef pOutFC As IFeatureClass, ByVal sTag As String, ByVal iLinPrec As Integer, _
+                                                 ByVal iAngPrec As Integer, ByVal dNoData As Double, ByVal bKeepFields As Boolean) As Boolean
+        Return ET_Polyline_Z_Chars(pInFC, bZ, sOutFName, pOutFC, sTag, iLinPrec, iAngPrec, dNoData, bKeepFields)
+    End Function
+
 End Module
 End Namespace

@@ -1,0 +1,11 @@
+' The resource managers that tools and commands read named strings from; all read My/Resources.resx.
+' Keys differ only in case (glb_Integer, glb_integer), hence IgnoreCase.
+Namespace RasterTools
+    Friend Module ResourceManagers
+        Friend ReadOnly m_Translator As New Global.System.Resources.ResourceManager("My.Resources.Resources", GetType(ResourceManagers).Assembly) With {.IgnoreCase = True}
+        Friend ReadOnly m_LocalizationManager As Global.System.Resources.ResourceManager = m_Translator
+        Friend ReadOnly g_resourcemanager As Global.System.Resources.ResourceManager = m_Translator
+        Friend ReadOnly pResourceManager As Global.System.Resources.ResourceManager = m_Translator
+        Friend ReadOnly g_oRes As Global.System.Resources.ResourceManager = m_Translator
+    End Module
+End Namespace
