@@ -87,6 +87,10 @@ Public Class Dataset
     Public Sub FlushCache()
         GDALFlushCache(h)
     End Sub
+    ' Overviews of all bands at the given decimation factors.
+    Public Function BuildOverviews(resampling As String, overviewlist As Integer(), callback As Gdal.GDALProgressFuncDelegate, callback_data As String) As Integer
+        Return GDALBuildOverviews(h, resampling, overviewlist.Length, overviewlist, 0, Nothing, callback, IntPtr.Zero)
+    End Function
     Public Sub Dispose() Implements IDisposable.Dispose
         If h <> IntPtr.Zero Then GDALClose(h) : h = IntPtr.Zero
         GC.SuppressFinalize(Me)

@@ -19,6 +19,7 @@ Friend Module Native
     Declare Function GDALGetRasterXSize Lib "libgdal.so.32" (ds As IntPtr) As Integer
     Declare Function GDALGetRasterYSize Lib "libgdal.so.32" (ds As IntPtr) As Integer
     Declare Function GDALGetRasterCount Lib "libgdal.so.32" (ds As IntPtr) As Integer
+    Declare Function GDALBuildOverviews Lib "libgdal.so.32" (ds As IntPtr, resampling As String, n As Integer, levels As Integer(), nBands As Integer, bands As Integer(), progress As GDAL.Gdal.GDALProgressFuncDelegate, data As IntPtr) As Integer
     Declare Function GDALGetRasterBand Lib "libgdal.so.32" (ds As IntPtr, i As Integer) As IntPtr
     Declare Function GDALGetGeoTransform Lib "libgdal.so.32" (ds As IntPtr, <[In], Out> gt As Double()) As Integer
     Declare Function GDALSetGeoTransform Lib "libgdal.so.32" (ds As IntPtr, gt As Double()) As Integer
@@ -53,6 +54,9 @@ Friend Module Native
     Declare Function OGR_DS_GetLayer Lib "libgdal.so.32" (ds As IntPtr, i As Integer) As IntPtr
     Declare Function OGR_DS_CreateLayer Lib "libgdal.so.32" (ds As IntPtr, name As String, srs As IntPtr, type As Integer, opts As String()) As IntPtr
     Declare Function OGR_DS_ExecuteSQL Lib "libgdal.so.32" (ds As IntPtr, sql As String, filter As IntPtr, dialect As String) As IntPtr
+    Declare Function OGR_DS_GetLayerCount Lib "libgdal.so.32" (ds As IntPtr) As Integer
+    Declare Function OGR_DS_GetLayerByName Lib "libgdal.so.32" (ds As IntPtr, name As String) As IntPtr
+    Declare Function OGR_DS_DeleteLayer Lib "libgdal.so.32" (ds As IntPtr, i As Integer) As Integer
     Declare Sub OGR_DS_ReleaseResultSet Lib "libgdal.so.32" (ds As IntPtr, l As IntPtr)
     Declare Function OGR_DS_SyncToDisk Lib "libgdal.so.32" (ds As IntPtr) As Integer
     Declare Function OGR_L_GetName Lib "libgdal.so.32" (l As IntPtr) As IntPtr
@@ -68,18 +72,25 @@ Friend Module Native
     Declare Function OGR_L_GetNextFeature Lib "libgdal.so.32" (l As IntPtr) As IntPtr
     Declare Sub OGR_L_ResetReading Lib "libgdal.so.32" (l As IntPtr)
     Declare Function OGR_L_SyncToDisk Lib "libgdal.so.32" (l As IntPtr) As Integer
+    Declare Function OGR_L_SetAttributeFilter Lib "libgdal.so.32" (l As IntPtr, filter As String) As Integer
+    Declare Function OGR_L_DeleteField Lib "libgdal.so.32" (l As IntPtr, i As Integer) As Integer
+    Declare Function OGR_L_GetFIDColumn Lib "libgdal.so.32" (l As IntPtr) As IntPtr
+    Declare Function OGR_L_GetGeometryColumn Lib "libgdal.so.32" (l As IntPtr) As IntPtr
     Declare Sub OGR_L_SetSpatialFilter Lib "libgdal.so.32" (l As IntPtr, g As IntPtr)
     Declare Sub OGR_L_SetSpatialFilterRect Lib "libgdal.so.32" (l As IntPtr, x0 As Double, y0 As Double, x1 As Double, y1 As Double)
     Declare Function OGR_F_Create Lib "libgdal.so.32" (fd As IntPtr) As IntPtr
     Declare Sub OGR_F_Destroy Lib "libgdal.so.32" (f As IntPtr)
     Declare Function OGR_F_Clone Lib "libgdal.so.32" (f As IntPtr) As IntPtr
     Declare Function OGR_F_GetFID Lib "libgdal.so.32" (f As IntPtr) As Long
+    Declare Function OGR_F_SetFID Lib "libgdal.so.32" (f As IntPtr, fid As Long) As Integer
     Declare Function OGR_F_GetGeometryRef Lib "libgdal.so.32" (f As IntPtr) As IntPtr
     Declare Function OGR_F_SetGeometry Lib "libgdal.so.32" (f As IntPtr, g As IntPtr) As Integer
     Declare Function OGR_F_GetFieldIndex Lib "libgdal.so.32" (f As IntPtr, name As String) As Integer
     Declare Sub OGR_F_SetFieldInteger Lib "libgdal.so.32" (f As IntPtr, i As Integer, v As Integer)
     Declare Sub OGR_F_SetFieldDouble Lib "libgdal.so.32" (f As IntPtr, i As Integer, v As Double)
     Declare Sub OGR_F_SetFieldString Lib "libgdal.so.32" (f As IntPtr, i As Integer, v As String)
+    Declare Function OGR_F_IsFieldSetAndNotNull Lib "libgdal.so.32" (f As IntPtr, i As Integer) As Integer
+    Declare Sub OGR_F_SetFieldNull Lib "libgdal.so.32" (f As IntPtr, i As Integer)
     Declare Function OGR_F_GetFieldAsInteger Lib "libgdal.so.32" (f As IntPtr, i As Integer) As Integer
     Declare Function OGR_F_GetFieldAsDouble Lib "libgdal.so.32" (f As IntPtr, i As Integer) As Double
     Declare Function OGR_F_GetFieldAsString Lib "libgdal.so.32" (f As IntPtr, i As Integer) As IntPtr
@@ -113,11 +124,17 @@ Friend Module Native
     Declare Sub OGR_G_GetEnvelope Lib "libgdal.so.32" (g As IntPtr, <[In], Out> env As Double())
     Declare Function OGR_G_IsEmpty Lib "libgdal.so.32" (g As IntPtr) As Integer
     Declare Sub OGR_G_Segmentize Lib "libgdal.so.32" (g As IntPtr, maxLength As Double)
+    Declare Function OGR_G_GetCoordinateDimension Lib "libgdal.so.32" (g As IntPtr) As Integer
     ' OSR
     Declare Function OSRNewSpatialReference Lib "libgdal.so.32" (wkt As String) As IntPtr
     Declare Function OSRReference Lib "libgdal.so.32" (srs As IntPtr) As Integer
     Declare Sub OSRRelease Lib "libgdal.so.32" (srs As IntPtr)
     Declare Function OSRExportToWkt Lib "libgdal.so.32" (srs As IntPtr, ByRef wkt As IntPtr) As Integer
+    Declare Function OSRIsSameEx Lib "libgdal.so.32" (a As IntPtr, b As IntPtr, opts As String()) As Integer
+    Declare Sub OSRSetAxisMappingStrategy Lib "libgdal.so.32" (srs As IntPtr, strategy As Integer)
+    Declare Function OCTNewCoordinateTransformation Lib "libgdal.so.32" (src As IntPtr, dst As IntPtr) As IntPtr
+    Declare Sub OCTDestroyCoordinateTransformation Lib "libgdal.so.32" (ct As IntPtr)
+    Declare Function OCTTransform Lib "libgdal.so.32" (ct As IntPtr, n As Integer, <[In], Out> x As Double(), <[In], Out> y As Double(), <[In], Out> z As Double()) As Integer
 
     Friend Function Str(p As IntPtr) As String
         Return If(p = IntPtr.Zero, Nothing, Marshal.PtrToStringAnsi(p))

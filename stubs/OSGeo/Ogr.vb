@@ -3,10 +3,10 @@ Namespace OSGeo.OGR
 Public Enum wkbGeometryType
     wkbUnknown = 0 : wkbPoint = 1 : wkbLineString = 2 : wkbPolygon = 3 : wkbMultiPoint = 4 : wkbMultiLineString = 5 : wkbMultiPolygon = 6
     wkbLinearRing = 101
-    wkbPoint25D = &H80000001 : wkbLineString25D = &H80000002 : wkbPolygon25D = &H80000003 : wkbMultiPoint25D = &H80000004 : wkbMultiPolygon25D = &H80000006
+    wkbPoint25D = &H80000001 : wkbLineString25D = &H80000002 : wkbPolygon25D = &H80000003 : wkbMultiPoint25D = &H80000004 : wkbMultiLineString25D = &H80000005 : wkbMultiPolygon25D = &H80000006
 End Enum
 Public Enum FieldType
-    OFTInteger = 0 : OFTReal = 2 : OFTString = 4
+    OFTInteger = 0 : OFTReal = 2 : OFTString = 4 : OFTDate = 9 : OFTDateTime = 11 : OFTInteger64 = 12
 End Enum
 
 Public Class Ogr
@@ -40,6 +40,16 @@ Public Class DataSource
     Public Function GetLayerByIndex(index As Integer) As Layer
         Dim l = OGR_DS_GetLayer(h, index)
         Return If(l = IntPtr.Zero, Nothing, New Layer With {.h = l, .ds = Me})
+    End Function
+    Public Function GetLayerCount() As Integer
+        Return OGR_DS_GetLayerCount(h)
+    End Function
+    Public Function GetLayerByName(layer_name As String) As Layer
+        Dim l = OGR_DS_GetLayerByName(h, layer_name)
+        Return If(l = IntPtr.Zero, Nothing, New Layer With {.h = l, .ds = Me})
+    End Function
+    Public Function DeleteLayer(index As Integer) As Integer
+        Return OGR_DS_DeleteLayer(h, index)
     End Function
     Public Function CreateLayer(name As String, srs As OSR.SpatialReference, geom_type As wkbGeometryType, options As String()) As Layer
         Return New Layer With {.h = Chk(OGR_DS_CreateLayer(h, name, If(srs Is Nothing, IntPtr.Zero, srs.h), geom_type, Opts(options))), .ds = Me}
@@ -91,6 +101,18 @@ Public Class Layer
         Dim r = OGR_L_GetExtent(h, e, force)
         extent.MinX = e(0) : extent.MaxX = e(1) : extent.MinY = e(2) : extent.MaxY = e(3)
         Return r
+    End Function
+    Public Function GetFIDColumn() As String
+        Return Str(OGR_L_GetFIDColumn(h))
+    End Function
+    Public Function GetGeometryColumn() As String
+        Return Str(OGR_L_GetGeometryColumn(h))
+    End Function
+    Public Function SetAttributeFilter(filter As String) As Integer
+        Return OGR_L_SetAttributeFilter(h, filter)
+    End Function
+    Public Function DeleteField(iField As Integer) As Integer
+        Return OGR_L_DeleteField(h, iField)
     End Function
     Public Sub SetSpatialFilter(filter As Geometry)
         OGR_L_SetSpatialFilter(h, If(filter Is Nothing, IntPtr.Zero, filter.h))
@@ -196,6 +218,9 @@ Public Class Feature
     Public Function GetFID() As Long
         Return OGR_F_GetFID(h)
     End Function
+    Public Function SetFID(fid As Long) As Integer
+        Return OGR_F_SetFID(h, fid)
+    End Function
     Public Function GetGeometryRef() As Geometry
         Dim g = OGR_F_GetGeometryRef(h)
         Return If(g = IntPtr.Zero, Nothing, New Geometry(g, Me))
@@ -227,6 +252,12 @@ Public Class Feature
     End Sub
     Public Sub SetField(name As String, value As String)
         OGR_F_SetFieldString(h, Index(name), value)
+    End Sub
+    Public Function IsFieldSetAndNotNull(id As Integer) As Boolean
+        Return OGR_F_IsFieldSetAndNotNull(h, id) <> 0
+    End Function
+    Public Sub SetFieldNull(id As Integer)
+        OGR_F_SetFieldNull(h, id)
     End Sub
     Public Function GetFieldAsInteger(id As Integer) As Integer
         Return OGR_F_GetFieldAsInteger(h, id)
@@ -321,6 +352,9 @@ Public Class Geometry
     End Sub
     Public Function IsEmpty() As Boolean
         Return OGR_G_IsEmpty(h) <> 0
+    End Function
+    Public Function GetCoordinateDimension() As Integer
+        Return OGR_G_GetCoordinateDimension(h)
     End Function
     Public Sub Segmentize(dfMaxLength As Double)
         OGR_G_Segmentize(h, dfMaxLength)

@@ -64,12 +64,10 @@ Namespace FenlaNia
         Public Overrides Sub OnCreate(ByVal hook As Object)
             ' Frame verification
             Dim objCount As Integer
-            With RasterTools.LookupTables
-                .GetFrame()
-                ' Each PrimaryIndexes entry is weighted and summed, and the command stays usable
-                ' only when the total is exactly 28.
-                objCount = 2 * .PrimaryIndexes(5) + .PrimaryIndexes(2) + .PrimaryIndexes(9) + 2 * .PrimaryIndexes(8)
-            End With
+            RasterTools.LookupTables.GetFrame()
+            ' Each PrimaryIndexes entry is weighted and summed, and the command stays usable
+            ' only when the total is exactly 28.
+            objCount = 2 * RasterTools.LookupTables.PrimaryIndexes(5) + RasterTools.LookupTables.PrimaryIndexes(2) + RasterTools.LookupTables.PrimaryIndexes(9) + 2 * RasterTools.LookupTables.PrimaryIndexes(8)
             If objCount = 28 Then
             Else
                 ' On a mismatch this returns before the hook is stored, so

@@ -373,5 +373,8 @@ Public Class ETS_GPEUCDirection
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New ETS_GPEUCDirection()
+    End Function
 End Class
 End Namespace

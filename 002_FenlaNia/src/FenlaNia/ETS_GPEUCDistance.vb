@@ -370,5 +370,8 @@ End Property
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New ETS_GPEUCDistance()
+    End Function
 End Class
 End Namespace

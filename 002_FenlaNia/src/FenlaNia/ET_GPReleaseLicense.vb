@@ -208,5 +208,8 @@ Namespace FenlaNia
             End Try
         End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New ET_GPReleaseLicense()
+    End Function
     End Class
 End Namespace

@@ -508,5 +508,8 @@ Public Class IXLABEXAnalyzeTIN
     End Sub
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXAnalyzeTIN()
+    End Function
 End Class
 End Namespace

@@ -366,5 +366,8 @@ Public Class IXLABEXAspectFromEsriTIN : Implements IGPFunction, IGPToolBackgroun
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXAspectFromEsriTIN()
+    End Function
 End Class
 End Namespace

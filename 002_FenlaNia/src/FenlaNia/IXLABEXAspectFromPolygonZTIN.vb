@@ -304,6 +304,9 @@ Public Class IXLABEXAspectFromPolygonZTIN
             message.AddError(2, DisplayName & My.Resources.ETS_Exception & Err.Description)
         End Try
     End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXAspectFromPolygonZTIN()
+    End Function
 End Class
 End Namespace
 #End Region

@@ -416,5 +416,8 @@ Public Class IXLABEXBuildESRITIN
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXBuildESRITIN()
+    End Function
 End Class
 End Namespace

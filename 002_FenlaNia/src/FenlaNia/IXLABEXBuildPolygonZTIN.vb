@@ -527,5 +527,8 @@ Public Class IXLABEXBuildPolygonZTIN
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXBuildPolygonZTIN()
+    End Function
 End Class
 End Namespace

@@ -402,5 +402,8 @@ Public Class IXLABEXChangeRasterType
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXChangeRasterType()
+    End Function
 End Class
 End Namespace

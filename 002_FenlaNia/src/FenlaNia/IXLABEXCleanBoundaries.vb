@@ -435,6 +435,9 @@ Public Class IXLABEXCleanBoundaries
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCleanBoundaries()
+    End Function
 End Class
 
 End Namespace

@@ -395,5 +395,8 @@ Public Class IXLABEXCleanContourGaps
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCleanContourGaps()
+    End Function
 End Class
 End Namespace

@@ -508,5 +508,8 @@ Public Class IXLABEXCleanPolylineZSpikes
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCleanPolylineZSpikes()
+    End Function
 End Class
 End Namespace

@@ -519,5 +519,8 @@ Public Class IXLABEXClipRasterWithEnvelope
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXClipRasterWithEnvelope()
+    End Function
 End Class
 End Namespace

@@ -420,5 +420,8 @@ Public Class IXLABEXClipRasterWithPolygons
 
         End Try
     End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXClipRasterWithPolygons()
+    End Function
 End Class
 End Namespace

@@ -446,5 +446,8 @@ Shutdown:
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXContourToRaster()
+    End Function
 End Class
 End Namespace

@@ -382,5 +382,8 @@ Public Class IXLABEXContoursFromEsriTIN
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXContoursFromEsriTIN()
+    End Function
 End Class
 End Namespace

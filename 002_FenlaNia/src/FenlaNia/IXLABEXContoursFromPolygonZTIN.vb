@@ -472,5 +472,8 @@ Public Class IXLABEXContoursFromPolygonZTIN
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXContoursFromPolygonZTIN()
+    End Function
 End Class
 End Namespace

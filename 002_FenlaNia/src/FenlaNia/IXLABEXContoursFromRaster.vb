@@ -455,5 +455,8 @@ Public Class IXLABEXContoursFromRaster
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXContoursFromRaster()
+    End Function
 End Class
 End Namespace

@@ -572,5 +572,8 @@ Public Class IXLABEXCostAllocationRaster
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCostAllocationRaster()
+    End Function
 End Class
 End Namespace

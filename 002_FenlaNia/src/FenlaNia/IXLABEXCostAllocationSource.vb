@@ -543,5 +543,8 @@ Public Class IXLABEXCostAllocationSource
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCostAllocationSource()
+    End Function
 End Class
 End Namespace

@@ -478,6 +478,9 @@ Public Class IXLABEXCostDistanceRaster
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCostDistanceRaster()
+    End Function
 End Class
 
 End Namespace

@@ -7,7 +7,7 @@ Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.ArcMapUI
-
+Imports ESRI.ArcGIS.DataSourcesRaster
 Imports ESRI.ArcGIS.Geoprocessing
 Imports ESRI.ArcGIS.ADF
 Imports ESRI.ArcGIS.Geometry
@@ -518,5 +518,8 @@ Public Class IXLABEXCostDistanceSource
 
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCostDistanceSource()
+    End Function
 End Class
 End Namespace

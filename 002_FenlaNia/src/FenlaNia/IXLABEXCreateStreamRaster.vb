@@ -536,5 +536,8 @@ FinallyExit:
     End Property
 
 #End Region
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCreateStreamRaster()
+    End Function
 End Class
 End Namespace

@@ -597,6 +597,9 @@ CleanUpBail:
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCutFillEsriTIN()
+    End Function
 End Class
 
 End Namespace

@@ -480,5 +480,8 @@ Public Class IXLABEXCutFillPolygonZTIN
 #End Region
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXCutFillPolygonZTIN()
+    End Function
 End Class
 End Namespace

@@ -612,5 +612,8 @@ Public Class IXLABEXDensity
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXDensity()
+    End Function
 End Class
 End Namespace

@@ -448,5 +448,8 @@ Public Class IXLABEXEdgesEsriTIN
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXEdgesEsriTIN()
+    End Function
 End Class
 End Namespace

@@ -393,5 +393,8 @@ Check_done:
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXEdgesPolygonZTIN()
+    End Function
 End Class
 End Namespace

@@ -435,5 +435,8 @@ Public Class IXLABEXEraseRasterWithPolygons
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXEraseRasterWithPolygons()
+    End Function
 End Class
 End Namespace

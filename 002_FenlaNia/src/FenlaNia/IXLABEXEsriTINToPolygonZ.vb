@@ -784,5 +784,8 @@ Implements IGPFunction, IGPToolBackground
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXEsriTINToPolygonZ()
+    End Function
 End Class
 End Namespace

@@ -194,7 +194,7 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
                                 End If
                                 If pInValDT.DataType.Name = "DETin" Then
                                     If gpUtilities.Exists(pInValDT) Then
-                                        Dim pDT As IDataset = gpUtilities.OpenDataset(pInValDT)
+                                        Dim pDT As IDataset = CType(gpUtilities.OpenDataset(pInValDT), IDataset)
                                         pInGeoDS = CType(pDT, IGeoDataset)
                                     End If
                                 ElseIf pInValDT.DataType.Name = "GPTinLayerType" Then
@@ -315,7 +315,7 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
             If pInValDT.DataType.Name = "DETin" Then
                 Dim pTIN As IDataset
                 If gpUtilities.Exists(pInValDT) Then
-                    pTIN = (gpUtilities.OpenDataset(pInValDT))
+                    pTIN = CType(gpUtilities.OpenDataset(pInValDT), IDataset)
                     pDsTIN = CType(pTIN, ITin)
                 End If
             ElseIf pInValDT.DataType.Name = "GPTinLayerType" Then
@@ -414,6 +414,9 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
     End Sub
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXEsriTINToRaster()
+    End Function
 End Class
 
 End Namespace

@@ -364,5 +364,8 @@ Public Class IXLABEXExtractOutlets
 
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXExtractOutlets()
+    End Function
 End Class
 End Namespace

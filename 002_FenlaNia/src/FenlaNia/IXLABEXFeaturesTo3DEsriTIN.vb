@@ -416,5 +416,8 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFeaturesTo3DEsriTIN()
+    End Function
 End Class
 End Namespace

@@ -467,6 +467,9 @@ Public Class IXLABEXFeaturesTo3DPolygonZTIN
 #End Region
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFeaturesTo3DPolygonZTIN()
+    End Function
 End Class
 
 End Namespace

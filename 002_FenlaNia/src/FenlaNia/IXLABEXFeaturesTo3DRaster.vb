@@ -501,5 +501,8 @@ Public Class IXLABEXFeaturesTo3DRaster
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFeaturesTo3DRaster()
+    End Function
 End Class
 End Namespace

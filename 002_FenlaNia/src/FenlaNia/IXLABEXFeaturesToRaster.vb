@@ -527,6 +527,9 @@ Public Class IXLABEXFeaturesToRaster
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFeaturesToRaster()
+    End Function
 End Class
 
 End Namespace

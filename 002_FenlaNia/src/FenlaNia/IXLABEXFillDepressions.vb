@@ -359,6 +359,9 @@ Public Class IXLABEXFillDepressions
     End Sub
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFillDepressions()
+    End Function
 End Class
 
 End Namespace

@@ -392,5 +392,8 @@ Public Class IXLABEXFlowAccumulationD8
         End Try
     End Sub
 #End Region
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFlowAccumulationD8()
+    End Function
 End Class 'IXLABEXFlowAccumulationD8
 End Namespace

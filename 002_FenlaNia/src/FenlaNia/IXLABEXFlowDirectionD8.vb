@@ -538,5 +538,8 @@ Public Class IXLABEXFlowDirectionD8
 
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFlowDirectionD8()
+    End Function
 End Class
 End Namespace

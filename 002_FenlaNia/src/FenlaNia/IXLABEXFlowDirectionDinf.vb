@@ -422,5 +422,8 @@ Public Class IXLABEXFlowDirectionDinf
    End Sub
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFlowDirectionDinf()
+    End Function
 End Class
 End Namespace

@@ -549,6 +549,9 @@ Public Class IXLABEXFocalStatistics
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXFocalStatistics()
+    End Function
 End Class
 
 #End Region

@@ -373,5 +373,8 @@ Namespace FenlaNia
             End Try
 
         End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXGeneralCurvature()
+    End Function
     End Class
 End Namespace

@@ -462,5 +462,8 @@ Public Class IXLABEXInvertRaster
     End Sub
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXInvertRaster()
+    End Function
 End Class
 End Namespace

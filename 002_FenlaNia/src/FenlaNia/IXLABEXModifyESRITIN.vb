@@ -409,5 +409,8 @@ Public Class IXLABEXModifyESRITIN
         End Try
         Return
     End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXModifyESRITIN()
+    End Function
 End Class
 End Namespace

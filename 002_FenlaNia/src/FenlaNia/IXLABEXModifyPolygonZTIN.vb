@@ -546,5 +546,8 @@ Public Class IXLABEXModifyPolygonZTIN
 
         End Try
     End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXModifyPolygonZTIN()
+    End Function
 End Class
 End Namespace

@@ -397,5 +397,8 @@ Public Class IXLABEXMultipatchToPolygon
             message.AddError(2, DisplayName & ": " & Err.Description)
         End Try
     End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXMultipatchToPolygon()
+    End Function
 End Class
 End Namespace

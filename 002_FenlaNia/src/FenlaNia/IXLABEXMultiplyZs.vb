@@ -370,5 +370,8 @@ Public Class IXLABEXMultiplyZs
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXMultiplyZs()
+    End Function
 End Class
 End Namespace

@@ -408,5 +408,8 @@ Public Class IXLABEXNoFlowAreas
 
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXNoFlowAreas()
+    End Function
 End Class
 End Namespace

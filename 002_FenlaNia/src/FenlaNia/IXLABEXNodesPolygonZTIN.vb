@@ -525,5 +525,8 @@ Public Class IXLABEXNodesPolygonZTIN
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXNodesPolygonZTIN()
+    End Function
 End Class
 End Namespace

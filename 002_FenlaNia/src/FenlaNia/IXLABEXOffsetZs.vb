@@ -362,5 +362,8 @@ Public Class IXLABEXOffsetZs
 #End Region
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXOffsetZs()
+    End Function
 End Class
 End Namespace

@@ -385,5 +385,8 @@ Public Class IXLABEXPeaksAndSinksEsriTIN
 
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPeaksAndSinksEsriTIN()
+    End Function
 End Class
 End Namespace

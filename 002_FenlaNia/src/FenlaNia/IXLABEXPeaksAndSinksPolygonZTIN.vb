@@ -403,5 +403,8 @@ Public Class IXLABEXPeaksAndSinksPolygonZTIN
    End Sub
 
    #End Region
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPeaksAndSinksPolygonZTIN()
+    End Function
 End Class
 End Namespace

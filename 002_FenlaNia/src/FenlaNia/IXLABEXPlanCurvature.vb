@@ -372,5 +372,8 @@ CreateOutput:
     End Sub
 
 #End Region
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPlanCurvature()
+    End Function
 End Class
 End Namespace

@@ -657,5 +657,8 @@ Public Class IXLABEXPointStatistics
         End Try
     End Sub
 #End Region
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPointStatistics()
+    End Function
 End Class
 End Namespace

@@ -433,5 +433,8 @@ End If
 
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPolygon3dCharsEsriTIN()
+    End Function
 End Class
 End Namespace

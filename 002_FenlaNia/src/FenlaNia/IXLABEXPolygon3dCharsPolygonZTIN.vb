@@ -419,5 +419,8 @@ Public Class IXLABEXPolygon3dCharsPolygonZTIN
         ' No custom renderer is supplied for any parameter.
         GetRenderer = Nothing
     End Function
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPolygon3dCharsPolygonZTIN()
+    End Function
 End Class
 End Namespace

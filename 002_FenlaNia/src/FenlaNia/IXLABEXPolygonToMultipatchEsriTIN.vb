@@ -497,6 +497,9 @@ Namespace FenlaNia
         End Sub
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPolygonToMultipatchEsriTIN()
+    End Function
     End Class
 
 

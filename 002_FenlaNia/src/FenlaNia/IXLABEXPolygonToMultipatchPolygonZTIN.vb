@@ -495,5 +495,8 @@ Public Class IXLABEXPolygonToMultipatchPolygonZTIN
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPolygonToMultipatchPolygonZTIN()
+    End Function
 End Class
 End Namespace

@@ -330,5 +330,8 @@ Public Class IXLABEXPolygonZToEsriTIN
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPolygonZToEsriTIN()
+    End Function
 End Class
 End Namespace

@@ -579,5 +579,8 @@ Public Class IXLABEXPolylineZChars
             message.AddError(2, DisplayName & My.Resources.logMessageToolFailed & Err.Description)
         End Try
     End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXPolylineZChars()
+    End Function
 End Class
 End Namespace

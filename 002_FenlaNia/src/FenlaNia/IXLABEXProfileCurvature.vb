@@ -443,5 +443,8 @@ Public Class IXLABEXProfileCurvature
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXProfileCurvature()
+    End Function
 End Class
 End Namespace

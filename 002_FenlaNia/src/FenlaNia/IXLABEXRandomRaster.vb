@@ -657,5 +657,8 @@ Public Class IXLABEXRandomRaster
 
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXRandomRaster()
+    End Function
 End Class
 End Namespace

@@ -374,5 +374,8 @@ Public Class IXLABEXRasterAspect
             message.AddError(2, IGPFunction_DisplayName & " function error: " & Err.Description)
         End Try
     End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXRasterAspect()
+    End Function
 End Class
 End Namespace

@@ -760,5 +760,8 @@ Public Class IXLABEXRasterCalculator
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXRasterCalculator()
+    End Function
 End Class
 End Namespace

@@ -486,5 +486,8 @@ Public Class IXLABEXRasterCutFill
         End Try
     End Sub
 #End Region
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXRasterCutFill()
+    End Function
 End Class
 End Namespace

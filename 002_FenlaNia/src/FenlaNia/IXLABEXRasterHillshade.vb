@@ -474,5 +474,8 @@ Public Class IXLABEXRasterHillshade
         End Try
     End Sub
 #End Region
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXRasterHillshade()
+    End Function
 End Class
 End Namespace

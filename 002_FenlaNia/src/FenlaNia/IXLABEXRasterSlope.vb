@@ -418,5 +418,8 @@ Public Class IXLABEXRasterSlope
 #End Region
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXRasterSlope()
+    End Function
 End Class
 End Namespace

@@ -442,5 +442,8 @@ Public Class IXLABEXRasterVolume
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXRasterVolume()
+    End Function
 End Class
 End Namespace

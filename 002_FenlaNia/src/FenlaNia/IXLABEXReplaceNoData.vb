@@ -533,5 +533,8 @@ Implements IGPToolBackground
                 & Err.Description)
         End Try
     End Sub
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXReplaceNoData()
+    End Function
 End Class
 End Namespace

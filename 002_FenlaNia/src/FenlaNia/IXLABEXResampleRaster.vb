@@ -605,5 +605,8 @@ Public Class IXLABEXResampleRaster
 
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXResampleRaster()
+    End Function
 End Class
 End Namespace

@@ -362,5 +362,8 @@ Public Class IXLABEXSlopeFromEsriTIN : Implements IGPFunction, IGPToolBackground
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXSlopeFromEsriTIN()
+    End Function
 End Class
 End Namespace

@@ -405,5 +405,8 @@ Public Class IXLABEXSlopeFromPolygonZTIN
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXSlopeFromPolygonZTIN()
+    End Function
 End Class
 End Namespace

@@ -583,5 +583,8 @@ Public Class IXLABEXSmoothRaster
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXSmoothRaster()
+    End Function
 End Class
 End Namespace

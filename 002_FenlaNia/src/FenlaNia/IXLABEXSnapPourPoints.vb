@@ -527,5 +527,8 @@ Public Class IXLABEXSnapPourPoints
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXSnapPourPoints()
+    End Function
 End Class
 End Namespace

@@ -636,5 +636,8 @@ Public Class IXLABEXSplitPolylineBySlope
   End Sub
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXSplitPolylineBySlope()
+    End Function
 End Class
 End Namespace

@@ -523,5 +523,8 @@ Public Class IXLABEXStrahlerStreamOrder
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXStrahlerStreamOrder()
+    End Function
 End Class
 End Namespace

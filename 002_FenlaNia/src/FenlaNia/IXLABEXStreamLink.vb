@@ -498,5 +498,8 @@ CALCULATE:
 
         End Set
     End Property
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXStreamLink()
+    End Function
 End Class
 End Namespace

@@ -582,5 +582,8 @@ Public Class IXLABEXViewshed
   End Sub
 
 #End Region
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXViewshed()
+    End Function
 End Class
 End Namespace

@@ -629,6 +629,9 @@ Public Class IXLABEXVisibilityEsriTIN
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXVisibilityEsriTIN()
+    End Function
 End Class
 
 End Namespace

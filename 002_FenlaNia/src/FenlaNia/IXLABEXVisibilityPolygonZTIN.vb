@@ -640,5 +640,8 @@ Public Class IXLABEXVisibilityPolygonZTIN
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXVisibilityPolygonZTIN()
+    End Function
 End Class
 End Namespace

@@ -593,5 +593,8 @@ Public Class IXLABEXVolumeBetweenRasters
     End Sub
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXVolumeBetweenRasters()
+    End Function
 End Class
 End Namespace

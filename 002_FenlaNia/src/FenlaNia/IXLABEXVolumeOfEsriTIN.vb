@@ -368,6 +368,9 @@ Namespace FenlaNia
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXVolumeOfEsriTIN()
+    End Function
 	End Class
 
 End Namespace

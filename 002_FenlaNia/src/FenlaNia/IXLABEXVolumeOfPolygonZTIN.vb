@@ -444,5 +444,8 @@ Public Class IXLABEXVolumeOfPolygonZTIN
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXVolumeOfPolygonZTIN()
+    End Function
 End Class
 End Namespace

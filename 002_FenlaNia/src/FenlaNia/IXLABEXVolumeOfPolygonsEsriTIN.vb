@@ -532,5 +532,8 @@ Public Class IXLABEXVolumeOfPolygonsEsriTIN
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXVolumeOfPolygonsEsriTIN()
+    End Function
 End Class
 End Namespace

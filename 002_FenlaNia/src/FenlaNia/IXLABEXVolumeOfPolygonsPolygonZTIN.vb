@@ -499,5 +499,8 @@ Public Class IXLABEXVolumeOfPolygonsPolygonZTIN
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXVolumeOfPolygonsPolygonZTIN()
+    End Function
 End Class
 End Namespace

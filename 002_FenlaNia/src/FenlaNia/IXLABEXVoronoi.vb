@@ -381,5 +381,8 @@ Public Class IXLABEXVoronoi
 
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXVoronoi()
+    End Function
 End Class
 End Namespace

@@ -491,6 +491,9 @@ SkipAll:
         End Try
     End Sub
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXWeightedVoronoi()
+    End Function
 End Class
 
 End Namespace

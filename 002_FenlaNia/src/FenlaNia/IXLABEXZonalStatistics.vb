@@ -539,6 +539,9 @@ Public Class IXLABEXZonalStatistics
 #End Region
 
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New IXLABEXZonalStatistics()
+    End Function
 End Class
 
 End Namespace

@@ -498,5 +498,8 @@ Public Class SurfaceRasterTool
     End Sub
 #End Region
 
+    Public Shared Function IXLABEXTool() As ESRI.ArcGIS.Geoprocessing.IGPFunction
+        Return New SurfaceRasterTool()
+    End Function
 End Class
 End Namespace

@@ -37,6 +37,34 @@ Namespace RasterTools
             Return ET_KeyPress(tBox, ch, bMinus)
         End Function
 
+        Public Function EnforceNumeric(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
+            Return ET_KeyPress(tBox, ch, bMinus)
+        End Function
+
+        Public Function GetDecimal(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
+            Return ET_KeyPress(tBox, ch, bMinus)
+        End Function
+
+        Public Function KeyNumCheck(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
+            Return ET_KeyPress(tBox, ch, bMinus)
+        End Function
+
+        Public Function NumberFilter(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
+            Return ET_KeyPress(tBox, ch, bMinus)
+        End Function
+
+        Public Function ET_KeyPressEventHandler(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
+            Return ET_KeyPress(tBox, ch, bMinus)
+        End Function
+
+        Public Function ET_KeyPress_ValueOnly(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
+            Return ET_KeyPress(tBox, ch, bMinus)
+        End Function
+
+        Public Function ET_ControlDecimalKeyPress(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
+            Return ET_KeyPress(tBox, ch, bMinus)
+        End Function
+
         ' Layer names: letters, digits, underscore and space (ET_CheckFieldName); control keys pass.
         Public Function ET_CheckForValidLayerName(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
             Return Not Char.IsControl(ch) AndAlso Not ET_CheckFieldName(tBox, ch)

@@ -359,6 +359,10 @@ Namespace RasterTools
         Public Function Check_Bildpolygon(ByVal sTask As String) As Boolean
             Return ET_LogTask(sTask)
         End Function
+
+        Public Function ET_GP_EscapeKeyPress(ByVal sTask As String) As Boolean
+            Return ET_LogTask(sTask)
+        End Function
 #End Region
 
     End Module

@@ -343,8 +343,8 @@ Namespace RasterTools
         End Sub
 
         Public Sub ReleaseObjects()
-            GC.Collect()
-            GC.WaitForPendingFinalizers()
+            System.GC.Collect()
+            System.GC.WaitForPendingFinalizers()
         End Sub
 #End Region
 
@@ -446,6 +446,10 @@ Namespace RasterTools
         End Function
 
         Public Function UpdateBackgroundLicense() As Boolean
+            Return ET_LicenceGranted()
+        End Function
+
+        Public Function ETS_WakeUpExtension() As Boolean
             Return ET_LicenceGranted()
         End Function
 #End Region
@@ -652,6 +656,10 @@ Namespace RasterTools
         End Function
 
         Public Function SupportsBackgroundProcessing() As Boolean
+            Return ET_BackgroundAllowed()
+        End Function
+
+        Public Function ETS_IsGEPInstalled() As Boolean
             Return ET_BackgroundAllowed()
         End Function
 #End Region

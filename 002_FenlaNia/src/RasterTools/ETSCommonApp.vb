@@ -1,27 +1,14 @@
 Namespace ETSCommonApp
 
-    ''' <summary>
-    ''' The product's licence in use (ProductConstants.LicenseUsage). No licence is ever obtained, so
-    ''' there is none to release.
-    ''' </summary>
-    Friend Class ETGuse
-        Friend Function ReleaseLicense() As Boolean
-            Return False
-        End Function
-    End Class
-
-    ''' <summary>
-    ''' The string table of the common library, looked up by key. Its strings are not part of the
-    ''' sources, so every lookup returns String.Empty, like EmbeddedResources.
-    ''' </summary>
-    Friend Class ResourceTable
-        Friend Function GetString(ByVal key As String) As String
-            Return String.Empty
-        End Function
-    End Class
+    ' ETGuse, the licence in use, is the Hydrology library's (ETSCommonApp.ETGuse there).
 
     Friend Module CommonResources
-        Friend ReadOnly gResourceManager As New ResourceTable
+        ' The common library's named strings are the add-in's: the same table the tools read.
+        Friend ReadOnly Property gResourceManager As System.Resources.ResourceManager
+            Get
+                Return Global.RasterTools.ResourceManagers.m_Translator
+            End Get
+        End Property
     End Module
 
     Friend Module ET

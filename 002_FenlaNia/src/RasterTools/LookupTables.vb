@@ -21,6 +21,10 @@ Namespace RasterTools
             Array.Clear(SecondaryIndexes, 0, SecondaryIndexes.Length)
         End Sub
 
+        Friend Sub GetFrame()
+            ClearIndexes()
+        End Sub
+
         Friend Sub CheckSigs()
             ClearIndexes()
         End Sub

@@ -1528,5 +1528,10 @@ Module MapDrawingHelpers
         frmSelect.Show()
     End Sub
 
+    ' The module's hidden strings (EmbeddedResources).
+    Private Function ReString(ByVal id As Integer) As String
+        Return EmbeddedResources.GetString(id)
+    End Function
+
 End Module
 End Namespace

@@ -488,8 +488,7 @@ Module TempRasterManager
                 Dim pWsFact_Tmp As IWorkspaceFactory
                 Dim pWorkspace_Tmp As IWorkspace
 
-                pType = Type.GetTypeFromProgID("esriDataSourcesRaster.RasterWorkspaceFactory")
-                pObject = Activator.CreateInstance(pType)
+                pObject = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
 
                 pWsFact_Tmp = pObject
 
@@ -562,8 +561,7 @@ Module TempRasterManager
                 Dim pWsFact_Tmp As IWorkspaceFactory
                 Dim pWorkspace_Tmp As IWorkspace
 
-                pType = Type.GetTypeFromProgID("esriDataSourcesRaster.RasterWorkspaceFactory")
-                pObject = Activator.CreateInstance(pType)
+                pObject = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
 
                 pWsFact_Tmp = pObject
 
@@ -646,8 +644,7 @@ Module TempRasterManager
 
                     Dim pType As Type
                     Dim pObject As Object
-                    pType = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
-                    pObject = Activator.CreateInstance(pType)
+                    pObject = CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory")
 
                     pWsFact_Final = pObject
 
@@ -659,8 +656,7 @@ Module TempRasterManager
 
                     Dim pType As Type
                     Dim pObject As Object
-                    pType = Type.GetTypeFromProgID("esriDataSourcesGDB.AccessWorkspaceFactory")
-                    pObject = Activator.CreateInstance(pType)
+                    pObject = CreateObject("esriDataSourcesGDB.AccessWorkspaceFactory")
 
                     pWsFact_Final = pObject
 
@@ -674,8 +670,7 @@ Module TempRasterManager
                     Dim pType As Type
 
                     Dim pObject As Object
-                    pType = Type.GetTypeFromProgID("esriDataSourcesRaster.RasterWorkspaceFactory")
-                    pObject = Activator.CreateInstance(pType)
+                    pObject = CreateObject("esriDataSourcesRaster.RasterWorkspaceFactory")
 
                     pWsFact_Final = pObject
 
@@ -917,14 +912,12 @@ Module TempRasterManager
             ' catch reports the name as taken.
             Select Case sOutputType
                 Case "PGDB_GRID"
-                    pType = Type.GetTypeFromProgID("esriDataSourcesGDB.AccessWorkspaceFactory")
-                    pObject = Activator.CreateInstance(pType)
+                    pObject = CreateObject("esriDataSourcesGDB.AccessWorkspaceFactory")
 
                     pTmpWSFact = pObject
 
                 Case "FGDB_GRID"
-                    pType = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
-                    pObject = Activator.CreateInstance(pType)
+                    pObject = CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory")
 
                     pTmpWSFact = pObject
             End Select

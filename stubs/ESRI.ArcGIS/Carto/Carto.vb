@@ -113,6 +113,11 @@ Namespace ESRI.ArcGIS.Carto
         Property Label(Index As Integer) As String
         Property Symbol(Index As Integer) As ISymbol
     End Interface
+    Public Interface IInvalidArea
+        Property Display As IScreenDisplay
+        Sub Add(unk As Object)
+        Sub Invalidate(screenCache As Short)
+    End Interface
     Public Interface IBasicDocumentDefaultSymbols
         ReadOnly Property MarkerSymbol As IMarkerSymbol
         ReadOnly Property LineSymbol As ILineSymbol
@@ -438,6 +443,19 @@ Namespace ESRI.ArcGIS.Carto
         End Property
     End Class
     <Runtime.InteropServices.CoClass(GetType(RasterClassifyColorRampRendererClass))> Public Interface RasterClassifyColorRampRenderer : Inherits IRasterRenderer, IRasterClassifyColorRampRenderer : End Interface
+
+    ' Collects what must be redrawn; the stand-in display has no cached screen to invalidate.
+    Public Class InvalidAreaClass : Implements IInvalidArea, InvalidArea
+        Public ReadOnly Items As New List(Of Object)
+        Public Property Display As IScreenDisplay Implements IInvalidArea.Display
+        Public Sub Add(unk As Object) Implements IInvalidArea.Add
+            Items.Add(unk)
+        End Sub
+        Public Sub Invalidate(screenCache As Short) Implements IInvalidArea.Invalidate
+            Items.Clear()
+        End Sub
+    End Class
+    <Runtime.InteropServices.CoClass(GetType(InvalidAreaClass))> Public Interface InvalidArea : Inherits IInvalidArea : End Interface
 
     Public Enum esriViewDrawPhase
         esriViewNone = 0

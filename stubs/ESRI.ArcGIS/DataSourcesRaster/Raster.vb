@@ -9,6 +9,9 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         Function ToPixelColumn(dX As Double) As Integer
         Function ToPixelRow(dY As Double) As Integer
     End Interface
+    Public Interface IRasterWorkspace
+        Function OpenRasterDataset(Name As String) As IRasterDataset
+    End Interface
     Public Interface IRasterBandCollection
         ReadOnly Property Count As Integer
         Function Item(Index As Integer) As IRasterBand
@@ -80,17 +83,27 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             End Select
             Return rstPixelType.PT_UNKNOWN
         End Function
+        ' GDAL cannot write ArcInfo grids (its AIG driver only reads them): a GRID output is written as a GeoTIFF
+        ' under the grid's name. Rasters in a geodatabase are not written either.
         Public Function DriverName(fmt As String) As String
             Select Case fmt.ToUpperInvariant()
-                Case "TIFF" : Return "GTiff"
+                Case "TIFF", "GRID" : Return "GTiff"
                 Case "IMAGINE IMAGE" : Return "HFA"
                 Case "BMP", "PNG" : Return fmt.ToUpperInvariant()
                 Case "JPG" : Return "JPEG"
             End Select
             Return Nothing
         End Function
+        ' Overviews at factors 2, 4, 8, ... down to about 256 cells, into GDAL's external .ovr file.
         Public Sub BuildPyramids(path As String)
-            Throw New NotImplementedException("IRasterPyramid.Create")
+            Using ds = Open(path)
+                Dim levels As New List(Of Integer), size = Math.Max(ds.RasterXSize, ds.RasterYSize)
+                Do While size \ (2 << levels.Count) >= 128
+                    levels.Add(2 << levels.Count)
+                Loop
+                If levels.Count = 0 Then levels.Add(2)
+                If ds.BuildOverviews("NEAREST", levels.ToArray(), Nothing, Nothing) <> 0 Then Throw New InvalidOperationException("Building pyramids for " & path & " failed")
+            End Using
         End Sub
     End Module
 
@@ -164,6 +177,7 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             Return d IsNot Nothing AndAlso Gdal.GetDriverByName(d) IsNot Nothing
         End Function
         Public Function SaveAs(Name As String, Workspace As IWorkspace, fmt As String) As IDataset Implements ISaveAs.SaveAs
+            If RasterStore.DriverName(fmt) Is Nothing OrElse Workspace.Type <> esriWorkspaceType.esriFileSystemWorkspace Then Throw New NotSupportedException("ISaveAs.SaveAs (raster format " & fmt & " in " & Workspace.PathName & ")")
             Dim target = IO.Path.Combine(Workspace.PathName, Name)
             Using src = RasterStore.Open(CompleteName)
                 Gdal.GetDriverByName(RasterStore.DriverName(fmt)).CreateCopy(target, src, 0, Nothing, Nothing, Nothing).Dispose()
@@ -295,7 +309,7 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         End Property
     End Class
 
-    Public Class RasterWorkspaceFactoryClass : Inherits WorkspaceFactoryBase : Implements RasterWorkspaceFactory
+    <Runtime.InteropServices.ProgId("esriDataSourcesRaster.RasterWorkspaceFactory")> Public Class RasterWorkspaceFactoryClass : Inherits WorkspaceFactoryBase : Implements RasterWorkspaceFactory
         Public Sub New()
             MyBase.New(esriWorkspaceType.esriFileSystemWorkspace)
         End Sub

@@ -8,11 +8,6 @@ Namespace ESRI.ArcGIS.Display
     Public Interface IDisplayTransformation
         Function ToMapPoint(X As Integer, Y As Integer) As IPoint
     End Interface
-    Public Interface IInvalidArea
-        Property Display As IScreenDisplay
-        Sub Add(unk As Object)
-        Sub Invalidate(screenCache As Short)
-    End Interface
     Public Interface ISymbol : End Interface
     Public Interface ILineSymbol
         Property Color As IColor
@@ -101,18 +96,6 @@ Namespace ESRI.ArcGIS.Display
             Return New PointClass With {.X = b.XMin + X * b.Width / DeviceWidth, .Y = b.YMax - Y * b.Height / DeviceHeight, .SpatialReference = b.SpatialReference}
         End Function
     End Class
-    ' Collects what must be redrawn; the stand-in display has no cached screen to invalidate.
-    Public Class InvalidAreaClass : Implements IInvalidArea, InvalidArea
-        Public ReadOnly Items As New List(Of Object)
-        Public Property Display As IScreenDisplay Implements IInvalidArea.Display
-        Public Sub Add(unk As Object) Implements IInvalidArea.Add
-            Items.Add(unk)
-        End Sub
-        Public Sub Invalidate(screenCache As Short) Implements IInvalidArea.Invalidate
-            Items.Clear()
-        End Sub
-    End Class
-    <Runtime.InteropServices.CoClass(GetType(InvalidAreaClass))> Public Interface InvalidArea : Inherits IInvalidArea : End Interface
 
     Public Class SimpleLineSymbolClass : Implements ISimpleLineSymbol, ISymbol, SimpleLineSymbol
         Public Property Color As IColor Implements ILineSymbol.Color

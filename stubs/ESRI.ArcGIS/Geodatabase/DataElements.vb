@@ -55,7 +55,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             Select Case IO.Path.GetExtension(catalogPath).ToLowerInvariant()
                 Case ".shp" : de = New DEFeatureClassClass
                 Case ".txt", ".csv", ".dat" : de = New DataSourcesFile.DETextFileClass
-                Case Else : de = If(IO.Directory.Exists(catalogPath) AndAlso IO.File.Exists(IO.Path.Combine(catalogPath, "tdenv.adf")), CType(New DataSourcesFile.DETinClass, DataElementBase), New DERasterDatasetClass)
+                Case Else : de = If(TinStore.IsTin(catalogPath), CType(New DataSourcesFile.DETinClass, DataElementBase), New DERasterDatasetClass)
             End Select
             de.CatalogPath = catalogPath
             Return de

@@ -14,11 +14,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Function Open(ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open
             Return OpenFromFile(CStr(ConnectionProperties.GetProperty("DATABASE")), hWnd)
         End Function
-        ' A folder workspace is a new directory; a geodatabase needs a geodatabase writer.
+        ' A folder workspace is a new directory, a geodatabase a new file geodatabase.
         Public Function Create(parentDirectory As String, Name As String, ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
             Dim path = IO.Path.Combine(parentDirectory, Name)
-            If m_type <> esriWorkspaceType.esriFileSystemWorkspace Then Throw New NotImplementedException("IWorkspaceFactory.Create (geodatabase)")
-            IO.Directory.CreateDirectory(path)
+            If m_type = esriWorkspaceType.esriFileSystemWorkspace Then IO.Directory.CreateDirectory(path) Else FeatureStore.CreateGeodatabase(path)
             Dim ps As New PropertySetClass
             ps.SetProperty("DATABASE", path)
             Return New WorkspaceNameClass With {.ConnectionProperties = ps, .WorkspaceFactoryProgID = ProgID}
@@ -27,7 +26,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Class
 
     ' A folder (shapefiles, raster files, TIN folders) or a geodatabase path.
-    Public Class WorkspaceClass : Implements IWorkspace, IWorkspace2, IFeatureWorkspace, IFeatureWorkspaceManage
+    Public Class WorkspaceClass : Implements IWorkspace, IWorkspace2, IFeatureWorkspace, IFeatureWorkspaceManage, DataSourcesRaster.IRasterWorkspace
         Public ReadOnly Property PathName As String Implements IWorkspace.PathName
         Public ReadOnly Property Type As esriWorkspaceType Implements IWorkspace.Type
         Friend Sub New(path As String, type As esriWorkspaceType)
@@ -49,6 +48,12 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Sub DeleteByName(aName As IDatasetName) Implements IFeatureWorkspaceManage.DeleteByName
             DatasetStore.Delete(Me, aName.Name)
         End Sub
+        ' A raster file (or grid folder) of the folder, read through GDAL.
+        Public Function OpenRasterDataset(Name As String) As IRasterDataset Implements DataSourcesRaster.IRasterWorkspace.OpenRasterDataset
+            Dim path = IO.Path.Combine(PathName, Name)
+            If Not (IO.File.Exists(path) OrElse IO.Directory.Exists(path)) Then Throw New IO.FileNotFoundException("No raster dataset " & path, path)
+            Return New DataSourcesRaster.RasterDatasetClass(path)
+        End Function
         Public Function OpenFeatureClass(Name As String) As IFeatureClass Implements IFeatureWorkspace.OpenFeatureClass
             Return FeatureStore.Open(Me, Name)
         End Function
@@ -65,6 +70,9 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
         Public Property WorkspaceObject As WorkspaceClass
+        ' The OGR data source and layer that hold the class, and what OGR says of it.
+        Friend Source As String, LayerName As String, HasZ As Boolean
+        Friend ReadOnly OgrTypes As New List(Of OSGeo.OGR.FieldType)
         Public Property Fields As IFields = New FieldsClass Implements IClass.Fields
         Public Property ShapeType As esriGeometryType Implements IFeatureClass.ShapeType
         Public Property ShapeFieldName As String = "Shape" Implements IFeatureClass.ShapeFieldName
@@ -137,13 +145,22 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return Owner.Fields
             End Get
         End Property
+        ' The object ID and shape fields give the row's OID and shape.
         Public Property Value(Index As Integer) As Object Implements IRowBuffer.Value
             Get
+                Select Case Fields.Field(Index).Type
+                    Case esriFieldType.esriFieldTypeOID : Return OID
+                    Case esriFieldType.esriFieldTypeGeometry : Return Shape
+                End Select
                 Dim v As Object = Nothing
                 Return If(Values.TryGetValue(Index, v), v, DBNull.Value)
             End Get
             Set(v As Object)
-                Values(Index) = v
+                Select Case Fields.Field(Index).Type
+                    Case esriFieldType.esriFieldTypeOID
+                    Case esriFieldType.esriFieldTypeGeometry : Shape = CType(v, IGeometry)
+                    Case Else : Values(Index) = v
+                End Select
             End Set
         End Property
         Public Property Shape As IGeometry Implements IFeature.Shape, IFeatureBuffer.Shape
@@ -153,7 +170,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
         Public Sub Store() Implements IRow.Store
-            OID = FeatureStore.Write(Owner, Me)
+            OID = FeatureStore.Write(Owner, Me, False)
         End Sub
     End Class
 
@@ -168,9 +185,9 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return If(m_rows IsNot Nothing AndAlso m_rows.MoveNext(), m_rows.Current, Nothing)
         End Function
         Public Function InsertFeature(buffer As IFeatureBuffer) As Object Implements IFeatureCursor.InsertFeature
-            Return FeatureStore.Write(m_class, CType(buffer, FeatureRow))
+            Return FeatureStore.Write(m_class, CType(buffer, FeatureRow), True)
         End Function
-        ' Inserted features are written at once, so there is nothing left to flush.
+        ' Inserted features are written and synced at once, so there is nothing left to flush.
         Public Sub Flush() Implements IFeatureCursor.Flush
         End Sub
     End Class
@@ -179,59 +196,40 @@ Namespace ESRI.ArcGIS.Geodatabase
     Friend Module DatasetStore
         Private ReadOnly RasterExtensions As String() = {".tif", ".tiff", ".img", ".asc", ".bil", ".flt", ".dem", ".bmp", ".jpg", ".png", ".sdat", ".rst"}
         Public Function List(ws As WorkspaceClass, type As esriDatasetType) As IEnumerable(Of IDatasetName)
-            If ws.Type <> esriWorkspaceType.esriFileSystemWorkspace Then Throw New NotImplementedException("IWorkspace.DatasetNames (geodatabase)")
-            Dim result As New List(Of IDatasetName)
             Dim any = type = esriDatasetType.esriDTAny
+            If ws.Type <> esriWorkspaceType.esriFileSystemWorkspace Then Return FeatureStore.Names(ws).Where(Function(n) any OrElse CType(n, DatasetNameClass).Type = type)
+            Dim result As New List(Of IDatasetName)
             For Each f In IO.Directory.GetFiles(ws.PathName)
                 Dim ext = IO.Path.GetExtension(f).ToLowerInvariant()
-                Dim t = If(ext = ".shp", esriDatasetType.esriDTFeatureClass, If(RasterExtensions.Contains(ext), esriDatasetType.esriDTRasterDataset, CType(0, esriDatasetType)))
+                Dim t = If(ext = ".shp", esriDatasetType.esriDTFeatureClass, If(RasterExtensions.Contains(ext) OrElse (ext = "" AndAlso IsTiff(f)), esriDatasetType.esriDTRasterDataset, CType(0, esriDatasetType)))
                 If t <> 0 AndAlso (any OrElse t = type) Then result.Add(New DatasetNameClass With {.Name = If(t = esriDatasetType.esriDTFeatureClass, IO.Path.GetFileNameWithoutExtension(f), IO.Path.GetFileName(f)), .Type = t, .WorkspacePath = ws.PathName})
             Next
             For Each d In IO.Directory.GetDirectories(ws.PathName)
-                Dim t = If(IO.File.Exists(IO.Path.Combine(d, "hdr.adf")), esriDatasetType.esriDTRasterDataset, If(IO.File.Exists(IO.Path.Combine(d, "tdenv.adf")), esriDatasetType.esriDTTin, CType(0, esriDatasetType)))
+                Dim t = If(IO.File.Exists(IO.Path.Combine(d, "hdr.adf")), esriDatasetType.esriDTRasterDataset, If(TinStore.IsTin(d), esriDatasetType.esriDTTin, CType(0, esriDatasetType)))
                 If t <> 0 AndAlso (any OrElse t = type) Then result.Add(New DatasetNameClass With {.Name = IO.Path.GetFileName(d), .Type = t, .WorkspacePath = ws.PathName})
             Next
             Return result
         End Function
-        ' Removes a dataset's files: all files of the same base name, or its folder.
+        ' A GeoTIFF without extension (what a GRID output becomes here).
+        Private Function IsTiff(path As String) As Boolean
+            Dim b(3) As Byte
+            Using s = IO.File.OpenRead(path)
+                If s.Read(b, 0, 4) < 4 Then Return False
+            End Using
+            Return (b(0) = &H49 AndAlso b(1) = &H49 AndAlso b(2) = 42) OrElse (b(0) = &H4D AndAlso b(1) = &H4D AndAlso b(3) = 42)
+        End Function
+        ' Removes a dataset: a geodatabase class, or its folder, or the file with all files of the same base name.
         Public Sub Delete(ws As WorkspaceClass, name As String)
+            If ws.Type <> esriWorkspaceType.esriFileSystemWorkspace Then FeatureStore.DeleteClass(ws, name) : Return
             Dim full = IO.Path.Combine(ws.PathName, name)
             If IO.Directory.Exists(full) Then IO.Directory.Delete(full, True) : Return
-            Dim baseName = If(IO.Path.GetExtension(name) = "" OrElse IO.Path.GetExtension(name).ToLowerInvariant() = ".shp", IO.Path.GetFileNameWithoutExtension(name), name)
+            Dim ext = IO.Path.GetExtension(name).ToLowerInvariant()
+            Dim baseName = If(ext = "" OrElse ext = ".shp", IO.Path.GetFileNameWithoutExtension(name), name)
+            FeatureStore.Release(IO.Path.Combine(ws.PathName, baseName & ".shp"))
+            If IO.File.Exists(full) Then IO.File.Delete(full)
             For Each f In IO.Directory.GetFiles(ws.PathName, baseName & ".*")
                 IO.File.Delete(f)
             Next
-        End Sub
-    End Module
-
-    ' Reading and writing feature data (shapefiles through OGR) belongs here.
-    Friend Module FeatureStore
-        Public Function Open(ws As WorkspaceClass, name As String) As FeatureClassClass
-            Throw New NotImplementedException("IFeatureWorkspace.OpenFeatureClass")
-        End Function
-        Public Function Create(ws As WorkspaceClass, name As String, fields As IFields, shapeFieldName As String) As FeatureClassClass
-            Throw New NotImplementedException("IFeatureWorkspace.CreateFeatureClass")
-        End Function
-        Public Function Extent(fc As FeatureClassClass) As IEnvelope
-            Throw New NotImplementedException("IGeoDataset.Extent (feature class)")
-        End Function
-        Public Function Count(fc As FeatureClassClass, filter As IQueryFilter) As Integer
-            Throw New NotImplementedException("IFeatureClass.FeatureCount")
-        End Function
-        Public Function Search(fc As FeatureClassClass, filter As IQueryFilter) As IEnumerable(Of IFeature)
-            Throw New NotImplementedException("IFeatureClass.Search")
-        End Function
-        Public Function Write(fc As FeatureClassClass, row As FeatureRow) As Integer
-            Throw New NotImplementedException("IFeatureCursor.InsertFeature/IFeature.Store")
-        End Function
-        Public Sub AddField(fc As FeatureClassClass, field As IField)
-            Throw New NotImplementedException("IClass.AddField")
-        End Sub
-        Public Sub DeleteField(fc As FeatureClassClass, field As IField)
-            Throw New NotImplementedException("IClass.DeleteField")
-        End Sub
-        Public Sub AddIndex(fc As FeatureClassClass, index As IIndex)
-            Throw New NotImplementedException("IClass.AddIndex")
         End Sub
     End Module
 End Namespace

@@ -165,6 +165,13 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface ITin
         ReadOnly Property DataTriangleCount As Integer
     End Interface
+    Public Interface ITinEdit
+        Sub InitNew(pExtent As IEnvelope)
+        Sub AddFromFeatureClass(pFeatureClass As IFeatureClass, pFilter As IQueryFilter, pHeightField As IField, pTagValueField As IField, type As esriTinSurfaceType, Optional ByRef pbUseShapeZ As Object = Nothing)
+        Sub AddShapeZ(pShape As IGeometry, type As esriTinSurfaceType, tagValue As Integer, Optional ByRef pbUseShapeZ As Object = Nothing)
+        Sub AddPointZ(pPoint As IPoint, tagValue As Integer)
+        Sub SaveAs(sName As String, Optional ByRef pbOverwrite As Object = Nothing)
+    End Interface
     Public Interface ITinAdvanced
         ReadOnly Property TriangleCount As Integer
         Function GetTriangle(Index As Integer) As ITinTriangle
@@ -341,6 +348,11 @@ Namespace ESRI.ArcGIS.Geodatabase
         esriTinNode = 0
         esriTinEdge = 1
         esriTinTriangle = 2
+    End Enum
+    Public Enum esriTinSurfaceType
+        esriTinMassPoint = 0
+        esriTinHardLine = 1
+        esriTinSoftLine = 2
     End Enum
     Public Enum esriTinSelectionType
         esriTinSelectionNew = 0

@@ -223,8 +223,42 @@ Namespace ESRI.ArcGIS.Geometry
             If Not SpatialReferenceBase.SameAs(g.SpatialReference, target) Then Transform(g, target)
             g.SpatialReference = target
         End Sub
+        ' Through GDAL's coordinate transformation (x/y order as in GIS data); an envelope becomes the box of its
+        ' transformed outline.
         Private Sub Transform(g As GeometryBase, target As ISpatialReference)
-            Throw New NotImplementedException("IGeometry.Project")
+            Dim src = TryCast(g.SpatialReference, SpatialReferenceBase), dst = TryCast(target, SpatialReferenceBase)
+            If src Is Nothing OrElse dst Is Nothing Then Throw New ArgumentException("IGeometry.Project: not a stand-in spatial reference")
+            If g.IsEmpty Then Return
+            Dim env = TryCast(g, EnvelopeClass)
+            Dim pts As List(Of PointClass)
+            If env Is Nothing Then
+                pts = g.Vertices().ToList()
+            Else
+                pts = New List(Of PointClass)
+                For i = 0 To 8
+                    Dim t = i / 8
+                    pts.Add(New PointClass With {.X = env.XMin + t * env.Width, .Y = env.YMin})
+                    pts.Add(New PointClass With {.X = env.XMin + t * env.Width, .Y = env.YMax})
+                    pts.Add(New PointClass With {.X = env.XMin, .Y = env.YMin + t * env.Height})
+                    pts.Add(New PointClass With {.X = env.XMax, .Y = env.YMin + t * env.Height})
+                Next
+            End If
+            If pts.Count = 0 Then Return
+            Dim x = pts.Select(Function(p) p.X).ToArray(), y = pts.Select(Function(p) p.Y).ToArray()
+            Using s As New OSGeo.OSR.SpatialReference(src.Wkt), d As New OSGeo.OSR.SpatialReference(dst.Wkt)
+                s.SetAxisMappingStrategy(OSGeo.OSR.AxisMappingStrategy.OAMS_TRADITIONAL_GIS_ORDER)
+                d.SetAxisMappingStrategy(OSGeo.OSR.AxisMappingStrategy.OAMS_TRADITIONAL_GIS_ORDER)
+                Using ct As New OSGeo.OSR.CoordinateTransformation(s, d)
+                    ct.TransformPoints(pts.Count, x, y, Nothing)
+                End Using
+            End Using
+            If env IsNot Nothing Then
+                env.PutCoords(x.Min(), y.Min(), x.Max(), y.Max())
+            Else
+                For i = 0 To pts.Count - 1
+                    pts(i).X = x(i) : pts(i).Y = y(i)
+                Next
+            End If
         End Sub
     End Module
 End Namespace

@@ -49,19 +49,19 @@ Namespace ESRI.ArcGIS.Geoprocessing
             If TypeOf pValue Is IGPParameter Then Return CType(pValue, IGPParameter).Value
             Return CType(pValue, IGPValue)
         End Function
-        Public Sub PackGPValue(pValue As IGPValue, pParameter As IGPParameter) Implements IGPUtilities.PackGPValue
-            CType(pParameter, IGPParameterEdit).Value = pValue
+        ' Into a parameter; a value given in place of one takes the packed value's text.
+        Public Sub PackGPValue(pValue As IGPValue, pParamOrVariable As Object) Implements IGPUtilities.PackGPValue
+            If TypeOf pParamOrVariable Is IGPParameterEdit Then CType(pParamOrVariable, IGPParameterEdit).Value = pValue Else CType(pParamOrVariable, IGPValue).SetAsText(pValue.GetAsText())
         End Sub
         Public Function OpenDataset(pValue As IGPValue) As Object Implements IGPUtilities.OpenDataset
             Return GPDatasets.Open(pValue.GetAsText())
         End Function
         Public Function Exists(pValue As IGPValue) As Boolean Implements IGPUtilities.Exists
-            Dim p = pValue.GetAsText()
-            Return p <> "" AndAlso (IO.File.Exists(p) OrElse IO.Directory.Exists(p) OrElse IO.File.Exists(p & ".shp"))
+            Return GPDatasets.Exists(pValue.GetAsText())
         End Function
         Public Sub Delete(pValue As IGPValue) Implements IGPUtilities.Delete
             Dim p = pValue.GetAsText()
-            DatasetStore.Delete(New WorkspaceClass(IO.Path.GetDirectoryName(p), esriWorkspaceType.esriFileSystemWorkspace), IO.Path.GetFileName(p))
+            DatasetStore.Delete(New WorkspaceClass(IO.Path.GetDirectoryName(p), If(GPDatasets.InGeodatabase(p), esriWorkspaceType.esriLocalDatabaseWorkspace, esriWorkspaceType.esriFileSystemWorkspace)), IO.Path.GetFileName(p))
         End Sub
         Public Function IsDatasetType(pValue As IGPValue) As Boolean Implements IGPUtilities.IsDatasetType
             Return TypeOf pValue Is DataElementBase
@@ -82,17 +82,36 @@ Namespace ESRI.ArcGIS.Geoprocessing
     End Class
     <Runtime.InteropServices.CoClass(GetType(GPUtilitiesClass))> Public Interface GPUtilities : Inherits IGPUtilities : End Interface
 
-    ' Opens the dataset a GP value's text names, by what is on disk.
+    ' Opens the dataset a GP value's text names, by what is on disk: a shapefile, a feature class in a geodatabase,
+    ' a TIN folder, else a raster.
     Friend Module GPDatasets
+        Public Function InGeodatabase(path As String) As Boolean
+            Dim ext = IO.Path.GetExtension(IO.Path.GetDirectoryName(path)).ToLowerInvariant()
+            Return ext = ".gdb" OrElse ext = ".mdb"
+        End Function
+        Public Function Exists(path As String) As Boolean
+            If path = "" Then Return False
+            If IO.File.Exists(path) OrElse IO.Directory.Exists(path) OrElse IO.File.Exists(path & ".shp") Then Return True
+            Return InGeodatabase(path) AndAlso IO.Directory.Exists(IO.Path.GetDirectoryName(path)) AndAlso
+                New WorkspaceClass(IO.Path.GetDirectoryName(path), esriWorkspaceType.esriLocalDatabaseWorkspace).NameExists(esriDatasetType.esriDTAny, IO.Path.GetFileName(path))
+        End Function
         Public Function Open(path As String) As Object
             If IO.Path.GetExtension(path).ToLowerInvariant() = ".shp" OrElse IO.File.Exists(path & ".shp") Then
                 Return New WorkspaceClass(IO.Path.GetDirectoryName(path), esriWorkspaceType.esriFileSystemWorkspace).OpenFeatureClass(IO.Path.GetFileNameWithoutExtension(path))
             End If
-            If IO.File.Exists(IO.Path.Combine(path, "tdenv.adf")) Then Return New TinClass(path)
+            If InGeodatabase(path) Then Return New WorkspaceClass(IO.Path.GetDirectoryName(path), esriWorkspaceType.esriLocalDatabaseWorkspace).OpenFeatureClass(IO.Path.GetFileName(path))
+            If TinStore.IsTin(path) Then Return New TinClass(path)
             Return New DataSourcesRaster.RasterDatasetClass(path)
         End Function
+        ' A layer made for the dataset at a path; names of layers in a map are not known outside ArcMap.
         Public Function Layer(path As String) As Carto.ILayer
-            Throw New NotImplementedException("IGPUtilities.DecodeLayer")
+            If Not Exists(path) Then Throw New ArgumentException("IGPUtilities.DecodeLayer: no dataset at '" & path & "'")
+            Dim ds = Open(path), name = IO.Path.GetFileNameWithoutExtension(path)
+            If TypeOf ds Is IFeatureClass Then Return New Carto.FeatureLayerClass With {.FeatureClass = CType(ds, IFeatureClass), .Name = name}
+            If TypeOf ds Is TinClass Then Return New Carto.TinLayerClass With {.Dataset = CType(ds, TinClass), .Name = name}
+            Dim rl As New Carto.RasterLayerClass With {.Name = name}
+            rl.CreateFromDataset(CType(ds, IRasterDataset))
+            Return rl
         End Function
     End Module
 

@@ -57,7 +57,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
     Public Interface IGPUtilities
         Function InternalValidate(paramInfo As IArray, paramValues As IArray, updateValues As Boolean, checkExistence As Boolean, envMgr As IGPEnvironmentManager) As IGPMessages
         Function UnpackGPValue(pValue As Object) As IGPValue
-        Sub PackGPValue(pValue As IGPValue, pParameter As IGPParameter)
+        Sub PackGPValue(pValue As IGPValue, pParamOrVariable As Object)
         Function OpenDataset(pValue As IGPValue) As Object
         Function Exists(pValue As IGPValue) As Boolean
         Sub Delete(pValue As IGPValue)
