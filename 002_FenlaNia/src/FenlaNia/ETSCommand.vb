@@ -68,7 +68,7 @@ Public NotInheritable Class ETSCommand
             ' the toolbar.
             If 2 * LookupTables.SecondaryIndexes(5) + LookupTables.SecondaryIndexes(2) + LookupTables.SecondaryIndexes(9) = 10 Then
                 Dim commandHandle As Integer = ElevationTools.SurfaceCommand.Handle.ToInt32()
-                lhWnd = ElevationTools.SurfaceCommand.HostControl.Handle.ToInt32()
+                lhWnd = ElevationTools.SurfaceCommand.RunPanel.Handle.ToInt32()
             End If
             Return lhWnd
         End Get

@@ -20,8 +20,7 @@ Imports RasterTools
 
 Namespace FenlaNia
 ''' <summary>
-''' Menu that collects the add-in's commands. The item strings match the m_name values the commands
-''' set, so a renamed m_name has to be changed here too.
+''' Menu that collects the add-in's commands. Each item string is the ProgId of its command class.
 ''' </summary>
 <ComClass(ETSHelpMenu.ClassId, ETSHelpMenu.InterfaceId, ETSHelpMenu.EventsId), _
  ProgId("FenlaNia.ETSHelpMenu")> _
@@ -65,15 +64,15 @@ Public NotInheritable Class ETSHelpMenu
 	Public Sub New()
 		MyBase.AddItem("ETSSetVerbosity")
         MyBase.BeginGroup()
-        MyBase.AddItem("ETSPurchase")
+        MyBase.AddItem("FenlaNia.ETSPurchase")
         MyBase.BeginGroup()
-        MyBase.AddItem("ETSLog")
+        MyBase.AddItem("FenlaNia.ETSLog")
         MyBase.BeginGroup()
-        MyBase.AddItem("ETSRasterCalc")
+        MyBase.AddItem("FenlaNia.ETSRasterCalc")
         MyBase.BeginGroup()
         MyBase.AddItem("ETSReclassifyBm")
         MyBase.BeginGroup()
-        MyBase.AddItem("ETSRegister")
+        MyBase.AddItem("FenlaNia.ETSRegister")
         MyBase.BeginGroup()
         ' ETSInstallChina is added only when IsLicenseChecked is False. It is read once, when the
         ' menu is built.
@@ -81,7 +80,7 @@ Public NotInheritable Class ETSHelpMenu
             MyBase.AddItem("ETSInstallChina")
         End If
         MyBase.BeginGroup()
-        MyBase.AddItem("ETSRequest")
+        MyBase.AddItem("FenlaNia.ETSRequest")
 	End Sub
 
 	Public Overrides ReadOnly Property Caption() As String

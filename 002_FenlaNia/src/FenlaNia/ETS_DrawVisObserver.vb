@@ -181,7 +181,7 @@ Public NotInheritable Class ETS_DrawVisObserver
             ' The clicked point must lie on the surface named in the options combo box, or nothing
             ' changes.
             m_pPoint = m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
-            inArcMap = ET_GetVerticalPosition(AppGlobals.ProfileOptions.cbSurfaceLayer.Text, m_pPoint)
+            inArcMap = ET_GetVerticalPosition(AppGlobals.ProfileOptions.LayerComboBox.Text, m_pPoint)
             If inArcMap = -1000000000.0 Then
                 Dim pr As Microsoft.VisualBasic.MsgBoxResult = MsgBox(c_sOutOfSurface, MsgBoxStyle.Critical)
                 Exit Sub

@@ -132,7 +132,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
                     AppGlobals.ProfileOptions.MxDocument = m_mxDocument
                     SetupDocumentEvents()
                     ETS_RefreshProfilePanel()
-                    AppGlobals.ProfileOptions.ArcApplication = CType(hook, ESRI.ArcGIS.Framework.IApplication)
+                    AppGlobals.ProfileOptions.Application = CType(hook, ESRI.ArcGIS.Framework.IApplication)
                 Else
                     m_enabled = False
                 End If
@@ -167,7 +167,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
         Get
             Dim ck As Integer
             ck = (AppGlobals.ProfileOptions.Handle.ToInt32)
-            Return AppGlobals.ProfileOptions.SurfaceCombo.Handle.ToInt32
+            Return AppGlobals.ProfileOptions.LayerComboBox.Handle.ToInt32
         End Get
 
     End Property
@@ -486,6 +486,24 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
             MsgBox(My.Resources.str67979 + ex.Message)
             LogFile.ET_WriteLogEntry(ex.Message + ArcGisHelpers.ET_GetVerString, My.Resources.str76741, False)
         End Try
+    End Sub
+
+    ' The document's and the focus map's events keep the surface list current.
+    Private Sub SetupDocumentEvents()
+        m_docEvents = CType(m_mxDocument, IDocumentEvents_Event)
+        AddHandler m_docEvents.NewDocument, AddressOf ETS_SurfaceLayerCombo_Load
+        AddHandler m_docEvents.OpenDocument, AddressOf ETS_SurfaceLayerCombo_Activate
+        m_activeViewEvents = CType(m_map, IActiveViewEvents_Event)
+        AddHandler m_activeViewEvents.ItemAdded, AddressOf ETS_SurfaceLayerCombo_Load_AfterItemAdded
+        AddHandler m_activeViewEvents.ItemDeleted, AddressOf ETS_SurfaceLayerCombo_Load_AfterlayerDeleted
+        AddHandler m_activeViewEvents.ItemDeleted, AddressOf ETS_SurfaceLayerCombo_Activate_AfterItemDeleted
+        AddHandler m_activeViewEvents.ContentsChanged, AddressOf ETS_SurfaceLayerCombo_ContentsChanged
+        AddHandler m_activeViewEvents.FocusMapChanged, AddressOf ETS_SurfaceLayerCombo_FocusMapChanged
+    End Sub
+
+    ' Redraws the panel that holds the surface combo.
+    Private Sub ETS_RefreshProfilePanel()
+        AppGlobals.ProfileOptions.Refresh()
     End Sub
 
 End Class

@@ -51,6 +51,8 @@ Public Class IXLABEXSlopeFromPolygonZTIN
         End Get
     End Property
 
+    ' The tool's name, the key that IXLABEXFactory creates it by.
+    Private Const toolname As String = "SlopeFromPolygonZTIN"
     Private ReadOnly Property Name() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Name
         Get
             Return toolname

@@ -104,11 +104,12 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
             ' The host is stored in shared globals that other tools read.
             If TypeOf hook Is IMxApplication Then
                 ElevationTools.MxApplication = CType(hook, IMxApplication)
-                AppGlobals.RasterPicker.pdoc = m_mxDocument
+                m_mxDocument = CType(CType(hook, IApplication).Document, IMxDocument)
+                AppGlobals.RasterPicker.MxDocument = m_mxDocument
                 Call PRIVALIN_RegisterDocumentEvents()
 
                 Call PRIVALIN_RegisterMapEvents()
-                AppGlobals.RasterPicker.papp = CType(hook, IApplication)
+                AppGlobals.RasterPicker.ArcApplication = CType(hook, IApplication)
 
             Else : MyBase.m_enabled = False
                 Exit Sub
@@ -127,7 +128,7 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
             Dim ahwnd1 As Integer
             Dim lhWnd2 As Integer
             ahwnd1 = AppGlobals.RasterPicker.Handle.ToInt32
-            lhWnd2 = AppGlobals.RasterPicker.cbo.Handle.ToInt32
+            lhWnd2 = AppGlobals.RasterPicker.RasterComboBox.Handle.ToInt32
             ' ArcMap hosts the returned window on the toolbar, so the combo box handle is returned
             ' rather than the picker form's handle.
             Return lhWnd2
@@ -231,6 +232,30 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
             Dim dmsg As MsgBoxResult = MsgBox("Populate Hydrologic Combo Bowel Fault" & ex.Message)
             Dim el As Boolean = LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), "PRIVALIN_SurfPanel OpenDocument", False)
         End Try
+    End Sub
+
+    ' The document's events, and its view's change of focus map, refill the combo.
+    Private Sub PRIVALIN_RegisterDocumentEvents()
+        m_docEvents = CType(m_mxDocument, IDocumentEvents_Event)
+        AddHandler m_docEvents.NewDocument, AddressOf Doc_Events_NewDocument
+        AddHandler m_docEvents.OpenDocument, AddressOf Doc_Events_OpenDocument
+        AddHandler CType(m_mxDocument.ActiveView, IActiveViewEvents_Event).FocusMapChanged, AddressOf Active_View_event_FocusMapChanged
+    End Sub
+
+    ' The focus map's events, moved from the map that had the focus to the one that has it now.
+    Private Sub PRIVALIN_RegisterMapEvents()
+        If m_view IsNot Nothing Then
+            RemoveHandler m_view.ItemAdded, AddressOf Acti_view_Evet_layer_Added
+            RemoveHandler m_view.ItemDeleted, AddressOf Acti_view_Evet_layer_removed
+            RemoveHandler m_view.ContentsChanged, AddressOf Acti_view_Evet_layer_deleted
+            RemoveHandler m_view.FocusMapChanged, AddressOf Active_View_Events_FocusMapChanged
+        End If
+        m_map = m_mxDocument.FocusMap
+        m_view = CType(m_map, IActiveViewEvents_Event)
+        AddHandler m_view.ItemAdded, AddressOf Acti_view_Evet_layer_Added
+        AddHandler m_view.ItemDeleted, AddressOf Acti_view_Evet_layer_removed
+        AddHandler m_view.ContentsChanged, AddressOf Acti_view_Evet_layer_deleted
+        AddHandler m_view.FocusMapChanged, AddressOf Active_View_Events_FocusMapChanged
     End Sub
 
 End Class

@@ -100,7 +100,7 @@ Public Class frmETG_ExtractOutlets
     Private Sub MainWizard_CancelClick() Handles MainWizard.CancelClick
         Dim mRet As MsgBoxResult
 
-        mRet = MsgBox("Do you want to close this form?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Close form")
+        mRet = MsgBox("Do you want to close this form?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Close form")
         If mRet = MsgBoxResult.Yes Then
             'the form is closed in the CancelClick handler
             Me.Close()

@@ -212,7 +212,7 @@ Public Class frmETG_FlowAccD8
             LogFile.ET_WriteLogEntry(sMsg, "", False)
          Else
             'add the layer to the map without legend
-            sResult = TempRasterManager.ET_AddRasterLayerToMap(sOutName, pOutRasterDS, pMap)
+            Call TempRasterManager.ET_AddRasterLayerToMap(sOutName, pOutRasterDS, pMap)
 
             'set pmxdoc to nothing to force screen update
             pMxDoc = Nothing

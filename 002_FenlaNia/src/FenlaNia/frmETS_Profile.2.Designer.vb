@@ -11,7 +11,6 @@ Partial Class frmETS_Profile
     Friend WithEvents CloseMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents OpenFileDialog As System.Windows.Forms.OpenFileDialog
     Friend WithEvents SaveProfileDialog As System.Windows.Forms.SaveFileDialog
-    Friend WithEvents ProfileChart As FenlaNia.ZalsaZo.chartControl
     Friend WithEvents MainToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents ZoomInButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ZoomOutButton As System.Windows.Forms.ToolStripButton
@@ -62,16 +61,8 @@ Partial Class frmETS_Profile
     Friend WithEvents ProfileSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents AboutMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AddLabelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents BackwardButtonFullLeftToRight As System.Windows.Forms.ToolStripButton
-    Friend WithEvents BackwardButtonFullRightToLeft As System.Windows.Forms.ToolStripButton
     Friend WithEvents CleanUpAxisToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents EditSymbologyMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ForwardButtonFullLeftToRight As System.Windows.Forms.ToolStripButton
-    Friend WithEvents ForwardButtonFullRightToLeft As System.Windows.Forms.ToolStripButton
-    Friend WithEvents LineDownFullButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents LineLeftButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents LineRightButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents LineUpFullButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents OpenProjectMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ProfileToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents RemoveProfileMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -81,21 +72,29 @@ Partial Class frmETS_Profile
     Friend WithEvents ShowCrossSectionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ShowOnLayoutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ShowOverheadToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents StopButtonFullReset As System.Windows.Forms.ToolStripButton
-    Friend WithEvents StopCompleteCircleButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents UpdateVisButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents ZoomAllButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gwa As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gwr As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gxa As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gxj As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gxt As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gxu As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gxv As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gxw As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gye As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gyf As System.Windows.Forms.ToolStripButton
-    Friend WithEvents gyo As System.Windows.Forms.ToolStripButton
-    Friend WithEvents ssExtents As System.Windows.Forms.ToolStripButton
+    Friend WithEvents gwa As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents gwr As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents gxa As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents gxj As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents gxt As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents gxu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents gxv As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents gxw As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents gyo As System.Windows.Forms.ToolStripMenuItem
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
 End Class
 End Namespace

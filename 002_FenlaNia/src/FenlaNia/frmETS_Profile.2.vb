@@ -29,7 +29,7 @@ Partial Public Class frmETS_Profile
     ''' <summary>
     ''' Zooms out one step on the chart.
     ''' </summary>
-    Private Sub ZoomOutClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ZoomOutButton.Click
+    Private Sub ZoomOutClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ZoomOutFixedButton.Click
         Try
             ' X and Y get the same factor around the pane's current midpoint, so the view stays
             ' centred; the factor is about 1/1.1, and two clicks give about 0.826.

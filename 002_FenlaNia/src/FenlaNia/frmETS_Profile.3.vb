@@ -438,7 +438,7 @@ Handles gxw.Click
   End Sub
 
   Private Sub ShowChartOptionsClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gye.Click
+Handles ProfileSettingsMenu.Click
 
     Try
       'chart properties
@@ -467,7 +467,7 @@ Handles gye.Click
   End Sub
 
   Private Sub ShowLosOptionsClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gyf.Click
+Handles LosSettingsMenu.Click
 
     Try
       ' set the los options

@@ -232,7 +232,7 @@ Partial Public Class frmETS_Profile
                 Case MsgBoxResult.Yes
                     ' A profile that already has a file name is saved there without asking.
                     If Not _currentFileName = String.Empty Then
-                        If saveProfile(_currentFileName, _profileType, Me.cControl) Then
+                        If ProjectKeys.ETS_SaveProfile(_currentFileName, _profileType, Me.cControl) Then
                             MsgBox("Profile(s) saved in " + _currentFileName)
                         Else
                             MsgBox("Profile(s) could not be saved. Did you allow write permission ?")
@@ -241,7 +241,7 @@ Partial Public Class frmETS_Profile
                         ' If this dialog is cancelled, nothing is saved and the form still closes.
                         Select Case SaveProfileDialog.ShowDialog
                             Case Windows.Forms.DialogResult.OK
-                                If saveProfile(SaveProfileDialog.FileName, _profileType, Me.cControl) Then
+                                If ProjectKeys.ETS_SaveProfile(SaveProfileDialog.FileName, _profileType, Me.cControl) Then
                                     MsgBox("Profile(s) saved in " + SaveProfileDialog.FileName)
                                 Else
                                     MsgBox("Profile(s) could not be saved. Did you allow write permission ?")
@@ -364,7 +364,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub RotateLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles LineLeftButton.Click
+    Private Sub RotateLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RedoButton.Click
 
         Try
 
@@ -385,7 +385,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub RotateRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles LineRightButton.Click
+    Private Sub RotateRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles PasteButton.Click
 
         Try
 
@@ -406,7 +406,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub SpinLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles LineUpFullButton.Click
+    Private Sub SpinLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UndoButton.Click
 
         Try
 
@@ -446,7 +446,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub SpinRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles LineDownFullButton.Click
+    Private Sub SpinRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CopyButton.Click
 
         Try
 
@@ -477,13 +477,13 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub StopSpinClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopCompleteCircleButton.Click
+    Private Sub StopSpinClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DeleteButton.Click
 
         AppGlobals.IsBusy = True
 
     End Sub
 
-    Private Sub UpdateVisibilityClick(sender As Object, e As EventArgs) Handles UpdateVisButton.Click
+    Private Sub UpdateVisibilityClick(sender As Object, e As EventArgs) Handles VisExtentButton.Click
         Try
             Call Me.updateVisibility()
         Catch ex As Exception
@@ -491,7 +491,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub StepForwardClick(sender As Object, e As EventArgs) Handles ForwardButtonFullLeftToRight.Click
+    Private Sub StepForwardClick(sender As Object, e As EventArgs) Handles MoveDownButton.Click
         Try
             Dim fLen As Double = AppGlobals.ProfileLine.Length
 
@@ -510,7 +510,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub StepBackClick(sender As Object, e As EventArgs) Handles BackwardButtonFullRightToLeft.Click
+    Private Sub StepBackClick(sender As Object, e As EventArgs) Handles RemovePointButton.Click
         Try
 
             'Calculate Intervall
@@ -527,7 +527,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub PlayForwardClick(sender As Object, e As EventArgs) Handles ForwardButtonFullRightToLeft.Click
+    Private Sub PlayForwardClick(sender As Object, e As EventArgs) Handles SelectAllButton.Click
 
         Try
 
@@ -567,7 +567,7 @@ Partial Public Class frmETS_Profile
     End Sub
 
     'Animation Button clicks
-    Private Sub PlayBackClick(sender As Object, e As EventArgs) Handles BackwardButtonFullLeftToRight.Click
+    Private Sub PlayBackClick(sender As Object, e As EventArgs) Handles AddPointButton.Click
         Try
 
             AppGlobals.IsProfileVisible = False
@@ -607,7 +607,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub ClearProfileClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopButtonFullReset.Click
+    Private Sub ClearProfileClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearButton.Click
 
         Try
 

@@ -9,7 +9,7 @@ Partial Public Class frmETS_Profile
     ''' <summary>
     ''' Set animation extents by the height range of all profiles
     ''' </summary>
-    Private Sub UpdateExtent(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ssExtents.Click
+    Private Sub UpdateExtent(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AniExtentButton.Click
         ' The range starts from the chart's current limits and can only widen, so profiles that
         ' fit inside it never shrink the extent.
         Try
@@ -196,7 +196,7 @@ Partial Public Class frmETS_Profile
             ' Profile, pPoint and pInter entries are looked up in ColProfiles by pName, and the
             ' cast must match pType or the tooltip falls back to an empty string.
             Select Case lyrObj.pType
-                Case "profile"
+                Case "surface"
                     obj = CType(Me.cControl.ColProfiles.Item(lyrObj.pName), ZalsaZo.Profile)
                     Return lyrObj.pName & " (" & obj.Type & " profile)"
                 Case "poi"

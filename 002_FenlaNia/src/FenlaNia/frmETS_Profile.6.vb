@@ -40,14 +40,14 @@ Partial Public Class frmETS_Profile
                             Me.Refresh()
                     End Select
                 Else
-                    ' Only the "Point-Point" and "BcLine" types open a dialog; any other pInter
+                    ' Only the "Point profile" and "Interval profile" types open a dialog; any other pInter
                     ' type does nothing.
                     If TypeOf (cControl.ColProfiles(dictName)) Is ZalsaZo.pInter Then
                         Dim pI As ZalsaZo.pInter
                         pI = cControl.ColProfiles(dictName)
                         Select Case pI.Type
 
-                            Case "Point-Point"
+                            Case "Point profile"
 
                                 Dim frmIP As New frmETS_InterPointOptions(Me)
                                 frmIP.initInterPointProperties(ps)
@@ -57,7 +57,7 @@ Partial Public Class frmETS_Profile
                                         Me.Refresh()
                                 End Select
 
-                            Case "BcLine"
+                            Case "Interval profile"
 
                                 Dim frmILB As New frmETS_InterLineOptions(Me)
                                 frmILB.initInterLineProperties(ps)

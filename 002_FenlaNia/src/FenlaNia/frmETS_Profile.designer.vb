@@ -80,6 +80,28 @@ Partial Class frmETS_Profile
         Me.ProfileTreeList = New BrightIdeasSoftware.TreeListView
         Me.ProfileColumn = New BrightIdeasSoftware.OLVColumn
         Me.ExportStatisticsMenu = New System.Windows.Forms.ToolStripMenuItem
+        Me.OpenProjectMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.gxj = New System.Windows.Forms.ToolStripMenuItem
+        Me.gxa = New System.Windows.Forms.ToolStripMenuItem
+        Me.gxt = New System.Windows.Forms.ToolStripMenuItem
+        Me.gxu = New System.Windows.Forms.ToolStripMenuItem
+        Me.gxv = New System.Windows.Forms.ToolStripMenuItem
+        Me.gwr = New System.Windows.Forms.ToolStripMenuItem
+        Me.gxw = New System.Windows.Forms.ToolStripMenuItem
+        Me.gyo = New System.Windows.Forms.ToolStripMenuItem
+        Me.ProfileToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem
+        Me.gwa = New System.Windows.Forms.ToolStripMenuItem
+        Me.AddLabelToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.CleanUpAxisToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ShowCrossSectionToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ShowOverheadToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ShowOnLayoutToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.EditSymbologyMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.SetActiveProfileMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.RemoveProfileMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.SaveFileButton = New System.Windows.Forms.ToolStripButton
+        Me.SaveAsButton = New System.Windows.Forms.ToolStripButton
+        Me.cControl = New FenlaNia.ZalsaZo.chartControl
         Me.MainMenu.SuspendLayout()
         Me.ChartContextMenu.SuspendLayout()
         Me.MainToolStrip.SuspendLayout()
@@ -100,7 +122,7 @@ Partial Class frmETS_Profile
         '
         'FileMenuItem
         '
-        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ViewMenuItem, Me.ProfileSeparator, Me.CloseMenuItem, Me.AboutMenuItem, Me.HelpMenuItem, Me.SeparatorFour2, Me.AdvancedMenuItem, Me.ColorsMenuItem, Me.SeparatorFive2, Me.SnapMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.ExportStatisticsMenu, Me.DataMenuItem})
+        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ViewMenuItem, Me.ProfileSeparator, Me.CloseMenuItem, Me.AboutMenuItem, Me.HelpMenuItem, Me.SeparatorFour2, Me.AdvancedMenuItem, Me.ColorsMenuItem, Me.SeparatorFive2, Me.SnapMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.ExportStatisticsMenu, Me.OpenProjectMenuItem, Me.gxj, Me.gxa, Me.gxt, Me.gxu, Me.gxv, Me.gwr, Me.gxw, Me.gyo, Me.ProfileToolStripMenuItem1, Me.DataMenuItem})
         Me.FileMenuItem.Name = "FileToolStripMenuItem"
         Me.FileMenuItem.Size = New System.Drawing.Size(35, 20)
         Me.FileMenuItem.Text = "File"
@@ -182,7 +204,7 @@ Partial Class frmETS_Profile
         '
         'ExportMenuItem
         '
-        Me.ExportMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ProfileSettingsMenu, Me.LosSettingsMenu, Me.PrintMenuItem})
+        Me.ExportMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ProfileSettingsMenu, Me.LosSettingsMenu, Me.PrintMenuItem, Me.gwa})
         Me.ExportMenuItem.Name = "ExportMenuItem"
         Me.ExportMenuItem.Size = New System.Drawing.Size(58, 20)
         Me.ExportMenuItem.Text = "ExportMenuItem"
@@ -207,7 +229,7 @@ Partial Class frmETS_Profile
         '
         'ZoomMenuItem
         '
-        Me.ZoomMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ResetMenuItem, Me.ScaleMenuItem})
+        Me.ZoomMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ResetMenuItem, Me.ScaleMenuItem, Me.AddLabelToolStripMenuItem, Me.CleanUpAxisToolStripMenuItem, Me.ShowCrossSectionToolStripMenuItem, Me.ShowOverheadToolStripMenuItem, Me.ShowOnLayoutToolStripMenuItem})
         Me.ZoomMenuItem.Name = "ViewToolStripMenuItem"
         Me.ZoomMenuItem.Size = New System.Drawing.Size(42, 20)
         Me.ZoomMenuItem.Text = "View"
@@ -271,7 +293,7 @@ Partial Class frmETS_Profile
         '
         'ChartContextMenu
         '
-        Me.ChartContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ShowGridMenuItem, Me.ShowDataPointsMenu, Me.PrintPreviewMenuItem, Me.PageSetupMenuItem, Me.FontMenuItem})
+        Me.ChartContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ShowGridMenuItem, Me.ShowDataPointsMenu, Me.PrintPreviewMenuItem, Me.PageSetupMenuItem, Me.FontMenuItem, Me.EditSymbologyMenuItem, Me.SetActiveProfileMenuItem, Me.RemoveProfileMenuItem})
         Me.ChartContextMenu.Name = "cmuDisplay"
         Me.ChartContextMenu.Size = New System.Drawing.Size(185, 114)
         '
@@ -312,7 +334,7 @@ Partial Class frmETS_Profile
         'MainToolStrip
         '
         Me.MainToolStrip.Dock = System.Windows.Forms.DockStyle.None
-        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ZoomInButton, Me.ZoomOutButton, Me.PanLeftButton, Me.PanRightButton, Me.ContextSeparator, Me.ZoomInFixedButton, Me.ZoomOutFixedButton, Me.SeparatorTwo, Me.RefreshButton, Me.MeasureButton, Me.MeasureTextBox, Me.SaveButton, Me.LoadButton, Me.ToolbarSeparator, Me.StatusLabel})
+        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ZoomInButton, Me.ZoomOutButton, Me.PanLeftButton, Me.PanRightButton, Me.ContextSeparator, Me.ZoomInFixedButton, Me.ZoomOutFixedButton, Me.SeparatorTwo, Me.RefreshButton, Me.MeasureButton, Me.MeasureTextBox, Me.SaveButton, Me.LoadButton, Me.ToolbarSeparator, Me.StatusLabel, Me.SaveFileButton, Me.SaveAsButton})
         Me.MainToolStrip.Location = New System.Drawing.Point(392, 0)
         Me.MainToolStrip.Name = "ToolStripMain_blended"
         Me.MainToolStrip.Size = New System.Drawing.Size(350, 25)
@@ -616,7 +638,7 @@ Partial Class frmETS_Profile
         '
         'ProfileColumn
         '
-        Me.ProfileColumn.AspectName = "obj.Text"
+        Me.ProfileColumn.AspectName = "pName"
         Me.ProfileColumn.FillsFreeSpace = True
         Me.ProfileColumn.IsEditable = False
         Me.ProfileColumn.MaximumWidth = 196
@@ -630,12 +652,148 @@ Partial Class frmETS_Profile
         Me.ExportStatisticsMenu.Size = New System.Drawing.Size(259, 22)
         Me.ExportStatisticsMenu.Text = "Save Profile Symbology and Layers"
         '
+        'OpenProjectMenuItem
+        '
+        Me.OpenProjectMenuItem.Name = "OpenProjectMenuItem"
+        Me.OpenProjectMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.OpenProjectMenuItem.Text = "Open Profile Project..."
+        '
+        'gxj
+        '
+        Me.gxj.Name = "gxj"
+        Me.gxj.Size = New System.Drawing.Size(259, 22)
+        Me.gxj.Text = "Add Surface Profile..."
+        '
+        'gxa
+        '
+        Me.gxa.Name = "gxa"
+        Me.gxa.Size = New System.Drawing.Size(259, 22)
+        Me.gxa.Text = "Add Layer Profile..."
+        '
+        'gxt
+        '
+        Me.gxt.Name = "gxt"
+        Me.gxt.Size = New System.Drawing.Size(259, 22)
+        Me.gxt.Text = "Save Profile in Layer..."
+        '
+        'gxu
+        '
+        Me.gxu.Name = "gxu"
+        Me.gxu.Size = New System.Drawing.Size(259, 22)
+        Me.gxu.Text = "Save Profile as New Layer..."
+        '
+        'gxv
+        '
+        Me.gxv.Name = "gxv"
+        Me.gxv.Size = New System.Drawing.Size(259, 22)
+        Me.gxv.Text = "Show Profile Data..."
+        '
+        'gwr
+        '
+        Me.gwr.Name = "gwr"
+        Me.gwr.Size = New System.Drawing.Size(259, 22)
+        Me.gwr.Text = "Export Surface Data..."
+        '
+        'gxw
+        '
+        Me.gxw.Name = "gxw"
+        Me.gxw.Size = New System.Drawing.Size(259, 22)
+        Me.gxw.Text = "Export Chart Image..."
+        '
+        'gyo
+        '
+        Me.gyo.Name = "gyo"
+        Me.gyo.Size = New System.Drawing.Size(259, 22)
+        Me.gyo.Text = "Statistics..."
+        '
+        'ProfileToolStripMenuItem1
+        '
+        Me.ProfileToolStripMenuItem1.Name = "ProfileToolStripMenuItem1"
+        Me.ProfileToolStripMenuItem1.Size = New System.Drawing.Size(259, 22)
+        Me.ProfileToolStripMenuItem1.Text = "Surface Statistics..."
+        '
+        'gwa
+        '
+        Me.gwa.Name = "gwa"
+        Me.gwa.Size = New System.Drawing.Size(259, 22)
+        Me.gwa.Text = "Sample Distance..."
+        '
+        'AddLabelToolStripMenuItem
+        '
+        Me.AddLabelToolStripMenuItem.Name = "AddLabelToolStripMenuItem"
+        Me.AddLabelToolStripMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.AddLabelToolStripMenuItem.Text = "Add Label..."
+        '
+        'CleanUpAxisToolStripMenuItem
+        '
+        Me.CleanUpAxisToolStripMenuItem.Name = "CleanUpAxisToolStripMenuItem"
+        Me.CleanUpAxisToolStripMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.CleanUpAxisToolStripMenuItem.Text = "Clean Up Axis"
+        '
+        'ShowCrossSectionToolStripMenuItem
+        '
+        Me.ShowCrossSectionToolStripMenuItem.Name = "ShowCrossSectionToolStripMenuItem"
+        Me.ShowCrossSectionToolStripMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ShowCrossSectionToolStripMenuItem.Text = "Cross Section..."
+        '
+        'ShowOverheadToolStripMenuItem
+        '
+        Me.ShowOverheadToolStripMenuItem.Name = "ShowOverheadToolStripMenuItem"
+        Me.ShowOverheadToolStripMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ShowOverheadToolStripMenuItem.Text = "Show Profile on Map..."
+        '
+        'ShowOnLayoutToolStripMenuItem
+        '
+        Me.ShowOnLayoutToolStripMenuItem.Name = "ShowOnLayoutToolStripMenuItem"
+        Me.ShowOnLayoutToolStripMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ShowOnLayoutToolStripMenuItem.Text = "Show Profile on Layout..."
+        '
+        'EditSymbologyMenuItem
+        '
+        Me.EditSymbologyMenuItem.Name = "EditSymbologyMenuItem"
+        Me.EditSymbologyMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.EditSymbologyMenuItem.Text = "Symbology..."
+        '
+        'SetActiveProfileMenuItem
+        '
+        Me.SetActiveProfileMenuItem.Name = "SetActiveProfileMenuItem"
+        Me.SetActiveProfileMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SetActiveProfileMenuItem.Text = "Set Active Profile"
+        '
+        'RemoveProfileMenuItem
+        '
+        Me.RemoveProfileMenuItem.Name = "RemoveProfileMenuItem"
+        Me.RemoveProfileMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.RemoveProfileMenuItem.Text = "Remove Profile"
+        '
+        'SaveFileButton
+        '
+        Me.SaveFileButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
+        Me.SaveFileButton.Name = "SaveFileButton"
+        Me.SaveFileButton.Size = New System.Drawing.Size(50, 22)
+        Me.SaveFileButton.Text = "Save"
+        '
+        'SaveAsButton
+        '
+        Me.SaveAsButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
+        Me.SaveAsButton.Name = "SaveAsButton"
+        Me.SaveAsButton.Size = New System.Drawing.Size(50, 22)
+        Me.SaveAsButton.Text = "Save As"
+        '
+        'cControl
+        '
+        Me.cControl.Location = New System.Drawing.Point(200, 25)
+        Me.cControl.Name = "cControl"
+        Me.cControl.Size = New System.Drawing.Size(850, 492)
+        Me.cControl.TabIndex = 23
+        '
         'frmETS_Profile
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.SystemColors.ActiveCaptionText
         Me.ClientSize = New System.Drawing.Size(1050, 517)
+        Me.Controls.Add(Me.cControl)
         Me.Controls.Add(Me.ProfileTreeList)
         Me.Controls.Add(Me.MainMenu)
         Me.Controls.Add(Me.MainToolStrip)

@@ -537,7 +537,7 @@ Partial Public Class frmETS_Profile
     ''' Restores the full chart extent. The selected tool and the button states are left as they
     ''' are.
     ''' </summary>
-    Private Sub ZoomAllClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles ZoomAllButton.Click
+    Private Sub ZoomAllClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles PanRightButton.Click
         Try
             cControl.zoomAll()
         Catch ex As Exception

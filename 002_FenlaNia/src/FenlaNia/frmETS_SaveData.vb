@@ -186,5 +186,10 @@ Public Class frmETS_SaveData
             Return False
         End Try
     End Function
+
+    ' Height of the named profile's surface at the point; -1000000000 off the surface.
+    Private Function getAttribValue(ByVal profileName As String, ByVal point As IPoint) As Double
+        Return ProfileGenerator.PRIVALIN_Query_Point_Z(profileName, point)
+    End Function
 End Class
 End Namespace

@@ -25,6 +25,46 @@ Friend Class AboutForm
 		AddHandler SupportLabel.Click, AddressOf SupportLabel_Click
 		AddHandler OkButton.Click, AddressOf OkButton_Click
 	End Sub
+
+	' The version of the add-in goes before what the caller has put in the label; the build date
+	' is that of the assembly file.
+	Private Sub AboutForm_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+		VersionLabel.Text = "Version " & MyServicesModule.Application.Info.Version.ToString() & " " & VersionLabel.Text
+		BuiltLabel.Text = "Built " & IO.File.GetLastWriteTime(GetType(AboutForm).Assembly.Location).ToShortDateString()
+	End Sub
+
+	Private Sub AboutForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+	End Sub
+
+	' The product labels and the web label open the address the web label shows.
+	Private Sub WebLabel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+		Try
+			Process.Start(New ProcessStartInfo(WebLabel.Text) With {.UseShellExecute = True})
+		Catch ex As Exception
+			MsgBox(WebLabel.Text)
+		End Try
+	End Sub
+
+	' Registering and purchasing are licence steps: no key exists and none is made, so they refuse.
+	Private Sub RegisterLabel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+		ArcGisHelpers.ET_ReportLicense(True)
+	End Sub
+
+	Private Sub PurchaseLabel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+		ArcGisHelpers.ET_ReportLicense(True)
+	End Sub
+
+	' Support requests go through the request form.
+	Private Sub SupportLabel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+		Using frmRequest As New SaveExportForm
+			frmRequest.ShowDialog(Me)
+		End Using
+	End Sub
+
+	Private Sub OkButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+		Me.DialogResult = System.Windows.Forms.DialogResult.OK
+		Me.Close()
+	End Sub
 		
 End Class
 End Namespace

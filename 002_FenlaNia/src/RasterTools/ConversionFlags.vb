@@ -10,7 +10,7 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.esriSystem
 
 Namespace RasterTools
-Module ConversionFlags
+Partial Module ConversionFlags
 
     ''' <summary>
     ''' Private to this module, so no other module can read or set it.

@@ -49,6 +49,13 @@ Namespace RasterTools
 
         End Function
 
+        ' ETG_GetRasterStats (IRasterStatistics): brings the statistics up to date; False when there are none.
+        Public Function ETG_GetRasterStats(ByVal pRstStats As IRasterStatistics) As Boolean
+            If pRstStats Is Nothing Then Return False
+            pRstStats.Recalculate()
+            Return True
+        End Function
+
         ' ETG_GetRasterStats (IRaster, Short)
         '
         ' Returns statistics of a raster by band (dMax and dMin are filled)

@@ -26,15 +26,16 @@ Module HelpBrowser
     Private Const p_UNKNOWN As Integer = 17
 
     '
-    Public Sub ET_ShowHelp(
+    Public Function ET_ShowHelp(
                             ByVal hwndCaller As Integer,
-                            ByRef sTopic As String)
+                            ByRef sTopic As String) As Integer
         'Content Topics:
         pm_pr = My.Application.Info.DirectoryPath & aex(12139)
         ' The help file path is the application folder joined with aex(12139). The return value is
-        ' kept in pm_id and not checked here.
+        ' kept in pm_id and returned to the caller.
         pm_id = ET_HH(hwndCaller, pm_pr, HH_DISPLAY_TOPIC, sTopic)
-    End Sub
+        Return pm_id
+    End Function
 #End Region
 End Module
 End Namespace

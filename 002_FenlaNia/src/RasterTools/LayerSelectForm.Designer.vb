@@ -18,5 +18,35 @@ Partial Class LayerSelectForm
     Private components As System.ComponentModel.IContainer
 
     Public WithEvents LayerComboBox As System.Windows.Forms.ComboBox
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.LayerComboBox = New System.Windows.Forms.ComboBox
+        Me.SuspendLayout()
+        '
+        'LayerComboBox
+        '
+        Me.LayerComboBox.FormattingEnabled = True
+        Me.LayerComboBox.Location = New System.Drawing.Point(0, 0)
+        Me.LayerComboBox.Name = "LayerComboBox"
+        Me.LayerComboBox.Size = New System.Drawing.Size(160, 21)
+        Me.LayerComboBox.TabIndex = 0
+        '
+        'LayerSelectForm
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(160, 21)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
+        Me.ShowInTaskbar = False
+        Me.Controls.Add(Me.LayerComboBox)
+        Me.Name = "LayerSelectForm"
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
 End Class
 End Namespace

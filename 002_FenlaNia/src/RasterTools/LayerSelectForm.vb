@@ -24,6 +24,9 @@ Friend Class LayerSelectForm
         AddHandler Me.FormClosed, AddressOf LayerSelectForm_FormClosed
     End Sub
 
+    Private Sub LayerSelectForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    End Sub
+
     ''' <summary>
     ''' The list is rebuilt on every drop-down so it shows the focus map's current layers. Clearing
     ''' it first prevents duplicates, and each item index matches the layer index at that moment.
@@ -48,8 +51,10 @@ Friend Class LayerSelectForm
 
     Private Sub cmbLayer_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LayerComboBox.TextChanged
         Try
-            ' Moves the caret back to the start after every text change.
+            ' Moves the caret back to the start after every text change. The chosen surface is the
+            ' one the surface tools read.
             LayerComboBox.SelectionStart = 0
+            AppGlobals.ProfileName = LayerComboBox.Text
         Catch ex As Exception
 
         End Try

@@ -14,7 +14,7 @@ Module LogFile
     ''' <param name="sFunction">The function name calling</param>
     ''' <param name="bDate">include date in output</param>
     ''' <returns>boolean success</returns>
-    Public Function ET_WriteLogEntry(ByRef sMessage As String, ByRef sFunction As String, ByRef bDate As Boolean) As Boolean
+    Public Function ET_WriteLogEntry(ByRef sMessage As String, Optional ByRef sFunction As String = "", Optional ByRef bDate As Boolean = False) As Boolean
 
         Dim sFileName As String
         Dim sPath As String

@@ -1,5 +1,5 @@
 Namespace RasterTools
-Friend Module ModuleFlags
+Partial Friend Module ModuleFlags
     ''' <summary>
     ''' Module-level, so one value is shared by all callers; it starts False.
     ''' </summary>

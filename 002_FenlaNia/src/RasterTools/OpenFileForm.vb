@@ -13,6 +13,15 @@ Friend Class OpenFileForm
         AddHandler OpenDialog.FileOk, AddressOf OpenDialog_FileOk
     End Sub
 
+    Private Sub OpenFileForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    End Sub
+
+    ' Registering from a licence file is a licence step: the file is not read and the registration
+    ' is refused.
+    Private Sub OpenDialog_FileOk(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+        ArcGisHelpers.ET_ReportLicense(True)
+    End Sub
+
     Private Sub Command1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CommandButton.Click
         Try
             Me.Close()

@@ -4,7 +4,7 @@ Namespace RasterTools
 ''' them. A settings file saved earlier holds the old text, so renaming a key's text breaks the
 ''' match with it.
 ''' </summary>
-Module ProjectKeys
+Partial Module ProjectKeys
 #Region "Line constants"
     '
     'Project(s):

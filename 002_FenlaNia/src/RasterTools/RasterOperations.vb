@@ -38,13 +38,14 @@ Namespace RasterTools
         End Function
 
         ' The pixel type of a raster (or of a dataset's full raster) without its "PT_" prefix; iType gets the
-        ' rstPixelType number, or 99 with "UNKNOWN" when the type cannot be read.
+        ' rstPixelType number plus one (1 to 3 for 1, 2 and 4 bit, 4 to 9 for the 8 to 32 bit integers, 10 and up
+        ' for floats, as the callers' checks read it), or 99 with "UNKNOWN" when the type cannot be read.
         Public Function ETG_GetPixelType(ByVal pRaster As Object, ByRef iType As Integer) As String
             Try
                 If TypeOf pRaster Is IRasterDataset2 Then pRaster = CType(pRaster, IRasterDataset2).CreateFullRaster()
                 Dim ePixel As rstPixelType = CType(pRaster, IRasterProps).PixelType
                 If ePixel <> rstPixelType.PT_UNKNOWN Then
-                    iType = ePixel
+                    iType = ePixel + 1
                     Return ePixel.ToString().Substring(3)
                 End If
             Catch

@@ -18,6 +18,26 @@ Friend Class RasterSelectForm
 		AddHandler RasterComboBox.TextChanged, AddressOf RasterComboBox_TextChanged
 		AddHandler RasterComboBox.KeyPress, AddressOf RasterComboBox_KeyPress
 	End Sub
+
+	Private Sub RasterSelectForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+	End Sub
+
+	' The list is filled again on every drop-down, so it shows the map's current surfaces.
+	Private Sub RasterComboBox_DropDown(ByVal sender As Object, ByVal e As System.EventArgs)
+		ProfileGenerator.ETS_PopulateHydroCombo(Me)
+	End Sub
+
+	' Moves the caret back to the start after every text change; the chosen raster is the one the
+	' hydrologic map tools read.
+	Private Sub RasterComboBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+		RasterComboBox.SelectionStart = 0
+		AppGlobals.ProfileCaption = RasterComboBox.Text
+	End Sub
+
+	' Enter (character 13) removes any highlighted selection in the box.
+	Private Sub RasterComboBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+		If e.KeyChar = Chr(13) Then RasterComboBox.SelectionLength = 0
+	End Sub
 	
 	''' <summary>
 	''' The document and application are only stored here, supplied by the caller.

@@ -10,5 +10,25 @@ Friend Class ResultForm
 		AddHandler OkButton.Click, AddressOf OkButton_Click
 	End Sub
 
+	' The check boxes are bound to the settings; OK keeps what they hold, Cancel undoes it.
+	Private Sub OkButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+		AppSettingsModule.Settings.Save()
+		Me.DialogResult = System.Windows.Forms.DialogResult.OK
+		Me.Close()
+	End Sub
+
+	Private Sub CancelButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+		AppSettingsModule.Settings.Reload()
+		Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
+		Me.Close()
+	End Sub
+
+	Private Sub ResultShapeButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+		Using dlg As New FolderBrowserDialog
+			dlg.SelectedPath = ResultTextBox.Text
+			If dlg.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then ResultTextBox.Text = dlg.SelectedPath
+		End Using
+	End Sub
+
 End Class
 End Namespace

@@ -13,5 +13,17 @@ Friend Class SaveExportForm
         AddHandler SaveButton.Click, AddressOf SaveButton_Click
         AddHandler MailButton.Click, AddressOf MailButton_Click
     End Sub
+
+    Private Sub SaveExportForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    End Sub
+
+    ' Requesting a licence is a licence step: nothing is written or sent, the request is refused.
+    Private Sub SaveButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        ArcGisHelpers.ET_ReportLicense(True)
+    End Sub
+
+    Private Sub MailButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        ArcGisHelpers.ET_ReportLicense(True)
+    End Sub
 End Class
 End Namespace

@@ -1185,7 +1185,7 @@ Module TempRasterManager
 
     End Function
     '*** ETG_ET_AddRasterLayerToMap
-    Sub ET_AddRasterLayerToMap(ByVal sName As String, ByVal pRDS As IRasterDataset2, ByVal pMap As IMap)
+    Function ET_AddRasterLayerToMap(ByVal sName As String, ByVal pRDS As IRasterDataset2, ByVal pMap As IMap) As IRasterLayer
         Dim pRaster As IRaster
         Dim pRL As IRasterLayer
         Dim pAV As IActiveView
@@ -1201,9 +1201,10 @@ Module TempRasterManager
             pRL.Name = sName
             pMap.AddLayer(pRL)
             pAV.Refresh()
+            ET_AddRasterLayerToMap = pRL
 
         Catch
-            ' Failures are only logged, so the caller is not told that no layer was added.
+            ' Failures are only logged, and the caller gets Nothing.
             ET_WriteLogEntry(Err.Description + ET_GetVerString, "ETG_ET_AddRasterLayerToMap", False)
         Finally
             pRaster = Nothing
@@ -1213,6 +1214,6 @@ Module TempRasterManager
         End Try
 
 
-    End Sub
+    End Function
 End Module
 End Namespace

@@ -23,7 +23,7 @@ Partial Module TerrainAnalysis
                 Dim t As Double = (dL - z(i)) / (z(j) - z(i))
                 pts.Add(x(i) + t * (x(j) - x(i))) : pts.Add(y(i) + t * (y(j) - y(i)))
             Next
-            If pts.Count <> 4 Then Continue For
+            If pts.Count <> 4 OrElse (pts(0) = pts(2) AndAlso pts(1) = pts(3)) Then Continue For
             If Not levels.ContainsKey(dL) Then levels(dL) = New List(Of Double())
             levels(dL).Add(pts.ToArray())
         Next

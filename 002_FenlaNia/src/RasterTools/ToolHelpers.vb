@@ -200,10 +200,10 @@ Namespace RasterTools
             Return ProfileGenerator.PRIVALIN_Query_Point_Z(sLayer, pPoint)
         End Function
 
-        ' Opens (or reuses) the profile window and shows the visibility profile of the line; the window's own
-        ' display type decides whether it accepts it.
+        ' Opens (or reuses) the profile window and shows the visibility profile of the line; a new window gets
+        ' sDisplayType, a reused one keeps its own display type, which decides whether it accepts the line.
         Public Sub ET_DrawEnvironmenalPolyline(ByVal pPolyline As IPolyline, ByVal sDisplayType As String)
-            If AppGlobals.ProfileForm Is Nothing OrElse AppGlobals.ProfileForm.IsDisposed Then AppGlobals.ProfileForm = New FenlaNia.frmETS_Profile
+            If AppGlobals.ProfileForm Is Nothing OrElse AppGlobals.ProfileForm.IsDisposed Then AppGlobals.ProfileForm = New FenlaNia.frmETS_Profile(sDisplayType)
             AppGlobals.ProfileForm.Show()
             AppGlobals.ProfileForm.newVisibilityProfile(pPolyline)
         End Sub

@@ -130,10 +130,65 @@ Friend Class WizardLauncherForm
 
         AppSettingsModule.Settings.Save()
     End Sub
+
+    ' Category buttons in the order of their index (1 to 10) and the category each one shows.
+    Private ReadOnly Property CategoryButtons() As Button()
+        Get
+            Return New Button() {SurfaceButton, GeoprocButton, StatisticsButton, HydrologyButton, RasterMathButton, MiscButton, PointsButton, PolylinesButton, PolygonsButton, ConvertButton}
+        End Get
+    End Property
+
+    ' Words of a wizard's name and the category it goes under; the first match counts, else Misc.
+    Private Shared ReadOnly CategoryWords As String(,) = {{"Flow", "Hydrology"}, {"Stream", "Hydrology"}, {"Watershed", "Hydrology"}, {"Fill", "Hydrology"},
+        {"Snap", "Hydrology"}, {"Outlet", "Hydrology"}, {"Stat", "Statistics"}, {"Density", "Statistics"}, {"RasterCalc", "RasterMath"},
+        {"Invert", "RasterMath"}, {"Smooth", "RasterMath"}, {"MultiplyOffset", "RasterMath"}, {"Clip", "Geoproc"}, {"Clean", "Geoproc"},
+        {"Distance", "Geoproc"}, {"Multipatch", "Polygons"}, {"VolumeForPolygons", "Polygons"}, {"FeaturesTo3D", "Points"},
+        {"To", "Convert"}, {"Contour", "Surface"}, {"TIN", "Surface"}, {"Volume", "Surface"}}
+
+    ''' <summary>
+    ''' The wizards are the add-in's frmETG_ forms, keyed by the rest of their name with their category.
+    ''' </summary>
+    Private Sub myLoadWizards()
+        wizardPanel.Clear()
+        For Each t As Type In GetType(WizardLauncherForm).Assembly.GetTypes()
+            If Not t.Name.StartsWith("frmETG_") OrElse Not GetType(Form).IsAssignableFrom(t) Then Continue For
+            Dim sName As String = t.Name.Substring(7)
+            Dim sCategory As String = "Misc"
+            For i As Integer = 0 To CategoryWords.GetLength(0) - 1
+                If sName.Contains(CategoryWords(i, 0)) Then
+                    sCategory = CategoryWords(i, 1)
+                    Exit For
+                End If
+            Next
+            wizardPanel(sName) = sCategory
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Marks the category button of index (1 to 10) as the active one and makes its category the
+    ''' active category.
+    ''' </summary>
+    Private Sub handleBtns(ByVal index As Integer)
+        Dim btns = CategoryButtons()
+        If index < 1 OrElse index > btns.Length Then Exit Sub
+        For i As Integer = 0 To btns.Length - 1
+            btns(i).BackgroundImage = If(i = index - 1, buttonImageTwentyFive, buttonImageFive)
+        Next
+        activeIndex = index
+        activeCategory = btns(index - 1).Name.Replace("Button", String.Empty)
+    End Sub
+
+    ' Fills the grid with the wizards of the category, by name.
+    Private Sub findForEvents(ByVal category As String)
+        WizardsGrid.Rows.Clear()
+        For Each w In wizardPanel.Where(Function(kv) kv.Value = category).OrderBy(Function(kv) kv.Key)
+            WizardsGrid.Rows.Add(buttonImageWhite, w.Key, ImageResources.Run)
+        Next
+    End Sub
 End Class
 End Namespace
 Namespace RasterTools
-Friend Module ModuleFlags2
+Partial Friend Module ModuleFlags2
     Dim popOutBrowserOpened As Boolean = False
 
 End Module

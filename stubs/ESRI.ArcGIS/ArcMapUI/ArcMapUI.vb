@@ -12,7 +12,10 @@ Namespace ESRI.ArcGIS.ArcMapUI
         Property SearchTolerance As Double
         Sub UpdateContents()
     End Interface
-    Public Interface IDocumentEvents_Event : End Interface
+    Public Interface IDocumentEvents_Event
+        Event NewDocument()
+        Event OpenDocument()
+    End Interface
     Public Interface IQueryAttributes
         Property Application As Object
         Property Layer As ILayer
@@ -36,6 +39,9 @@ Namespace ESRI.ArcGIS.ArcMapUI
     End Class
     Public Class MxDocumentClass : Implements IMxDocument, IBasicDocumentDefaultSymbols, IDocumentEvents_Event
         Private m_map As IMap = New MapClass
+        ' The stand-in host has one document from the start; it neither opens nor makes another.
+        Public Event NewDocument() Implements IDocumentEvents_Event.NewDocument
+        Public Event OpenDocument() Implements IDocumentEvents_Event.OpenDocument
         Public Property ActiveView As IActiveView = CType(m_map, IActiveView) Implements IMxDocument.ActiveView
         Public ReadOnly Property PageLayout As IPageLayout = New PageLayoutClass Implements IMxDocument.PageLayout
         Public Property SearchTolerance As Double = 1 Implements IMxDocument.SearchTolerance

@@ -10,7 +10,12 @@ Namespace ESRI.ArcGIS.Carto
         Sub Refresh()
         Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope)
     End Interface
-    Public Interface IActiveViewEvents_Event : End Interface
+    Public Interface IActiveViewEvents_Event
+        Event ItemAdded(Item As Object)
+        Event ItemDeleted(Item As Object)
+        Event ContentsChanged()
+        Event FocusMapChanged()
+    End Interface
     Public Interface IMap
         Property Name As String
         Property SpatialReference As ISpatialReference
@@ -133,6 +138,10 @@ Namespace ESRI.ArcGIS.Carto
         Private ReadOnly m_selected As New List(Of IElement)
         Private ReadOnly m_tables As New List(Of IStandaloneTable)
         Private m_cursor As Integer
+        Public Event ItemAdded(Item As Object) Implements IActiveViewEvents_Event.ItemAdded
+        Public Event ItemDeleted(Item As Object) Implements IActiveViewEvents_Event.ItemDeleted
+        Public Event ContentsChanged() Implements IActiveViewEvents_Event.ContentsChanged
+        Public Event FocusMapChanged() Implements IActiveViewEvents_Event.FocusMapChanged
         Public Property Name As String = "Layers" Implements IMap.Name
         Public Property SpatialReference As ISpatialReference Implements IMap.SpatialReference
         Public ReadOnly Property ScreenDisplay As IScreenDisplay = New ScreenDisplayClass Implements IActiveView.ScreenDisplay
@@ -173,6 +182,7 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub AddLayer(Layer As ILayer) Implements IMap.AddLayer
             m_layers.Insert(0, Layer)
             If SpatialReference Is Nothing AndAlso TypeOf Layer Is IGeoDataset Then SpatialReference = CType(Layer, IGeoDataset).SpatialReference
+            RaiseEvent ItemAdded(Layer)
         End Sub
         Public Sub AddElement(Element As IElement, zorder As Integer) Implements IGraphicsContainer.AddElement
             m_elements.Add(Element)

@@ -1,0 +1,104 @@
+' ModuleFlags: rasters made from features and TINs (features, contours, density, IDW, TIN surfaces) by the Hydrology engine.
+Imports System.IO
+Imports DormeRia
+Imports ESRI.ArcGIS.DataSourcesRaster
+Imports ESRI.ArcGIS.Geodatabase
+Imports OSGeo.GDAL
+Imports OSGeo.OGR
+Imports Hydro = Hydrology
+
+Namespace RasterTools
+Partial Friend Module ModuleFlags
+
+    ' The values of sField burnt into cells of dCell, features ordered by sPriorityField, over the extent of
+    ' pExtentRaster when given (giFeaturesToRaster); polygons as thickness when bThick.
+    Friend Function FeaturesToRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, _
+                                     ByVal sPriorityField As String, ByVal pExtentRaster As IRaster, ByVal bThick As Boolean, ByRef sMsg As String) As IRasterDataset2
+        Dim oLayer As clsLayer = Nothing, eType As DataType, dNoData As Double, ext As clsExtent = Nothing
+        Try
+            oLayer = New clsLayer(DatasetFile(pFC), sField, sPriorityField)
+            eType = FieldRasterType(oLayer, sField, dNoData)
+            If eType = DataType.GDT_Unknown Then Throw New ArgumentException("The field " & sField & " holds no numbers.")
+            If pExtentRaster IsNot Nothing Then
+                Dim e = CType(pExtentRaster, IRasterProps).Extent
+                ' As in gi*, an extent counts only when none of its bounds is 0.
+                If e.XMin <> 0 And e.XMax <> 0 And e.YMin <> 0 And e.YMax <> 0 Then ext = New clsExtent(e.XMin, e.XMax, e.YMin, e.YMax)
+            End If
+        Catch ex As Exception
+            Release({oLayer})
+            sMsg = ex.Message : Return Nothing
+        End Try
+        Return RunStep(sOut, Function() NewRasterFromLayer(sOut, oLayer, ext, dCell, eType, dNoData),
+                       Function(o) Hydro.RasterConversions.ETR_FeaturesToRaster(oLayer, o, bThick, Nothing), sMsg, oLayer)
+    End Function
+
+    ' A surface interpolated between the contour lines, heights from sField (giContoursToRaster).
+    Friend Function ETS_ContourToRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        Return SourceStep(pFC, sField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.RasterConversions.ETR_ContoursToRaster(l, o, False, Nothing), sMsg)
+    End Function
+
+    ' Density of the values of sField within dRadius, scaled by dCoef (giDensityRaster).
+    Friend Function ETG_Densities(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByVal dRadius As Double, _
+                                  ByVal dCoef As Double, ByRef sMsg As String) As IRasterDataset2
+        Return SourceStep(pFC, sField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.RasterConversions.ETR_DensityRaster(l, o, dRadius, dCoef, Nothing), sMsg)
+    End Function
+
+    ' The tool gives the radius first; its numeric "area units" value is the only one left for the cell size.
+    Friend Function Density(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dRadius As Double, ByVal dCell As Double, _
+                            ByVal dCoef As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ETG_Densities(pFC, sOut, sField, dCell, dRadius, dCoef, sMsg)
+    End Function
+
+    ' Inverse distance weighted surface of sField: power dPower, at most iNumPoints points within dRadius (InverseDistanceWeightedRaster).
+    Friend Function CreateIdwRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByVal dPower As Double, _
+                                    ByVal iNumPoints As Integer, ByVal dRadius As Double, ByRef sMsg As String) As IRasterDataset2
+        Return SourceStep(pFC, sField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.RasterConversions.ETR_IDW(l, o, dPower, iNumPoints, dRadius, Nothing), sMsg)
+    End Function
+
+    ' The TIN's surface on cells of dCell over its extent, each cell from the triangle under its centre (giTinToRaster).
+    ' The engine reads a TIN as a shapefile of 3D triangles, which is written from the TIN's triangles first.
+    Friend Function ETG_TinToRaster(ByVal pTin As ITin, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        Dim sTri As String = Path.Combine(Path.GetTempPath(), "tin" & Guid.NewGuid().ToString("N") & ".shp")
+        Dim oTin As New clsTin
+        Try
+            Dim pTinAdv As ITinAdvanced = CType(pTin, ITinAdvanced)
+            Ogr.RegisterAll()
+            Using ds As DataSource = Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(sTri, Nothing)
+                Dim l As Layer = ds.CreateLayer("tin", Nothing, wkbGeometryType.wkbPolygon25D, Nothing)
+                For i As Integer = 1 To pTinAdv.TriangleCount
+                    Dim t As ITinTriangle = pTinAdv.GetTriangle(i)
+                    If Not t.IsInsideDataArea Then Continue For
+                    Dim ring As New Geometry(wkbGeometryType.wkbLinearRing), g As New Geometry(wkbGeometryType.wkbPolygon25D)
+                    For k As Integer = 0 To 3
+                        ring.AddPoint(t.Node(k Mod 3).X, t.Node(k Mod 3).Y, t.Node(k Mod 3).Z)
+                    Next
+                    g.AddGeometry(ring)
+                    Using f As New Feature(l.GetLayerDefn())
+                        f.SetGeometry(g)
+                        l.CreateFeature(f)
+                    End Using
+                Next
+            End Using
+            If Not oTin.readTin(sTri, Nothing) Then Throw New ArgumentException("The TIN has no triangles.")
+        Catch ex As Exception
+            sMsg = ex.Message : Return Nothing
+        Finally
+            For Each f As String In Directory.GetFiles(Path.GetTempPath(), Path.GetFileNameWithoutExtension(sTri) & ".*")
+                File.Delete(f)
+            Next
+        End Try
+        Return RunStep(sOut, Function() NewRasterOnExtent(sOut, New clsExtent(oTin.xMin, oTin.xMax, oTin.yMin, oTin.yMax), dCell, True, DataType.GDT_Float32, Single.MinValue, String.Empty),
+                       Function(o) Hydro.RasterAlgorithms.ETR_TinToRaster(oTin, o, Nothing), sMsg)
+    End Function
+
+    Friend Function ET_TINToRaster(ByVal pTin As ITin, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ETG_TinToRaster(pTin, sOut, dCell, sMsg)
+    End Function
+
+    ' Linear interpolation is the engine's only way.
+    Friend Function ETGP_TinConvertToRaster(ByVal pTin As ITin, ByVal sOut As String, ByVal dCell As Double, ByVal sMethod As String) As IRasterDataset2
+        Return ETG_TinToRaster(pTin, sOut, dCell, String.Empty)
+    End Function
+
+End Module
+End Namespace

@@ -1,0 +1,195 @@
+' ModuleFlags: surface work on a DEM (slope, aspect, hillshade, curvature, contours, viewshed, cut/fill volumes) by the Hydrology engine.
+Imports System.IO
+Imports DormeRia
+Imports ESRI.ArcGIS.Geodatabase
+Imports OSGeo.GDAL
+Imports OSGeo.OGR
+Imports Hydro = Hydrology
+
+Namespace RasterTools
+Partial Friend Module ModuleFlags
+
+    ' Slope of the DEM in degrees or percent rise, as giSlopeRaster computes it.
+    Friend Function RasterSlopeFromRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal bDegrees As Boolean, ByRef sMsg As String) As IRasterDataset2
+        Dim oIn As clsRaster
+        Try
+            oIn = New clsRaster(DatasetFile(pIn))
+        Catch ex As Exception
+            sMsg = ex.Message : Return Nothing
+        End Try
+        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
+                       Function(o) Hydro.RasterOperations.ETR_Slope(oIn, o, bDegrees, Nothing), sMsg, oIn)
+    End Function
+
+    Friend Function ETG_Slopes(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal bPercentRise As Boolean, ByRef sMsg As String) As IRasterDataset2
+        Return RasterSlopeFromRasterDataset(pIn, sOut, Not bPercentRise, sMsg)
+    End Function
+
+    ' Aspect of the DEM in degrees (giAspectRaster).
+    Friend Function RasterAspectFromRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
+        Dim oIn As clsRaster
+        Try
+            oIn = New clsRaster(DatasetFile(pIn))
+        Catch ex As Exception
+            sMsg = ex.Message : Return Nothing
+        End Try
+        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
+                       Function(o) Hydro.RasterOperations.ETR_Aspect(oIn, o, Nothing), sMsg, oIn)
+    End Function
+
+    Friend Function ETG_Raster_Aspect(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
+        Return RasterAspectFromRasterDataset(pIn, sOut, sMsg)
+    End Function
+
+    ' Hillshade for a sun at azimuth dAz and altitude dAlt (giHillshadeRaster).
+    Friend Function RasterHillshadeFromRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, ByRef sMsg As String) As IRasterDataset2
+        Dim oIn As clsRaster
+        Try
+            oIn = New clsRaster(DatasetFile(pIn))
+        Catch ex As Exception
+            sMsg = ex.Message : Return Nothing
+        End Try
+        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
+                       Function(o) Hydro.RasterOperations.ETR_Hillshade(oIn, o, dAz, dAlt, Nothing), sMsg, oIn)
+    End Function
+
+    Friend Function ETG_CreateHillshade(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, ByRef sMsg As String) As IRasterDataset2
+        Return RasterHillshadeFromRasterDataset(pIn, sOut, dAz, dAlt, sMsg)
+    End Function
+
+    ' Curvature of the kind sOption names, as giRasterCurvature passes it to the engine ("plan", "profile", "tangential").
+    Friend Function ET_GeoSurface_FirstOrder(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOption As String, ByRef sMsg As String) As IRasterDataset2
+        Dim oIn As clsRaster
+        Try
+            oIn = New clsRaster(DatasetFile(pIn))
+        Catch ex As Exception
+            sMsg = ex.Message : Return Nothing
+        End Try
+        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
+                       Function(o) Hydro.RasterOperations.ETR_RasterCurvature(oIn, o, sOption, Nothing), sMsg, oIn)
+    End Function
+
+    Friend Function ETG_CreateDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOption As String, ByRef sMsg As String) As IRasterDataset2
+        Return ET_GeoSurface_FirstOrder(pIn, sOut, sOption, sMsg)
+    End Function
+
+    Friend Function CreateFloatRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOption As String, ByRef sMsg As String) As IRasterDataset2
+        Return ET_GeoSurface_FirstOrder(pIn, sOut, sOption, sMsg)
+    End Function
+
+    ' General curvature, the tool's only kind: the engine's "plan" formula, -100 (d2z/dx2 + d2z/dy2). The output is
+    ' always 32 bit float.
+    Friend Function ET_CreateOutputRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sPixelType As String, ByRef sMsg As String) As IRasterDataset2
+        Return ET_GeoSurface_FirstOrder(pIn, sOut, "plan", sMsg)
+    End Function
+
+    ' Contour lines from base level dBase every dInterval into a new line shapefile with the ELEVATION field the
+    ' engine fills (giRasterToContours); 3D lines when bZ.
+    Friend Function InterpolateContoursRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dBase As Double, ByVal dInterval As Double, _
+                                                     ByVal iSmooth As Integer, ByVal bZ As Boolean) As IFeatureClass
+        Dim oIn As clsRaster = Nothing, oLayer As clsLayer = Nothing, sFile As String = ShapeFile(sOut)
+        Try
+            oIn = New clsRaster(DatasetFile(pIn))
+            Ogr.RegisterAll()
+            Using ds As DataSource = Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(sFile, Nothing)
+                Dim srs As OSGeo.OSR.SpatialReference = If(oIn.dataProj = String.Empty, Nothing, New OSGeo.OSR.SpatialReference(oIn.dataProj))
+                Dim l As Layer = ds.CreateLayer(Path.GetFileNameWithoutExtension(sFile), srs, If(bZ, wkbGeometryType.wkbLineString25D, wkbGeometryType.wkbLineString), Nothing)
+                l.CreateField(New FieldDefn("ELEVATION", OSGeo.OGR.FieldType.OFTReal), 1)
+            End Using
+            oLayer = New clsLayer(sFile, String.Empty, String.Empty)
+            Dim bOK As Boolean = Hydro.ContourGenerator.ETR_RasterToContours(oIn, oLayer, dBase, dInterval, iSmooth, bZ, Nothing)
+            Release({oLayer, oIn})
+            oLayer = Nothing : oIn = Nothing
+            Return If(bOK, OpenShapeFile(sFile), Nothing)
+        Catch ex As Exception
+            Release({oLayer, oIn})
+            Return Nothing
+        End Try
+    End Function
+
+    Friend Function ETR_Contour(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dBase As Double, ByVal dInterval As Double, ByVal iSmooth As Integer, ByVal bZ As Boolean) As IFeatureClass
+        Return InterpolateContoursRasterDataset(pIn, sOut, dBase, dInterval, iSmooth, bZ)
+    End Function
+
+    Friend Function ETG_CreateContoursFromRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dInterval As Double, ByVal dBase As Double, ByVal iSmooth As Integer, ByVal bZ As Boolean) As IFeatureClass
+        Return InterpolateContoursRasterDataset(pIn, sOut, dBase, dInterval, iSmooth, bZ)
+    End Function
+
+    ' Cells seen from the observers of pObservers (offset field sOffsetField) on the DEM (giViewshedRaster).
+    Friend Function ViewAnalysisRaster(ByVal pObservers As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOffsetField As String, _
+                                       ByVal dTargetOffset As Double, ByVal bCurv As Boolean, ByVal dRetraction As Double, ByVal dRadio As Double, _
+                                       ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
+        Dim oLayer As clsLayer = Nothing, oIn As clsRaster
+        Try
+            oLayer = New clsLayer(DatasetFile(pObservers), sOffsetField, String.Empty)
+            oIn = New clsRaster(DatasetFile(pIn))
+        Catch ex As Exception
+            Release({oLayer})
+            sMsg = ex.Message : Return Nothing
+        End Try
+        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Int16, Int16.MinValue),
+                       Function(o) Hydro.ViewshedAnalysis.ETR_ViewshedRaster(oLayer, oIn, o, dTargetOffset, bCurv, dRetraction, dRadio, dCutOff, Nothing), sMsg, oLayer, oIn)
+    End Function
+
+    Friend Function ETS_ViewshedMaker(ByVal pObservers As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOffsetField As String, _
+                                      ByVal dTargetOffset As Double, ByVal bCurv As Boolean, ByVal dRetraction As Double, ByVal dRadio As Double, _
+                                      ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ViewAnalysisRaster(pObservers, pIn, sOut, sOffsetField, dTargetOffset, bCurv, dRetraction, dRadio, dCutOff, sMsg)
+    End Function
+
+    ' Cut and fill zones of a DEM against the level dLevel, or against pAfter when given (giRasterVolume); sOption is
+    ' the engine's "CUTFILL", "FILLCUT" or "BOTH". The engine makes the output itself.
+    Friend Function ETGeoWallStats_ET_Spatial_CutFill(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal pAfter As IRasterDataset2, _
+                                                      ByVal sOption As String, ByVal dLevel As Double, ByRef sMsg As String) As IRasterDataset2
+        Dim oIn As clsRaster = Nothing, oAfter As clsRaster = Nothing, oVolume As clsRaster = Nothing
+        Try
+            oIn = New clsRaster(DatasetFile(pIn))
+            If pAfter IsNot Nothing Then oAfter = New clsRaster(DatasetFile(pAfter))
+            Return EngineOutput(Hydro.RasterOperations.ETR_RasterVolume(oIn, oVolume, sOut, oAfter, sOption, dLevel, Nothing), oVolume, sOut, sMsg)
+        Catch ex As Exception
+            sMsg = ex.Message : Return Nothing
+        Finally
+            Release({oIn, oAfter})
+        End Try
+    End Function
+
+    ' Cut and fill between two DEMs, both kinds of zone.
+    Friend Function FenlaNiaVolumeBetweenRasters(ByVal pBase As IRasterDataset2, ByVal sOut As String, ByVal pSecond As IRasterDataset2, _
+                                                 ByVal sVerticalUnits As String, ByVal dLevel As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ETGeoWallStats_ET_Spatial_CutFill(pBase, sOut, pSecond, "BOTH", dLevel, sMsg)
+    End Function
+
+    ' Cut and fill of a DEM against the surface the polygons' field sElField gives (giRasterCutFillPg).
+    Friend Function CutFillRaster(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sElField As String, ByRef sMsg As String) As IRasterDataset2
+        Dim oLayer As clsLayer = Nothing, oIn As clsRaster = Nothing, oOut As clsRaster = Nothing
+        Try
+            oLayer = New clsLayer(DatasetFile(pPolygons), sElField, String.Empty)
+            oIn = New clsRaster(DatasetFile(pIn))
+            Return EngineOutput(Hydro.RasterOperations.ETR_CutFillRasterPg(oLayer, oIn, oOut, sOut, sElField, Nothing), oOut, sOut, sMsg)
+        Catch ex As Exception
+            sMsg = ex.Message : Return Nothing
+        Finally
+            Release({oLayer, oIn})
+        End Try
+    End Function
+
+    Friend Function RasterCutFill(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sElField As String, ByRef sMsg As String) As IRasterDataset2
+        Return CutFillRaster(pPolygons, pIn, sOut, sElField, sMsg)
+    End Function
+
+    Friend Function Sample2Raster(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sElField As String, ByRef sMsg As String) As IRasterDataset2
+        Return CutFillRaster(pPolygons, pIn, sOut, sElField, sMsg)
+    End Function
+
+    ' An output the engine created itself: closed with its statistics and opened, or Nothing.
+    Private Function EngineOutput(ByVal bOK As Boolean, ByVal oOut As clsRaster, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
+        If bOK AndAlso oOut IsNot Nothing AndAlso oOut.dataset IsNot Nothing Then
+            oOut.ComputeStatsAndClose()
+            Return OpenRasterFile(sOut)
+        End If
+        sMsg = "The computation of " & Path.GetFileName(sOut) & " did not complete."
+        Return Nothing
+    End Function
+
+End Module
+End Namespace

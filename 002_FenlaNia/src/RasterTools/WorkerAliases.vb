@@ -1,0 +1,148 @@
+' WorkerAliases: the names under which ETSCore, the point statistics tool and the wizards call the raster, TIN and volume workers.
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+
+Namespace RasterTools
+Friend Module WorkerAliases
+
+#Region "TINs (ETSCore)"
+    Friend Function ETG_BuildEsriTin(ByVal pFC As IFeatureClass, ByVal sOutTin As String, ByVal sZField As String, ByVal sType As String, ByRef sMsg As String) As ITin
+        Return ConversionFlags.ET_BuildTin(pFC, sOutTin, sZField, sType, sMsg)
+    End Function
+
+    Friend Function ETG_BuildPolygonZTin(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sHeightField As String, ByVal dAz As Double, ByVal dAlt As Double, _
+                                         ByRef sMsg As String) As IFeatureClass
+        Return ConversionFlags.ET_CreatePolygonTIN(pFC, sOut, sHeightField, dAz, dAlt, sMsg)
+    End Function
+
+    Friend Function ETG_ModifyEsriTin(ByVal sTinName As String, ByVal pFC As IFeatureClass, ByVal sOutTin As String, ByVal pTinDs As IGeoDataset, _
+                                      ByVal sHeightField As String, ByVal sMode As String, ByRef sMsg As String) As ITin
+        Return ConversionFlags.ET_ModifyESRITIN(sTinName, pFC, sOutTin, pTinDs, sHeightField, sMode, sMsg)
+    End Function
+
+    ' The PolygonZ TIN comes first here, second in the worker.
+    Friend Function ETG_ModifyPolygonZTin(ByVal pZTin As IFeatureClass, ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sHeightField As String, _
+                                          ByVal dAz As Double, ByVal dAlt As Double, ByRef sMsg As String) As IFeatureClass
+        Return ConversionFlags.ET_ModifyPolygonWithZTIN(pFC, pZTin, sOut, sHeightField, dAz, dAlt, sMsg)
+    End Function
+
+    Friend Function ETG_ESRITin2PolygonZTin(ByVal sTinName As String, ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, _
+                                            ByRef sMsg As String) As IFeatureClass
+        Return ConversionFlags.EsriTINToPolygon(sTinName, pSRef, sOut, dAz, dAlt, sMsg)
+    End Function
+#End Region
+
+#Region "Rasters from features"
+    Friend Function ETG_ContoursToRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags.ETS_ContourToRaster(pFC, sOut, sField, dCell, sMsg)
+    End Function
+
+    Friend Function ETG_CreateRasterDs(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags.ETS_ContourToRaster(pFC, sOut, sField, dCell, sMsg)
+    End Function
+
+    Friend Function ETG_IDW(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByVal dPower As Double, _
+                            ByVal iNumPoints As Integer, ByVal dCutoff As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags.CreateIdwRaster(pFC, sOut, sField, dCell, dPower, iNumPoints, dCutoff, sMsg)
+    End Function
+
+    Friend Function ETG_Density(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByVal dRadius As Double, _
+                                ByVal dCoef As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags.ETG_Densities(pFC, sOut, sField, dCell, dRadius, dCoef, sMsg)
+    End Function
+
+    ' The distance to the nearest source does not depend on the order of the sources, so the sort field is not used.
+    Friend Function ETGet_GridDistance(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByVal sSortField As String, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags.ET_DistanceMapping_EucledeanDistance(pFC, sOut, dCell, sMsg)
+    End Function
+
+    ' The wizard asks no field for allocation; the cells take the first numeric field of the sources (the "Id" of a shapefile).
+    Friend Function ETGet_GridAllocation(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        Dim numeric() As esriFieldType = {esriFieldType.esriFieldTypeSmallInteger, esriFieldType.esriFieldTypeInteger, esriFieldType.esriFieldTypeSingle, esriFieldType.esriFieldTypeDouble}
+        Dim sField As String = String.Empty
+        For i As Integer = 0 To pFC.Fields.FieldCount - 1
+            If numeric.Contains(pFC.Fields.Field(i).Type) Then sField = pFC.Fields.Field(i).Name : Exit For
+        Next
+        Return ModuleFlags.ET_Allocation_VoronoiAllocation(pFC, sOut, dCell, sField, sMsg)
+    End Function
+
+    Friend Function ETGet_GridDirection(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags.ET_DistanceMapping_EucledeanDirection(pFC, sOut, dCell, sMsg)
+    End Function
+#End Region
+
+#Region "Raster edits and hydrology"
+    Friend Function ETG_CalcFocalStats(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sStats As String, ByVal sNeighborhood As String, _
+                                       ByVal iSize As Integer, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags.FM_FocalStatistics(pIn, sOut, sStats, sNeighborhood, iSize, sMsg)
+    End Function
+
+    Friend Function ET_NegateRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags.InvertRaster(pIn, sOut, sMsg)
+    End Function
+
+    ' The D8 directions come first here, second in the worker.
+    Friend Function ETG_DoStreamLink(ByVal pDir As IRasterDataset2, ByVal pStream As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
+        Return ModuleFlags2.AppStreamLink(pStream, pDir, sOut, sMsg)
+    End Function
+#End Region
+
+#Region "Features on surfaces"
+    Friend Function ET_CreateSurfaceFromFeaturesTIN(ByVal pFC As IFeatureClass, ByVal pTin As ITin, ByVal sOut As String, ByVal bVertex As Boolean, ByRef sMsg As String) As IFeatureClass
+        Return ConversionFlags.ETG_AddFeaturesTo3DTin(pFC, pTin, sOut, bVertex, sMsg)
+    End Function
+
+    Friend Function ET_CreateSurfaceFromFeaturesFLAT(ByVal pFC As IFeatureClass, ByVal pZTin As IFeatureClass, ByVal sOut As String, ByVal bVertex As Boolean, ByRef sMsg As String) As IFeatureClass
+        Return ConversionFlags.ETG_AddFeaturesToPolygonZTin(pFC, pZTin, sOut, bVertex, sMsg)
+    End Function
+
+    Friend Function ET_CreateSurfaceFromFeaturesRaster(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dSample As Double, ByRef sMsg As String) As IFeatureClass
+        Return ModuleFlags.ETG_AddFeaturesToRaster(pFC, pIn, sOut, dSample, sMsg)
+    End Function
+#End Region
+
+#Region "Volumes against a level (cut and fill of each triangle inside the polygons)"
+    Friend Function ETS_VolumePolygonsEsriTinForLevel(ByVal pFC As IFeatureClass, ByVal pTin As ITin, ByVal sOut As String, ByVal dLevel As Double, _
+                                                      ByVal sLevelField As String, ByRef sMsg As String) As IFeatureClass
+        Return TinVolumeCalculator.ET_CutFillEsriTin(pFC, pTin, sOut, dLevel, sLevelField, sMsg)
+    End Function
+
+    Friend Function ETS_VolumePolygonsETTinForLevel(ByVal pFC As IFeatureClass, ByVal pZTin As IFeatureClass, ByVal sOut As String, ByVal dLevel As Double, _
+                                                    ByVal sLevelField As String, ByRef sMsg As String) As IFeatureClass
+        Return TinVolumeCalculator.ET_CutFillPolygonZTin(pFC, pZTin, sOut, dLevel, sLevelField, sMsg)
+    End Function
+#End Region
+
+#Region "Point statistics (tool)"
+    ' The fields ETR_PointStatistics gives every output point, after its prefix and "_" (COUNT whole numbers, the rest
+    ' real); integer rasters also get MAJORITY, MINORITY and VARIETY.
+    Private ReadOnly PointStatFields() As String = {"VALUE", "COUNT", "SUM", "MIN", "MAX", "RANGE", "MEAN", "MEDIAN", "STD"}
+
+    ' The tool's statistic (Mean or Median) chooses no window: the worker writes both, over the square of iSize cells.
+    Friend Function ETX_CreatePointStatistics(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sStatistic As String, _
+                                              ByVal iSize As Integer, ByVal sPrefix As String, ByRef sMsg As String) As IFeatureClass
+        Return ModuleFlags.FM_PointStatistics(pFC, pIn, sOut, "square", iSize, sPrefix, sMsg)
+    End Function
+
+    ' The output's schema before the run: the worker's fields for the empty prefix ("_VALUE", ...) added to newFields.
+    Friend Function ETG_SetFieldsStats(ByVal newFields As IFieldsEdit) As IFields
+        For Each s As String In PointStatFields
+            If newFields.FindField("_" & s) >= 0 Then Continue For
+            newFields.AddField(New FieldClass With {.Name = "_" & s, .Type = If(s = "COUNT", esriFieldType.esriFieldTypeInteger, esriFieldType.esriFieldTypeDouble)})
+        Next
+        Return newFields
+    End Function
+
+    ' The worker writes the same fields whatever the output is named.
+    Friend Function ETG_SetFieldsHistogram(ByVal newFields As IFieldsEdit) As IFields
+        Return ETG_SetFieldsStats(newFields)
+    End Function
+
+    ' The worker makes no histogram bins, so there is no bin count to check: False, bGood left as it is.
+    Friend Function ETG_ValidHistogram(ByVal sName As String, ByRef bGood As Boolean) As Boolean
+        Return False
+    End Function
+#End Region
+
+End Module
+End Namespace
