@@ -22,7 +22,7 @@ Public Class Gdal
         GDALAllRegister()
     End Sub
     Public Shared Function Open(utf8_path As String, eAccess As Access) As Dataset
-        Return New Dataset(Chk(GDALOpen(utf8_path, eAccess)))
+        Return New Dataset(Chk(GDALOpen(FilePath(utf8_path), eAccess)))
     End Function
     Public Shared Function GetDriverByName(name As String) As Driver
         Dim h = GDALGetDriverByName(name)
@@ -33,13 +33,13 @@ End Class
 Public Class Driver
     Friend h As IntPtr
     Public Function Create(utf8_path As String, xsize As Integer, ysize As Integer, bands As Integer, eType As DataType, options As String()) As Dataset
-        Return New Dataset(Chk(GDALCreate(h, utf8_path, xsize, ysize, bands, eType, Opts(options))))
+        Return New Dataset(Chk(GDALCreate(h, FilePath(utf8_path), xsize, ysize, bands, eType, Opts(options))))
     End Function
     Public Function CreateCopy(utf8_path As String, src As Dataset, strict As Integer, options As String(), callback As Gdal.GDALProgressFuncDelegate, callback_data As String) As Dataset
-        Return New Dataset(Chk(GDALCreateCopy(h, utf8_path, src.h, strict, Opts(options), callback, IntPtr.Zero)))
+        Return New Dataset(Chk(GDALCreateCopy(h, FilePath(utf8_path), src.h, strict, Opts(options), callback, IntPtr.Zero)))
     End Function
     Public Function Delete(utf8_path As String) As Integer
-        Return GDALDeleteDataset(h, utf8_path)
+        Return GDALDeleteDataset(h, FilePath(utf8_path))
     End Function
 End Class
 

@@ -146,6 +146,11 @@ Friend Module Native
         Return p
     End Function
 
+    ' GDAL on Windows reads either separator in a file name; here a backslash is a plain character, so it becomes "/".
+    Friend Function FilePath(p As String) As String
+        Return If(p Is Nothing OrElse IO.Path.DirectorySeparatorChar = "\"c, p, p.Replace("\"c, "/"c))
+    End Function
+
     ' String lists go to GDAL as NULL-terminated char**.
     Friend Function Opts(o As String()) As String()
         Return If(o Is Nothing, Nothing, o.Concat({CStr(Nothing)}).ToArray())

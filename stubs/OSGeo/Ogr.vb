@@ -15,7 +15,7 @@ Public Class Ogr
     End Sub
     ' Like the bindings, a file that OGR cannot open gives Nothing.
     Public Shared Function Open(utf8_path As String, update As Integer) As DataSource
-        Dim h = OGROpen(utf8_path, update, IntPtr.Zero)
+        Dim h = OGROpen(FilePath(utf8_path), update, IntPtr.Zero)
         Return If(h = IntPtr.Zero, Nothing, New DataSource With {.h = h})
     End Function
     Public Shared Function GetDriverByName(name As String) As Driver
@@ -27,10 +27,10 @@ End Class
 Public Class Driver
     Friend h As IntPtr
     Public Function CreateDataSource(utf8_path As String, options As String()) As DataSource
-        Return New DataSource With {.h = Chk(OGR_Dr_CreateDataSource(h, utf8_path, Opts(options)))}
+        Return New DataSource With {.h = Chk(OGR_Dr_CreateDataSource(h, FilePath(utf8_path), Opts(options)))}
     End Function
     Public Function DeleteDataSource(utf8_path As String) As Integer
-        Return OGR_Dr_DeleteDataSource(h, utf8_path)
+        Return OGR_Dr_DeleteDataSource(h, FilePath(utf8_path))
     End Function
 End Class
 

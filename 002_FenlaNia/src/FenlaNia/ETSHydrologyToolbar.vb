@@ -58,9 +58,9 @@ Public NotInheritable Class ETSHydrologyToolbar
 	''' sinks, then flow direction, then flow accumulation.
 	''' </summary>
 	Public Sub New()
-		MyBase.AddItem("ETSFillSinks")
-        MyBase.AddItem("ETSFlowDir")
-        MyBase.AddItem("ETSFlowAccu")
+		MyBase.AddItem("FenlaNia.ETSFillSinks")
+        MyBase.AddItem("FenlaNia.ETSFlowDir")
+        MyBase.AddItem("FenlaNia.ETSFlowAccu")
 
 	End Sub
 

@@ -141,7 +141,7 @@ Namespace FenlaNia
             Dim pGPMessage As IGPMessage
             Dim pGPMessages As IGPMessages = New GPMessages
             Dim param As IGPParameter
-            Dim value As IGPValue
+            Dim value As IGPParameter
             Dim old_trace_value As String = String.Empty
             Try
                 Dim iCounter As Integer = 0

@@ -228,7 +228,7 @@ Public Class IXLABEXBuildESRITIN
 
             For m = 0 To m_paramvalues.Count - 1
                 Dim pParameter As IGPParameter = CType(m_paramvalues.Element(m), IGPParameter)
-                Dim pGPValueOriginal As IGPValue = CType(paramvalues.Element(m), IGPValue)
+                Dim pGPValueOriginal As IGPParameter = CType(paramvalues.Element(m), IGPParameter)
 
                 ' pInputVariableValue is a class field that Execute also uses. Here it is
                 ' overwritten on every pass of the loop.

@@ -212,10 +212,10 @@ Public Class IXLABEXChangeRasterType
                             End If
                             'It exists so open the data set.
                             Select Case pGPValue.DataType.Name
-                                Case "RasterLayer"
+                                Case cDERasterLayer
                                     pLayer = gp.OpenDataset(pGPValue)
                                     pRaster = RasterOperations.ETG_OpenRasterFromLayer(pLayer)
-                                Case "RasterDataset"
+                                Case cDERasterDataset
                                     pRasterDS = gp.OpenDataset(pGPValue)
                                     pRaster = pRasterDS.CreateFullRaster
                             End Select
@@ -321,10 +321,10 @@ Public Class IXLABEXChangeRasterType
                 pGPValue = gp.UnpackGPValue(pGPValue)
             End If
             Select Case pGPValue.DataType.Name
-                Case "RasterLayer"
+                Case cDERasterLayer
                     pLayer = gp.OpenDataset(pGPValue)
                     pRasterDStemp = RasterOperations.ETG_RasterDatasetFromLayer(pLayer)
-                Case "RasterDataset"
+                Case cDERasterDataset
                     pRasterDStemp = gp.OpenDataset(pGPValue)
                 Case Else
                     message.AddError(2, pParameter.Name & " - Incorrect Input Type.")

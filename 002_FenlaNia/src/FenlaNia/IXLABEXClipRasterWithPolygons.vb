@@ -264,7 +264,7 @@ Public Class IXLABEXClipRasterWithPolygons
                     ' name is ignored while the flag is still True afterwards.
                     bNotStrictMode = True
                     sErr = TempRasterManager.ETG_IsValidRasterName(sOutCls, sOutAsText, sFolder, sName, bIsValidWksName, bNotStrictMode)
-                    If Not (sErr = vbNullString) Then
+                    If Not (sErr = ETG_VALID_RASTER) Then
                         If bIsValidWksName = True Then
                             If bNotStrictMode = True Then
                             Else

@@ -91,10 +91,10 @@ Public Class IXLABEXContoursFromRaster
                                     Dim msg As IGPMessage = pBackParamvalues.SetAsText(strType)
                                 End If
                                 Select Case pBackParamvalues.DataType.Name
-                                    Case "Raster Layer"
+                                    Case "GPRasterLayerType"
                                         pRasterLayerIn = pGPUtilities.OpenDataset(pBackParamvalues)
                                         pInRaster = RasterOperations.ETG_OpenRasterFromLayer(pRasterLayerIn)
-                                    Case "Raster Dataset"
+                                    Case "DERasterDatasetType"
                                         pRasterDataIn = pGPUtilities.OpenDataset(pBackParamvalues)
                                         pInRaster = pRasterDataIn.CreateFullRaster
                                 End Select
@@ -205,10 +205,10 @@ Public Class IXLABEXContoursFromRaster
             If Not pVar Is Nothing Then pBackParamvalues = pGPUtilities.UnpackGPValue(pBackParamvalues)
 
             Select Case pBackParamvalues.DataType.Name
-                Case "Raster Layer"
+                Case "GPRasterLayerType"
                     pRasterLayerIn = pGPUtilities.OpenDataset(pBackParamvalues)
                     pRasterDataIn = RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayerIn)
-                Case "Raster Dataset"
+                Case "DERasterDatasetType"
                     pRasterDataIn = pGPUtilities.OpenDataset(pBackParamvalues)
                 Case Else
                     message.AddError(2, pGPParameter.Name & " is not a valid raster!")

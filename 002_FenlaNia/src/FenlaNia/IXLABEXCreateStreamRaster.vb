@@ -238,10 +238,10 @@ Public Class IXLABEXCreateStreamRaster
                             ' Layers and datasets are opened differently but both end as an
                             ' IRaster, so extent, spatial reference and pixel type are read the
                             ' same way.
-                            If m_value.DataType.Name = "RasterLayer" Then
+                            If m_value.DataType.Name = "GPRasterLayerType" Then
                                 MPRasterLayer = CType(CType(m_gpUtilities.OpenDataset(m_value), IRasterLayer), IRasterLayer)
                                 MPRaster = RasterOperations.ETG_OpenRasterFromLayer(MPRasterLayer)
-                            ElseIf m_value.DataType.Name = "RasterDataset" Then
+                            ElseIf m_value.DataType.Name = "DERasterDatasetType" Then
                                 MPRasterDataset = CType(m_gpUtilities.OpenDataset(m_value), IRasterDataset2)
                                 MPRaster = CType(MPRasterDataset.CreateFullRaster, IRaster)
                             End If
@@ -320,7 +320,7 @@ Public Class IXLABEXCreateStreamRaster
                         ' CheckName comes back True; then the output is still packed. Every other
                         ' failure reports an error on this parameter and Exit For stops validating
                         ' the later parameters.
-                        If pResult <> "success" Then
+                        If pResult <> g_strSuccess Then
                             If FolderExist = True Then
                                 If (CheckName = True) Then
                                     'This case is only for Workspace is File
@@ -405,11 +405,11 @@ FinallyExit:
             ' underlying dataset.
             If TypeOf m_value Is IGPVariable Then m_value = (m_gpUtilities.UnpackGPValue(m_value))
 
-            If m_value.DataType.Name = "RasterLayer" Then
+            If m_value.DataType.Name = "GPRasterLayerType" Then
                 RasterLayer = CType(m_gpUtilities.OpenDataset(m_value), IRasterLayer)
                 StreamRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(RasterLayer)
 
-            ElseIf m_value.DataType.Name = "RasterDataset" Then
+            ElseIf m_value.DataType.Name = "DERasterDatasetType" Then
                 StreamRasterDataset = CType(m_gpUtilities.OpenDataset(m_value), IRasterDataset2)
 
             Else

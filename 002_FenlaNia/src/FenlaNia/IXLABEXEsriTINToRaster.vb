@@ -192,7 +192,7 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
                                     'replace the dataset output in the dataelement value param so that no invalid %%
                                     Dim pRet = pInValDT.SetAsText(pInDT)
                                 End If
-                                If pInValDT.DataType.Name = "DETin" Then
+                                If pInValDT.DataType.Name = "DETinType" Then
                                     If gpUtilities.Exists(pInValDT) Then
                                         Dim pDT As IDataset = CType(gpUtilities.OpenDataset(pInValDT), IDataset)
                                         pInGeoDS = CType(pDT, IGeoDataset)
@@ -228,7 +228,7 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
                             Dim pIsValidRasterResult As String = TempRasterManager.ETG_IsValidRasterName(pInRD, pInRD_DirPath, pInRD_FileName, String.Empty, pDirExists, pShouldExist)
                             ' This is an exact, case-sensitive match, so it must equal the success
                             ' string returned by ETG_IsValidRasterName character for character.
-                            If pIsValidRasterResult <> "Sucess" Then
+                            If pIsValidRasterResult <> ETG_VALID_RASTER Then
                                 ' A failed name check is still accepted when the directory exists
                                 ' and pShouldExist is True.
                                 If pDirExists Then

@@ -185,10 +185,10 @@ Public Class IXLABEXExtractOutlets
                                 layerPath = WorkspaceTypeResolver.GPT_ReplaceWorkspace(layerPath)
                                 m_inputValue.SetAsText(layerPath)
                             End If
-                            If m_inputValue.DataType.Name = "Layer" Then
+                            If m_inputValue.DataType.Name = "GPRasterLayerType" Then
                                 pRasterLayer = CType(gpUtils.OpenDataset(m_inputValue), IRasterLayer)
                                 pRaster = RasterOperations.ETG_OpenRasterFromLayer(pRasterLayer)
-                            ElseIf m_inputValue.DataType.Name = "DERasterDataset" Then
+                            ElseIf m_inputValue.DataType.Name = "DERasterDatasetType" Then
                                 pRDS = CType(gpUtils.OpenDataset(m_inputValue), IRasterDataset2)
                                 pRaster = pRDS.CreateFullRaster()
                             End If
@@ -291,10 +291,10 @@ Public Class IXLABEXExtractOutlets
                 m_inputValue = gpUtils.UnpackGPValue(m_inputValue)
             End If
 
-            If m_inputValue.DataType.Name = "Layer" Then
+            If m_inputValue.DataType.Name = "GPRasterLayerType" Then
                 gpRasLayer = CType(gpUtils.OpenDataset(m_inputValue), IRasterLayer)
                 pRDS = RasterOperations.ETG_RasterDatasetFromLayer(gpRasLayer)
-            ElseIf m_inputValue.DataType.Name = "DERasterDataset" Then
+            ElseIf m_inputValue.DataType.Name = "DERasterDatasetType" Then
                 pRDS = CType(gpUtils.OpenDataset(m_inputValue), IRasterDataset2)
             Else
                 message.AddError(2, parameter.Name & " is not or layer.")

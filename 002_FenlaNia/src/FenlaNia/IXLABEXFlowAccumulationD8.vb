@@ -188,13 +188,13 @@ Public Class IXLABEXFlowAccumulationD8
                                 pGPMessage = pInv.SetAsText(strDataElementName)
                             End If
 
-                            ' "File" values are opened as a raster layer and "Folder" values as a
+                            ' Raster layer values are opened as a raster layer and raster dataset values as a
                             ' raster dataset. Both paths end with pRasterIn set for the extent and
                             ' pixel-type checks.
-                            If pInv.DataType.Name = "File" Then
+                            If pInv.DataType.Name = "GPRasterLayerType" Then
                                 pRasterLayerIn = CType(m_gpUtilities.OpenDataset(pInv), IRasterLayer)
                                 pRasterIn = RasterTools.RasterOperations.ETG_OpenRasterFromLayer(pRasterLayerIn)
-                            ElseIf pInv.DataType.Name = "Folder" Then
+                            ElseIf pInv.DataType.Name = "DERasterDatasetType" Then
                                 pRDS2In = CType(m_gpUtilities.OpenDataset(pInv), IRasterDataset2)
                                 pRasterIn = pRDS2In.CreateFullRaster
                             End If
@@ -238,10 +238,10 @@ Public Class IXLABEXFlowAccumulationD8
                         End If
                         bIsManaged = True
                         strReason = RasterTools.TempRasterManager.ETG_IsValidRasterName(strDataElementName, strType, strName, strPath, isManaged, bIsManaged)
-                        ' Any result other than the literal "True" is a failure reason. It is
+                        ' Any result other than the success text is a failure reason. It is
                         ' reported only when isManaged or bIsManaged is False afterwards;
                         ' otherwise validation goes on.
-                        If strReason <> "True" Then
+                        If strReason <> RasterTools.g_strSuccess Then
                             If Not isManaged Then
                                 gpMessages.ReplaceError(pParamIdx, 2, pGPParameter.DisplayName & strReason)
                                 ' Leaving the loop skips the output description update below.
@@ -302,10 +302,10 @@ Public Class IXLABEXFlowAccumulationD8
             If TypeOf pInv Is IGPVariable Then pInv = m_gpUtilities.UnpackGPValue(pInv)
 
             Select Case pInv.DataType.Name
-                Case "File"
+                Case "GPRasterLayerType"
                     pRasterLayerIn = CType(m_gpUtilities.OpenDataset(pInv), IRasterLayer)
                     pRasterIn = RasterTools.RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayerIn)
-                Case "Folder"
+                Case "DERasterDatasetType"
                     pRasterIn = CType(m_gpUtilities.OpenDataset(pInv), IRasterDataset2)
                 Case Else
                     message.AddError(2, pGPParameter.Name & " input parameter is not recognized as a Raster type")

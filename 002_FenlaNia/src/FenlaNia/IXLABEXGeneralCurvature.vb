@@ -184,10 +184,10 @@ Namespace FenlaNia
                                 finRasterDataset = Nothing
 
                                 'Check which data type supplied
-                                If m_gpValueOutput.DataType.Name = "Raster Layer" Then
+                                If m_gpValueOutput.DataType.Name = "GPRasterLayerType" Then
                                     finRasterLayer = m_gpUtils.OpenDataset(m_gpValueOutput)
                                     finputRaster = RasterOperations.ETG_OpenRasterFromLayer(finRasterLayer)
-                                ElseIf m_gpValueOutput.DataType.Name = "Raster Dataset" Then
+                                ElseIf m_gpValueOutput.DataType.Name = "DERasterDatasetType" Then
                                     finRasterDataset = m_gpUtils.OpenDataset(m_gpValueOutput)
                                     finputRaster = finRasterDataset.CreateFullRaster
                                 End If
@@ -293,10 +293,10 @@ Namespace FenlaNia
                     m_gpValueOutput = m_gpUtils.UnpackGPValue(m_gpValueOutput)
                 End If
 
-                If m_gpValueOutput.DataType.Name = "Raster Layer" Then
+                If m_gpValueOutput.DataType.Name = "GPRasterLayerType" Then
                     pRasterLayer = m_gpUtils.OpenDataset(m_gpValueOutput)
                     inputRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayer)
-                ElseIf m_gpValueOutput.DataType.Name = "Raster Dataset" Then
+                ElseIf m_gpValueOutput.DataType.Name = "DERasterDatasetType" Then
                     inputRasterDataset = m_gpUtils.OpenDataset(m_gpValueOutput)
                 Else ' this should not happen
                     message.AddError(2, fParameter.Name + pETS_IsNotRasterError)

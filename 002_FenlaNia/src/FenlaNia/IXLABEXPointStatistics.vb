@@ -262,10 +262,10 @@ Public Class IXLABEXPointStatistics
                                 Name = ETShortFileName(Name)
                                 Dim tmpMesg As IGPMessage = m_TmpParameterVals.SetAsText(Name)
                             End If
-                            If m_TmpParameterVals.DataType.Name = "Raster Layer" Then
+                            If m_TmpParameterVals.DataType.Name = "GPRasterLayerType" Then
                                 rasterLayer = m_gpUtilities.OpenDataset(m_TmpParameterVals)               ' Stats Pred
                                 rasterSurf = ETG_OpenRasterFromLayer(rasterLayer)               ' Stats Pred
-                            ElseIf m_TmpParameterVals.DataType.Name = "Raster Dataset" Then               ' Raster
+                            ElseIf m_TmpParameterVals.DataType.Name = "DERasterDatasetType" Then               ' Raster
                                 rasterDsCustom = CType(m_gpUtilities.OpenDataset(m_TmpParameterVals), IRasterDataset2)   ' Model 
                                 rasterSurf = rasterDsCustom.CreateFullRaster()                                           ' Error Surf
                             End If
@@ -551,10 +551,10 @@ Public Class IXLABEXPointStatistics
             If TypeOf m_TmpParameterVals Is IGPVariable Then
                 m_TmpParameterVals = m_gpUtilities.UnpackGPValue(m_TmpParameterVals)
             End If
-            If m_TmpParameterVals.DataType.Name = "Raster Layer" Then
+            If m_TmpParameterVals.DataType.Name = "GPRasterLayerType" Then
                 rasterLayer = m_gpUtilities.OpenDataset(m_TmpParameterVals)               ' Stats Pred
                 rasterDsCustom = ETG_RasterDatasetFromLayer(rasterLayer)               ' Stats Pred
-            ElseIf m_TmpParameterVals.DataType.Name = "Raster Dataset" Then               ' Raster
+            ElseIf m_TmpParameterVals.DataType.Name = "DERasterDatasetType" Then               ' Raster
                 rasterDsCustom = CType(m_gpUtilities.OpenDataset(m_TmpParameterVals), IRasterDataset2)   ' Model 
             Else
                 message.AddError(2, gpParam.Name + " must be floating-point (TIFF) or Integer (IMG) raster layer, contact ET TalnoRo technical support.")

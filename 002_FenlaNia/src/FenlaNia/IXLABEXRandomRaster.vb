@@ -221,7 +221,7 @@ Public Class IXLABEXRandomRaster
         Dim pParam As IGPParameter
         Dim pFeatureParam As IGPParameter = Nothing
         Dim pExtentParam As IGPParameter
-        Dim pGPValue As IGPValue
+        Dim pGPValue As Object
         Dim i As Integer
         Dim pCloneValue As IClone
         Dim pOutPutDS As IDEGeoDataset = Nothing

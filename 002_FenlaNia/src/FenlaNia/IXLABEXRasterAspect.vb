@@ -189,10 +189,10 @@ Public Class IXLABEXRasterAspect
                             Dim pGPMessage As IGPMessage = z_ValuePackaged.SetAsText(pInField)
                         End If
                         Select Case z_ValuePackaged.DataType.Name
-                            Case "Raster Dataset"
+                            Case "DERasterDatasetType"
                                 pLayer2D = z_GPUtilities.OpenDataset(z_ValuePackaged)
                                 pRaster = RasterOperations.ETG_OpenRasterFromLayer(pLayer2D)
-                            Case "Raster Layer"
+                            Case "GPRasterLayerType"
                                 pRasterDataset = z_GPUtilities.OpenDataset(z_ValuePackaged)
                                 pRaster = pRasterDataset.CreateFullRaster()
                         End Select
@@ -293,10 +293,10 @@ Public Class IXLABEXRasterAspect
                 z_ValuePackaged = z_GPUtilities.UnpackGPValue(z_ValuePackaged)
             End If
             Select Case z_ValuePackaged.DataType.Name
-                Case "Raster Dataset"
+                Case "DERasterDatasetType"
                     pLayer2D = z_GPUtilities.OpenDataset(z_ValuePackaged)
                     pRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(pLayer2D)
-                Case "Raster Layer"
+                Case "GPRasterLayerType"
                     pRasterDataset = z_GPUtilities.OpenDataset(z_ValuePackaged)
                 Case Else
                     message.AddError(2, pParam.Name & " is not a Raster")

@@ -230,12 +230,12 @@ Public Class IXLABEXRasterHillshade
                             Dim pTradGPVarString As IGPMessage = pHillshadeVar.SetAsText(sPath)
                         End If
 
-                        If pHillshadeVar.DataType.Name = "Raster Layer" Then
+                        If pHillshadeVar.DataType.Name = "GPRasterLayerType" Then
 
                             pRasterLayer = m_gpUtilities.OpenDataset(pHillshadeVar)
                             pRaster = RasterOperations.ETG_OpenRasterFromLayer(pRasterLayer)
 
-                        ElseIf pHillshadeVar.DataType.Name = "Raster Dataset" Then
+                        ElseIf pHillshadeVar.DataType.Name = "DERasterDatasetType" Then
                             pRasterDataset = m_gpUtilities.OpenDataset(pHillshadeVar)
                             pRaster = pRasterDataset.CreateFullRaster
                         End If
@@ -342,11 +342,11 @@ Public Class IXLABEXRasterHillshade
             If TypeOf (pHillshadeVar) Is IGPVariable Then
                 pHillshadeVar = m_gpUtilities.UnpackGPValue(pHillshadeVar)
             End If
-            If pHillshadeVar.DataType.Name = "Raster Layer" Then
+            If pHillshadeVar.DataType.Name = "GPRasterLayerType" Then
                 pRasterLayer = m_gpUtilities.OpenDataset(pHillshadeVar)
                 pRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayer)
 
-            ElseIf pHillshadeVar.DataType.Name = "Raster Dataset" Then
+            ElseIf pHillshadeVar.DataType.Name = "DERasterDatasetType" Then
                 pRasterDataset = m_gpUtilities.OpenDataset(pHillshadeVar)
 
             Else

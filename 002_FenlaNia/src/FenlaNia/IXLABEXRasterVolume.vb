@@ -228,10 +228,10 @@ Public Class IXLABEXRasterVolume
                   pstr = WorkspaceTypeResolver.GPGetDBPath(pstr)
                   pOutputWSpace.SetAsText(pstr)
                 End If
-                If pOutputWSpace.DataType.Name = "Raster Layer" Then
+                If pOutputWSpace.DataType.Name = "GPRasterLayerType" Then
                   pRLayer = pGPUtilities.OpenDataset(pOutputWSpace)
                   pSourceRaster = RasterOperations.ETG_OpenRasterFromLayer(pRLayer)
-                ElseIf pOutputWSpace.DataType.Name = "Raster Dataset" Then
+                ElseIf pOutputWSpace.DataType.Name = "DERasterDatasetType" Then
                   pInRasterDS2 = pGPUtilities.OpenDataset(pOutputWSpace)
                   pSourceRaster = pInRasterDS2.CreateFullRaster
                 End If
@@ -333,10 +333,10 @@ Public Class IXLABEXRasterVolume
         pOutputWSpace = pGPUtilities.UnpackGPValue(pOutputWSpace)
       End If
 
-      If pOutputWSpace.DataType.Name = "Raster Layer" Then
+      If pOutputWSpace.DataType.Name = "GPRasterLayerType" Then
         pRasterLayer = pGPUtilities.OpenDataset(pOutputWSpace)
         pInRasterDS2 = RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayer)
-      ElseIf pOutputWSpace.DataType.Name = "Raster Dataset" Then
+      ElseIf pOutputWSpace.DataType.Name = "DERasterDatasetType" Then
         pInRasterDS2 = pGPUtilities.OpenDataset(pOutputWSpace)
       Else
         message.AddError(2, pParam.Name + pcnNotSupp)

@@ -66,10 +66,10 @@ Public Class IXLABEXStreamLink
             ' A layer needs its dataset resolved through the helper, while a dataset value opens
             ' directly. Any other type only adds an error.
             Select Case m_pInputRasterDatasetVariable.DataType.Name
-                Case Is = "Raster Layer"
+                Case Is = "GPRasterLayerType"
                     pInputRasterMapLayer = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                     pInputRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(pInputRasterMapLayer)
-                Case "Raster Dataset"
+                Case "DERasterDatasetType"
                     ' GP passes us a raster dataset.
                     pInputRasterDataset = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                 Case Else
@@ -89,10 +89,10 @@ Public Class IXLABEXStreamLink
             End If
 
             Select Case m_pInputRasterDatasetVariable.DataType.Name
-                Case Is = "Raster Layer"
+                Case Is = "GPRasterLayerType"
                     pInputRasterMapLayer = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                     pInputPourDataset = RasterOperations.ETG_RasterDatasetFromLayer(pInputRasterMapLayer)
-                Case "Raster Dataset"
+                Case "DERasterDatasetType"
                     ' GP passes us a raster dataset.
                     pInputPourDataset = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                 Case Else
@@ -312,10 +312,10 @@ CALCULATE:
                             End If
                             ' Get the Dataset from the theme
                             Select Case m_pInputRasterDatasetVariable.DataType.Name
-                                Case Is = "Raster Layer"
+                                Case Is = "GPRasterLayerType"
                                     pInputRasterLayer = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                                     pInputRaster = RasterOperations.ETG_OpenRasterFromLayer(pInputRasterLayer)
-                                Case "Raster Dataset"
+                                Case "DERasterDatasetType"
                                     pInputRasterDataset = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                                     pInputRaster = pInputRasterDataset.CreateFullRaster
                             End Select
@@ -350,10 +350,10 @@ CALCULATE:
                             End If
                             ' Get the Dataset from the theme
                             Select Case m_pInputRasterDatasetVariable.DataType.Name
-                                Case Is = "Raster Layer"
+                                Case Is = "GPRasterLayerType"
                                     pInputRasterLayer = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                                     pInputRaster = RasterOperations.ETG_OpenRasterFromLayer(pInputRasterLayer)
-                                Case "Raster Dataset"
+                                Case "DERasterDatasetType"
                                     pInputRasterDataset = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                                     pInputRaster = pInputRasterDataset.CreateFullRaster
                             End Select

@@ -234,7 +234,7 @@ Public Class IXLABEXVolumeBetweenRasters
                                     pGPMessage = m_pGPParam.SetAsText(sInputRasterName)
                                 End If
 
-                                If m_pGPParam.DataType.Name = "Raster Layer" Then
+                                If m_pGPParam.DataType.Name = "GPRasterLayerType" Then
 
                                     ' A layer is first opened and then resolved to its raster. A
                                     ' dataset instead goes through CreateFullRaster.
@@ -245,7 +245,7 @@ Public Class IXLABEXVolumeBetweenRasters
 
                                     Select Case m_pGPParam.DataType.Name
 
-                                        Case "Raster Dataset"
+                                        Case "DERasterDatasetType"
 
                                             pRasterDataset2 = pGPUtilities.OpenDataset(m_pGPParam)
                                             pRaster = pRasterDataset2.CreateFullRaster
@@ -364,7 +364,7 @@ Public Class IXLABEXVolumeBetweenRasters
                                     pGPMessage = m_pGPParam.SetAsText(sInputRasterName)
                                 End If
 
-                                If m_pGPParam.DataType.Name = "Raster Layer" Then
+                                If m_pGPParam.DataType.Name = "GPRasterLayerType" Then
 
                                     pRasterLayer = pGPUtilities.OpenDataset(m_pGPParam)
                                     pRaster = RasterOperations.ETG_OpenRasterFromLayer(pRasterLayer)
@@ -373,7 +373,7 @@ Public Class IXLABEXVolumeBetweenRasters
 
                                     Select Case m_pGPParam.DataType.Name
 
-                                        Case "Raster Dataset"
+                                        Case "DERasterDatasetType"
 
                                             pRasterDataset2 = pGPUtilities.OpenDataset(m_pGPParam)
                                             pRaster = pRasterDataset2.CreateFullRaster
@@ -447,14 +447,14 @@ Public Class IXLABEXVolumeBetweenRasters
 
             Select Case m_pGPParam.DataType.Name
 
-                Case "Raster Layer"
+                Case "GPRasterLayerType"
 
                     pRasterLayer1 = pGPUtilities.OpenDataset(m_pGPParam)
                     ' A layer input is resolved to its raster dataset, so both input kinds reach
                     ' the calculation as IRasterDataset2.
                     prasterdataset1 = RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayer1)
 
-                Case "Raster Dataset"
+                Case "DERasterDatasetType"
 
                     prasterdataset1 = pGPUtilities.OpenDataset(m_pGPParam)
 
@@ -496,12 +496,12 @@ Public Class IXLABEXVolumeBetweenRasters
 
             Select Case m_pGPParam.DataType.Name
 
-                Case "Raster Layer"
+                Case "GPRasterLayerType"
 
                     pRasterLayer2 = pGPUtilities.OpenDataset(m_pGPParam)
                     prasterdataset2 = RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayer2)
 
-                Case "Raster Dataset"
+                Case "DERasterDatasetType"
 
                     prasterdataset2 = pGPUtilities.OpenDataset(m_pGPParam)
 

@@ -289,12 +289,12 @@ Public Class IXLABEXWeightedVoronoi
                                 Dim SetAsTextGPMessage As IGPMessage = bci.SetAsText(rasterName)
                             End If
                             Dim boolIsValid As Boolean = True
-                            ' Only the exact text "Valid." passes. Any other returned text is
+                            ' Only the success text passes. Any other returned text is
                             ' added after the display name as the error. For floating point
                             ' output, an error is raised only when boolIsValid comes back False.
                             Dim strValidRasterName As String = TempRasterManager.ETG_IsValidRasterName(rasterName, strClassify, strBitDepth, strStatsType, boolIsFloat, boolIsValid)
                             Select Case strValidRasterName
-                                Case "Valid."
+                                Case g_strSuccess
                                 Case Else
                                     If boolIsFloat Then
                                         If Not boolIsValid Then

@@ -181,17 +181,17 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
             ' Only the three known surface types continue; any other type string ends the click
             ' silently. Each branch also exits when the named layer is not found.
             Select Case sType
-                Case "Raster"
+                Case CEtsSFC.RasterSurface
                     playr = LayerQueries.ET_GetRasterLayer(AppGlobals.ProfileName)
                     If playr Is Nothing Then Exit Sub
                     pGeoDataset = CType(playr, IGeoDataset)
                     pSpatialRef = pGeoDataset.SpatialReference
-                Case "TIN"
+                Case CEtsSFC.TINSurface
                     playr = CType(LayerQueries.ET_GetTinLayer(AppGlobals.ProfileName), ILayer)
                     If playr Is Nothing Then Exit Sub
                     pGeoDataset = CType(playr, IGeoDataset)
                     pSpatialRef = pGeoDataset.SpatialReference
-                Case "TOPOGRAPHY"
+                Case CEtsSFC.ShapeFileSurface
                     pfeaturelayer = LayerQueries.ET_getLayer(AppGlobals.ProfileName)
                     If pfeaturelayer Is Nothing Then Exit Sub
                     pGeoDataset = CType(pfeaturelayer, IGeoDataset)

@@ -26,7 +26,7 @@ Namespace RasterTools
             Dim pPath As IPointCollection = New Path
             For i As Integer = 0 To pPointColl.PointCount - 1
                 Dim p As IPoint = pPointColl.Point(i)
-                If pPath.PointCount = 0 OrElse Not CType(p, IRelationalOperator).Equals(pPath.Point(pPath.PointCount - 1)) Then pPath.AddPoint(p)
+                If pPath.PointCount = 0 OrElse p.X <> pPath.Point(pPath.PointCount - 1).X OrElse p.Y <> pPath.Point(pPath.PointCount - 1).Y Then pPath.AddPoint(p)
             Next
             Return pPath
         End Function

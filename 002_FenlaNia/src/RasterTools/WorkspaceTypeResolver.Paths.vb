@@ -537,21 +537,6 @@ Partial Module WorkspaceTypeResolver
     Public Function GetClassNameOnly(ByVal s As String) As String
         Return Path.GetFileNameWithoutExtension(DatasetName(s))
     End Function
-    Public Function GetNameString(ByVal s As String) As String
-        Return Path.GetFileNameWithoutExtension(DatasetName(s))
-    End Function
-    Public Function StripDatasetName(ByVal s As String) As String
-        Return Path.GetFileNameWithoutExtension(DatasetName(s))
-    End Function
-    Public Function GetFeatureNameFromPath(ByVal s As String) As String
-        Return Path.GetFileNameWithoutExtension(DatasetName(s))
-    End Function
-    Public Function sGetFileNameNoExtension(ByVal s As String) As String
-        Return Path.GetFileNameWithoutExtension(DatasetName(s))
-    End Function
-    Public Function Utils_GetNameOfFieldName(ByVal s As String) As String
-        Return Path.GetFileNameWithoutExtension(DatasetName(s))
-    End Function
 
     ' Field name at the end of "layer.field" or "path\field".
     Public Function ET_ParseFieldNameFromString(ByVal s As String) As String
@@ -559,10 +544,13 @@ Partial Module WorkspaceTypeResolver
         Return s.Substring(Math.Max(SepIndex(s), s.LastIndexOf("."c)) + 1).Trim()
     End Function
 
-    ' The output name with characters other than ASCII letters, digits and "_" replaced by "_".
+    ' The output-field mode of the output's workspace: OutputFields2 for a folder, OutputFields3 for a geodatabase.
     Public Function ReplaceForValidCharMultiCultureString8(ByVal s As String) As String
-        Dim sName As String = GetFeatureNameFromPath(s)
-        Return New String(sName.Select(Function(c) If(AscW(c) < 128 AndAlso (Char.IsLetterOrDigit(c) OrElse c = "_"c), c, "_"c)).ToArray())
+        Select Case ET_PathKind(ET_PlainPath(s))
+            Case KindFolder : Return FenlaNia.ETS_Res_Strings.ResString_OF_OutputFields2
+            Case KindGdb, KindMemory : Return FenlaNia.ETS_Res_Strings.ResString_OF_OutputFields3
+            Case Else : Return ""
+        End Select
     End Function
 
     ' Workspace-kind tokens (see ET_KindToken).
@@ -576,6 +564,21 @@ Partial Module WorkspaceTypeResolver
         Return GetWorkspaceType(s)
     End Function
     Public Function getWorkspaceName(ByVal s As String) As String
+        Return GetWorkspaceType(s)
+    End Function
+    Public Function GetNameString(ByVal s As String) As String
+        Return GetWorkspaceType(s)
+    End Function
+    Public Function Utils_GetNameOfFieldName(ByVal s As String) As String
+        Return GetWorkspaceType(s)
+    End Function
+    Public Function StripDatasetName(ByVal s As String) As String
+        Return GetWorkspaceType(s)
+    End Function
+    Public Function GetFeatureNameFromPath(ByVal s As String) As String
+        Return GetWorkspaceType(s)
+    End Function
+    Public Function sGetFileNameNoExtension(ByVal s As String) As String
         Return GetWorkspaceType(s)
     End Function
     Public Function GetOutFieldPath(ByVal s As String) As String

@@ -270,12 +270,58 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         End Function
     End Class
 
-    Public Class RasterBandClass : Implements IRasterBand, IRasterStatistics
+    Public Class RasterBandClass : Implements IRasterBand, IRasterStatistics, IRasterProps
         Private ReadOnly m_ds As RasterDatasetClass, m_band As Integer
         Private m_min As Double = Double.NaN, m_max As Double = Double.NaN
         Friend Sub New(ds As RasterDatasetClass, band As Integer)
             m_ds = ds : m_band = band
         End Sub
+        ' A band has the properties of its dataset's raster.
+        Private ReadOnly Property Props As IRasterProps
+            Get
+                Return New RasterClass(m_ds)
+            End Get
+        End Property
+        Public ReadOnly Property Width As Integer Implements IRasterProps.Width
+            Get
+                Return Props.Width
+            End Get
+        End Property
+        Public ReadOnly Property Height As Integer Implements IRasterProps.Height
+            Get
+                Return Props.Height
+            End Get
+        End Property
+        Public ReadOnly Property Extent As IEnvelope Implements IRasterProps.Extent
+            Get
+                Return Props.Extent
+            End Get
+        End Property
+        Public ReadOnly Property SpatialReference As ISpatialReference Implements IRasterProps.SpatialReference
+            Get
+                Return Props.SpatialReference
+            End Get
+        End Property
+        Public ReadOnly Property MeanCellSize As IPnt Implements IRasterProps.MeanCellSize
+            Get
+                Return Props.MeanCellSize
+            End Get
+        End Property
+        Public ReadOnly Property NoDataValue As Object Implements IRasterProps.NoDataValue
+            Get
+                Return Props.NoDataValue
+            End Get
+        End Property
+        Public ReadOnly Property PixelType As rstPixelType Implements IRasterProps.PixelType
+            Get
+                Return Props.PixelType
+            End Get
+        End Property
+        Public ReadOnly Property IsInteger As Boolean Implements IRasterProps.IsInteger
+            Get
+                Return Props.IsInteger
+            End Get
+        End Property
         Public ReadOnly Property Statistics As IRasterStatistics Implements IRasterBand.Statistics
             Get
                 If Double.IsNaN(m_min) Then Recalculate()

@@ -182,12 +182,12 @@ Namespace ESRI.ArcGIS.Geometry
                 Dim d = Math.Sqrt((inPoint.X - px) ^ 2 + (inPoint.Y - py) ^ 2)
                 If d < best Then
                     best = d : along = walked + t * Math.Sqrt(len2)
-                    outPoint.PutCoords(px, py) : outPoint.Z = s(0).Z + t * (s(1).Z - s(0).Z)
+                    If outPoint IsNot Nothing Then outPoint.PutCoords(px, py) : outPoint.Z = s(0).Z + t * (s(1).Z - s(0).Z)
                     bRightSide = dx * (inPoint.Y - s(0).Y) - dy * (inPoint.X - s(0).X) < 0
                 End If
                 walked += Math.Sqrt(len2)
             Next
-            outPoint.SpatialReference = SpatialReference
+            If outPoint IsNot Nothing Then outPoint.SpatialReference = SpatialReference
             distanceFromCurve = best
             distanceAlongCurve = If(asRatio AndAlso walked > 0, along / walked, along)
         End Sub

@@ -83,19 +83,21 @@ Namespace ESRI.ArcGIS.Geoprocessing
     <Runtime.InteropServices.CoClass(GetType(GPUtilitiesClass))> Public Interface GPUtilities : Inherits IGPUtilities : End Interface
 
     ' Opens the dataset a GP value's text names, by what is on disk: a shapefile, a feature class in a geodatabase,
-    ' a TIN folder, else a raster.
+    ' a TIN folder, else a raster. A path in double quotes (as tools quote paths with spaces) names the same dataset.
     Friend Module GPDatasets
         Public Function InGeodatabase(path As String) As Boolean
             Dim ext = IO.Path.GetExtension(IO.Path.GetDirectoryName(path)).ToLowerInvariant()
             Return ext = ".gdb" OrElse ext = ".mdb"
         End Function
         Public Function Exists(path As String) As Boolean
+            path = If(path, "").Trim(""""c)
             If path = "" Then Return False
             If IO.File.Exists(path) OrElse IO.Directory.Exists(path) OrElse IO.File.Exists(path & ".shp") Then Return True
             Return InGeodatabase(path) AndAlso IO.Directory.Exists(IO.Path.GetDirectoryName(path)) AndAlso
                 New WorkspaceClass(IO.Path.GetDirectoryName(path), esriWorkspaceType.esriLocalDatabaseWorkspace).NameExists(esriDatasetType.esriDTAny, IO.Path.GetFileName(path))
         End Function
         Public Function Open(path As String) As Object
+            path = If(path, "").Trim(""""c)
             If IO.Path.GetExtension(path).ToLowerInvariant() = ".shp" OrElse IO.File.Exists(path & ".shp") Then
                 Return New WorkspaceClass(IO.Path.GetDirectoryName(path), esriWorkspaceType.esriFileSystemWorkspace).OpenFeatureClass(IO.Path.GetFileNameWithoutExtension(path))
             End If
