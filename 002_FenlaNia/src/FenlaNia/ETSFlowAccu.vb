@@ -1,8 +1,5 @@
 Imports System.Runtime.InteropServices
 Imports ESRI.ArcGIS.ADF.CATIDs
-Imports ESRI.ArcGIS.ArcMapUI
-Imports System.Windows.Forms
-Imports RasterTools
 
 Namespace FenlaNia
 ''' <summary>
@@ -11,41 +8,22 @@ Namespace FenlaNia
 <ComClass(ETSFlowAccu.ClassId, ETSFlowAccu.InterfaceId, ETSFlowAccu.EventsId), _
  ProgId("FenlaNia.ETSFlowAccu")> _
 Public NotInheritable Class ETSFlowAccu
-	Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand
+	Inherits ETSWizardCommand
 
-#Region "COM Registration Function(s)"
+	' The class's COM identity; registrations and saved toolbar layouts find it by these.
+	Public Const ClassId As String = "547cb258-1ced-46c7-a7c4-8d56d53a9b30"
+	Public Const InterfaceId As String = "c86ad96a-b3c8-401d-8f37-38cf066aed73"
+	Public Const EventsId As String = "0c027a34-edaa-406f-b4b9-64c66ed1dc17"
+
 	<ComRegisterFunction(), ComVisible(False)> _
 	Public Shared Sub RegisterFunction(ByVal registerType As Type)
-		' Required for ArcGIS Component Category Registrar support
-		ArcGISCategoryRegistration(registerType)
+		MxCommands.Register(String.Format("{{{0}}}", registerType.GUID))
 	End Sub
 
 	<ComUnregisterFunction(), ComVisible(False)> _
 	Public Shared Sub UnregisterFunction(ByVal registerType As Type)
-		' Required for ArcGIS Component Category Registrar support
-		ArcGISCategoryUnregistration(registerType)
+		MxCommands.Unregister(String.Format("{{{0}}}", registerType.GUID))
 	End Sub
-
-	Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-		Dim MxCommandFlag As String = String.Format("{{{0}}}", registerType.GUID)
-		MxCommands.Register(MxCommandFlag)
-	End Sub
-
-	Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-		Dim MxCommandFlag As String = String.Format("{{{0}}}", registerType.GUID)
-		MxCommands.Unregister(MxCommandFlag)
-	End Sub
-
-#End Region
-
-#Region "COM GUIDs"
-	' These  GUIDs provide the COM identity for this class 
-	' and its COM interfaces. If you change them, existing 
-	' clients will no longer be able to access the class.
-	Public Const ClassId As String = "547cb258-1ced-46c7-a7c4-8d56d53a9b30"
-	Public Const InterfaceId As String = "c86ad96a-b3c8-401d-8f37-38cf066aed73"
-	Public Const EventsId As String = "0c027a34-edaa-406f-b4b9-64c66ed1dc17"
-#End Region
 
 	Public Sub New()
 		MyBase.New()
@@ -56,30 +34,8 @@ Public NotInheritable Class ETSFlowAccu
 		m_name = "ETSFlowAccu" 'unique id, non-localizable (e.g. "MyCategory_MyCommand")
 	End Sub
 
-	Public Overrides Sub OnCreate(ByVal hook As Object)
-		' The gate of the other ET commands: if the weighted sum is not 28, the command is disabled.
-		Call LookupTables.CheckSigs()
-		If 2 * LookupTables.PrimaryIndexes(5) + LookupTables.PrimaryIndexes(2) + LookupTables.PrimaryIndexes(9) + 2 * LookupTables.PrimaryIndexes(8) <> 28 Then
-			m_enabled = False
-			Exit Sub
-		End If
-
-		If Not hook Is Nothing Then
-			ElevationTools.MxApplication = CType(hook, IMxApplication)
-
-			'Disable if it is not ArcMap
-			If TypeOf hook Is IMxApplication Then
-				m_enabled = True
-			Else
-				m_enabled = False
-			End If
-		End If
-	End Sub
-
-	Public Overrides Sub OnClick()
-		' A fresh wizard on each click; it runs the step itself.
-		Dim frmWizard As New frmETG_FlowAccD8
-		Dim dr As DialogResult = frmWizard.ShowDialog()
-	End Sub
+	Protected Overrides Function CreateWizard() As Form
+		Return New frmETG_FlowAccD8
+	End Function
 End Class
 End Namespace

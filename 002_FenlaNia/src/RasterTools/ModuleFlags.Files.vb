@@ -23,6 +23,18 @@ Partial Friend Module ModuleFlags
         Return If(Path.GetExtension(sOut) = String.Empty, sOut & ".shp", sOut)
     End Function
 
+    ' A new empty shapefile (".shp" added to a bare name) of eGeom in the projection sWkt with the one field sField,
+    ' opened as gi* opens its vector outputs.
+    Friend Function NewShapeLayer(ByRef sFile As String, ByVal eGeom As wkbGeometryType, ByVal sWkt As String, ByVal sField As String, ByVal eField As OSGeo.OGR.FieldType) As clsLayer
+        sFile = ShapeFile(sFile)
+        Ogr.RegisterAll()
+        Using ds As DataSource = Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(sFile, Nothing)
+            Dim oSRS As OSGeo.OSR.SpatialReference = If(String.IsNullOrEmpty(sWkt), Nothing, New OSGeo.OSR.SpatialReference(sWkt))
+            ds.CreateLayer(Path.GetFileNameWithoutExtension(sFile), oSRS, eGeom, Nothing).CreateField(New FieldDefn(sField, eField), 1)
+        End Using
+        Return New clsLayer(sFile, String.Empty, String.Empty)
+    End Function
+
     ' A raster file as the stand-in's raster dataset.
     Friend Function OpenRasterFile(ByVal sFile As String) As IRasterDataset2
         Dim pWorkspace As IRasterWorkspace = CType(New RasterWorkspaceFactory().OpenFromFile(Path.GetDirectoryName(sFile), 0), IRasterWorkspace)
@@ -121,7 +133,7 @@ Partial Friend Module ModuleFlags
 
     ' Runs one engine step into the output made by makeOut and hands back the stand-in's dataset of sOut, or Nothing
     ' with the reason in sMsg. The step's inputs are released afterwards.
-    Private Function RunStep(ByVal sOut As String, ByVal makeOut As Func(Of clsRaster), ByVal work As Func(Of clsRaster, Boolean), _
+    Friend Function RunStep(ByVal sOut As String, ByVal makeOut As Func(Of clsRaster), ByVal work As Func(Of clsRaster, Boolean), _
                              ByRef sMsg As String, ByVal ParamArray inputs() As Object) As IRasterDataset2
         Dim oOut As clsRaster = Nothing
         Try
@@ -145,7 +157,7 @@ Partial Friend Module ModuleFlags
     End Function
 
     ' Closes the engine's rasters and layers.
-    Private Sub Release(ByVal items() As Object)
+    Friend Sub Release(ByVal ParamArray items() As Object)
         For Each o As Object In items
             If TypeOf o Is clsRaster Then CType(o, clsRaster).CloseDataset()
             If TypeOf o Is clsLayer Then CType(o, clsLayer).finalise()

@@ -90,13 +90,7 @@ Partial Friend Module ModuleFlags
         Dim oIn As clsRaster = Nothing, oLayer As clsLayer = Nothing, sFile As String = ShapeFile(sOut)
         Try
             oIn = New clsRaster(DatasetFile(pIn))
-            Ogr.RegisterAll()
-            Using ds As DataSource = Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(sFile, Nothing)
-                Dim srs As OSGeo.OSR.SpatialReference = If(oIn.dataProj = String.Empty, Nothing, New OSGeo.OSR.SpatialReference(oIn.dataProj))
-                Dim l As Layer = ds.CreateLayer(Path.GetFileNameWithoutExtension(sFile), srs, If(bZ, wkbGeometryType.wkbLineString25D, wkbGeometryType.wkbLineString), Nothing)
-                l.CreateField(New FieldDefn("ELEVATION", OSGeo.OGR.FieldType.OFTReal), 1)
-            End Using
-            oLayer = New clsLayer(sFile, String.Empty, String.Empty)
+            oLayer = NewShapeLayer(sFile, If(bZ, wkbGeometryType.wkbLineString25D, wkbGeometryType.wkbLineString), oIn.dataProj, "ELEVATION", OSGeo.OGR.FieldType.OFTReal)
             Dim bOK As Boolean = Hydro.ContourGenerator.ETR_RasterToContours(oIn, oLayer, dBase, dInterval, iSmooth, bZ, Nothing)
             Release({oLayer, oIn})
             oLayer = Nothing : oIn = Nothing

@@ -15,47 +15,15 @@ Partial Friend Module ModuleFlags2
     ' dNoData (the first raster's own when eType is Unknown), and opens sOut.
     Private Function GridStep(ByVal sOut As String, ByVal eType As DataType, ByVal dNoData As Double, ByVal work As Func(Of clsRaster(), clsRaster, Boolean), _
                               ByRef sMsg As String, ByVal ParamArray pInputs() As IRasterDataset2) As IRasterDataset2
-        Dim oIn() As clsRaster = {}, oOut As clsRaster = Nothing
+        Dim oIn() As clsRaster
         Try
             oIn = pInputs.Select(Function(p) If(p Is Nothing, Nothing, New clsRaster(ModuleFlags.DatasetFile(p)))).ToArray()
             If eType = DataType.GDT_Unknown Then eType = oIn(0).rasDataType : dNoData = oIn(0).bandList(0).noDataValue
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If work(oIn, oOut) Then
-                oOut.ComputeStatsAndClose()
-                oOut = Nothing
-                Return ModuleFlags.OpenRasterFile(sOut)
-            End If
-            sMsg = "The computation of " & Path.GetFileName(sOut) & " did not complete."
         Catch ex As Exception
             sMsg = ex.Message
-        Finally
-            CloseAll(oIn)
-            If oOut IsNot Nothing Then
-                oOut.CloseDataset()
-                If File.Exists(sOut) Then File.Delete(sOut)
-            End If
+            Return Nothing
         End Try
-        Return Nothing
-    End Function
-
-    ' Closes the engine's rasters and layers.
-    Private Sub CloseAll(ByVal ParamArray items() As Object)
-        For Each o As Object In items
-            If TypeOf o Is clsRaster Then CType(o, clsRaster).CloseDataset()
-            If TypeOf o Is clsLayer Then CType(o, clsLayer).finalise()
-        Next
-    End Sub
-
-    ' A new empty shapefile (".shp" added to a bare name) of eGeom in the projection sWkt, opened as gi* opens its
-    ' vector outputs.
-    Private Function NewShapeLayer(ByRef sFile As String, ByVal eGeom As OGR.wkbGeometryType, ByVal sWkt As String) As clsLayer
-        If Path.GetExtension(sFile) = String.Empty Then sFile &= ".shp"
-        OGR.Ogr.RegisterAll()
-        Using ds As OGR.DataSource = OGR.Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(sFile, Nothing)
-            Dim oSRS As OSGeo.OSR.SpatialReference = If(String.IsNullOrEmpty(sWkt), Nothing, New OSGeo.OSR.SpatialReference(sWkt))
-            ds.CreateLayer(Path.GetFileNameWithoutExtension(sFile), oSRS, eGeom, Nothing).CreateField(New OGR.FieldDefn("Id", OGR.FieldType.OFTInteger), 1)
-        End Using
-        Return New clsLayer(sFile, String.Empty, String.Empty)
+        Return ModuleFlags.RunStep(sOut, Function() ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData), Function(o) work(oIn, o), sMsg, oIn)
     End Function
 
     ' Cells without a downslope neighbour: 1 on flats, 2 in pits (giNoFlowAreas).
@@ -174,7 +142,7 @@ Partial Friend Module ModuleFlags2
             sMsg = ex.Message
             Return Nothing
         Finally
-            CloseAll(oOutlets)
+            ModuleFlags.Release(oOutlets)
         End Try
     End Function
 
@@ -202,15 +170,15 @@ Partial Friend Module ModuleFlags2
         Dim oDir As clsRaster = Nothing, oOut As clsLayer = Nothing
         Try
             oDir = New clsRaster(ModuleFlags.DatasetFile(pDir))
-            oOut = NewShapeLayer(sOut, OGR.wkbGeometryType.wkbPoint, oDir.dataProj)
+            oOut = ModuleFlags.NewShapeLayer(sOut, OGR.wkbGeometryType.wkbPoint, oDir.dataProj, "Id", OGR.FieldType.OFTInteger)
             Dim bOK As Boolean = Hydro.RasterHydrologyTools.ETR_ExtractOutlets(oDir, oOut, Nothing)
-            CloseAll(oOut, oDir) : oOut = Nothing : oDir = Nothing
+            ModuleFlags.Release(oOut, oDir) : oOut = Nothing : oDir = Nothing
             If bOK Then Return ModuleFlags.OpenShapeFile(sOut)
             sMsg = "The outlets could not be extracted."
         Catch ex As Exception
             sMsg = ex.Message
         Finally
-            CloseAll(oOut, oDir)
+            ModuleFlags.Release(oOut, oDir)
         End Try
         Return Nothing
     End Function
@@ -237,13 +205,13 @@ Partial Friend Module ModuleFlags2
             oOut.hLayer.ResetReading()
             oOut.addField("Failed", OGR.FieldType.OFTReal)
             Dim bOK As Boolean = Hydro.RasterHydrologyTools.ETR_SnapPourPoints(oRaster, oOut, sOption, dDistance, Nothing)
-            CloseAll(oOut, oIn, oRaster) : oOut = Nothing : oIn = Nothing : oRaster = Nothing
+            ModuleFlags.Release(oOut, oIn, oRaster) : oOut = Nothing : oIn = Nothing : oRaster = Nothing
             If bOK Then Return ModuleFlags.OpenShapeFile(sOut)
             sMsg = "The pour points could not be snapped."
         Catch ex As Exception
             sMsg = ex.Message
         Finally
-            CloseAll(oOut, oIn, oRaster)
+            ModuleFlags.Release(oOut, oIn, oRaster)
         End Try
         Return Nothing
     End Function
@@ -265,16 +233,16 @@ Partial Friend Module ModuleFlags2
         Try
             oStream = New clsRaster(ModuleFlags.DatasetFile(pStream))
             oDir = New clsRaster(ModuleFlags.DatasetFile(pDir))
-            oLines = NewShapeLayer(sOutStream, OGR.wkbGeometryType.wkbLineString, oStream.dataProj)
-            If sOutNode <> String.Empty Then oNodes = NewShapeLayer(sOutNode, OGR.wkbGeometryType.wkbPoint, oStream.dataProj)
+            oLines = ModuleFlags.NewShapeLayer(sOutStream, OGR.wkbGeometryType.wkbLineString, oStream.dataProj, "Id", OGR.FieldType.OFTInteger)
+            If sOutNode <> String.Empty Then oNodes = ModuleFlags.NewShapeLayer(sOutNode, OGR.wkbGeometryType.wkbPoint, oStream.dataProj, "Id", OGR.FieldType.OFTInteger)
             Dim bOK As Boolean = Hydro.RasterHydrologyTools.ETR_StreamRasterToFeatures(oStream, oDir, oLines, oNodes, Nothing)
-            CloseAll(oLines, oNodes, oStream, oDir) : oLines = Nothing : oNodes = Nothing : oStream = Nothing : oDir = Nothing
+            ModuleFlags.Release(oLines, oNodes, oStream, oDir) : oLines = Nothing : oNodes = Nothing : oStream = Nothing : oDir = Nothing
             If bOK Then Return ModuleFlags.OpenShapeFile(sOutStream)
             sMsg = "The stream features could not be created."
         Catch ex As Exception
             sMsg = ex.Message
         Finally
-            CloseAll(oLines, oNodes, oStream, oDir)
+            ModuleFlags.Release(oLines, oNodes, oStream, oDir)
         End Try
         Return Nothing
     End Function
@@ -291,18 +259,18 @@ Partial Friend Module ModuleFlags2
         Dim oDem As clsRaster = Nothing, oBasins As clsRaster = Nothing, oLines As clsLayer = Nothing, oNodes As clsLayer = Nothing
         Try
             oDem = New clsRaster(ModuleFlags.DatasetFile(pDem))
-            If sOutStream <> String.Empty Then oLines = NewShapeLayer(sOutStream, OGR.wkbGeometryType.wkbLineString, oDem.dataProj)
-            If sOutNode <> String.Empty Then oNodes = NewShapeLayer(sOutNode, OGR.wkbGeometryType.wkbPoint, oDem.dataProj)
+            If sOutStream <> String.Empty Then oLines = ModuleFlags.NewShapeLayer(sOutStream, OGR.wkbGeometryType.wkbLineString, oDem.dataProj, "Id", OGR.FieldType.OFTInteger)
+            If sOutNode <> String.Empty Then oNodes = ModuleFlags.NewShapeLayer(sOutNode, OGR.wkbGeometryType.wkbPoint, oDem.dataProj, "Id", OGR.FieldType.OFTInteger)
             If sWatershed <> String.Empty Then oBasins = ModuleFlags.NewRasterLike(sWatershed, oDem, DataType.GDT_Int32, Int32.MinValue)
             Dim bOK As Boolean = Hydro.RasterHydrologyTools.ETR_StreamsAndWatershed(oDem, oLines, sMethod, dThreshold, oNodes, oBasins, Nothing)
             If bOK AndAlso oBasins IsNot Nothing Then oBasins.ComputeStatsAndClose() : oBasins = Nothing
-            CloseAll(oLines, oNodes, oDem, oBasins) : oLines = Nothing : oNodes = Nothing : oDem = Nothing : oBasins = Nothing
+            ModuleFlags.Release(oLines, oNodes, oDem, oBasins) : oLines = Nothing : oNodes = Nothing : oDem = Nothing : oBasins = Nothing
             If bOK AndAlso sOutStream <> String.Empty Then Return ModuleFlags.OpenShapeFile(sOutStream)
             sMsg = "The streams and watersheds could not be created."
         Catch ex As Exception
             sMsg = ex.Message
         Finally
-            CloseAll(oLines, oNodes, oDem, oBasins)
+            ModuleFlags.Release(oLines, oNodes, oDem, oBasins)
         End Try
         Return Nothing
     End Function
