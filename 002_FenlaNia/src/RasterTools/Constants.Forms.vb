@@ -134,7 +134,7 @@ Namespace FenlaNia
 
     ' ETG_GetRasterLayers type "Raster": single-band rasters of a supported pixel type.
     Friend NotInheritable Class modCommonErrorTexts
-        Public Const c_ErrNoInputRaster As String = "Raster"
+        Public Const c_ErrNoInputRaster As String = "No input raster was found."
         Public Const c_ErrNoValidInputLayer As String = "There is no valid raster layer in the map."
         Public Const c_ToolName As String = "Fill Depressions"
         Public Const c_ErrNoRasterCache As String = "Some raster layers cannot be used. Remove them from the map to make them available."
@@ -159,7 +159,7 @@ Namespace FenlaNia
         Public Const NoProjectedFeatureLayers As String = "There is no feature layer with a projected coordinate system in the map."
         Public Const NoFeatureLayersinMap As String = "There is no suitable layer in the map."
         Public Const ReflectionPoint As String = "Sample to Raster"
-        Public Const RASTER_LAYER_FILTER As String = "Raster"
+        Public Const RASTER_LAYER_FILTER As String = "All"
         Public Const NoRasterLayerVal As String = "Some raster layers cannot be used. Remove them from the map to make them available."
         Public Const FORMAT_GRID As String = "GRID"
         Public Const FORMAT_ASCII As String = "ASCII"

@@ -706,7 +706,7 @@ Partial Module LayerQueries
                                 End If
                             End If
 
-                        Case "BuildVectorfield"
+                        Case Else ' BuildVectorfield and any other type: every surface
                             If TypeOf pMapLayer Is ESRI.ArcGIS.Carto.IRasterLayer Or TypeOf pMapLayer Is ESRI.ArcGIS.Carto.ITinLayer Then
                                 'Einzelne Tin/Surface
                                 If Not pDEMLayers.Contains((pMapLayer.Name.ToString)) Then
@@ -1110,9 +1110,9 @@ next_pFeatureLayer:
                                         bInvalid = True
                                     End If
                                 End If
-                            ' Tin applies only the coordinate system test, with no geometry
-                            ' filter.
-                            Case "Tin"
+                            ' Tin, like any other type, applies only the coordinate system test,
+                            ' with no geometry filter.
+                            Case Else
                                 If ETG_IsValidRasterCS(pFeatureLayer) Then
                                     pFeatureLayers.Add(pFeatureLayer.Name)
                                 Else
@@ -1326,8 +1326,8 @@ next_pFeatureLayer:
                                         If bSingle Then
                                             pRBColl = pRaster
                                             If pRBColl.Count = 1 Then
-                                                ' Only these three sType values add names; any other
-                                                ' value adds none.
+                                                ' Raster and EnhancedSingleBand filter by pixel type;
+                                                ' any other value adds every layer.
                                                 Select Case sType
                                                     Case "Meßlinien"
                                                         pRasterLayers.Add(pMapLayer.Name)
@@ -1339,6 +1339,8 @@ next_pFeatureLayer:
                                                         If bit > 9 And bit <= 11 Then
                                                             pRasterLayers.Add(pMapLayer.Name)
                                                         End If
+                                                    Case Else
+                                                        pRasterLayers.Add(pMapLayer.Name)
                                                 End Select
                                             End If
                                         Else
@@ -1358,6 +1360,8 @@ next_pFeatureLayer:
                                                     If bit >= 9 And bit <= 11 Then
                                                         pRasterLayers.Add(pMapLayer.Name)
                                                     End If
+                                                Case Else
+                                                    pRasterLayers.Add(pMapLayer.Name)
                                             End Select
 
                                         End If

@@ -1,0 +1,118 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports ESRI.ArcGIS.Carto
+Imports HydrologyTests
+Imports OSGeo.GDAL
+Imports OSGeo.OGR
+Imports RasterTools
+
+Namespace FenlaNiaTests
+''' <summary>
+''' The add-in's forms on a map with a DEM, a D8 direction raster, Z points, a Z line, a Z polygon and a TIN. A message
+''' box a form shows on its way (the texts are hidden strings) is noted and closed by a timer, as a user would.
+''' </summary>
+<TestFixture>
+Public Class FormTests : Inherits MapFixture
+
+    Private ReadOnly boxes As New List(Of String)
+    Private WithEvents watch As New Timer With {.Interval = 200}
+
+    Private Sub watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles watch.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToArray()
+            boxes.Add(f.Text)
+            f.Close()
+        Next
+    End Sub
+
+    <SetUp>
+    Public Sub MakeMap()
+        AddRaster("dem", 20, 20, Function(c, r) c + r)
+        AddRaster("d8", 20, 20, Function(c, r) 1, DataType.GDT_Byte)
+        Dim pts() As Geometry = {New Geometry(wkbGeometryType.wkbPoint25D), New Geometry(wkbGeometryType.wkbPoint25D), New Geometry(wkbGeometryType.wkbPoint25D)}
+        pts(0).AddPoint(1050, 1950, 3) : pts(1).AddPoint(1100, 1900, 5) : pts(2).AddPoint(1150, 1990, 4)
+        Dim pPoints As IFeatureLayer = AddShapes("pts", wkbGeometryType.wkbPoint25D, pts)
+        Dim line As New Geometry(wkbGeometryType.wkbLineString25D)
+        line.AddPoint(1010, 1990, 1) : line.AddPoint(1150, 1850, 2)
+        AddShapes("lines", wkbGeometryType.wkbLineString25D, line)
+        AddShapes("polys", wkbGeometryType.wkbPolygon25D, MakePolygonZ(1010, 1990, 1, 1150, 1990, 2, 1150, 1850, 3))
+        Dim sMsg As String = String.Empty
+        Dim pTin = ConversionFlags.ET_BuildTin(pPoints.FeatureClass, Out("tin"), "V", "masspoints", sMsg)
+        Assert.IsNotNull(pTin, sMsg)
+        pMap.AddLayer(New TinLayerClass With {.Name = "tin", .Dataset = pTin})
+        ShowLayers()
+        boxes.Clear()
+        watch.Start()
+    End Sub
+
+    <TearDown>
+    Public Sub StopWatch()
+        watch.Stop()
+    End Sub
+
+    ' The form as its caller makes it: the profile window's dialogs get the profile window, the wizards that serve
+    ' several functions get one of them.
+    Private Shared Function Open(ByVal t As Type, ByVal profile As FenlaNia.frmETS_Profile) As Form
+        Dim functions As New Dictionary(Of String, String) From {{"frmETG_InterpolateContours", EMarsFunction},
+            {"frmETG_RasterDistance", "Distance"}, {"frmETG_TIN2EdgesNodes", Global.FenlaNia.ET.ETStringTable.et_TIN2Nodes},
+            {"frmETS_VolumeForPolygons", MATH_SpatialVolume3D}}
+        Dim ctor As ConstructorInfo = t.GetConstructors().OrderBy(Function(c) c.GetParameters().Length).First()
+        Dim args() As Object = ctor.GetParameters().Select(Function(p) If(p.ParameterType.GetElementType() Is GetType(FenlaNia.frmETS_Profile), profile,
+            If(p.IsOptional, p.DefaultValue, CObj(If(functions.ContainsKey(t.Name), functions(t.Name), String.Empty))))).ToArray()
+        Dim f As Form = CType(ctor.Invoke(args), Form)
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    <Test>
+    Public Sub EveryFormOpens()
+        ' Every form constructs and shows with each control its designer declares; the wizards list the map's layers.
+        Dim failed As New List(Of String)
+        Using profile As New FenlaNia.frmETS_Profile
+            For Each t As Type In GetType(FenlaNia.IXLABEXFactory).Assembly.GetTypes().Where(Function(x) GetType(Form).IsAssignableFrom(x) AndAlso Not x.IsAbstract)
+                Try
+                    Using f As Form = Open(t, profile)
+                        Dim missing = t.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly).
+                            Where(Function(fi) GetType(Control).IsAssignableFrom(fi.FieldType) AndAlso fi.GetValue(f) Is Nothing).Select(Function(fi) fi.Name).ToArray()
+                        If Not f.Visible OrElse f.Controls.Count = 0 OrElse missing.Length > 0 Then failed.Add(t.Name & " lacks " & String.Join(", ", missing))
+                    End Using
+                Catch ex As Exception
+                    failed.Add(t.Name & ": " & If(ex.InnerException, ex).ToString())
+                End Try
+            Next
+        End Using
+        Assert.IsEmpty(failed, String.Join(vbLf, failed))
+    End Sub
+
+    <Test>
+    Public Sub WizardPagesNextBackFinish()
+        ' frmETG_Watershed: Next waits for a D8 raster and an output name; the pour-point page allows Finish while no
+        ' pour-point layer is chosen; Back returns; Finish checks the output name, whose workspace the stripped
+        ' WorkspaceTypeResolver can't tell, so it says so and the wizard stays open.
+        Using f As New FenlaNia.frmETG_Watershed
+            f.Show()
+            Dim w As ETwizard.Wizard = f.MainWizard
+            Dim press = Sub(sText As String)
+                            Dim b As Button = w.Controls.OfType(Of Button)().Single(Function(x) x.Text = sText)
+                            If b.Enabled Then b.PerformClick()
+                        End Sub
+            Assert.AreSame(f.RasterPage, w.CurrentPage)
+            press("Next >")
+            Assert.AreSame(f.RasterPage, w.CurrentPage, "no input yet")
+            f.txtResult.Text = Out("basins.tif")
+            f.cmbLay.SelectedItem = "d8"
+            press("Next >")
+            Assert.AreSame(f.FeaturePage, w.CurrentPage)
+            Assert.IsTrue(f.FeaturePage.FinishEnabled, "no pour points")
+            press("< Back")
+            Assert.AreSame(f.RasterPage, w.CurrentPage)
+            press("Next >")
+            press("Finish")
+            Application.DoEvents()
+            Assert.AreEqual(1, boxes.Count, String.Join("|", boxes))
+            Assert.IsFalse(f.IsDisposed)
+            Assert.IsFalse(IO.File.Exists(Out("basins.tif")))
+        End Using
+    End Sub
+End Class
+End Namespace
