@@ -10,9 +10,8 @@ Namespace FenlaNiaTests
 ''' <summary>
 ''' The work behind the licence gate of the commands (AddIn.vb, ETS*.vb) and what the toolbars and the menu list. A
 ''' dialog a command opens modally is opened here modelessly and closed by the test. Not tested: ETSPurchase,
-''' ETSRegister, ETSRequest and ETSAbout (their work is the licence itself), ETSHelp (HTML Help of Windows), and the
-''' wizards of ETSRasterCalc, ETSFillSinks, ETSFlowDir and ETSFlowAccu, whose constructors end in a message box on this
-''' map (their workers have tests in HydrologyWorkerTests and the GP tool tests).
+''' ETSRegister, ETSRequest and ETSAbout (their work is the licence itself) and ETSHelp (HTML Help of Windows). The
+''' wizard commands are tested in FormTests.
 ''' </summary>
 <TestFixture>
 Public Class CommandTests : Inherits MapFixture

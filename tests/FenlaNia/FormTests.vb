@@ -15,14 +15,26 @@ Namespace FenlaNiaTests
 Public Class FormTests : Inherits MapFixture
 
     Private ReadOnly boxes As New List(Of String)
+    ' Wizards a command showed, with the items of their combo boxes, when the test closes them as a user would.
+    Private ReadOnly wizards As New List(Of String)
+    Private bCloseWizards As Boolean
     Private WithEvents watch As New Timer With {.Interval = 200}
 
     Private Sub watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles watch.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToArray()
-            boxes.Add(f.Text)
-            f.Close()
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If f.GetType().Name = "MessageBoxForm" Then
+                boxes.Add(f.Text)
+                f.Close()
+            ElseIf bCloseWizards AndAlso f.Modal Then
+                wizards.Add(f.GetType().Name & ":" & String.Join(",", Combos(f).SelectMany(Function(c) c.Items.Cast(Of Object)())))
+                f.Close()
+            End If
         Next
     End Sub
+
+    Private Shared Function Combos(ByVal c As Control) As IEnumerable(Of ComboBox)
+        Return c.Controls.OfType(Of ComboBox)().Concat(c.Controls.Cast(Of Control)().SelectMany(Function(x) Combos(x)))
+    End Function
 
     <SetUp>
     Public Sub MakeMap()
@@ -82,6 +94,18 @@ Public Class FormTests : Inherits MapFixture
             Next
         End Using
         Assert.IsEmpty(failed, String.Join(vbLf, failed))
+    End Sub
+
+    <Test>
+    Public Sub CommandsOpenTheirWizards()
+        ' ETSRasterCalc and the hydrology toolbar's commands (behind their licence gate): OnClick shows the wizard
+        ' modally, offering the map's rasters.
+        bCloseWizards = True
+        For Each cmd As ESRI.ArcGIS.ADF.BaseClasses.BaseCommand In {New FenlaNia.ETSRasterCalc(), New FenlaNia.ETSFillSinks(), New FenlaNia.ETSFlowDir(), New FenlaNia.ETSFlowAccu()}
+            cmd.OnClick()
+        Next
+        Assert.AreEqual({"frmETG_RasterCalc", "frmETG_FillDepressions", "frmETG_FlowDirD8", "frmETG_FlowAccD8"}, wizards.Select(Function(w) w.Split(":"c)(0)).ToArray())
+        Assert.IsTrue(wizards.All(Function(w) w.Contains("dem")), String.Join(vbLf, wizards))
     End Sub
 
     <Test>
