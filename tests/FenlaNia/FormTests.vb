@@ -52,7 +52,7 @@ Public Class FormTests : Inherits MapFixture
         Assert.IsNotNull(pTin, sMsg)
         pMap.AddLayer(New TinLayerClass With {.Name = "tin", .Dataset = pTin})
         ShowLayers()
-        boxes.Clear()
+        boxes.Clear() : wizards.Clear() : bCloseWizards = False
         watch.Start()
     End Sub
 
@@ -106,6 +106,21 @@ Public Class FormTests : Inherits MapFixture
         Next
         Assert.AreEqual({"frmETG_RasterCalc", "frmETG_FillDepressions", "frmETG_FlowDirD8", "frmETG_FlowAccD8"}, wizards.Select(Function(w) w.Split(":"c)(0)).ToArray())
         Assert.IsTrue(wizards.All(Function(w) w.Contains("dem")), String.Join(vbLf, wizards))
+    End Sub
+
+    <Test>
+    Public Sub LauncherRunsTheChosenWizard()
+        ' ETSCommandAlternative's launcher: a category button lists its wizards; the Run cell of a row opens that one.
+        bCloseWizards = True
+        Using f As New WizardLauncherForm
+            f.Show()
+            f.HydrologyButton.PerformClick()
+            Dim row As DataGridViewRow = f.WizardsGrid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(1).Value) = "Watershed")
+            GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f.WizardsGrid,
+                {New DataGridViewCellEventArgs(f.WizardRunColumn.Index, row.Index)})
+        End Using
+        Assert.AreEqual(1, wizards.Count, String.Join(vbLf, wizards))
+        StringAssert.StartsWith("frmETG_Watershed:", wizards(0))
     End Sub
 
     <Test>

@@ -146,12 +146,13 @@ Friend Class WizardLauncherForm
         {"To", "Convert"}, {"Contour", "Surface"}, {"TIN", "Surface"}, {"Volume", "Surface"}}
 
     ''' <summary>
-    ''' The wizards are the add-in's frmETG_ forms, keyed by the rest of their name with their category.
+    ''' The wizards are the add-in's frmETG_ forms that open on their own, keyed by the rest of
+    ''' their name with their category.
     ''' </summary>
     Private Sub myLoadWizards()
         wizardPanel.Clear()
         For Each t As Type In GetType(WizardLauncherForm).Assembly.GetTypes()
-            If Not t.Name.StartsWith("frmETG_") OrElse Not GetType(Form).IsAssignableFrom(t) Then Continue For
+            If Not t.Name.StartsWith("frmETG_") OrElse Not GetType(Form).IsAssignableFrom(t) OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
             Dim sName As String = t.Name.Substring(7)
             Dim sCategory As String = "Misc"
             For i As Integer = 0 To CategoryWords.GetLength(0) - 1
@@ -184,6 +185,29 @@ Friend Class WizardLauncherForm
         For Each w In wizardPanel.Where(Function(kv) kv.Value = category).OrderBy(Function(kv) kv.Key)
             WizardsGrid.Rows.Add(buttonImageWhite, w.Key, ImageResources.Run)
         Next
+    End Sub
+
+    ' A category button lists its wizards, with none chosen.
+    Private Sub CategoryButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SurfaceButton.Click, GeoprocButton.Click,
+            StatisticsButton.Click, HydrologyButton.Click, RasterMathButton.Click, MiscButton.Click, PointsButton.Click,
+            PolylinesButton.Click, PolygonsButton.Click, ConvertButton.Click
+        handleBtns(Array.IndexOf(CategoryButtons(), sender) + 1)
+        activeRow = -1
+        findForEvents(activeCategory)
+    End Sub
+
+    ' A click on a row chooses its wizard; a click on its Run cell also opens it.
+    Private Sub WizardsGrid_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles WizardsGrid.CellClick
+        If e.RowIndex < 0 Then Exit Sub
+        activeRow = e.RowIndex
+        If e.ColumnIndex = WizardRunColumn.Index Then GoButton.PerformClick()
+    End Sub
+
+    ' Opens the chosen wizard, which runs its step itself.
+    Private Sub GoButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles GoButton.Click
+        If activeRow < 0 Then Exit Sub
+        Dim t As Type = GetType(WizardLauncherForm).Assembly.GetType("FenlaNia.frmETG_" & CStr(WizardsGrid.Rows(activeRow).Cells(1).Value))
+        Dim dr As DialogResult = CType(Activator.CreateInstance(t), Form).ShowDialog()
     End Sub
 End Class
 End Namespace
