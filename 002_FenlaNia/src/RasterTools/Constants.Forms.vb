@@ -132,7 +132,7 @@ Namespace FenlaNia
         Public Const g_msg_LoadFenlaNia As String = "FenlaNia could not be loaded: "
     End Class
 
-    ' ETG_GetRasterLayers type "Raster": single-band rasters of a supported pixel type.
+    ' Messages and names of the fill-depressions wizard.
     Friend NotInheritable Class modCommonErrorTexts
         Public Const c_ErrNoInputRaster As String = "No input raster was found."
         Public Const c_ErrNoValidInputLayer As String = "There is no valid raster layer in the map."
