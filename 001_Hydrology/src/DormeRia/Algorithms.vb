@@ -11,23 +11,30 @@ Friend Module Algorithms
     End Function
 
     ''' <summary>
-    ''' Adds the inner points of the arc around centre cPnt between its neighbours, in walking
+    ''' Adds the inner points of the arc around centre pCentre between its neighbours, in walking
     ''' order, every 5 degrees at most. Forwards the arc runs from pPrev to pNext, backwards from
     ''' pNext to pPrev; type 1 turns counter-clockwise forwards, type 2 clockwise.
     ''' </summary>
-    Public Sub addArcPoints(ByRef pList As List(Of clsTopPnt), ByVal cPnt As clsTopPnt, ByVal pPrev As clsTopPnt, ByVal pNext As clsTopPnt, ByVal bForward As Boolean)
-        Dim pS As clsTopPnt = If(bForward, pPrev, pNext)
-        Dim pE As clsTopPnt = If(bForward, pNext, pPrev)
-        Dim bCCW As Boolean = (cPnt.pType = 1) = bForward
-        Dim r As Double = Math.Sqrt((pS.x - cPnt.x) ^ 2 + (pS.y - cPnt.y) ^ 2)
-        Dim a0 As Double = Math.Atan2(pS.y - cPnt.y, pS.x - cPnt.x)
-        Dim sweep As Double = Math.Atan2(pE.y - cPnt.y, pE.x - cPnt.x) - a0
-        If bCCW And sweep <= 0 Then sweep += 2 * Math.PI
-        If Not bCCW And sweep >= 0 Then sweep -= 2 * Math.PI
-        Dim n As Integer = CInt(Math.Ceiling(Math.Abs(sweep) / (Math.PI / 36)))
-        For i As Integer = 1 To n - 1
-            Dim a As Double = a0 + sweep * i / n
-            pList.Add(New clsTopPnt(cPnt.x + r * Math.Cos(a), cPnt.y + r * Math.Sin(a), 0))
+    Public Sub addArcPoints(ByRef pList As List(Of clsTopPnt), ByVal pCentre As clsTopPnt, ByVal pPrev As clsTopPnt, ByVal pNext As clsTopPnt, ByVal bForward As Boolean)
+        Dim pS As clsTopPnt
+        Dim pE As clsTopPnt
+        If bForward Then
+            pS = pPrev
+            pE = pNext
+        Else
+            pS = pNext
+            pE = pPrev
+        End If
+        Dim bCCW As Boolean = (pCentre.pType = 1) = bForward
+        Dim dRadius As Double = Math.Sqrt((pS.x - pCentre.x) ^ 2 + (pS.y - pCentre.y) ^ 2)
+        Dim dStart As Double = Math.Atan2(pS.y - pCentre.y, pS.x - pCentre.x)
+        Dim dSweep As Double = Math.Atan2(pE.y - pCentre.y, pE.x - pCentre.x) - dStart
+        If bCCW And dSweep <= 0 Then dSweep += 2 * Math.PI
+        If Not bCCW And dSweep >= 0 Then dSweep -= 2 * Math.PI
+        Dim iSteps As Integer = CInt(Math.Ceiling(Math.Abs(dSweep) / (Math.PI / 36)))
+        For i As Integer = 1 To iSteps - 1
+            Dim dAngle As Double = dStart + dSweep * i / iSteps
+            pList.Add(New clsTopPnt(pCentre.x + dRadius * Math.Cos(dAngle), pCentre.y + dRadius * Math.Sin(dAngle), 0))
         Next
     End Sub
 End Module

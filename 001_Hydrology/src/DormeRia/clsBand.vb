@@ -11,10 +11,10 @@ Public Class clsBand
     Public noDataValue As Double
 
     Public Sub New(ByVal oBand As Band)
-        Dim hasVal As Integer
+        Dim iHasVal As Integer
         band = oBand
         dataType = oBand.DataType
-        oBand.GetNoDataValue(noDataValue, hasVal)
+        oBand.GetNoDataValue(noDataValue, iHasVal)
     End Sub
 
     Public Sub New(ByVal oBand As Band, ByVal dNoData As Double)

@@ -6,8 +6,10 @@ Public Class clsDist
     Public i1 As Integer
     Public i2 As Integer
     Public distance As Double
-    Public Sub New(ByVal x As Integer, ByVal y As Integer, ByVal dist As Double)
-        i1 = x : i2 = y : distance = dist
+    Public Sub New(ByVal iX As Integer, ByVal iY As Integer, ByVal dDist As Double)
+        i1 = iX
+        i2 = iY
+        distance = dDist
     End Sub
 End Class
 

@@ -9,13 +9,20 @@ Public Class clsStats
     Public dMin, dMax, dRange, dSum, dMean, dMedian, dStd As Double
     Public major, minor, variety As Integer
 
-    Public Sub New(ByVal z As Double)
-        zVal = z
+    Public Sub New(ByVal dZ As Double)
+        zVal = dZ
     End Sub
 
-    Public Sub New(ByVal n As Integer, ByVal min As Double, ByVal max As Double, ByVal range As Double, ByVal sum As Double, _
-                   ByVal mean As Double, ByVal median As Double, ByVal std As Double)
-        count = n : dMin = min : dMax = max : dRange = range : dSum = sum : dMean = mean : dMedian = median : dStd = std
+    Public Sub New(ByVal iCount As Integer, ByVal dMinValue As Double, ByVal dMaxValue As Double, ByVal dRangeValue As Double, ByVal dSumValue As Double, _
+                   ByVal dMeanValue As Double, ByVal dMedianValue As Double, ByVal dStdValue As Double)
+        count = iCount
+        dMin = dMinValue
+        dMax = dMaxValue
+        dRange = dRangeValue
+        dSum = dSumValue
+        dMean = dMeanValue
+        dMedian = dMedianValue
+        dStd = dStdValue
     End Sub
 End Class
 End Namespace

@@ -10,8 +10,8 @@ Public Class clsStream
     Public startX As Double
     Public startY As Double
     Public segmentList As New List(Of List(Of clsTopPnt))
-    Public Sub New(ByVal linkID As Integer)
-        id = linkID
+    Public Sub New(ByVal iLinkID As Integer)
+        id = iLinkID
     End Sub
 End Class
 End Namespace

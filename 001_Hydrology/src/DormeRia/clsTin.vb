@@ -8,8 +8,10 @@ Public Class clsTPoint
     Public x As Double
     Public y As Double
     Public z As Double
-    Public Sub New(ByVal px As Double, ByVal py As Double, ByVal pz As Double)
-        x = px : y = py : z = pz
+    Public Sub New(ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double)
+        x = dX
+        y = dY
+        z = dZ
     End Sub
 End Class
 
@@ -29,45 +31,63 @@ Public Class clsTin
     ''' </summary>
     Public Function readTin(ByVal sTinName As String, ByRef frmProg As frmRun) As Boolean
         Ogr.RegisterAll()
-        Dim ds As DataSource = Ogr.Open(sTinName, 0)
-        If ds Is Nothing Then Return False
-        Dim lyr As Layer = ds.GetLayerByIndex(0)
-        lyr.ResetReading()
-        Dim f As Feature = lyr.GetNextFeature()
-        Do Until f Is Nothing
-            Dim g As Geometry = f.GetGeometryRef()
-            If g IsNot Nothing AndAlso g.GetGeometryCount() > 0 Then
-                Dim r As Geometry = g.GetGeometryRef(0)
-                If r.GetPointCount() >= 3 Then
-                    tri.Add(Enumerable.Range(0, 3).Select(Function(i) New clsTPoint(r.GetX(i), r.GetY(i), r.GetZ(i))).ToArray())
+        Dim oDS As DataSource = Ogr.Open(sTinName, 0)
+        If oDS Is Nothing Then Return False
+        Dim oLayer As Layer = oDS.GetLayerByIndex(0)
+        oLayer.ResetReading()
+        Dim oFeature As Feature = oLayer.GetNextFeature()
+        Do Until oFeature Is Nothing
+            Dim oGeom As Geometry = oFeature.GetGeometryRef()
+            If oGeom IsNot Nothing AndAlso oGeom.GetGeometryCount() > 0 Then
+                Dim oRing As Geometry = oGeom.GetGeometryRef(0)
+                If oRing.GetPointCount() >= 3 Then
+                    Dim pTri(2) As clsTPoint
+                    For i As Integer = 0 To 2
+                        pTri(i) = New clsTPoint(oRing.GetX(i), oRing.GetY(i), oRing.GetZ(i))
+                    Next
+                    tri.Add(pTri)
                 End If
             End If
-            f.Dispose()
-            f = lyr.GetNextFeature()
+            oFeature.Dispose()
+            oFeature = oLayer.GetNextFeature()
         Loop
-        ds.Dispose()
+        oDS.Dispose()
         If tri.Count = 0 Then Return False
-        xMin = tri.Min(Function(t) t.Min(Function(p) p.x)) : xMax = tri.Max(Function(t) t.Max(Function(p) p.x))
-        yMin = tri.Min(Function(t) t.Min(Function(p) p.y)) : yMax = tri.Max(Function(t) t.Max(Function(p) p.y))
+        xMin = tri(0)(0).x
+        xMax = tri(0)(0).x
+        yMin = tri(0)(0).y
+        yMax = tri(0)(0).y
+        For Each pTri As clsTPoint() In tri
+            For Each pPnt As clsTPoint In pTri
+                xMin = Math.Min(xMin, pPnt.x)
+                xMax = Math.Max(xMax, pPnt.x)
+                yMin = Math.Min(yMin, pPnt.y)
+                yMax = Math.Max(yMax, pPnt.y)
+            Next
+        Next
         nB = CInt(Math.Ceiling(Math.Sqrt(tri.Count)))
         ReDim buckets(nB - 1, nB - 1)
         For k As Integer = 0 To tri.Count - 1
-            Dim t As clsTPoint() = tri(k)
-            For bx As Integer = BucketX(t.Min(Function(p) p.x)) To BucketX(t.Max(Function(p) p.x))
-                For by As Integer = BucketY(t.Min(Function(p) p.y)) To BucketY(t.Max(Function(p) p.y))
-                    If buckets(bx, by) Is Nothing Then buckets(bx, by) = New List(Of Integer)
-                    buckets(bx, by).Add(k)
+            Dim pTri As clsTPoint() = tri(k)
+            Dim dTriXMin As Double = Math.Min(Math.Min(pTri(0).x, pTri(1).x), pTri(2).x)
+            Dim dTriXMax As Double = Math.Max(Math.Max(pTri(0).x, pTri(1).x), pTri(2).x)
+            Dim dTriYMin As Double = Math.Min(Math.Min(pTri(0).y, pTri(1).y), pTri(2).y)
+            Dim dTriYMax As Double = Math.Max(Math.Max(pTri(0).y, pTri(1).y), pTri(2).y)
+            For iBX As Integer = BucketX(dTriXMin) To BucketX(dTriXMax)
+                For iBY As Integer = BucketY(dTriYMin) To BucketY(dTriYMax)
+                    If buckets(iBX, iBY) Is Nothing Then buckets(iBX, iBY) = New List(Of Integer)
+                    buckets(iBX, iBY).Add(k)
                 Next
             Next
         Next
         Return True
     End Function
 
-    Private Function BucketX(ByVal x As Double) As Integer
-        Return Math.Max(0, Math.Min(nB - 1, CInt(Math.Floor((x - xMin) / (xMax - xMin) * nB))))
+    Private Function BucketX(ByVal dX As Double) As Integer
+        Return Math.Max(0, Math.Min(nB - 1, CInt(Math.Floor((dX - xMin) / (xMax - xMin) * nB))))
     End Function
-    Private Function BucketY(ByVal y As Double) As Integer
-        Return Math.Max(0, Math.Min(nB - 1, CInt(Math.Floor((y - yMin) / (yMax - yMin) * nB))))
+    Private Function BucketY(ByVal dY As Double) As Integer
+        Return Math.Max(0, Math.Min(nB - 1, CInt(Math.Floor((dY - yMin) / (yMax - yMin) * nB))))
     End Function
 
     ''' <summary>
@@ -76,54 +96,59 @@ Public Class clsTin
     ''' </summary>
     Public Function getZfromTin(ByVal pList As List(Of clsTPoint), ByVal bNoData As Boolean, ByVal fNoData As Single) As List(Of clsTPoint)
         Dim outList As New List(Of clsTPoint)
-        For Each p As clsTPoint In pList
-            Dim z As Double = If(bNoData, fNoData, p.z)
-            If p.x >= xMin And p.x <= xMax And p.y >= yMin And p.y <= yMax Then
-                Dim cand As List(Of Integer) = buckets(BucketX(p.x), BucketY(p.y))
-                If cand IsNot Nothing Then
-                    For Each k As Integer In cand
-                        Dim t As clsTPoint() = tri(k)
-                        Dim d As Double = (t(1).y - t(2).y) * (t(0).x - t(2).x) + (t(2).x - t(1).x) * (t(0).y - t(2).y)
-                        If d = 0 Then Continue For
-                        Dim a As Double = ((t(1).y - t(2).y) * (p.x - t(2).x) + (t(2).x - t(1).x) * (p.y - t(2).y)) / d
-                        Dim b As Double = ((t(2).y - t(0).y) * (p.x - t(2).x) + (t(0).x - t(2).x) * (p.y - t(2).y)) / d
-                        If a >= 0 And b >= 0 And a + b <= 1 Then
-                            z = a * t(0).z + b * t(1).z + (1 - a - b) * t(2).z
+        For Each pPnt As clsTPoint In pList
+            Dim dZ As Double
+            If bNoData Then
+                dZ = fNoData
+            Else
+                dZ = pPnt.z
+            End If
+            If pPnt.x >= xMin And pPnt.x <= xMax And pPnt.y >= yMin And pPnt.y <= yMax Then
+                Dim pCand As List(Of Integer) = buckets(BucketX(pPnt.x), BucketY(pPnt.y))
+                If pCand IsNot Nothing Then
+                    For Each k As Integer In pCand
+                        Dim pTri As clsTPoint() = tri(k)
+                        Dim dDet As Double = (pTri(1).y - pTri(2).y) * (pTri(0).x - pTri(2).x) + (pTri(2).x - pTri(1).x) * (pTri(0).y - pTri(2).y)
+                        If dDet = 0 Then Continue For
+                        Dim dA As Double = ((pTri(1).y - pTri(2).y) * (pPnt.x - pTri(2).x) + (pTri(2).x - pTri(1).x) * (pPnt.y - pTri(2).y)) / dDet
+                        Dim dB As Double = ((pTri(2).y - pTri(0).y) * (pPnt.x - pTri(2).x) + (pTri(0).x - pTri(2).x) * (pPnt.y - pTri(2).y)) / dDet
+                        If dA >= 0 And dB >= 0 And dA + dB <= 1 Then
+                            dZ = dA * pTri(0).z + dB * pTri(1).z + (1 - dA - dB) * pTri(2).z
                             Exit For
                         End If
                     Next
                 End If
             End If
-            outList.Add(New clsTPoint(p.x, p.y, z))
+            outList.Add(New clsTPoint(pPnt.x, pPnt.y, dZ))
         Next
         Return outList
     End Function
 
     ''' <summary>
-    ''' The fractions (0 to 1, ascending) along the line from (x1, y1) to (x2, y2) at which it
+    ''' The fractions (0 to 1, ascending) along the line from (dX1, dY1) to (dX2, dY2) at which it
     ''' crosses a triangle edge.
     ''' </summary>
-    Friend Function edgeCrossings(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double) As List(Of Double)
-        Dim ts As New SortedSet(Of Double)
-        Dim seen As New HashSet(Of Integer)
-        For bx As Integer = BucketX(Math.Min(x1, x2)) To BucketX(Math.Max(x1, x2))
-            For by As Integer = BucketY(Math.Min(y1, y2)) To BucketY(Math.Max(y1, y2))
-                If buckets(bx, by) Is Nothing Then Continue For
-                For Each k As Integer In buckets(bx, by)
-                    If Not seen.Add(k) Then Continue For
-                    Dim t As clsTPoint() = tri(k)
-                    For e As Integer = 0 To 2
-                        Dim a As clsTPoint = t(e), b As clsTPoint = t((e + 1) Mod 3)
-                        Dim den As Double = (x2 - x1) * (b.y - a.y) - (y2 - y1) * (b.x - a.x)
-                        If den = 0 Then Continue For
-                        Dim s As Double = ((a.x - x1) * (b.y - a.y) - (a.y - y1) * (b.x - a.x)) / den
-                        Dim u As Double = ((a.x - x1) * (y2 - y1) - (a.y - y1) * (x2 - x1)) / den
-                        If s > 0 And s < 1 And u >= 0 And u <= 1 Then ts.Add(s)
+    Friend Function edgeCrossings(ByVal dX1 As Double, ByVal dY1 As Double, ByVal dX2 As Double, ByVal dY2 As Double) As List(Of Double)
+        Dim pFractions As New SortedSet(Of Double)
+        Dim pSeen As New HashSet(Of Integer)
+        For iBX As Integer = BucketX(Math.Min(dX1, dX2)) To BucketX(Math.Max(dX1, dX2))
+            For iBY As Integer = BucketY(Math.Min(dY1, dY2)) To BucketY(Math.Max(dY1, dY2))
+                If buckets(iBX, iBY) Is Nothing Then Continue For
+                For Each k As Integer In buckets(iBX, iBY)
+                    If Not pSeen.Add(k) Then Continue For
+                    Dim pTri As clsTPoint() = tri(k)
+                    For iEdge As Integer = 0 To 2
+                        Dim pA As clsTPoint = pTri(iEdge), pB As clsTPoint = pTri((iEdge + 1) Mod 3)
+                        Dim dDen As Double = (dX2 - dX1) * (pB.y - pA.y) - (dY2 - dY1) * (pB.x - pA.x)
+                        If dDen = 0 Then Continue For
+                        Dim dS As Double = ((pA.x - dX1) * (pB.y - pA.y) - (pA.y - dY1) * (pB.x - pA.x)) / dDen
+                        Dim dU As Double = ((pA.x - dX1) * (dY2 - dY1) - (pA.y - dY1) * (dX2 - dX1)) / dDen
+                        If dS > 0 And dS < 1 And dU >= 0 And dU <= 1 Then pFractions.Add(dS)
                     Next
                 Next
             Next
         Next
-        Return ts.ToList()
+        Return New List(Of Double)(pFractions)
     End Function
 End Class
 End Namespace

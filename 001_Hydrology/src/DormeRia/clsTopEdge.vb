@@ -8,8 +8,10 @@ Public Class clsTopPnt
     Public x As Double
     Public y As Double
     Public pType As Int16
-    Public Sub New(ByVal px As Double, ByVal py As Double, ByVal iType As Int16)
-        x = px : y = py : pType = iType
+    Public Sub New(ByVal dX As Double, ByVal dY As Double, ByVal iType As Int16)
+        x = dX
+        y = dY
+        pType = iType
     End Sub
 End Class
 
@@ -26,8 +28,10 @@ Public Class clsTopEdge
     Public edgeDirection As Boolean
     Public segAngle As Double
     Public polyID As Integer = 0
-    Public Sub New(ByVal fromNode As String, ByVal toNode As String, ByVal segID As Integer)
-        n1 = fromNode : n2 = toNode : segmentID = segID
+    Public Sub New(ByVal sFromNode As String, ByVal sToNode As String, ByVal iSegID As Integer)
+        n1 = sFromNode
+        n2 = sToNode
+        segmentID = iSegID
     End Sub
 End Class
 
@@ -40,8 +44,8 @@ Public Class clsTopRing
     Public xMin, xMax, yMin, yMax As Double
     Public ringOrientation As Integer
     Public innerRingList As New List(Of clsTopRing)
-    Public Sub New(ByVal id As Integer, ByVal firstEdge As clsTopEdge)
-        startEdge = firstEdge
+    Public Sub New(ByVal iID As Integer, ByVal pFirstEdge As clsTopEdge)
+        startEdge = pFirstEdge
     End Sub
 
     Public ReadOnly Property extentArea() As Double
@@ -51,24 +55,30 @@ Public Class clsTopRing
     End Property
 
     ''' <summary>
-    ''' True when pnt lies inside the ring's outline (its vertices in walking order, ray casting).
+    ''' True when pPnt lies inside the ring's outline (its vertices in walking order, ray casting).
     ''' </summary>
-    Public Function contains(ByVal pnt As clsTopPnt, ByVal segDict As Dictionary(Of Integer, List(Of clsTopPnt))) As Boolean
-        Dim pts As New List(Of clsTopPnt)
-        Dim ed As clsTopEdge = startEdge
+    Public Function contains(ByVal pPnt As clsTopPnt, ByVal pSegDict As Dictionary(Of Integer, List(Of clsTopPnt))) As Boolean
+        Dim pPts As New List(Of clsTopPnt)
+        Dim pEdge As clsTopEdge = startEdge
         Do
-            Dim seg As List(Of clsTopPnt) = segDict.Item(ed.segmentID)
-            If ed.edgeDirection Then pts.AddRange(seg) Else pts.AddRange(Enumerable.Reverse(seg))
-            ed = ed.nextE
-        Loop Until ed Is startEdge
-        Dim inside As Boolean = False
-        Dim j As Integer = pts.Count - 1
-        For i As Integer = 0 To pts.Count - 1
-            If (pts(i).y > pnt.y) <> (pts(j).y > pnt.y) AndAlso _
-               pnt.x < (pts(j).x - pts(i).x) * (pnt.y - pts(i).y) / (pts(j).y - pts(i).y) + pts(i).x Then inside = Not inside
+            Dim pSeg As List(Of clsTopPnt) = pSegDict.Item(pEdge.segmentID)
+            If pEdge.edgeDirection Then
+                pPts.AddRange(pSeg)
+            Else
+                For k As Integer = pSeg.Count - 1 To 0 Step -1
+                    pPts.Add(pSeg(k))
+                Next
+            End If
+            pEdge = pEdge.nextE
+        Loop Until pEdge Is startEdge
+        Dim bInside As Boolean = False
+        Dim j As Integer = pPts.Count - 1
+        For i As Integer = 0 To pPts.Count - 1
+            If (pPts(i).y > pPnt.y) <> (pPts(j).y > pPnt.y) AndAlso _
+               pPnt.x < (pPts(j).x - pPts(i).x) * (pPnt.y - pPts(i).y) / (pPts(j).y - pPts(i).y) + pPts(i).x Then bInside = Not bInside
             j = i
         Next
-        Return inside
+        Return bInside
     End Function
 End Class
 End Namespace

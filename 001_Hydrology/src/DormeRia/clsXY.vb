@@ -5,8 +5,9 @@ Namespace DormeRia
 Public Class clsXY
     Public x As Integer
     Public y As Integer
-    Public Sub New(ByVal col As Integer, ByVal row As Integer)
-        x = col : y = row
+    Public Sub New(ByVal iCol As Integer, ByVal iRow As Integer)
+        x = iCol
+        y = iRow
     End Sub
 End Class
 
@@ -20,8 +21,11 @@ Public Class clsXYcon
     Public y As Integer
     Public d As Single
     Public t As Integer
-    Public Sub New(ByVal col As Integer, ByVal row As Integer, ByVal dist As Single, ByVal alloc As Single, ByVal nodeType As Integer)
-        x = col : y = row : d = dist : t = nodeType
+    Public Sub New(ByVal iCol As Integer, ByVal iRow As Integer, ByVal fDist As Single, ByVal fAlloc As Single, ByVal iNodeType As Integer)
+        x = iCol
+        y = iRow
+        d = fDist
+        t = iNodeType
     End Sub
 End Class
 
@@ -34,8 +38,11 @@ Public Class clsXYZt
     Public y As Integer
     Public z As Single
     Public t As Single
-    Public Sub New(ByVal col As Integer, ByVal row As Integer, ByVal zVal As Single, ByVal tVal As Single)
-        x = col : y = row : z = zVal : t = tVal
+    Public Sub New(ByVal iCol As Integer, ByVal iRow As Integer, ByVal fZ As Single, ByVal fT As Single)
+        x = iCol
+        y = iRow
+        z = fZ
+        t = fT
     End Sub
 End Class
 
@@ -46,8 +53,10 @@ Public Class SamplePoint
     Public x As Integer
     Public y As Integer
     Public z As Double
-    Public Sub New(ByVal col As Integer, ByVal row As Integer, ByVal zVal As Double)
-        x = col : y = row : z = zVal
+    Public Sub New(ByVal iCol As Integer, ByVal iRow As Integer, ByVal dZ As Double)
+        x = iCol
+        y = iRow
+        z = dZ
     End Sub
 End Class
 
@@ -59,8 +68,8 @@ Public Class clsHorPoint
     Public angle As Double
     Public nextP As clsHorPoint
     Public prevP As clsHorPoint
-    Public Sub New(ByVal col As Integer, ByVal row As Integer, ByVal h As Double, ByVal s As Double, ByVal a As Double)
-        angle = a
+    Public Sub New(ByVal iCol As Integer, ByVal iRow As Integer, ByVal dHeight As Double, ByVal dSlope As Double, ByVal dAngle As Double)
+        angle = dAngle
     End Sub
 End Class
 End Namespace

@@ -12,17 +12,18 @@ Partial Module ContourGenerator
     Private dDataMin, dDataMax As Double
 
     ''' <summary>
-    ''' The levels baseC + k * contInt that lie within dMin to dMax, ascending. False when contInt
+    ''' The levels dBaseC + k * dContInt that lie within dMin to dMax, ascending. False when dContInt
     ''' is not positive.
     ''' </summary>
-    Public Function ETR_CalcIsoLevels(ByRef dLevel() As Double, ByVal contInt As Double, ByVal baseC As Double, ByVal dMin As Double, ByVal dMax As Double) As Boolean
-        If Not contInt > 0 Then Return False
-        dDataMin = dMin : dDataMax = dMax
-        Dim levels As New List(Of Double)
-        For k As Long = CLng(Math.Ceiling((dMin - baseC) / contInt)) To CLng(Math.Floor((dMax - baseC) / contInt))
-            levels.Add(baseC + k * contInt)
+    Public Function ETR_CalcIsoLevels(ByRef dLevel() As Double, ByVal dContInt As Double, ByVal dBaseC As Double, ByVal dMin As Double, ByVal dMax As Double) As Boolean
+        If Not dContInt > 0 Then Return False
+        dDataMin = dMin
+        dDataMax = dMax
+        Dim pLevels As New List(Of Double)
+        For k As Long = CLng(Math.Ceiling((dMin - dBaseC) / dContInt)) To CLng(Math.Floor((dMax - dBaseC) / dContInt))
+            pLevels.Add(dBaseC + k * dContInt)
         Next
-        dLevel = levels.ToArray()
+        dLevel = pLevels.ToArray()
         Return True
     End Function
 
@@ -32,44 +33,56 @@ Partial Module ContourGenerator
     ''' corners straddle the level on both diagonals is split by its mean value.
     ''' </summary>
     Public Function ETR_Contour(ByRef fSource() As Single, ByRef xCoords() As Double, ByRef yCoords() As Double, ByRef dLevel() As Double) As List(Of clsSegment)
-        Dim segs As New List(Of clsSegment)
-        Dim w As Integer = xCoords.Length
+        Dim pSegs As New List(Of clsSegment)
+        Dim iWidth As Integer = xCoords.Length
         For j As Integer = 0 To yCoords.Length - 2
-            For i As Integer = 0 To w - 2
+            For i As Integer = 0 To iWidth - 2
                 ' corners: top left, top right, bottom right, bottom left
-                Dim v() As Double = {fSource(i + j * w), fSource(i + 1 + j * w), fSource(i + 1 + (j + 1) * w), fSource(i + (j + 1) * w)}
-                If v.Any(Function(d) d < dDataMin Or d > dDataMax Or Double.IsNaN(d)) Then Continue For
+                Dim dV() As Double = {fSource(i + j * iWidth), fSource(i + 1 + j * iWidth), fSource(i + 1 + (j + 1) * iWidth), fSource(i + (j + 1) * iWidth)}
+                Dim bOutside As Boolean = False
+                For Each dCorner As Double In dV
+                    If dCorner < dDataMin Or dCorner > dDataMax Or Double.IsNaN(dCorner) Then bOutside = True
+                Next
+                If bOutside Then Continue For
                 For Each dL As Double In dLevel
                     ' edges: top, right, bottom, left; each crossing is found from its left or upper corner
-                    Dim p(3)() As Double
-                    p(0) = Cross(xCoords(i), yCoords(j), v(0), xCoords(i + 1), yCoords(j), v(1), dL)
-                    p(1) = Cross(xCoords(i + 1), yCoords(j), v(1), xCoords(i + 1), yCoords(j + 1), v(2), dL)
-                    p(2) = Cross(xCoords(i), yCoords(j + 1), v(3), xCoords(i + 1), yCoords(j + 1), v(2), dL)
-                    p(3) = Cross(xCoords(i), yCoords(j), v(0), xCoords(i), yCoords(j + 1), v(3), dL)
-                    Dim hit As List(Of Integer) = Enumerable.Range(0, 4).Where(Function(e) p(e) IsNot Nothing).ToList()
-                    If hit.Count = 2 Then
-                        segs.Add(New clsSegment(p(hit(0))(0), p(hit(0))(1), p(hit(1))(0), p(hit(1))(1), dL))
-                    ElseIf hit.Count = 4 Then
-                        If (v.Average() >= dL) = (v(0) >= dL) Then
+                    Dim pCross(3)() As Double
+                    pCross(0) = Cross(xCoords(i), yCoords(j), dV(0), xCoords(i + 1), yCoords(j), dV(1), dL)
+                    pCross(1) = Cross(xCoords(i + 1), yCoords(j), dV(1), xCoords(i + 1), yCoords(j + 1), dV(2), dL)
+                    pCross(2) = Cross(xCoords(i), yCoords(j + 1), dV(3), xCoords(i + 1), yCoords(j + 1), dV(2), dL)
+                    pCross(3) = Cross(xCoords(i), yCoords(j), dV(0), xCoords(i), yCoords(j + 1), dV(3), dL)
+                    Dim pHit As New List(Of Integer)
+                    For iEdge As Integer = 0 To 3
+                        If pCross(iEdge) IsNot Nothing Then pHit.Add(iEdge)
+                    Next
+                    If pHit.Count = 2 Then
+                        pSegs.Add(New clsSegment(pCross(pHit(0))(0), pCross(pHit(0))(1), pCross(pHit(1))(0), pCross(pHit(1))(1), dL))
+                    ElseIf pHit.Count = 4 Then
+                        If ((dV(0) + dV(1) + dV(2) + dV(3)) / 4 >= dL) = (dV(0) >= dL) Then
                             ' the top left and bottom right corners join through the middle
-                            segs.Add(New clsSegment(p(0)(0), p(0)(1), p(1)(0), p(1)(1), dL))
-                            segs.Add(New clsSegment(p(2)(0), p(2)(1), p(3)(0), p(3)(1), dL))
+                            pSegs.Add(New clsSegment(pCross(0)(0), pCross(0)(1), pCross(1)(0), pCross(1)(1), dL))
+                            pSegs.Add(New clsSegment(pCross(2)(0), pCross(2)(1), pCross(3)(0), pCross(3)(1), dL))
                         Else
-                            segs.Add(New clsSegment(p(0)(0), p(0)(1), p(3)(0), p(3)(1), dL))
-                            segs.Add(New clsSegment(p(1)(0), p(1)(1), p(2)(0), p(2)(1), dL))
+                            pSegs.Add(New clsSegment(pCross(0)(0), pCross(0)(1), pCross(3)(0), pCross(3)(1), dL))
+                            pSegs.Add(New clsSegment(pCross(1)(0), pCross(1)(1), pCross(2)(0), pCross(2)(1), dL))
                         End If
                     End If
                 Next
             Next
         Next
-        Return segs
+        Return pSegs
     End Function
 
     ' The point where level dL crosses the edge from a to b, or Nothing when both ends lie on one side.
-    Private Function Cross(ByVal xa As Double, ByVal ya As Double, ByVal va As Double, ByVal xb As Double, ByVal yb As Double, ByVal vb As Double, ByVal dL As Double) As Double()
-        If (va >= dL) = (vb >= dL) Then Return Nothing
-        Dim t As Double = (dL - va) / (vb - va)
-        Return New Double() {xa + t * (xb - xa), ya + t * (yb - ya)}
+    Private Function Cross(ByVal dXa As Double, ByVal dYa As Double, ByVal dVa As Double, ByVal dXb As Double, ByVal dYb As Double, ByVal dVb As Double, ByVal dL As Double) As Double()
+        If (dVa >= dL) = (dVb >= dL) Then Return Nothing
+        Dim dT As Double = (dL - dVa) / (dVb - dVa)
+        Return New Double() {dXa + dT * (dXb - dXa), dYa + dT * (dYb - dYa)}
+    End Function
+
+    ' The key of point (dX, dY) rounded to dTol, so that ends closer than dTol meet.
+    Private Function PointKey(ByVal dX As Double, ByVal dY As Double, ByVal dTol As Double) As String
+        Return Math.Round(dX / dTol).ToString() & "|" & Math.Round(dY / dTol).ToString()
     End Function
 
     ''' <summary>
@@ -81,43 +94,70 @@ Partial Module ContourGenerator
                                                    ByVal bZ As Boolean, ByVal dCellSize As Double) As Boolean
         If iSmooth <= 0 Then Return ETR_WriteContourSegments(outLayer, segList, bZ)
         Dim dTol As Double = dCellSize * 0.000001
-        Dim key = Function(x As Double, y As Double) Math.Round(x / dTol).ToString() & "|" & Math.Round(y / dTol).ToString()
         Dim outList As New List(Of clsSegment)
-        For Each grp In segList.GroupBy(Function(s) s.level)
+        ' the pieces grouped by level, the levels in the order they first occur
+        Dim pLevels As New List(Of Double)
+        Dim pGroups As New Dictionary(Of Double, List(Of clsSegment))
+        For Each pSeg As clsSegment In segList
+            If Not pGroups.ContainsKey(pSeg.level) Then
+                pGroups.Add(pSeg.level, New List(Of clsSegment))
+                pLevels.Add(pSeg.level)
+            End If
+            pGroups(pSeg.level).Add(pSeg)
+        Next
+        For Each dGroupLevel As Double In pLevels
+            Dim pGroup As List(Of clsSegment) = pGroups(dGroupLevel)
             ' ends: point key to the pieces that end there
-            Dim ends As New Dictionary(Of String, List(Of clsSegment))
-            For Each s In grp
-                For Each k In {key(s.x1, s.y1), key(s.x2, s.y2)}
-                    If Not ends.ContainsKey(k) Then ends(k) = New List(Of clsSegment)
-                    ends(k).Add(s)
+            Dim pEnds As New Dictionary(Of String, List(Of clsSegment))
+            For Each pSeg As clsSegment In pGroup
+                For Each sKey As String In New String() {PointKey(pSeg.x1, pSeg.y1, dTol), PointKey(pSeg.x2, pSeg.y2, dTol)}
+                    If Not pEnds.ContainsKey(sKey) Then pEnds(sKey) = New List(Of clsSegment)
+                    pEnds(sKey).Add(pSeg)
                 Next
             Next
-            Dim used As New HashSet(Of clsSegment)
-            For Each s In grp
-                If used.Contains(s) Then Continue For
-                used.Add(s)
-                Dim pts As New List(Of Double()) From {New Double() {s.x1, s.y1}, New Double() {s.x2, s.y2}}
-                For Each bFront In {False, True}
+            Dim pUsed As New HashSet(Of clsSegment)
+            For Each pSeg As clsSegment In pGroup
+                If pUsed.Contains(pSeg) Then Continue For
+                pUsed.Add(pSeg)
+                Dim pPts As New List(Of Double()) From {New Double() {pSeg.x1, pSeg.y1}, New Double() {pSeg.x2, pSeg.y2}}
+                For Each bFront As Boolean In New Boolean() {False, True}
                     Do
-                        Dim pEnd As Double() = If(bFront, pts(0), pts(pts.Count - 1))
-                        Dim nxt As clsSegment = ends(key(pEnd(0), pEnd(1))).FirstOrDefault(Function(o) Not used.Contains(o))
-                        If nxt Is Nothing Then Exit Do
-                        used.Add(nxt)
-                        Dim pNew As Double() = If(key(nxt.x1, nxt.y1) = key(pEnd(0), pEnd(1)), New Double() {nxt.x2, nxt.y2}, New Double() {nxt.x1, nxt.y1})
-                        If bFront Then pts.Insert(0, pNew) Else pts.Add(pNew)
+                        Dim pEnd As Double()
+                        If bFront Then
+                            pEnd = pPts(0)
+                        Else
+                            pEnd = pPts(pPts.Count - 1)
+                        End If
+                        Dim sEndKey As String = PointKey(pEnd(0), pEnd(1), dTol)
+                        Dim pNext As clsSegment = Nothing
+                        For Each pCand As clsSegment In pEnds(sEndKey)
+                            If Not pUsed.Contains(pCand) Then
+                                pNext = pCand
+                                Exit For
+                            End If
+                        Next
+                        If pNext Is Nothing Then Exit Do
+                        pUsed.Add(pNext)
+                        Dim pNew As Double()
+                        If PointKey(pNext.x1, pNext.y1, dTol) = sEndKey Then
+                            pNew = New Double() {pNext.x2, pNext.y2}
+                        Else
+                            pNew = New Double() {pNext.x1, pNext.y1}
+                        End If
+                        If bFront Then pPts.Insert(0, pNew) Else pPts.Add(pNew)
                     Loop
                 Next
-                For n As Integer = 1 To iSmooth
-                    Dim sm As New List(Of Double()) From {pts(0)}
-                    For k As Integer = 0 To pts.Count - 2
-                        sm.Add(New Double() {0.75 * pts(k)(0) + 0.25 * pts(k + 1)(0), 0.75 * pts(k)(1) + 0.25 * pts(k + 1)(1)})
-                        sm.Add(New Double() {0.25 * pts(k)(0) + 0.75 * pts(k + 1)(0), 0.25 * pts(k)(1) + 0.75 * pts(k + 1)(1)})
+                For iPass As Integer = 1 To iSmooth
+                    Dim pSmooth As New List(Of Double()) From {pPts(0)}
+                    For k As Integer = 0 To pPts.Count - 2
+                        pSmooth.Add(New Double() {0.75 * pPts(k)(0) + 0.25 * pPts(k + 1)(0), 0.75 * pPts(k)(1) + 0.25 * pPts(k + 1)(1)})
+                        pSmooth.Add(New Double() {0.25 * pPts(k)(0) + 0.75 * pPts(k + 1)(0), 0.25 * pPts(k)(1) + 0.75 * pPts(k + 1)(1)})
                     Next
-                    sm.Add(pts(pts.Count - 1))
-                    pts = sm
+                    pSmooth.Add(pPts(pPts.Count - 1))
+                    pPts = pSmooth
                 Next
-                For k As Integer = 0 To pts.Count - 2
-                    outList.Add(New clsSegment(pts(k)(0), pts(k)(1), pts(k + 1)(0), pts(k + 1)(1), grp.Key))
+                For k As Integer = 0 To pPts.Count - 2
+                    outList.Add(New clsSegment(pPts(k)(0), pPts(k)(1), pPts(k + 1)(0), pPts(k + 1)(1), dGroupLevel))
                 Next
             Next
         Next

@@ -108,20 +108,23 @@ Partial Module LogWriter
     ''' The top-left corner for a progress window centred on window hW (0 for the desktop). Where
     ''' the window rectangle cannot be read, the primary screen's working area is used.
     ''' </summary>
-    Public Sub getFormSymbolicLocation(ByVal hW As Integer, ByRef x As Integer, ByRef y As Integer)
-        Dim r As RECT
+    Public Sub getFormSymbolicLocation(ByVal hW As Integer, ByRef iX As Integer, ByRef iY As Integer)
+        Dim pRect As RECT
         Try
             If hW = 0 Then hW = GetDesktopWindow()
-            GetWindowRect(hW, r)
+            GetWindowRect(hW, pRect)
         Catch ex As Exception When TypeOf ex Is DllNotFoundException Or TypeOf ex Is EntryPointNotFoundException
-            Dim a As System.Drawing.Rectangle = Screen.PrimaryScreen.WorkingArea
-            r.Left = a.Left : r.Top = a.Top : r.Right = a.Right : r.Bottom = a.Bottom
+            Dim pArea As System.Drawing.Rectangle = Screen.PrimaryScreen.WorkingArea
+            pRect.Left = pArea.Left
+            pRect.Top = pArea.Top
+            pRect.Right = pArea.Right
+            pRect.Bottom = pArea.Bottom
         End Try
-        x = (r.Left + r.Right) \ 2 - 180
-        y = (r.Top + r.Bottom) \ 2 - 50
+        iX = (pRect.Left + pRect.Right) \ 2 - 180
+        iY = (pRect.Top + pRect.Bottom) \ 2 - 50
     End Sub
-    Public Sub ETR_FormScreenPosition(ByVal hW As Integer, ByRef x As Integer, ByRef y As Integer)
-        getFormSymbolicLocation(hW, x, y)
+    Public Sub ETR_FormScreenPosition(ByVal hW As Integer, ByRef iX As Integer, ByRef iY As Integer)
+        getFormSymbolicLocation(hW, iX, iY)
     End Sub
 
     ''' <summary>
@@ -135,45 +138,45 @@ Partial Module LogWriter
 
 #Region "Progress steps"
     ''' <summary>
-    ''' For a progress of n units: the bar maximum iMax (n) and the step iStep between updates, one
-    ''' hundredth of n and at least 1. For n = 100 that is 100 and 1.
+    ''' For a progress of iUnits units: the bar maximum iMax (iUnits) and the step iStep between
+    ''' updates, one hundredth of iUnits and at least 1. For iUnits = 100 that is 100 and 1.
     ''' </summary>
-    Public Sub GetProgressSteps(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        iMax = n
-        iStep = Math.Max(1, n \ 100)
+    Public Sub GetProgressSteps(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        iMax = iUnits
+        iStep = Math.Max(1, iUnits \ 100)
     End Sub
-    Public Sub ETR_GetProgressSteps(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub ETR_GetProgressSteps(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub ETR_GetProgInfo(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub ETR_GetProgInfo(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub ETR_GetStep(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub ETR_GetStep(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub ETR_PercentCalc(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub ETR_PercentCalc(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub ETR_OptimalBlockSize(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub ETR_OptimalBlockSize(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub ETR_SetStep(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub ETR_SetStep(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub GetStepLen(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub GetStepLen(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub SetMaxMinProgBar(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub SetMaxMinProgBar(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub setProgMultiplier(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub setProgMultiplier(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub setProgressStep(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub setProgressStep(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub bh(ByVal n As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
-        GetProgressSteps(n, iMax, iStep)
+    Public Sub bh(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+        GetProgressSteps(iUnits, iMax, iStep)
     End Sub
 #End Region
 End Module

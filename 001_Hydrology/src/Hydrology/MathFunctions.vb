@@ -115,21 +115,21 @@ Module MathFunctions
     ''' without the 1.
     ''' </summary>
     Public Function InitialiseParser(ByVal sDecimal As String) As muParser.Parser
-        Dim p As New muParser.Parser
-        p.SetDecSep(CChar(sDecimal))
-        If sDecimal = "," Then p.SetArgSep(";"c)
-        p.DefineFun("ceiling", AddressOf ceiling1)
-        p.DefineFun("round", AddressOf round1)
-        p.DefineFun("floor", AddressOf floor1)
-        p.DefineFun("not", AddressOf not1)
-        p.DefineFun("sqr", AddressOf sqr1)
-        p.DefineFun("sqrt", AddressOf sqrt1)
-        p.DefineFun("rad", AddressOf rad1)
-        p.DefineFun("if", AddressOf if1)
-        p.DefineFun("and", AddressOf and1)
-        p.DefineFun("or", AddressOf or1)
-        p.DefineFun("xor", AddressOf xor1)
-        Return p
+        Dim pParser As New muParser.Parser
+        pParser.SetDecSep(CChar(sDecimal))
+        If sDecimal = "," Then pParser.SetArgSep(";"c)
+        pParser.DefineFun("ceiling", AddressOf ceiling1)
+        pParser.DefineFun("round", AddressOf round1)
+        pParser.DefineFun("floor", AddressOf floor1)
+        pParser.DefineFun("not", AddressOf not1)
+        pParser.DefineFun("sqr", AddressOf sqr1)
+        pParser.DefineFun("sqrt", AddressOf sqrt1)
+        pParser.DefineFun("rad", AddressOf rad1)
+        pParser.DefineFun("if", AddressOf if1)
+        pParser.DefineFun("and", AddressOf and1)
+        pParser.DefineFun("or", AddressOf or1)
+        pParser.DefineFun("xor", AddressOf xor1)
+        Return pParser
     End Function
 
     ''' <summary>

@@ -9,21 +9,30 @@ Partial Friend Module RasterAlgorithms
     ''' added wherever a line crosses a triangle edge, so the line follows the surface.
     ''' </summary>
     Private Function GeometryTo3D(ByVal pGeom As Geometry, ByRef inTin As clsTin, ByVal bVertex As Boolean) As Geometry
-        Dim oTin As clsTin = inTin
-        Return RasterConversions.ETR_Copy3D(pGeom, Function(pts) oTin.getZfromTin(If(bVertex, pts, Densify(pts, oTin)), False, 0))
+        Return RasterConversions.ETR_Copy3D(pGeom, inTin, bVertex, Nothing, Nothing)
+    End Function
+
+    ' The points with heights from oTin; without bVertex a point is first added at each crossing
+    ' of a triangle edge.
+    Friend Function TinZ(ByVal pPts As List(Of clsTPoint), ByVal oTin As clsTin, ByVal bVertex As Boolean) As List(Of clsTPoint)
+        If bVertex Then
+            Return oTin.getZfromTin(pPts, False, 0)
+        Else
+            Return oTin.getZfromTin(Densify(pPts, oTin), False, 0)
+        End If
     End Function
 
     ' The points with a point added at each crossing of a triangle edge between neighbours.
-    Private Function Densify(ByVal pts As List(Of clsTPoint), ByVal oTin As clsTin) As List(Of clsTPoint)
+    Private Function Densify(ByVal pPts As List(Of clsTPoint), ByVal oTin As clsTin) As List(Of clsTPoint)
         Dim outPts As New List(Of clsTPoint)
-        For i As Integer = 0 To pts.Count - 1
+        For i As Integer = 0 To pPts.Count - 1
             If i > 0 Then
-                Dim p0 As clsTPoint = pts(i - 1), p1 As clsTPoint = pts(i)
-                For Each t As Double In oTin.edgeCrossings(p0.x, p0.y, p1.x, p1.y)
-                    outPts.Add(New clsTPoint(p0.x + t * (p1.x - p0.x), p0.y + t * (p1.y - p0.y), p0.z + t * (p1.z - p0.z)))
+                Dim p0 As clsTPoint = pPts(i - 1), p1 As clsTPoint = pPts(i)
+                For Each dT As Double In oTin.edgeCrossings(p0.x, p0.y, p1.x, p1.y)
+                    outPts.Add(New clsTPoint(p0.x + dT * (p1.x - p0.x), p0.y + dT * (p1.y - p0.y), p0.z + dT * (p1.z - p0.z)))
                 Next
             End If
-            outPts.Add(pts(i))
+            outPts.Add(pPts(i))
         Next
         Return outPts
     End Function

@@ -228,7 +228,11 @@ Partial Module RasterCellOps
                     aspectValue = 180 - System.Math.Atan(xComp / yComp) * valueFlag + 90 * (yComp / Math.Abs(yComp))
                 ElseIf xComp <> 0 Then
                     ' A slope straight north or south: 180 when it rises northwards, else 0.
-                    aspectValue = If(xComp > 0, 180, 0)
+                    If xComp > 0 Then
+                        aspectValue = 180
+                    Else
+                        aspectValue = 0
+                    End If
                 Else
                     ' The value -1 is returned for flat cells. Callers must tell it apart from a
                     ' real aspect.

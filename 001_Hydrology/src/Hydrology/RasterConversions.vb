@@ -10,65 +10,77 @@ Namespace Hydrology
 Partial Module RasterConversions
 
     ''' <summary>
-    ''' A 25D copy of pGeom, part by part; the vertices of each line or ring pass through setZ,
-    ''' which gives them their z and may add vertices. A closed line becomes a linear ring, so a
-    ''' copied ring can go into a polygon.
+    ''' A 25D copy of pGeom, part by part. With oTin the vertices of each line or ring get their z
+    ''' through RasterAlgorithms.TinZ (bVertex as there), which may add vertices; without it they
+    ''' get it through RasterZ from oRaster (from fBuffer when given). A closed line becomes a
+    ''' linear ring, so a copied ring can go into a polygon.
     ''' </summary>
-    Friend Function ETR_Copy3D(ByVal pGeom As Geometry, ByVal setZ As Func(Of List(Of clsTPoint), List(Of clsTPoint))) As Geometry
-        Dim gType As Integer = pGeom.GetGeometryType() And &HFF
+    Friend Function ETR_Copy3D(ByVal pGeom As Geometry, ByVal oTin As clsTin, ByVal bVertex As Boolean, ByVal oRaster As clsRaster, ByVal fBuffer() As Single) As Geometry
+        Dim iGeomType As Integer = pGeom.GetGeometryType() And &HFF
         Dim nParts As Integer = pGeom.GetGeometryCount()
-        Dim pts As New List(Of clsTPoint)
+        Dim pPts As New List(Of clsTPoint)
         For i As Integer = 0 To pGeom.GetPointCount() - 1
-            pts.Add(New clsTPoint(pGeom.GetX(i), pGeom.GetY(i), pGeom.GetZ(i)))
+            pPts.Add(New clsTPoint(pGeom.GetX(i), pGeom.GetY(i), pGeom.GetZ(i)))
         Next
-        Dim bRing As Boolean = nParts = 0 And gType = wkbGeometryType.wkbLineString AndAlso pts.Count >= 4 AndAlso _
-                               pts(0).x = pts(pts.Count - 1).x And pts(0).y = pts(pts.Count - 1).y
-        Dim outGeom As New Geometry(If(bRing, wkbGeometryType.wkbLinearRing, CType(gType Or &H80000000, wkbGeometryType)))
+        Dim bRing As Boolean = nParts = 0 And iGeomType = wkbGeometryType.wkbLineString AndAlso pPts.Count >= 4 AndAlso _
+                               pPts(0).x = pPts(pPts.Count - 1).x And pPts(0).y = pPts(pPts.Count - 1).y
+        Dim pOutGeom As Geometry
+        If bRing Then
+            pOutGeom = New Geometry(wkbGeometryType.wkbLinearRing)
+        Else
+            pOutGeom = New Geometry(CType(iGeomType Or &H80000000, wkbGeometryType))
+        End If
         For i As Integer = 0 To nParts - 1
-            outGeom.AddGeometry(ETR_Copy3D(pGeom.GetGeometryRef(i), setZ))
+            pOutGeom.AddGeometry(ETR_Copy3D(pGeom.GetGeometryRef(i), oTin, bVertex, oRaster, fBuffer))
         Next
         If nParts = 0 Then
-            For Each p As clsTPoint In setZ(pts)
-                outGeom.AddPoint(p.x, p.y, p.z)
+            If oTin IsNot Nothing Then
+                pPts = RasterAlgorithms.TinZ(pPts, oTin, bVertex)
+            Else
+                pPts = RasterZ(pPts, oRaster, fBuffer)
+            End If
+            For Each pPnt As clsTPoint In pPts
+                pOutGeom.AddPoint(pPnt.x, pPnt.y, pPnt.z)
             Next
         End If
-        Return outGeom
+        Return pOutGeom
     End Function
 
-    ' The points with z from the raster cell each lies on, read through cellValue; a point off the
-    ' raster or on nodata keeps its z.
-    Private Function RasterZ(ByVal pts As List(Of clsTPoint), ByRef inRaster As clsRaster, ByVal cellValue As Func(Of Integer, Integer, Single)) As List(Of clsTPoint)
+    ' The points with z from the raster cell each lies on, taken from fBuffer (the whole of band 1)
+    ' or, without it, read from inRaster; a point off the raster or on nodata keeps its z. A failed
+    ' read throws InvalidOperationException.
+    Private Function RasterZ(ByVal pPts As List(Of clsTPoint), ByRef inRaster As clsRaster, ByVal fBuffer() As Single) As List(Of clsTPoint)
         Dim fNoData As Single = CSng(inRaster.bandList(0).noDataValue)
-        For Each p As clsTPoint In pts
-            Dim col As Integer = CInt(Math.Floor((p.x - inRaster.xMin) / inRaster.cellSize))
-            Dim row As Integer = CInt(Math.Floor((inRaster.yMax - p.y) / inRaster.cellSize))
-            If col < 0 Or col >= inRaster.sizeX Or row < 0 Or row >= inRaster.sizeY Then Continue For
-            Dim f As Single = cellValue(col, row)
-            If f <> fNoData Then p.z = f
+        For Each pPnt As clsTPoint In pPts
+            Dim iCol As Integer = CInt(Math.Floor((pPnt.x - inRaster.xMin) / inRaster.cellSize))
+            Dim iRow As Integer = CInt(Math.Floor((inRaster.yMax - pPnt.y) / inRaster.cellSize))
+            If iCol < 0 Or iCol >= inRaster.sizeX Or iRow < 0 Or iRow >= inRaster.sizeY Then Continue For
+            Dim fValue As Single
+            If fBuffer IsNot Nothing Then
+                fValue = fBuffer(iCol + iRow * inRaster.sizeX)
+            Else
+                Dim fCell(0) As Single
+                If Not inRaster.readBlock(iCol, iRow, 1, 1, fCell) Then Throw New InvalidOperationException("read failed")
+                fValue = fCell(0)
+            End If
+            If fValue <> fNoData Then pPnt.z = fValue
         Next
-        Return pts
+        Return pPts
     End Function
 
     ''' <summary>
     ''' A 25D copy of pGeometry with z from pRaster, the whole of inRaster's band 1 in memory.
     ''' </summary>
     Public Function ETR_CopyTo3DFromBuffer(ByVal pGeometry As Geometry, ByRef inRaster As clsRaster, ByRef pRaster() As Single) As Geometry
-        Dim buf() As Single = pRaster, oRaster As clsRaster = inRaster
-        Return ETR_Copy3D(pGeometry, Function(pts) RasterZ(pts, oRaster, Function(c, r) buf(c + r * oRaster.sizeX)))
+        Return ETR_Copy3D(pGeometry, Nothing, False, inRaster, pRaster)
     End Function
 
     ''' <summary>
     ''' A 25D copy of pGeometry with z read cell by cell from inRaster; Nothing when a read fails.
     ''' </summary>
     Public Function ETR_CopyTo3DFromRaster(ByVal pGeometry As Geometry, ByRef inRaster As clsRaster) As Geometry
-        Dim oRaster As clsRaster = inRaster
-        Dim readCell = Function(c As Integer, r As Integer) As Single
-                           Dim f(0) As Single
-                           If Not oRaster.readBlock(c, r, 1, 1, f) Then Throw New InvalidOperationException("read failed")
-                           Return f(0)
-                       End Function
         Try
-            Return ETR_Copy3D(pGeometry, Function(pts) RasterZ(pts, oRaster, readCell))
+            Return ETR_Copy3D(pGeometry, Nothing, False, inRaster, Nothing)
         Catch ex As InvalidOperationException
             Return Nothing
         End Try
@@ -78,24 +90,24 @@ Partial Module RasterConversions
     ''' Simple density: each cell gets dCoef times the sum of the sample values within dRadius (map
     ''' units) of its centre, divided by the circle's area. False for a radius under one cell.
     ''' </summary>
-    Public Function ETR_CellsToDensity(ByRef cells() As SamplePoint, ByRef outRaster As clsRaster, ByVal dRadius As Double, ByVal dCoef As Double, ByRef frmProg As frmRun) As Boolean
+    Public Function ETR_CellsToDensity(ByRef pCells() As SamplePoint, ByRef outRaster As clsRaster, ByVal dRadius As Double, ByVal dCoef As Double, ByRef frmProg As frmRun) As Boolean
         Dim nX As Integer = outRaster.sizeX, nY As Integer = outRaster.sizeY
-        Dim r As Integer = CInt(Math.Floor(dRadius / outRaster.cellSize))
-        If r < 1 Then Return False
-        Dim sums(nX * nY - 1) As Double
-        For k As Integer = 0 To cells.Length - 1
-            If frmProg IsNot Nothing AndAlso k Mod 100 = 0 Then frmProg.updateProgress("", "", CInt(k * 100L \ cells.Length))
-            Dim c As SamplePoint = cells(k)
-            For dy As Integer = Math.Max(-r, -c.y) To Math.Min(r, nY - 1 - c.y)
-                For dx As Integer = Math.Max(-r, -c.x) To Math.Min(r, nX - 1 - c.x)
-                    If dx * dx + dy * dy <= r * r Then sums(c.x + dx + (c.y + dy) * nX) += c.z
+        Dim iRadius As Integer = CInt(Math.Floor(dRadius / outRaster.cellSize))
+        If iRadius < 1 Then Return False
+        Dim dSums(nX * nY - 1) As Double
+        For k As Integer = 0 To pCells.Length - 1
+            If frmProg IsNot Nothing AndAlso k Mod 100 = 0 Then frmProg.updateProgress("", "", CInt(k * 100L \ pCells.Length))
+            Dim pCell As SamplePoint = pCells(k)
+            For iDY As Integer = Math.Max(-iRadius, -pCell.y) To Math.Min(iRadius, nY - 1 - pCell.y)
+                For iDX As Integer = Math.Max(-iRadius, -pCell.x) To Math.Min(iRadius, nX - 1 - pCell.x)
+                    If iDX * iDX + iDY * iDY <= iRadius * iRadius Then dSums(pCell.x + iDX + (pCell.y + iDY) * nX) += pCell.z
                 Next
             Next
         Next
         Dim outData(nX * nY - 1) As Single
-        Dim area As Double = Math.PI * dRadius * dRadius
+        Dim dArea As Double = Math.PI * dRadius * dRadius
         For i As Integer = 0 To outData.Length - 1
-            outData(i) = CSng(dCoef * sums(i) / area)
+            outData(i) = CSng(dCoef * dSums(i) / dArea)
         Next
         Return outRaster.writeBlock(0, 0, nX, nY, outData)
     End Function
@@ -104,16 +116,16 @@ Partial Module RasterConversions
     ''' From the contour line cells: distRaster gets each cell's distance to the nearest line cell
     ''' (map units), allocRaster that line cell's value.
     ''' </summary>
-    Public Function ETR_LinesToRasters(ByRef cells() As SamplePoint, ByRef distRaster As clsRaster, ByRef allocRaster As clsRaster, ByRef frmProg As frmRun) As Boolean
+    Public Function ETR_LinesToRasters(ByRef pCells() As SamplePoint, ByRef distRaster As clsRaster, ByRef allocRaster As clsRaster, ByRef frmProg As frmRun) As Boolean
         Dim nX As Integer = distRaster.sizeX
-        Dim near() As Integer = DistanceTools.ETR_NearestSource(cells, nX, distRaster.sizeY)
-        Dim dist(near.Length - 1) As Single, alloc(near.Length - 1) As Single
-        For i As Integer = 0 To near.Length - 1
-            Dim s As SamplePoint = cells(near(i))
-            dist(i) = CSng(Math.Sqrt((s.x - i Mod nX) ^ 2 + (s.y - i \ nX) ^ 2) * distRaster.cellSize)
-            alloc(i) = CSng(s.z)
+        Dim iNear() As Integer = DistanceTools.ETR_NearestSource(pCells, nX, distRaster.sizeY)
+        Dim fDist(iNear.Length - 1) As Single, fAlloc(iNear.Length - 1) As Single
+        For i As Integer = 0 To iNear.Length - 1
+            Dim pSource As SamplePoint = pCells(iNear(i))
+            fDist(i) = CSng(Math.Sqrt((pSource.x - i Mod nX) ^ 2 + (pSource.y - i \ nX) ^ 2) * distRaster.cellSize)
+            fAlloc(i) = CSng(pSource.z)
         Next
-        Return distRaster.writeBlock(0, 0, nX, distRaster.sizeY, dist) And allocRaster.writeBlock(0, 0, nX, distRaster.sizeY, alloc)
+        Return distRaster.writeBlock(0, 0, nX, distRaster.sizeY, fDist) And allocRaster.writeBlock(0, 0, nX, distRaster.sizeY, fAlloc)
     End Function
 
     ''' <summary>
@@ -123,26 +135,26 @@ Partial Module RasterConversions
     ''' </summary>
     Public Function ETR_IMC(ByRef allocRaster As clsRaster, ByRef maskRaster As clsRaster, ByRef frmProg As frmRun) As SamplePoint()
         Dim nX As Integer = allocRaster.sizeX, nY As Integer = allocRaster.sizeY
-        Dim alloc(nX * nY - 1) As Single, mask(nX * nY - 1) As Single
-        If Not allocRaster.readBlock(0, 0, nX, nY, alloc) Or Not maskRaster.readBlock(0, 0, nX, nY, mask) Then Return Nothing
+        Dim fAlloc(nX * nY - 1) As Single, fMask(nX * nY - 1) As Single
+        If Not allocRaster.readBlock(0, 0, nX, nY, fAlloc) Or Not maskRaster.readBlock(0, 0, nX, nY, fMask) Then Return Nothing
         Dim fNoA As Single = CSng(allocRaster.bandList(0).noDataValue), fNoM As Single = CSng(maskRaster.bandList(0).noDataValue)
-        Dim mids As New List(Of SamplePoint)
-        For y As Integer = 0 To nY - 1
-            For x As Integer = 0 To nX - 1
-                Dim a As Single = alloc(x + y * nX)
-                If a = fNoA Or mask(x + y * nX) = fNoM Then Continue For
-                For Each d In {New Integer() {1, 0}, New Integer() {-1, 0}, New Integer() {0, 1}, New Integer() {0, -1}}
-                    Dim nx1 As Integer = x + d(0), ny1 As Integer = y + d(1)
-                    If nx1 < 0 Or nx1 >= nX Or ny1 < 0 Or ny1 >= nY Then Continue For
-                    Dim b As Single = alloc(nx1 + ny1 * nX)
-                    If b <> fNoA And b <> a Then
-                        mids.Add(New SamplePoint(x, y, (CDbl(a) + b) / 2))
+        Dim pMids As New List(Of SamplePoint)
+        For iY As Integer = 0 To nY - 1
+            For iX As Integer = 0 To nX - 1
+                Dim fA As Single = fAlloc(iX + iY * nX)
+                If fA = fNoA Or fMask(iX + iY * nX) = fNoM Then Continue For
+                For Each iOffset As Integer() In New Integer()() {New Integer() {1, 0}, New Integer() {-1, 0}, New Integer() {0, 1}, New Integer() {0, -1}}
+                    Dim iNbrX As Integer = iX + iOffset(0), iNbrY As Integer = iY + iOffset(1)
+                    If iNbrX < 0 Or iNbrX >= nX Or iNbrY < 0 Or iNbrY >= nY Then Continue For
+                    Dim fB As Single = fAlloc(iNbrX + iNbrY * nX)
+                    If fB <> fNoA And fB <> fA Then
+                        pMids.Add(New SamplePoint(iX, iY, (CDbl(fA) + fB) / 2))
                         Exit For
                     End If
                 Next
             Next
         Next
-        Return mids.ToArray()
+        Return pMids.ToArray()
     End Function
 
     ''' <summary>

@@ -368,38 +368,45 @@ Jump:
     ''' <summary>
     ''' Scanline step of the zone flood: from column i of row j, the run of cells equal to iValue
     ''' is widened left and right, set to iZone and returned as a range; Nothing when cell (i, j)
-    ''' does not hold iValue. maskGrid is indexed (column, row).
+    ''' does not hold iValue. iMaskGrid is indexed (column, row).
     ''' </summary>
-    Public Function ETR_SetCells(ByRef maskGrid(,) As Short, ByVal i As Integer, ByVal j As Integer, ByVal iZone As Short, ByVal iValue As Integer) As clsRange
-        If maskGrid(i, j) <> iValue Then Return Nothing
-        Dim x1 As Integer = i, x2 As Integer = i
-        Do While x1 > 0 AndAlso maskGrid(x1 - 1, j) = iValue
-            x1 -= 1
+    Public Function ETR_SetCells(ByRef iMaskGrid(,) As Short, ByVal i As Integer, ByVal j As Integer, ByVal iZone As Short, ByVal iValue As Integer) As clsRange
+        If iMaskGrid(i, j) <> iValue Then Return Nothing
+        Dim iX1 As Integer = i, iX2 As Integer = i
+        Do While iX1 > 0 AndAlso iMaskGrid(iX1 - 1, j) = iValue
+            iX1 -= 1
         Loop
-        Do While x2 < UBound(maskGrid, 1) AndAlso maskGrid(x2 + 1, j) = iValue
-            x2 += 1
+        Do While iX2 < UBound(iMaskGrid, 1) AndAlso iMaskGrid(iX2 + 1, j) = iValue
+            iX2 += 1
         Loop
-        For k As Integer = x1 To x2
-            maskGrid(k, j) = iZone
+        For k As Integer = iX1 To iX2
+            iMaskGrid(k, j) = iZone
         Next
-        Return New clsRange(j, x1, x2)
+        Return New clsRange(j, iX1, iX2)
     End Function
 
     ''' <summary>
-    ''' The cells of the square ring at distance r around (x, y) that lie on a w by h grid, ordered
-    ''' by their angle from the x axis (0 to 2 pi). Empty when the ring lies wholly off the grid.
+    ''' The cells of the square ring at distance iRadius around (iX, iY) that lie on an iWidth by
+    ''' iHeight grid, ordered by their angle from the x axis (0 to 2 pi). Empty when the ring lies
+    ''' wholly off the grid.
     ''' </summary>
-    Public Function ds(ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer, ByVal r As Integer) As List(Of clsXY)
-        Dim ring As New List(Of clsXY)
-        For dy As Integer = -r To r
-            For dx As Integer = -r To r
-                If Math.Max(Math.Abs(dx), Math.Abs(dy)) = r AndAlso x + dx >= 0 AndAlso x + dx < w AndAlso y + dy >= 0 AndAlso y + dy < h Then
-                    ring.Add(New clsXY(x + dx, y + dy))
+    Public Function ds(ByVal iX As Integer, ByVal iY As Integer, ByVal iWidth As Integer, ByVal iHeight As Integer, ByVal iRadius As Integer) As List(Of clsXY)
+        Dim pRing As New List(Of clsXY)
+        For iDY As Integer = -iRadius To iRadius
+            For iDX As Integer = -iRadius To iRadius
+                If Math.Max(Math.Abs(iDX), Math.Abs(iDY)) = iRadius AndAlso iX + iDX >= 0 AndAlso iX + iDX < iWidth AndAlso iY + iDY >= 0 AndAlso iY + iDY < iHeight Then
+                    pRing.Add(New clsXY(iX + iDX, iY + iDY))
                 End If
             Next
         Next
-        Dim angle = Function(p As clsXY) (Math.Atan2(p.y - y, p.x - x) + 2 * Math.PI) Mod (2 * Math.PI)
-        Return ring.OrderBy(angle).ToList()
+        ' every ring cell lies in another direction, so no two angles are equal
+        Dim pCells() As clsXY = pRing.ToArray()
+        Dim dAngles(pCells.Length - 1) As Double
+        For i As Integer = 0 To pCells.Length - 1
+            dAngles(i) = (Math.Atan2(pCells(i).y - iY, pCells(i).x - iX) + 2 * Math.PI) Mod (2 * Math.PI)
+        Next
+        Array.Sort(dAngles, pCells)
+        Return New List(Of clsXY)(pCells)
     End Function
 End Module
 End Namespace

@@ -10,37 +10,47 @@ Namespace Hydrology
         ''' ends it. Tiles share a row, so on a tile's first row a piece already present is not
         ''' added again.
         ''' </summary>
-        Private Function BuildStreamSegments(ByRef linkGrid() As Integer, ByRef nodeGrid() As Integer, ByRef dirGrid() As Integer, _
-                                             ByRef dX() As Double, ByRef dY() As Double, ByRef streamArray() As clsStream, _
-                                             ByVal linkNodata As Double, ByVal nodeNodata As Double, ByVal dirNodata As Double) As Boolean
+        Private Function BuildStreamSegments(ByRef iLinkGrid() As Integer, ByRef iNodeGrid() As Integer, ByRef iDirGrid() As Integer, _
+                                             ByRef dX() As Double, ByRef dY() As Double, ByRef pStreamArray() As clsStream, _
+                                             ByVal dLinkNodata As Double, ByVal dNodeNodata As Double, ByVal dDirNodata As Double) As Boolean
             Dim nCol As Integer = dX.Length
             Dim nRow As Integer = dY.Length
             For iRow As Integer = 0 To nRow - 1
                 For iCol As Integer = 0 To nCol - 1
-                    Dim pos As Integer = iCol + iRow * nCol
-                    Dim iLink As Integer = linkGrid(pos)
-                    If iLink = CInt(linkNodata) Or iLink <= 0 Then Continue For
-                    If streamArray(iLink) Is Nothing Then streamArray(iLink) = New clsStream(iLink)
-                    Dim oStream As clsStream = streamArray(iLink)
-                    Dim iDir As Integer = dirGrid(pos)
-                    Dim bNode As Boolean = nodeGrid(pos) <> CInt(nodeNodata)
-                    If bNode And iDir = 0 Then oStream.toNode = nodeGrid(pos)
-                    If iDir <= 0 Or iDir = CInt(dirNodata) Then Continue For
+                    Dim iPos As Integer = iCol + iRow * nCol
+                    Dim iLink As Integer = iLinkGrid(iPos)
+                    If iLink = CInt(dLinkNodata) Or iLink <= 0 Then Continue For
+                    If pStreamArray(iLink) Is Nothing Then pStreamArray(iLink) = New clsStream(iLink)
+                    Dim oStream As clsStream = pStreamArray(iLink)
+                    Dim iDir As Integer = iDirGrid(iPos)
+                    Dim bNode As Boolean = iNodeGrid(iPos) <> CInt(dNodeNodata)
+                    If bNode And iDir = 0 Then oStream.toNode = iNodeGrid(iPos)
+                    If iDir <= 0 Or iDir = CInt(dDirNodata) Then Continue For
                     If bNode Then
-                        oStream.fromNode = nodeGrid(pos)
+                        oStream.fromNode = iNodeGrid(iPos)
                         oStream.startX = dX(iCol)
                         oStream.startY = dY(iRow)
                     End If
                     Dim k As Integer = CInt(Math.Log(iDir) / ln2)
                     If k > 7 Then Continue For
-                    Dim nc As Integer = iCol + colOffset(k)
-                    Dim nr As Integer = iRow + rowOffset(k)
-                    If nc < 0 Or nc >= nCol Or nr < 0 Or nr >= nRow Then Continue For
-                    Dim px As Double = dX(iCol), py As Double = dY(iRow)
-                    If iRow = 0 AndAlso oStream.segmentList.Exists(Function(s) s(0).x = px And s(0).y = py) Then Continue For
-                    oStream.segmentList.Add(New List(Of clsTopPnt) From {New clsTopPnt(px, py, 0), New clsTopPnt(dX(nc), dY(nr), 0)})
-                    Dim npos As Integer = nc + nr * nCol
-                    If linkGrid(npos) <> iLink And nodeGrid(npos) <> CInt(nodeNodata) Then oStream.toNode = nodeGrid(npos)
+                    Dim iNextCol As Integer = iCol + colOffset(k)
+                    Dim iNextRow As Integer = iRow + rowOffset(k)
+                    If iNextCol < 0 Or iNextCol >= nCol Or iNextRow < 0 Or iNextRow >= nRow Then Continue For
+                    Dim dCellX As Double = dX(iCol), dCellY As Double = dY(iRow)
+                    If iRow = 0 Then
+                        ' a piece from this cell came with the tile above
+                        Dim bPresent As Boolean = False
+                        For Each pSeg As List(Of clsTopPnt) In oStream.segmentList
+                            If pSeg(0).x = dCellX And pSeg(0).y = dCellY Then
+                                bPresent = True
+                                Exit For
+                            End If
+                        Next
+                        If bPresent Then Continue For
+                    End If
+                    oStream.segmentList.Add(New List(Of clsTopPnt) From {New clsTopPnt(dCellX, dCellY, 0), New clsTopPnt(dX(iNextCol), dY(iNextRow), 0)})
+                    Dim iNextPos As Integer = iNextCol + iNextRow * nCol
+                    If iLinkGrid(iNextPos) <> iLink And iNodeGrid(iNextPos) <> CInt(dNodeNodata) Then oStream.toNode = iNodeGrid(iNextPos)
                 Next
             Next
             Return True

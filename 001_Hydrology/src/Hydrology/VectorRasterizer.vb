@@ -17,16 +17,16 @@ Friend Module VectorRasterizer
 
     ' The point geometries (parts) of a point or multipoint, or the lines of a line or multiline.
     Private Function Parts(ByVal oGeom As Geometry) As List(Of Geometry)
-        Dim lst As New List(Of Geometry)
-        If oGeom Is Nothing Then Return lst
+        Dim pList As New List(Of Geometry)
+        If oGeom Is Nothing Then Return pList
         If oGeom.GetGeometryCount() = 0 Then
-            lst.Add(oGeom)
+            pList.Add(oGeom)
         Else
             For i As Integer = 0 To oGeom.GetGeometryCount() - 1
-                lst.AddRange(Parts(oGeom.GetGeometryRef(i)))
+                pList.AddRange(Parts(oGeom.GetGeometryRef(i)))
             Next
         End If
-        Return lst
+        Return pList
     End Function
 
     ' Steps the progress bar to the share of features done.
@@ -41,11 +41,11 @@ Friend Module VectorRasterizer
     ''' One cell per point of every feature, valued from sValueField.
     ''' </summary>
     Public Function ETR_PointsToCells(ByRef hLayer As Layer, ByRef outRaster As clsRaster, ByVal sValueField As String, ByRef frmProg As frmRun) As SamplePoint()
-        Dim cells As New List(Of SamplePoint)
-        For Each c As clsXYZt In ETR_PointsToCellsW(hLayer, outRaster, sValueField, String.Empty, frmProg)
-            cells.Add(New SamplePoint(c.x, c.y, c.z))
+        Dim pCells As New List(Of SamplePoint)
+        For Each pCell As clsXYZt In ETR_PointsToCellsW(hLayer, outRaster, sValueField, String.Empty, frmProg)
+            pCells.Add(New SamplePoint(pCell.x, pCell.y, pCell.z))
         Next
-        Return cells.ToArray()
+        Return pCells.ToArray()
     End Function
 
     ''' <summary>
@@ -53,25 +53,30 @@ Friend Module VectorRasterizer
     ''' </summary>
     Public Function ETR_PointsToCellsW(ByRef hLayer As Layer, ByRef outRaster As clsRaster, ByVal sValueField As String, ByVal sWeightField As String, _
                                        Optional ByRef frmProg As frmRun = Nothing) As clsXYZt()
-        Dim cells As New List(Of clsXYZt)
+        Dim pCells As New List(Of clsXYZt)
         Dim nFeat As Long = hLayer.GetFeatureCount(1), iFeat As Long = 0
         hLayer.ResetReading()
         Dim oFeat As Feature = hLayer.GetNextFeature()
         Do Until oFeat Is Nothing
             ShowFeatureProgress(frmProg, iFeat, nFeat)
-            For Each p As Geometry In Parts(oFeat.GetGeometryRef())
-                If p.GetPointCount() = 0 Then Continue For
-                Dim col As Integer = CInt(Math.Floor((p.GetX(0) - outRaster.xMin) / outRaster.cellSize))
-                Dim row As Integer = CInt(Math.Floor((outRaster.yMax - p.GetY(0)) / outRaster.cellSize))
-                If col < 0 Or col >= outRaster.sizeX Or row < 0 Or row >= outRaster.sizeY Then Continue For
-                Dim z As Double = If(sValueField = clsDormeRia.ETM_ValueField_Z, p.GetZ(0), FieldValue(oFeat, sValueField))
-                cells.Add(New clsXYZt(col, row, CSng(z), CSng(FieldValue(oFeat, sWeightField))))
+            For Each oPart As Geometry In Parts(oFeat.GetGeometryRef())
+                If oPart.GetPointCount() = 0 Then Continue For
+                Dim iCol As Integer = CInt(Math.Floor((oPart.GetX(0) - outRaster.xMin) / outRaster.cellSize))
+                Dim iRow As Integer = CInt(Math.Floor((outRaster.yMax - oPart.GetY(0)) / outRaster.cellSize))
+                If iCol < 0 Or iCol >= outRaster.sizeX Or iRow < 0 Or iRow >= outRaster.sizeY Then Continue For
+                Dim dZ As Double
+                If sValueField = clsDormeRia.ETM_ValueField_Z Then
+                    dZ = oPart.GetZ(0)
+                Else
+                    dZ = FieldValue(oFeat, sValueField)
+                End If
+                pCells.Add(New clsXYZt(iCol, iRow, CSng(dZ), CSng(FieldValue(oFeat, sWeightField))))
             Next
             oFeat.Dispose()
             oFeat = hLayer.GetNextFeature()
             iFeat += 1
         Loop
-        Return cells.ToArray()
+        Return pCells.ToArray()
     End Function
 
     ''' <summary>
@@ -80,30 +85,36 @@ Friend Module VectorRasterizer
     ''' goes to a side neighbour, adding the corner cell.
     ''' </summary>
     Public Function ETR_PolylinesToCells(ByRef hLayer As Layer, ByRef outRaster As clsRaster, ByVal sValueField As String, ByVal bThick As Boolean, ByRef frmProg As frmRun) As SamplePoint()
-        Dim cells As New List(Of SamplePoint)
-        Dim cs As Double = outRaster.cellSize
+        Dim pCells As New List(Of SamplePoint)
+        Dim dCellSize As Double = outRaster.cellSize
         Dim nFeat As Long = hLayer.GetFeatureCount(1), iFeat As Long = 0
         hLayer.ResetReading()
         Dim oFeat As Feature = hLayer.GetNextFeature()
         Do Until oFeat Is Nothing
             ShowFeatureProgress(frmProg, iFeat, nFeat)
             Dim bZ As Boolean = sValueField = clsDormeRia.ETM_ValueField_Z
-            Dim dVal As Double = If(bZ, 0, FieldValue(oFeat, sValueField))
-            For Each ln As Geometry In Parts(oFeat.GetGeometryRef())
-                Dim lastCol As Integer = Integer.MinValue, lastRow As Integer = Integer.MinValue
-                For i As Integer = 0 To ln.GetPointCount() - 2
-                    Dim fx0 As Double = (ln.GetX(i) - outRaster.xMin) / cs, fy0 As Double = (outRaster.yMax - ln.GetY(i)) / cs
-                    Dim fx1 As Double = (ln.GetX(i + 1) - outRaster.xMin) / cs, fy1 As Double = (outRaster.yMax - ln.GetY(i + 1)) / cs
-                    Dim n As Integer = Math.Max(1, CInt(Math.Ceiling(2 * Math.Max(Math.Abs(fx1 - fx0), Math.Abs(fy1 - fy0)))))
-                    For k As Integer = 0 To n
-                        Dim f As Double = k / n
-                        Dim col As Integer = CInt(Math.Floor(fx0 + f * (fx1 - fx0)))
-                        Dim row As Integer = CInt(Math.Floor(fy0 + f * (fy1 - fy0)))
-                        If col = lastCol And row = lastRow Then Continue For
-                        If bZ Then dVal = ln.GetZ(i) + f * (ln.GetZ(i + 1) - ln.GetZ(i))
-                        If bThick And lastCol <> Integer.MinValue And col <> lastCol And row <> lastRow Then AddCell(cells, outRaster, col, lastRow, dVal)
-                        AddCell(cells, outRaster, col, row, dVal)
-                        lastCol = col : lastRow = row
+            Dim dVal As Double
+            If bZ Then
+                dVal = 0
+            Else
+                dVal = FieldValue(oFeat, sValueField)
+            End If
+            For Each oLine As Geometry In Parts(oFeat.GetGeometryRef())
+                Dim iLastCol As Integer = Integer.MinValue, iLastRow As Integer = Integer.MinValue
+                For i As Integer = 0 To oLine.GetPointCount() - 2
+                    Dim dX0 As Double = (oLine.GetX(i) - outRaster.xMin) / dCellSize, dY0 As Double = (outRaster.yMax - oLine.GetY(i)) / dCellSize
+                    Dim dX1 As Double = (oLine.GetX(i + 1) - outRaster.xMin) / dCellSize, dY1 As Double = (outRaster.yMax - oLine.GetY(i + 1)) / dCellSize
+                    Dim iSteps As Integer = Math.Max(1, CInt(Math.Ceiling(2 * Math.Max(Math.Abs(dX1 - dX0), Math.Abs(dY1 - dY0)))))
+                    For k As Integer = 0 To iSteps
+                        Dim dF As Double = k / iSteps
+                        Dim iCol As Integer = CInt(Math.Floor(dX0 + dF * (dX1 - dX0)))
+                        Dim iRow As Integer = CInt(Math.Floor(dY0 + dF * (dY1 - dY0)))
+                        If iCol = iLastCol And iRow = iLastRow Then Continue For
+                        If bZ Then dVal = oLine.GetZ(i) + dF * (oLine.GetZ(i + 1) - oLine.GetZ(i))
+                        If bThick And iLastCol <> Integer.MinValue And iCol <> iLastCol And iRow <> iLastRow Then AddCell(pCells, outRaster, iCol, iLastRow, dVal)
+                        AddCell(pCells, outRaster, iCol, iRow, dVal)
+                        iLastCol = iCol
+                        iLastRow = iRow
                     Next
                 Next
             Next
@@ -111,11 +122,11 @@ Friend Module VectorRasterizer
             oFeat = hLayer.GetNextFeature()
             iFeat += 1
         Loop
-        Return cells.ToArray()
+        Return pCells.ToArray()
     End Function
 
-    Private Sub AddCell(ByVal cells As List(Of SamplePoint), ByVal oRaster As clsRaster, ByVal col As Integer, ByVal row As Integer, ByVal dVal As Double)
-        If col >= 0 And col < oRaster.sizeX And row >= 0 And row < oRaster.sizeY Then cells.Add(New SamplePoint(col, row, dVal))
+    Private Sub AddCell(ByVal pCells As List(Of SamplePoint), ByVal oRaster As clsRaster, ByVal iCol As Integer, ByVal iRow As Integer, ByVal dVal As Double)
+        If iCol >= 0 And iCol < oRaster.sizeX And iRow >= 0 And iRow < oRaster.sizeY Then pCells.Add(New SamplePoint(iCol, iRow, dVal))
     End Sub
 
     ''' <summary>
@@ -123,7 +134,7 @@ Friend Module VectorRasterizer
     ''' Z field).
     ''' </summary>
     Public Function ETR_PolygonsToRanges(ByRef hLayer As Layer, ByRef outRaster As clsRaster, ByVal sValueField As String, ByRef frmProg As frmRun) As List(Of clsPolyRange)
-        Dim polys As New List(Of clsPolyRange)
+        Dim pPolys As New List(Of clsPolyRange)
         Dim nFeat As Long = hLayer.GetFeatureCount(1), iFeat As Long = 0
         hLayer.ResetReading()
         Dim oFeat As Feature = hLayer.GetNextFeature()
@@ -131,73 +142,91 @@ Friend Module VectorRasterizer
             ShowFeatureProgress(frmProg, iFeat, nFeat)
             Dim oGeom As Geometry = oFeat.GetGeometryRef()
             If oGeom IsNot Nothing Then
-                Dim rings As List(Of Geometry) = Parts(oGeom)
-                Dim dVal As Double = If(sValueField = clsDormeRia.ETM_ValueField_Z, If(rings.Count > 0 AndAlso rings(0).GetPointCount() > 0, rings(0).GetZ(0), 0), FieldValue(oFeat, sValueField))
-                polys.Add(ETR_PolygonToRanges(oGeom, outRaster, CSng(dVal)))
+                Dim pRings As List(Of Geometry) = Parts(oGeom)
+                Dim dVal As Double
+                If sValueField = clsDormeRia.ETM_ValueField_Z Then
+                    If pRings.Count > 0 AndAlso pRings(0).GetPointCount() > 0 Then
+                        dVal = pRings(0).GetZ(0)
+                    Else
+                        dVal = 0
+                    End If
+                Else
+                    dVal = FieldValue(oFeat, sValueField)
+                End If
+                pPolys.Add(ETR_PolygonToRanges(oGeom, outRaster, CSng(dVal)))
             End If
             oFeat.Dispose()
             oFeat = hLayer.GetNextFeature()
             iFeat += 1
         Loop
-        Return polys
+        Return pPolys
     End Function
 
     ''' <summary>
-    ''' The cells of outRaster whose centres lie inside the polygon, with value sValue.
+    ''' The cells of outRaster whose centres lie inside the polygon, with value fValue.
     ''' </summary>
-    Public Function ETR_PolygonToRanges(ByVal oGeom As Geometry, ByRef outRaster As clsRaster, ByVal sValue As Single) As clsPolyRange
-        Return ETR_PolygonToRanges(oGeom, outRaster.getExtent(), outRaster.sizeX, outRaster.sizeY, outRaster.cellSize, sValue)
+    Public Function ETR_PolygonToRanges(ByVal oGeom As Geometry, ByRef outRaster As clsRaster, ByVal fValue As Single) As clsPolyRange
+        Return ETR_PolygonToRanges(oGeom, outRaster.getExtent(), outRaster.sizeX, outRaster.sizeY, outRaster.cellSize, fValue)
     End Function
 
     ''' <summary>
-    ''' The cells of a grid (nX by nY cells of size cs, top left at ext.xMin, ext.yMax) whose
-    ''' centres lie inside the polygon, holes and all parts counted by the even-odd rule: one
-    ''' range per row and inside span, with value sValue.
+    ''' The cells of a grid (nX by nY cells of size dCellSize, top left at oExtent.xMin,
+    ''' oExtent.yMax) whose centres lie inside the polygon, holes and all parts counted by the
+    ''' even-odd rule: one range per row and inside span, with value fValue.
     ''' </summary>
-    Public Function ETR_PolygonToRanges(ByVal oGeom As Geometry, ByVal ext As clsExtent, ByVal nX As Integer, ByVal nY As Integer, ByVal cs As Double, ByVal sValue As Single) As clsPolyRange
-        Dim ranges As New List(Of clsRange)
-        Dim edges As New List(Of Double())
-        For Each rg As Geometry In Parts(oGeom)
-            For i As Integer = 0 To rg.GetPointCount() - 2
-                edges.Add(New Double() {rg.GetX(i), rg.GetY(i), rg.GetX(i + 1), rg.GetY(i + 1)})
+    Public Function ETR_PolygonToRanges(ByVal oGeom As Geometry, ByVal oExtent As clsExtent, ByVal nX As Integer, ByVal nY As Integer, ByVal dCellSize As Double, ByVal fValue As Single) As clsPolyRange
+        Dim pRanges As New List(Of clsRange)
+        Dim pEdges As New List(Of Double())
+        For Each oRing As Geometry In Parts(oGeom)
+            For i As Integer = 0 To oRing.GetPointCount() - 2
+                pEdges.Add(New Double() {oRing.GetX(i), oRing.GetY(i), oRing.GetX(i + 1), oRing.GetY(i + 1)})
             Next
         Next
-        If edges.Count > 0 Then
-            Dim yTop As Double = edges.Max(Function(e) Math.Max(e(1), e(3))), yBot As Double = edges.Min(Function(e) Math.Min(e(1), e(3)))
-            Dim r0 As Integer = Math.Max(0, CInt(Math.Floor((ext.yMax - yTop) / cs)))
-            Dim r1 As Integer = Math.Min(nY - 1, CInt(Math.Floor((ext.yMax - yBot) / cs)))
-            For row As Integer = r0 To r1
-                Dim yc As Double = ext.yMax - (row + 0.5) * cs
-                Dim xs As List(Of Double) = edges.Where(Function(e) (e(1) > yc) <> (e(3) > yc)) _
-                    .Select(Function(e) e(0) + (yc - e(1)) * (e(2) - e(0)) / (e(3) - e(1))).OrderBy(Function(x) x).ToList()
-                For k As Integer = 0 To xs.Count - 2 Step 2
-                    Dim c0 As Integer = Math.Max(0, CInt(Math.Ceiling((xs(k) - ext.xMin) / cs - 0.5)))
-                    Dim c1 As Integer = Math.Min(nX - 1, CInt(Math.Floor((xs(k + 1) - ext.xMin) / cs - 0.5)))
-                    If c0 <= c1 Then ranges.Add(New clsRange(row, c0, c1))
+        If pEdges.Count > 0 Then
+            Dim dTop As Double = Math.Max(pEdges(0)(1), pEdges(0)(3))
+            Dim dBottom As Double = Math.Min(pEdges(0)(1), pEdges(0)(3))
+            For Each dEdge As Double() In pEdges
+                dTop = Math.Max(dTop, Math.Max(dEdge(1), dEdge(3)))
+                dBottom = Math.Min(dBottom, Math.Min(dEdge(1), dEdge(3)))
+            Next
+            Dim iRow0 As Integer = Math.Max(0, CInt(Math.Floor((oExtent.yMax - dTop) / dCellSize)))
+            Dim iRow1 As Integer = Math.Min(nY - 1, CInt(Math.Floor((oExtent.yMax - dBottom) / dCellSize)))
+            For iRow As Integer = iRow0 To iRow1
+                Dim dYc As Double = oExtent.yMax - (iRow + 0.5) * dCellSize
+                ' the x of each edge crossing the row's centre line, ascending
+                Dim pXs As New List(Of Double)
+                For Each dEdge As Double() In pEdges
+                    If (dEdge(1) > dYc) <> (dEdge(3) > dYc) Then pXs.Add(dEdge(0) + (dYc - dEdge(1)) * (dEdge(2) - dEdge(0)) / (dEdge(3) - dEdge(1)))
+                Next
+                pXs.Sort()
+                For k As Integer = 0 To pXs.Count - 2 Step 2
+                    Dim iCol0 As Integer = Math.Max(0, CInt(Math.Ceiling((pXs(k) - oExtent.xMin) / dCellSize - 0.5)))
+                    Dim iCol1 As Integer = Math.Min(nX - 1, CInt(Math.Floor((pXs(k + 1) - oExtent.xMin) / dCellSize - 0.5)))
+                    If iCol0 <= iCol1 Then pRanges.Add(New clsRange(iRow, iCol0, iCol1))
                 Next
             Next
         End If
-        Return New clsPolyRange(sValue, ranges)
+        Return New clsPolyRange(fValue, pRanges)
     End Function
 
     ''' <summary>
-    ''' The cells on the straight line from cell (x0, y0) to cell (x1, y1), the start cell twice
+    ''' The cells on the straight line from cell (iX0, iY0) to cell (iX1, iY1), the start cell twice
     ''' first: the viewshed walk skips element 0, takes element 1 (z 0) as level and starts its
     ''' horizon at element 2. z is each cell's distance from the start in map units and t half the
     ''' line's length within one cell.
     ''' </summary>
-    Public Function ETG_DrawCellLine(ByVal x0 As Integer, ByVal y0 As Integer, ByVal x1 As Integer, ByVal y1 As Integer, ByVal dCellsize As Double) As clsXYZt()
-        Dim n As Integer = Math.Max(Math.Abs(x1 - x0), Math.Abs(y1 - y0))
-        If n = 0 Then Return New clsXYZt() {New clsXYZt(x0, y0, 0, CSng(dCellsize / 2))}
-        Dim tHalf As Single = CSng(Math.Sqrt((x1 - x0) ^ 2 + (y1 - y0) ^ 2) / n * dCellsize / 2)
-        Dim cells(n + 1) As clsXYZt
-        cells(0) = New clsXYZt(x0, y0, 0, tHalf)
-        For i As Integer = 0 To n
-            Dim x As Integer = x0 + CInt(Math.Round(i * (x1 - x0) / n))
-            Dim y As Integer = y0 + CInt(Math.Round(i * (y1 - y0) / n))
-            cells(i + 1) = New clsXYZt(x, y, CSng(Math.Sqrt((x - x0) ^ 2 + (y - y0) ^ 2) * dCellsize), tHalf)
+    Public Function ETG_DrawCellLine(ByVal iX0 As Integer, ByVal iY0 As Integer, ByVal iX1 As Integer, ByVal iY1 As Integer, ByVal dCellsize As Double) As clsXYZt()
+        Dim iSteps As Integer = Math.Max(Math.Abs(iX1 - iX0), Math.Abs(iY1 - iY0))
+        If iSteps = 0 Then Return New clsXYZt() {New clsXYZt(iX0, iY0, 0, CSng(dCellsize / 2))}
+        Dim fHalf As Single = CSng(Math.Sqrt((iX1 - iX0) ^ 2 + (iY1 - iY0) ^ 2) / iSteps * dCellsize / 2)
+        Dim pCells(iSteps + 1) As clsXYZt
+        pCells(0) = New clsXYZt(iX0, iY0, 0, fHalf)
+        For i As Integer = 0 To iSteps
+            Dim iX As Integer = iX0 + CInt(Math.Round(i * (iX1 - iX0) / iSteps))
+            Dim iY As Integer = iY0 + CInt(Math.Round(i * (iY1 - iY0) / iSteps))
+            pCells(i + 1) = New clsXYZt(iX, iY, CSng(Math.Sqrt((iX - iX0) ^ 2 + (iY - iY0) ^ 2) * dCellsize), fHalf)
         Next
-        Return cells
+        Return pCells
     End Function
 End Module
 End Namespace
