@@ -10,8 +10,6 @@ Public Class GpTinAnalysisToolTests
 
     ' The surface passes: no errors, an existing log output is only warned about, a new output is described with the
     ' field the tool adds. A 2D polygon class for a PolygonZ TIN, or a feature layer for an Esri TIN, gets an error there.
-    ' CutFillEsriTIN's output is left out: WorkspaceTypeResolver.ET_ParseFieldNameFromString gives "shp" for it, not the
-    ' workspace token the tool selects on (IXLABEXCutFillEsriTIN.vb:298), so every output would be refused.
     <TestCase("AspectFromPolygonZTIN", 0, "P", "ASPECT", "PZ", "OUT")>
     <TestCase("SlopeFromPolygonZTIN", 0, "P", "SLOPED", "PZ", "OUT", "DEGREES")>
     <TestCase("VolumeOfPolygonsPolygonZTIN", 1, "P", "", "P", "PZ", "OUT")>
@@ -21,7 +19,7 @@ Public Class GpTinAnalysisToolTests
     <TestCase("SlopeFromEsriTIN", 0, "PL", "SLOPE", "TINL", "OUT", "DEGREES")>
     <TestCase("VolumeOfEsriTIN", 0, "PL", "", "TINL", "LOG", "1")>
     <TestCase("VolumeOfPolygonsEsriTIN", 1, "PL", "REAL_VOL", "P", "TINL", "OUT")>
-    <TestCase("CutFillEsriTIN", 1, "PL", "", "P", "TINL")>
+    <TestCase("CutFillEsriTIN", 1, "PL", "DIMS", "P", "TINL", "OUT")>
     Public Sub SurfaceInputChecked(ByVal sTool As String, ByVal iSurface As Integer, ByVal sWrong As String, ByVal sField As String, ParamArray template() As String)
         Dim pars As IArray = Nothing
         Dim msgs As IGPMessages = Run(sTool, template, pars)
@@ -40,6 +38,17 @@ Public Class GpTinAnalysisToolTests
     Public Sub VolumeOfPolygonZTINWarnsOfExistingLog()
         Assert.AreEqual(esriGPMessageType.esriGPMessageTypeWarning, Run("VolumeOfPolygonZTIN", {"", "LOG", "1"}).GetMessage(1).Type)
         Assert.AreEqual(esriGPMessageType.esriGPMessageTypeEmpty, Run("VolumeOfPolygonZTIN", {"", "OUT", "1"}).GetMessage(1).Type)
+    End Sub
+
+    ' ESRITINToRaster's Execute takes the TIN dataset its Validate takes: no "is not a TIN" error comes before its licence
+    ' check, which ends the run.
+    <Test>
+    Public Sub EsriTINToRasterExecuteTakesTheTinDataset()
+        Dim pars As IArray = Nothing
+        Assert.IsEmpty(Errors(Run("ESRITINToRaster", {"TIN", "", "10"}, pars)))
+        Dim msgs As IGPMessages = New GPMessagesClass
+        CreateTool("ESRITINToRaster").Execute(pars, New ESRI.ArcGIS.Display.CancelTrackerClass, New ESRI.ArcGIS.Geoprocessing.GPEnvironmentManagerClass, msgs)
+        Assert.IsEmpty(Errors(msgs))
     End Sub
 
     ' Only the mistake: an existing TIN is also refused, since the TIN type names it accepts are hidden strings.

@@ -70,13 +70,17 @@ Public Class TinWorkerTests
         Assert.AreEqual({0.0, 10, 20, 0, 10, 0}, {g.GetX(0), g.GetX(1), g.GetX(2), g.GetZ(0), g.GetZ(1), g.GetZ(2)}, "a vertex where it crosses the edges at the top")
     End Sub
 
-    <Test>
-    Public Sub VolumesAndCutFillInPolygon()
-        Dim pSquare As IFeatureClass = ModuleFlags.OpenShapeFile(WriteShape(Out("sq.shp"), wkbGeometryType.wkbPolygon, {MakePolygon(0, 0, 20, 0, 20, 20, 0, 20)}, "LEV", OSGeo.OGR.FieldType.OFTReal, {5}))
-        ' The TIN is handed on by its name, as the map's TIN layer of that name.
+    ' The TIN is handed on by its name, as the map's TIN layer of that name.
+    Private Sub AddTinLayer()
         Dim app As New ESRI.ArcGIS.ArcMapUI.MxApplicationClass
         ElevationTools.MxApplication = app
         CType(app.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap.AddLayer(New ESRI.ArcGIS.Carto.TinLayerClass With {.Dataset = pTin, .Name = "pyramid"})
+    End Sub
+
+    <Test>
+    Public Sub VolumesAndCutFillInPolygon()
+        Dim pSquare As IFeatureClass = ModuleFlags.OpenShapeFile(WriteShape(Out("sq.shp"), wkbGeometryType.wkbPolygon, {MakePolygon(0, 0, 20, 0, 20, 20, 0, 20)}, "LEV", OSGeo.OGR.FieldType.OFTReal, {5}))
+        AddTinLayer()
         Count(TinVolumeCalculator.ETS_VolumeOfPolygonsEsriTin(pSquare, pTin, Out("vol.shp"), 0, "", sMsg))
         Assert.AreEqual(400 * 10 / 3.0, ReadFields(Out("vol.shp"), "VOL_ABOVE")(0)(0), 0.01, "the pyramid above 0")
         Assert.AreEqual(4, Count(TinVolumeCalculator.ET_GCF_ZTIN(pSquare, ConversionFlags.TinTriangleClass(pTin, Out("tri.shp")), Out("cf.shp"), 0, "LEV", sMsg)))
@@ -84,6 +88,87 @@ Public Class TinWorkerTests
         Assert.AreEqual(100 * 5 / 3.0, v.Sum(Function(x) x(0)), 0.01, "cut: the top above the polygon's level 5")
         Assert.AreEqual(400 * 5 - 400 * 10 / 3.0 + 100 * 5 / 3.0, v.Sum(Function(x) x(1)), 0.01, "fill: from the surface up to 5")
     End Sub
+
+    ' The totals as ETSCore.VolumeOfEsriTin hands them over: area below, area above, volume below, volume above. At level
+    ' 5 the top of the pyramid (a 10 m square, 5 m high) lies above: 100 * 5 / 3 of volume on 100 * Sqrt(2) of its 45
+    ' degree faces. Below lie the other 300 * Sqrt(2) of the faces and the box of 400 * 5 less the pyramid's part
+    ' under 5 (400 * 10 / 3 - 100 * 5 / 3).
+    <Test>
+    Public Sub VolumeOfTinAtALevel()
+        Dim dABelow, dAAbove, dVolBelow, dVolAbove As Double
+        Assert.IsTrue(TinVolumeCalculator.ET_VolumeOfEsriTin(pTin, 5, dABelow, dAAbove, dVolBelow, dVolAbove))
+        Assert.AreEqual(300 * Math.Sqrt(2), dABelow, 0.001, "area below")
+        Assert.AreEqual(100 * Math.Sqrt(2), dAAbove, 0.001, "area above")
+        Assert.AreEqual(2000 - (4000 - 500) / 3.0, dVolBelow, 0.001, "volume below")
+        Assert.AreEqual(500 / 3.0, dVolAbove, 0.001, "volume above")
+    End Sub
+
+    ' Two zones, the halves of the pyramid's square on either side of its diagonal from (20, 0) to (0, 20), which runs
+    ' along two ridges. Each holds two faces: plan area 200, 3D area 200 * Sqrt(2), Z from 0 to 10, all at 45 degrees.
+    Private Function Zones() As IFeatureClass
+        AddTinLayer()
+        Return ModuleFlags.OpenShapeFile(WriteShape(Out("zones.shp"), wkbGeometryType.wkbPolygon, _
+            {MakePolygon(0, 0, 20, 0, 0, 20), MakePolygon(20, 0, 20, 20, 0, 20)}, "ZONE", OSGeo.OGR.FieldType.OFTInteger, {1, 2}))
+    End Function
+
+    ' The figures of each zone in the order eslimit (lowest Z), eslimit_1 (highest Z), msarea (steepest slope), Areaparea
+    ' (plan area), mparea (3D area).
+    Private Shared ReadOnly ZoneFigures As Double() = {0, 10, 45, 200, 200 * Math.Sqrt(2)}
+    Private Shared Sub AssertZoneFigures(ByVal sPath As String)
+        Dim rows = ReadFields(sPath, "eslimit", "eslimit_1", "msarea", "Areaparea", "mparea")
+        Assert.AreEqual(2, rows.Count, "one feature per zone")
+        For Each r As Double() In rows
+            For i As Integer = 0 To ZoneFigures.Length - 1
+                Assert.AreEqual(ZoneFigures(i), r(i), 0.001, "zone figure " & i)
+            Next
+        Next
+    End Sub
+
+    ' PolygonToMultipatch of the Esri TIN (the tool and ETSCore): a multipatch of its two faces per zone.
+    <Test>
+    Public Sub PolygonToMultipatchOfTin()
+        Dim pOut As IFeatureClass = TinVolumeCalculator.ETS_PolygonToMultipatchEsriTIN(Zones(), pTin, Out("mp.shp"), sMsg)
+        Assert.AreEqual(2, Count(pOut))
+        Assert.AreEqual(ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryMultiPatch, ModuleFlags.OpenShapeFile(Out("mp.shp")).ShapeType)
+        AssertZoneFigures(Out("mp.shp"))
+        Assert.AreEqual({2, 2}, ReadFeatures(Out("mp.shp"), "").Select(Function(f) f.Item1.GetGeometryCount()).ToArray(), "triangles per zone")
+    End Sub
+
+    ' Polygon3DChars of the Esri TIN: each zone's polygon with the same figures.
+    <Test>
+    Public Sub Polygon3DCharsOfTin()
+        Dim pOut As IFeatureClass = TinVolumeCalculator.ETS_Polygon3DCharsEsriTIN(Zones(), pTin, Out("chars.shp"), sMsg)
+        Assert.AreEqual(2, Count(pOut))
+        Assert.AreEqual(ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon, pOut.ShapeType)
+        AssertZoneFigures(Out("chars.shp"))
+    End Sub
+
+    ' MultipatchToPolygon: a multipatch shapefile of the pyramid's four faces, clockwise seen from above as ArcGIS writes
+    ' a surface, gives one polygon per face, each rising at 45 degrees (100 %). The output is a geodatabase class: its
+    ' field Slope_String is longer than a shapefile allows.
+    <Test>
+    Public Sub MultipatchFacesToPolygons()
+        Using ds As DataSource = Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(Out("faces.shp"), Nothing)
+            Dim lyr As Layer = ds.CreateLayer("faces", Nothing, wkbGeometryType.wkbMultiPolygon25D, {"SHPT=MULTIPATCH"})
+            lyr.CreateField(New FieldDefn("ID", OSGeo.OGR.FieldType.OFTInteger), 0)
+            Using f As New Feature(lyr.GetLayerDefn())
+                Dim g As New Geometry(wkbGeometryType.wkbMultiPolygon25D)
+                Dim c As Double() = {0, 0, 20, 0, 20, 20, 0, 20}
+                For k As Integer = 0 To 3
+                    g.AddGeometry(MakePolygonZ(c((2 * k + 2) Mod 8), c((2 * k + 3) Mod 8), 0, c(2 * k), c(2 * k + 1), 0, 10, 10, 10))
+                Next
+                f.SetField("ID", 1)
+                f.SetGeometry(g)
+                lyr.CreateFeature(f)
+            End Using
+        End Using
+        Dim pOut As IFeatureClass = TinConverter.ETS_MultipatchToPolygons(ModuleFlags.OpenShapeFile(Out("faces.shp")), Out("out.gdb/poly"), "")
+        Assert.AreEqual(4, Count(pOut))
+        For Each r As Double() In ReadFields(Out("out.gdb"), "Slope", "Slope_String")
+            Assert.AreEqual({45.0, 100}, r.Select(Function(v) Math.Round(v, 6)).ToArray())
+        Next
+    End Sub
+
     <Test>
     Public Sub PolygonZTinsFromFeatures()
         Dim pPts As IFeatureClass = ModuleFlags.OpenShapeFile(Out("pts.shp"))

@@ -2,9 +2,11 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports HydrologyTests
 Imports OSGeo.OGR
 Imports RasterTools
+Imports FieldType = OSGeo.OGR.FieldType
 
 Namespace FenlaNiaTests
-' Clean contour gaps: ends of lines of one height are joined across gaps up to the gap width.
+' Clean contour gaps: ends of lines of one height are joined across gaps up to the gap width. The Z passes as
+' CoreFunctions hands them on: MultiplyZs with the mode "Z", OffsetZs with "Offset", CleanSpikes with its tolerance.
 <TestFixture>
 Public Class ZValueProcessingTests
     Inherits WorkerFixture
@@ -12,6 +14,48 @@ Public Class ZValueProcessingTests
     Private Shared Function Coords(ByVal g As Geometry) As Double()
         Return Enumerable.Range(0, g.GetPointCount()).SelectMany(Function(i) {g.GetX(i), g.GetY(i)}).ToArray()
     End Function
+
+    ' A 3D line through (0, 0), (10, 0), (20, 0), ... with the Z given, and the integer Id field (7) of a new shapefile.
+    Private Function LineZ(ByVal z() As Double) As IFeatureClass
+        Dim g As New Geometry(wkbGeometryType.wkbLineString25D)
+        For i As Integer = 0 To z.Length - 1
+            g.AddPoint(10 * i, 0, z(i))
+        Next
+        Return Features("lz", wkbGeometryType.wkbLineString25D, {g}, "Id", {7}, FieldType.OFTInteger)
+    End Function
+
+    ' The Z of every vertex of every feature of an output.
+    Private Shared Function Zs(ByVal sPath As String) As Double()
+        Return ReadFeatures(sPath, "Id").SelectMany(Function(f) Enumerable.Range(0, f.Item1.GetPointCount()).Select(Function(i) f.Item1.GetZ(i))).ToArray()
+    End Function
+
+    <Test>
+    Public Sub MultiplyZsMultipliesEachZ()
+        Assert.IsNotNull(ZValueProcessing.ETS_MultiplyOffsetZs(LineZ({1, 2, 3}), Out("mz.shp"), "Z", 2))
+        Assert.AreEqual({2.0, 4, 6}, Zs(Out("mz.shp")))
+    End Sub
+
+    ' Points take their own branch: Z 5 and 8 raised by 10.
+    <Test>
+    Public Sub OffsetZsRaisesPoints()
+        Dim pts(1) As Geometry
+        For k As Integer = 0 To 1
+            pts(k) = New Geometry(wkbGeometryType.wkbPoint25D)
+            pts(k).AddPoint(10 * k, 0, 5 + 3 * k)
+        Next
+        Dim pFC As IFeatureClass = Features("pz", wkbGeometryType.wkbPoint25D, pts, "Id", {1, 2}, FieldType.OFTInteger)
+        Assert.IsNotNull(ZValueProcessing.ETS_MultiplyOffsetZs(pFC, Out("oz.shp"), "Offset", 10))
+        Assert.AreEqual({15.0, 18}, Zs(Out("oz.shp")))
+    End Sub
+
+    ' Z 10, 50, 12 with 10 m between the vertices rise 400 % and fall 380 %: at a tolerance of 500 % the tip becomes
+    ' (10 + 12) / 2 = 11. The line keeps its Id.
+    <Test>
+    Public Sub CleanSpikesLevelsTheTip()
+        Assert.IsNotNull(ZValueProcessing.ETS_CleanSpikes(LineZ({10, 50, 12}), Out("cs.shp"), 500, True, -9999))
+        Assert.AreEqual({10.0, 11, 12}, Zs(Out("cs.shp")))
+        Assert.AreEqual(7, ReadFeatures(Out("cs.shp"), "Id")(0).Item2)
+    End Sub
 
     <Test>
     Public Sub EqualHeightEndsWithinTheGapAreJoined()

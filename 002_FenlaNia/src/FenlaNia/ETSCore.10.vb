@@ -360,8 +360,8 @@ NextRaster:
             '-------------------------------------------------
             'Check to make sure input is a point feature class
             '-------------------------------------------------
-            If ArcGisHelpers.ET_GetShapeType(pointFeatureClass) <> "POINT" Then
-                ' The shape type must equal "POINT" exactly. This check runs after both null
+            If ArcGisHelpers.ET_GetShapeType(pointFeatureClass) <> "Point" Then
+                ' The shape type must equal "Point" exactly. This check runs after both null
                 ' checks, so a missing raster is reported before a wrong shape.
                 LogFile.ET_WriteLogEntry("RASTER_NOT_DEM", sProcedure, True)
                 Return Nothing
@@ -415,7 +415,7 @@ NextFeatureClassEx:
     End Function
     ''' <summary>
     ''' Zonal statistics of inRasterDataset over the polygons of polygonFeatureClass, written to
-    ''' sOutFeature with sPrefix. Only feature classes whose shape type is exactly "POLYGON" pass.
+    ''' sOutFeature with sPrefix. Only feature classes whose shape type is exactly "Polygon" pass.
     ''' </summary>
     Function ZonalStatistics(ByRef polygonFeatureClass As IFeatureClass, ByRef inRasterDataset As IRasterDataset2, ByVal sOutFeature As String, _
                                 ByVal sPrefix As String) As IFeatureClass
@@ -444,7 +444,7 @@ NextFeatureClassEx:
             '-------------------------------------------------
             'Check to make sure input is a polygon feature class
             '-------------------------------------------------
-            If ArcGisHelpers.ET_GetShapeType(polygonFeatureClass) <> "POLYGON" Then
+            If ArcGisHelpers.ET_GetShapeType(polygonFeatureClass) <> "Polygon" Then
                 ' Checked after both null checks, so a missing raster is reported before a wrong
                 ' shape type.
                 LogFile.ET_WriteLogEntry("FEATURE_NOT_POLYGON", sProcedure, True)
@@ -592,7 +592,7 @@ NextRaster:
             '-------------------------------------------------
             'Check to make sure data type is supported by this function
             '-------------------------------------------------
-            If ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "POLYGON" Then
+            If ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "Polygon" Then
                 LogFile.ET_WriteLogEntry("INVALID_SHAPE_TYPE", sProcedure, True)
                 Return Nothing
             End If
@@ -672,7 +672,7 @@ NextTin:
             '-------------------------------------------------
             'Check to make sure data type is supported by this function
             '-------------------------------------------------
-            If ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "POLYGON" Then
+            If ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "Polygon" Then
                 LogFile.ET_WriteLogEntry("INVALID_SHAPE_TYPE", sProcedure, True)
                 Return Nothing
             End If

@@ -6,7 +6,7 @@ Namespace FenlaNia
 Partial Public Class ETSCore
 
     ''' <summary>
-    ''' Builds a cost-allocation surface from polyline sources, passing sIDField, sWeightField,
+    ''' Builds a cost-allocation surface from point sources, passing sIDField, sWeightField,
     ''' dCellSize and dCutOff through unchanged. It returns the new raster, or Nothing on a failed
     ''' check, a rejected output name, a failed tool run or an exception. No error is raised, so
     ''' callers must test for Nothing.
@@ -27,9 +27,9 @@ Partial Public Class ETSCore
                 Dim bRet As Boolean = LogFile.ET_WriteLogEntry("No_InputClass", aSource, True)
                 Return Nothing
             End If
-            ' Only polyline feature classes are accepted as sources. Point and polygon classes are
+            ' Only point feature classes are accepted as sources. Polyline and polygon classes are
             ' logged and rejected here, before any licence message can appear.
-            If ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "Polyline" Then
+            If ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "Point" Then
                 Dim bRet As Boolean = LogFile.ET_WriteLogEntry("CostDistanceAnalyst_InputClass_IsNotPolyLine", aSource, True)
                 Return Nothing
             End If
@@ -110,7 +110,7 @@ Partial Public Class ETSCore
                 Dim bRet As Boolean = LogFile.ET_WriteLogEntry("No_InputClass", aSource, True)
                 Return Nothing
             End If
-            If ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "Polyline" Then
+            If ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "Point" Then
                 Dim bRet As Boolean = LogFile.ET_WriteLogEntry("CostDistanceAnalyst_InputClass_IsNotPolyLine", aSource, True)
                 Return Nothing
             End If

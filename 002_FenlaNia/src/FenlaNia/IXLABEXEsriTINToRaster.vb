@@ -312,7 +312,7 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
             If pGPVariable IsNot Nothing Then
                 pInValDT = gpUtilities.UnpackGPValue(pInValDT)
             End If
-            If pInValDT.DataType.Name = "DETin" Then
+            If pInValDT.DataType.Name = "DETinType" Then
                 Dim pTIN As IDataset
                 If gpUtilities.Exists(pInValDT) Then
                     pTIN = CType(gpUtilities.OpenDataset(pInValDT), IDataset)

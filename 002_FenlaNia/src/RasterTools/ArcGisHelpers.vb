@@ -36,9 +36,7 @@ Namespace RasterTools
                 ElseIf pInFeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline Then
                     sShapeType = "Polyline"
                 ElseIf pInFeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Then
-                    ' The point type is reported as the plural "Points", so callers comparing
-                    ' these strings must use that exact spelling.
-                    sShapeType = "Points"
+                    sShapeType = "Point"
                 ElseIf pInFeatureClass.ShapeType = esriGeometryType.esriGeometryMultipoint Then
                     sShapeType = "Multipoint"
                 Else

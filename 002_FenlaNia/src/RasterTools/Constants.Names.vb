@@ -23,7 +23,7 @@ Namespace RasterTools
         Public Const EMarsFunction As String = "Einzelsurface", c_sETModeSL As String = "Surface_Feature", ET_Def_FieldName_Tin As String = "Tin"
         Public Const esriGeometryPoint As String = "Punkte", ET_CSID_LAYER_NODE_SURFACES As String = "Strukturlinien"
         ' Geometry type words of ArcGisHelpers.ET_GetShapeType (read back by FieldConverter when a class is made).
-        Public Const cETGeomTypePoint As String = "Points", cETGeomTypeLine As String = "Polyline", cETGeomTypePolygon As String = "Polygon", cETGeomTypeMultipoint As String = "Multipoint", cPolyline As String = "Polyline"
+        Public Const cETGeomTypePoint As String = "Point", cETGeomTypeLine As String = "Polyline", cETGeomTypePolygon As String = "Polygon", cETGeomTypeMultipoint As String = "Multipoint", cPolyline As String = "Polyline"
         ' Field types of WorkspaceTypeResolver.ET_AddField.
         Public Const cDoubleType As String = "Double", cTextType As String = "Text"
         ' Data type names of geoprocessing values, and the marker of a serialized parameter text.

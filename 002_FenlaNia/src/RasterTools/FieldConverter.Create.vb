@@ -261,8 +261,11 @@ Partial Module FieldConverter
         If sName = "" OrElse sName = "FC" OrElse sName = "FC.shp" Then Return sOutFName
         Return ET_GetTempLayerFilename(IO.Path.GetFileNameWithoutExtension(sName), sOutFName)
     End Function
+    ' A shape type other than a multipatch (":ET3Dchars") makes the polygon class that carries the
+    ' same figures.
     Public Function ET_CreateMultipatchFC(ByVal sOutFName As String, ByVal sKey As String, ByVal sShapeType As String, ByVal pSRef As ISpatialReference, _
                                           ByVal sName As String, ByVal bZ As Boolean, ByVal bM As Boolean, ByVal pFields As IFields) As IFeatureClass
+        If ET_GeometryTypeOf(sShapeType, Nothing) <> esriGeometryType.esriGeometryMultiPatch Then sShapeType = "Polygon"
         Return ET_NewFeatureClass(TargetName(sOutFName, sName), sShapeType, pSRef, bZ, bM, Nothing, pFields, Nothing)
     End Function
     Public Function ET_CreateNewMultipatchFC(ByVal sOutFName As String, ByVal sKey As String, ByVal sShapeType As String, ByVal pSRef As ISpatialReference, _
@@ -271,7 +274,8 @@ Partial Module FieldConverter
     End Function
 
     ' With the append status the class goes to (or is reopened in) the temporary geodatabase, named
-    ' after sKey; otherwise sOutFName is created.
+    ' after sKey; otherwise sOutFName is created. The second form makes any other status an
+    ' intermediate class beside sOutFName (see TargetName).
     Public Function ET_FCExists(ByVal sOutFName As String, ByVal sKey As String, ByVal sShapeType As String, ByVal pSRef As ISpatialReference, _
                                 ByVal sStatus As String, ByVal bZ As Boolean, ByVal bM As Boolean) As IFeatureClass
         If sStatus = ETClasses.ModDeclarations.c_sP_AppendToLayer Then
@@ -281,7 +285,7 @@ Partial Module FieldConverter
     End Function
     Public Function ET_FCExists(ByVal pInFC As IFeatureClass, ByVal sOutFName As String, ByVal sShapeType As String, ByVal sStatus As String, _
                                 ByVal fieldDic As Dictionary(Of String, String), ByVal pSRef As ISpatialReference, ByVal bZ As Boolean, ByVal bM As Boolean) As IFeatureClass
-        If sStatus = ETClasses.ModDeclarations.c_sP_AppendToLayer Then sOutFName = ET_GetTempFC(ETClasses.ModDeclarations.c_sP_TempGDB, sOutFName)
+        If sStatus = ETClasses.ModDeclarations.c_sP_AppendToLayer Then sOutFName = ET_GetTempFC(ETClasses.ModDeclarations.c_sP_TempGDB, sOutFName) Else sOutFName = TargetName(sOutFName, sStatus)
         Return ET_NewFeatureClass(sOutFName, sShapeType, pSRef, bZ, bM, pInFC, Nothing, fieldDic)
     End Function
 
@@ -324,8 +328,8 @@ Partial Module FieldConverter
         End Try
     End Function
 
-    ' Inserts pGeo with the attributes of pFeature mapped through fieldDic; the status field (when
-    ' nStatusField >= 0) gets sStatus. pExtra is not used.
+    ' Inserts pGeo with the attributes of pFeature mapped through fieldDic. nStatusField, sStatus
+    ' and pExtra are not used.
     Public Sub ET_InsertAsNewFeature(ByVal pCursor As IFeatureCursor, ByVal pBuffer As IFeatureBuffer, ByVal pFeature As IFeature, ByVal pGeo As IGeometry, _
                                      ByVal nStatusField As Integer, ByVal fieldDic As Dictionary(Of String, String), ByVal sStatus As String, ByVal pExtra As Object)
         pBuffer.Shape = pGeo
@@ -338,7 +342,6 @@ Partial Module FieldConverter
             Dim j As Integer = pOutFields.FindField(fieldDic(pF.Name))
             If j >= 0 AndAlso pOutFields.Field(j).Editable Then pBuffer.Value(j) = pFeature.Value(i)
         Next
-        If nStatusField >= 0 Then pBuffer.Value(nStatusField) = sStatus
         pCursor.InsertFeature(pBuffer)
     End Sub
 

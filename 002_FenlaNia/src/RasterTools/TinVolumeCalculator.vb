@@ -9,8 +9,8 @@ Partial Module TinVolumeCalculator
     ''' Results are added to the ByRef totals. It returns False for an empty TIN, on cancel, or on
     ''' error.
     ''' </summary>
-    Public Function ET_VolumeOfEsriTin(ByVal pInTin As ESRI.ArcGIS.Geodatabase.ITin, ByVal dLevel As Double, ByRef dVolBelow As Double, ByRef dVolAbove As Double, _
-                                ByRef dABelow As Double, ByRef dAAbove As Double) As Boolean
+    Public Function ET_VolumeOfEsriTin(ByVal pInTin As ESRI.ArcGIS.Geodatabase.ITin, ByVal dLevel As Double, ByRef dABelow As Double, ByRef dAAbove As Double, _
+                                ByRef dVolBelow As Double, ByRef dVolAbove As Double) As Boolean
         'Description:  Calculate volumes at a given level in a tin 
         '   Factor attributes for each tin triangle and accumulates total.
         'Dependencies:ET_GetVolume
@@ -116,8 +116,8 @@ Partial Module TinVolumeCalculator
     ''' Like ET_VolumeOfEsriTin, but reads each triangle from a polygon feature class holding the
     ''' surface. Each shape must be a single triangle.
     ''' </summary>
-    Public Function ET_VolumeOfETTin(ByVal pSurfaceFC As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal dLevel As Double, ByRef dVolBelow As Double, ByRef dVolAbove As Double, _
-                ByRef dABelow As Double, ByRef dAAbove As Double) As Boolean
+    Public Function ET_VolumeOfETTin(ByVal pSurfaceFC As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal dLevel As Double, ByRef dABelow As Double, ByRef dAAbove As Double, _
+                ByRef dVolBelow As Double, ByRef dVolAbove As Double) As Boolean
         'Description:  Calculate volumes at a given level in a tin 
         '   Factor attributes for each surface area and accumulates total; uses TIN feature class
         'Dependencies:ET_GetVolume

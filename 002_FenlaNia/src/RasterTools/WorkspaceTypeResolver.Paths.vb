@@ -538,10 +538,16 @@ Partial Module WorkspaceTypeResolver
         Return Path.GetFileNameWithoutExtension(DatasetName(s))
     End Function
 
-    ' Field name at the end of "layer.field" or "path\field".
+    ' The field mode of a CutFill output by its workspace: ETMeanField (shapefile fields) for a
+    ' folder, ETField (geodatabase fields) for a geodatabase.
     Public Function ET_ParseFieldNameFromString(ByVal s As String) As String
-        s = ET_Unquote(s)
-        Return s.Substring(Math.Max(SepIndex(s), s.LastIndexOf("."c)) + 1).Trim()
+        Select Case ET_PathKind(ET_PlainPath(s))
+            Case KindFolder
+                Return ETMeanField
+            Case KindGdb, KindMemory
+                Return ETField
+        End Select
+        Return ""
     End Function
 
     ' The output-field mode of the output's workspace: OutputFields2 for a folder, OutputFields3 for a geodatabase.
@@ -626,9 +632,8 @@ Partial Module WorkspaceTypeResolver
     Public Function GetOutputType(ByVal s As String) As String
         Return If(ET_PathKind(s) = KindFolder, ETC_ShapeFileExtension, GetWorkspaceType(s))
     End Function
-    ' Names made by FieldConverter.ET_GetTempLayerFilename("tmpFC", ...) give "tmpFC".
+    ' The workspace-kind token of an output path (see ET_KindToken).
     Public Function ET_GetWorkspaceType(ByVal s As String) As String
-        If ET_NamePart(s).StartsWith("tmpFC", StringComparison.OrdinalIgnoreCase) Then Return "tmpFC"
         Return GetWorkspaceType(s)
     End Function
     Public Function ET_GetDataSourceType(ByVal s As String) As String

@@ -10,7 +10,7 @@ Namespace RasterTools
 Friend Module ZValueProcessing
 
     ''' <summary>
-    ''' Writes a new feature class. Every Z is multiplied by dValue when sWhat is "one", or
+    ''' Writes a new feature class. Every Z is multiplied by dValue when sWhat is "Z", or
     ''' increased by dValue for any other sWhat. Returns Nothing on empty input, failure or cancel.
     ''' </summary>
     Public Function ETS_MultiplyOffsetZs(ByVal pInFeatureClass As IFeatureClass, _
@@ -45,7 +45,7 @@ Friend Module ZValueProcessing
 
         Try
 
-            If sWhat = "one" Then
+            If sWhat = "Z" Then
                 sMessage = "Multiplying z coordinates"
             Else
                 sMessage = "Adding to z coordinates"
@@ -121,7 +121,7 @@ Friend Module ZValueProcessing
                                     pPt2 = pInGeometry
                                     pPt1 = New PointClass
                                     pPt1.PutCoords(pPt2.X, pPt2.Y)
-                                    If sWhat = "one" Then
+                                    If sWhat = "Z" Then
                                         pPt1.Z = pPt2.Z * dValue
                                     Else
                                         pPt1.Z = pPt2.Z + dValue
@@ -131,10 +131,11 @@ Friend Module ZValueProcessing
                                     pZAware2 = pPt1
                                     pZAware2.ZAware = True
                                     pFeatureBuffer.Shape = pPt1
+                                    pInGeometry = pPt1
                                 Case Else
                                     Dim pZ2 As IZCollection
                                     pZ2 = pInGeometry
-                                    If sWhat = "one" Then
+                                    If sWhat = "Z" Then
                                         ' Example: Z 120 with dValue 1.5 becomes 180. Through
                                         ' OffsetZs with dValue -20 it becomes 100.
                                         pZ2.MultiplyZs(dValue)

@@ -152,7 +152,9 @@ Namespace ESRI.ArcGIS.Geodatabase
                     If ds.GetLayerByName(fc.LayerName) IsNot Nothing Then Throw New IO.IOException("Feature class " & fc.LayerName & " already exists in " & fc.Source)
                 End If
                 Dim srs = SrsOf(gdef.SpatialReference)
-                Dim l = ds.CreateLayer(fc.LayerName, srs, OgrBridge.LayerType(gdef.GeometryType, gdef.HasZ, Not IsFolder(ws)), Nothing)
+                ' A multipatch shapefile is written as one (shape type 31).
+                Dim opts = If(IsFolder(ws) AndAlso gdef.GeometryType = esriGeometryType.esriGeometryMultiPatch, {"SHPT=MULTIPATCH"}, Nothing)
+                Dim l = ds.CreateLayer(fc.LayerName, srs, OgrBridge.LayerType(gdef.GeometryType, gdef.HasZ, Not IsFolder(ws)), opts)
                 srs?.Dispose()
                 For i = 0 To fields.FieldCount - 1
                     NewField(l, fields.Field(i))
@@ -230,7 +232,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 row.Values(a + 2) = ReadValue(fc, f, a)
             Next
             Dim g = f.GetGeometryRef()
-            If g IsNot Nothing Then row.Shape = OgrBridge.FromOgr(g, fc.SpatialReference)
+            If g IsNot Nothing Then row.Shape = If(fc.ShapeType = esriGeometryType.esriGeometryMultiPatch, OgrBridge.MultiPatchFromOgr(g, fc.SpatialReference), OgrBridge.FromOgr(g, fc.SpatialReference))
             Return row
         End Function
         Private Function ReadValue(fc As FeatureClassClass, f As Feature, a As Integer) As Object

@@ -10,7 +10,7 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
 
         ' The OGR layer type of a shape type; shapefiles keep lines and polygons single, geodatabases multi.
-        ' A multipatch is stored as polygons with Z.
+        ' A multipatch is stored as polygons with Z (a shapefile of the multipatch shape type, see FeatureStore.Create).
         Public Function LayerType(t As esriGeometryType, hasZ As Boolean, multi As Boolean) As wkbGeometryType
             Select Case t
                 Case esriGeometryType.esriGeometryPoint : Return Kind(1, hasZ)
@@ -22,9 +22,11 @@ Namespace ESRI.ArcGIS.Geometry
             Throw New NotSupportedException("A feature class of " & t.ToString())
         End Function
 
-        ' The shape type of an OGR layer type (flat, 2.5D or ISO), and whether it has Z.
+        ' The shape type of an OGR layer type (flat, 2.5D or ISO), and whether it has Z. OGR's shapefile driver
+        ' gives a multipatch shapefile the unknown type.
         Public Function ShapeType(t As wkbGeometryType, ByRef hasZ As Boolean) As esriGeometryType
             Dim v = CInt(t)
+            If v = 0 Then hasZ = True : Return esriGeometryType.esriGeometryMultiPatch
             hasZ = (v And Z25D) <> 0 OrElse ((v And &HFFFF) \ 1000) Mod 2 = 1
             Select Case (v And &HFFFF) Mod 1000
                 Case 1 : Return esriGeometryType.esriGeometryPoint
@@ -111,6 +113,23 @@ Namespace ESRI.ArcGIS.Geometry
         Private Function Parts(g As OgrGeometry) As IEnumerable(Of OgrGeometry)
             Return Enumerable.Range(0, g.GetGeometryCount()).Select(Function(i) g.GetGeometryRef(i))
         End Function
+
+        ' A multipatch of the OGR geometry of a multipatch feature (polygons, triangles, TINs or a collection of
+        ' them): every ring becomes a ring part.
+        Public Function MultiPatchFromOgr(g As OgrGeometry, sr As ISpatialReference) As IGeometry
+            Dim mp As New MultiPatchClass With {.SpatialReference = sr, .ZAware = True}
+            AddRings(mp, g)
+            Return mp
+        End Function
+        Private Sub AddRings(mp As MultiPatchClass, g As OgrGeometry)
+            If g.GetGeometryCount() = 0 Then
+                If g.GetPointCount() > 0 Then mp.Parts.Add(Points(g, True)) : mp.PartKinds.Add(esriGeometryType.esriGeometryRing)
+                Return
+            End If
+            For Each p In Parts(g)
+                AddRings(mp, p)
+            Next
+        End Sub
 
         ' The stand-in shape of an OGR geometry; polygon rings come clockwise outside, counter-clockwise for holes.
         Public Function FromOgr(g As OgrGeometry, sr As ISpatialReference) As IGeometry
