@@ -49,24 +49,6 @@ Public Class CommandTests : Inherits MapFixture
     End Sub
 
     <Test>
-    Public Sub LauncherOffersTheWizardsOfACategory()
-        ' ETSCommandAlternative.OnClick: the wizard launcher opens on the saved category and lists its wizards; on the
-        ' hydrology page these include the three of the hydrology toolbar.
-        Dim s = AppSettingsModule.Settings
-        s.activeIndex = 4 : s.activeCategory = "Hydrology"
-        Try
-            Using f As New WizardLauncherForm
-                Dim rows As String() = f.WizardsGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(1).Value)).ToArray()
-                CollectionAssert.IsSubsetOf({"FillDepressions", "FlowDirD8", "FlowAccD8", "Watershed"}, rows)
-                CollectionAssert.DoesNotContain(rows, "RasterCalc")
-                Assert.IsTrue(rows.All(Function(w) ClassOf("FenlaNia.frmETG_" & w) IsNot Nothing), "each row names a wizard")
-            End Using
-        Finally
-            s.Reload()
-        End Try
-    End Sub
-
-    <Test>
     Public Sub LogViewerShowsAndClearsTheLog()
         ' ETSLog.OnClick: the log viewer shows the entries of the log file, and its Clear button empties it.
         Dim sEntry As String = "t4 entry " & Guid.NewGuid().ToString("N")

@@ -76,16 +76,37 @@ Public Class FormTests : Inherits MapFixture
         Return f
     End Function
 
+    ' The metadata tokens that a form's InitializeComponent stores to or calls: a control it creates is stored in its
+    ' field, or (WithEvents) handed to the field's property setter.
+    Private Shared Function DesignerTokens(ByVal t As Type) As HashSet(Of Integer)
+        Dim tokens As New HashSet(Of Integer)
+        Dim m As MethodInfo = t.GetMethod("InitializeComponent", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+        If m Is Nothing Then Return tokens
+        Dim il() As Byte = m.GetMethodBody().GetILAsByteArray()
+        For i As Integer = 0 To il.Length - 5
+            If il(i) = &H7D OrElse il(i) = &H28 OrElse il(i) = &H6F Then tokens.Add(BitConverter.ToInt32(il, i + 1))
+        Next
+        Return tokens
+    End Function
+
+    Private Shared Function DesignerCreates(ByVal t As Type, ByVal fi As FieldInfo, ByVal tokens As HashSet(Of Integer)) As Boolean
+        If tokens.Contains(fi.MetadataToken) Then Return True
+        Dim p As PropertyInfo = t.GetProperty(fi.Name.TrimStart("_"c), BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+        Return p IsNot Nothing AndAlso p.GetSetMethod(True) IsNot Nothing AndAlso tokens.Contains(p.GetSetMethod(True).MetadataToken)
+    End Function
+
     <Test>
     Public Sub EveryFormOpens()
-        ' Every form constructs and shows with each control its designer declares; the wizards list the map's layers.
+        ' Every form constructs and shows with each control its designer creates; the wizards list the map's layers.
         Dim failed As New List(Of String)
         Using profile As New FenlaNia.frmETS_Profile
             For Each t As Type In GetType(FenlaNia.IXLABEXFactory).Assembly.GetTypes().Where(Function(x) GetType(Form).IsAssignableFrom(x) AndAlso Not x.IsAbstract)
                 Try
                     Using f As Form = Open(t, profile)
+                        Dim tokens As HashSet(Of Integer) = DesignerTokens(t)
                         Dim missing = t.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly).
-                            Where(Function(fi) GetType(Control).IsAssignableFrom(fi.FieldType) AndAlso fi.GetValue(f) Is Nothing).Select(Function(fi) fi.Name).ToArray()
+                            Where(Function(fi) GetType(Control).IsAssignableFrom(fi.FieldType) AndAlso DesignerCreates(t, fi, tokens) AndAlso fi.GetValue(f) Is Nothing).
+                            Select(Function(fi) fi.Name).ToArray()
                         If Not f.Visible OrElse f.Controls.Count = 0 OrElse missing.Length > 0 Then failed.Add(t.Name & " lacks " & String.Join(", ", missing))
                     End Using
                 Catch ex As Exception

@@ -107,7 +107,7 @@ Public Class GpRasterAnalysisToolTests
     <Test>
     Public Sub RasterCalculatorExpression()
         Dim a As String = Raster("dem.tif", DataType.GDT_Float32), b As String = Raster("int.tif", DataType.GDT_Int32)
-        Assert.AreEqual("...", Flags(Check("RasterCalculator", a, b, "", "", "", "a + b * 2"), 0, 1, 5))
+        Assert.AreEqual("...", Flags(Check("RasterCalculator", a, b, "", "", "", "ceiling(a) + b * 2"), 0, 1, 5), "with a function of the engine's parser")
         Dim msgs As IGPMessages = Check("RasterCalculator", a, b, "", "", "", "a + c")
         Assert.AreEqual("E", Flags(msgs, 5), "raster C is not given")
         StringAssert.EndsWith("c", msgs.GetMessage(5).Description)

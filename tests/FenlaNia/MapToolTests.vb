@@ -7,6 +7,8 @@ Imports HydrologyTests
 Imports OSGeo.GDAL
 Imports OSGeo.OGR
 Imports RasterTools
+Imports System.Reflection
+Imports ESRI.ArcGIS.ADF.BaseClasses
 
 Namespace FenlaNiaTests
 ''' <summary>
@@ -97,75 +99,112 @@ Public MustInherit Class MapFixture : Inherits WorkerFixture
 End Class
 
 ''' <summary>
-''' The work behind the licence gate of each map tool (ETS_*, PRIVALIN_*), done as the tool's mouse handlers do it on a
-''' map with layers the test makes: the mouse point turned into map coordinates, the surface layer picked by its name,
-''' then the helper or worker the tool hands them to. Workers with tests of their own (HydrologyWorkerTests) are not
-''' checked again.
+''' Each map tool (ETS_*, PRIVALIN_*) as ArcMap drives it, on a map with layers the test makes: the tool is created, given
+''' the state its OnCreate sets after the licence check (which refuses), selected (OnClick), and fed the mouse at the
+''' screen pixels of map points, as the host example feeds it. A message box a tool shows is noted and closed, as a user
+''' would. Not here, as their work stops at hidden strings: ETS_PolylineOnSurface (the draped line is drawn with the
+''' document's default symbol of a hidden type name, the marker symbol, which is no line symbol; the edit session's
+''' editor is found by a hidden id), ETS_PolygonOnSurface (OnDblClick picks the surface by hidden type strings),
+''' ETS_ProfileFeature and ETS_PointWatershed (their layer type tests are hidden strings; the watershed worker is tested
+''' in HydrologyWorkerTests).
 ''' </summary>
 <TestFixture>
 Public Class MapToolTests : Inherits MapFixture
 
-    ' The 5 by 5 D8 grid of StreamTests (outlet at column 2, row 4) as the layer "fdir" the tool is pointed at.
-    Private Function ClickOnFlowDirections(ByVal x As Double, ByVal y As Double, ByRef pDir As IRasterDataset2) As IPoint
-        AddRaster("fdir", 5, 5, Function(c, r) StreamTests.Dirs(c + 5 * r), DataType.GDT_Int32)
-        ShowLayers()
-        AppGlobals.ProfileCaption = "fdir"
-        Assert.AreEqual(CEtsSFC.RasterSurface, LayerQueries.FenlaNiaLayerType("fdir"), "a raster surface")
-        Dim pLayer As IRasterLayer = LayerQueries.ET_GetRasterLayer("fdir")
-        ' The tool's D8 check (GridHelpers.ETG_IsFlowDirD8) reads the band as IRasterProps, which the stand-in's band is not.
-        pDir = RasterOperations.ETG_RasterDatasetFromLayer(pLayer)
-        Dim p As IPoint = Click(x, y), env As IEnvelope = pLayer.AreaOfInterest
-        Assert.IsTrue(p.X > env.XMin AndAlso p.X < env.XMax AndAlso p.Y > env.YMin AndAlso p.Y < env.YMax, "inside the layer")
-        Dim pSearch As IPoint = New PointClass
-        pSearch.PutCoords(p.X, p.Y)
-        pSearch.SpatialReference = pMap.SpatialReference
-        Return pSearch
+    Private ReadOnly boxes As New List(Of String)
+    Private WithEvents watch As New System.Windows.Forms.Timer With {.Interval = 200}
+
+    Private Sub watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles watch.Tick
+        For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().ToArray()
+            If f.GetType().Name = "MessageBoxForm" Then
+                boxes.Add(f.Text)
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    <SetUp>
+    Public Sub WatchBoxes()
+        boxes.Clear()
+        watch.Start()
+    End Sub
+
+    <TearDown>
+    Public Sub CloseWindows()
+        watch.Stop()
+        If AppGlobals.ProfileForm IsNot Nothing Then AppGlobals.ProfileForm.Dispose()
+        AppGlobals.ProfileForm = Nothing
+    End Sub
+
+    ' A field or (WithEvents) property of the tool, as its OnCreate sets it after the licence check.
+    Private Shared Sub SetMember(ByVal o As Object, ByVal sName As String, ByVal v As Object)
+        Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim p As PropertyInfo = o.GetType().GetProperty(sName, Flags)
+        If p IsNot Nothing Then p.SetValue(o, v) Else o.GetType().GetField(sName, Flags).SetValue(o, v)
+    End Sub
+
+    ' A method the tool's OnCreate runs after the licence check.
+    Private Shared Sub Run(ByVal o As Object, ByVal sName As String)
+        o.GetType().GetMethod(sName, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(o, Nothing)
+    End Sub
+
+    Private ReadOnly Property App As MxApplicationClass
+        Get
+            Return CType(ElevationTools.MxApplication, MxApplicationClass)
+        End Get
+    End Property
+
+    ' The mouse of the host at map point (x, y): its screen pixel at 10 pixels a metre.
+    Private Function Px(ByVal x As Double, ByVal y As Double) As Integer()
+        Dim b As IEnvelope = CType(pMap, IActiveView).Extent
+        Return {CInt((x - b.XMin) * 10), CInt((b.YMax - y) * 10)}
     End Function
+
+    Private Sub Press(ByVal pTool As BaseTool, ByVal x As Double, ByVal y As Double)
+        Dim p() As Integer = Px(x, y)
+        pTool.OnMouseDown(1, 0, p(0), p(1))
+    End Sub
+
+    Private Sub MoveTo(ByVal pTool As BaseTool, ByVal x As Double, ByVal y As Double)
+        Dim p() As Integer = Px(x, y)
+        pTool.OnMouseMove(1, 0, p(0), p(1))
+    End Sub
+
+    Private Sub Release(ByVal pTool As BaseTool, ByVal x As Double, ByVal y As Double)
+        Dim p() As Integer = Px(x, y)
+        pTool.OnMouseUp(1, 0, p(0), p(1))
+    End Sub
 
     ' z = 10 * row + column on the 6 by 6 DEM "dem", the surface the tools are pointed at.
     Private Shared Function Z(ByVal c As Integer, ByVal r As Integer) As Double
         Return 10 * r + c
     End Function
 
-    ' Whether z is the height of a cell touching (x, y) (a vertex on a cell edge may take either side).
-    Private Shared Function OnSurface(ByVal v() As Double) As Boolean
-        For Each dx As Double In {-0.000001, 0.000001}
-            For Each dy As Double In {-0.000001, 0.000001}
-                If Math.Abs(Z(CInt(Math.Floor((v(0) + dx - 1000) / 10)), CInt(Math.Floor((2000 - v(1) - dy) / 10))) - v(2)) < 0.0001 Then Return True
-            Next
-        Next
-        Return False
-    End Function
-
-    Private Function DemLayer() As IRasterLayer
-        Dim pLayer As IRasterLayer = AddRaster("dem", 6, 6, AddressOf Z)
+    ' The DEM as the surface chosen in the surface combo (AppGlobals.ProfileName).
+    Private Sub DemLayer()
+        AddRaster("dem", 6, 6, AddressOf Z)
         ShowLayers()
         AppGlobals.ProfileName = "dem"
-        Assert.AreEqual(CEtsSFC.RasterSurface, LayerQueries.FenlaNiaLayerType("dem"), "a raster surface")
-        Return pLayer
-    End Function
+    End Sub
 
-    Private Shared Function Line(ByVal p1 As IPoint, ByVal p2 As IPoint) As IPolyline
-        Dim pLine As IPolyline = New PolylineClass
-        pLine.FromPoint = p1 : pLine.ToPoint = p2
-        Return pLine
-    End Function
-
-    Private Shared Function MarkersOf(ByVal g As List(Of IElement), ByVal sName As String) As List(Of IPoint)
-        Return g.Where(Function(e) TypeOf e Is IMarkerElement AndAlso CStr(CType(e, IElementProperties2).CustomProperty) = sName).Select(Function(e) CType(e.Geometry, IPoint)).ToList()
+    Private Shared Function MarkersOf(ByVal g As List(Of IElement), ByVal sName As String) As List(Of Double())
+        Return g.Where(Function(e) TypeOf e Is IMarkerElement AndAlso CStr(CType(e, IElementProperties2).CustomProperty) = sName).
+            Select(Function(e) New Double() {CType(e.Geometry, IPoint).X, CType(e.Geometry, IPoint).Y}).ToList()
     End Function
 
     <Test>
+    <Ignore("needs the stand-in's IRubberBand.TrackNew to track the press, moves and release the host feeds")>
     Public Sub CrossSectionLineReplacesTheLastAndIsStored()
-        ' ETS_DrawCrossSecLine.OnMouseDown after its rubber band (IRubberBand.TrackNew, which the stand-in does not do):
-        ' the last section line is deleted, the new one drawn in red, then stored in the map's layer "CrossSections".
+        ' ETS_DrawCrossSecLine: a drag draws the section line in red in place of the last one and stores it in the map's
+        ' layer "CrossSections".
         AddShapes(g_pRect_Line, wkbGeometryType.wkbLineString, MakeLine(1000, 1000, 1010, 1010))
         DemLayer()
-        For Each pLine As IPolyline In {Line(Click(1005, 1995), Click(1055, 1945)), Line(Click(1015, 1955), Click(1045, 1985))}
-            MapDrawingHelpers.ETS_DeleteGraphicElements(g_pProfile_DrawLine, True, False)
-            MapDrawingHelpers.ETS_DrawPolyline(pLine, True, g_pProfile_DrawLine, Drawing.Color.Red.ToArgb, 1, 0)
-            pLine.SpatialReference = pMap.SpatialReference
-            Assert.IsTrue(ProfileGenerator.ET_AddFeature(pLine, g_pRect_Line), "stored")
+        Dim pTool As New FenlaNia.ETS_DrawCrossSecLine
+        pTool.OnClick()
+        For Each xy As Double() In {New Double() {1005, 1995, 1055, 1945}, New Double() {1015, 1955, 1045, 1985}}
+            Press(pTool, xy(0), xy(1))
+            MoveTo(pTool, (xy(0) + xy(2)) / 2, (xy(1) + xy(3)) / 2)
+            Release(pTool, xy(2), xy(3))
         Next
         Dim g = Graphics()
         Assert.AreEqual(1, g.Count, "one section line")
@@ -179,151 +218,64 @@ Public Class MapToolTests : Inherits MapFixture
 
     <Test>
     Public Sub VisibilityLineMarksItsEnds()
-        ' ETS_DrawVisLine.OnMouseDown/OnMouseUp: the line from press to release, its start tested on the surface, one start
-        ' and one end marker (a new line replaces both); the profile window it then opens is the chart's work.
+        ' ETS_DrawVisLine: a drag from press to release on the surface puts one start and one end marker (a new drag
+        ' replaces both) and hands the line to the profile window, which draws its visibility along it on the map; a drag
+        ' that starts off the surface is refused with a message.
         DemLayer()
-        For Each xy As Double() In {New Double() {1015, 1985, 1045, 1955}, New Double() {1025, 1975, 1055, 1945}}
-            Dim pStart As IPoint = Click(xy(0), xy(1)), pEnd As IPoint = Click(xy(2), xy(3))
-            pStart.SpatialReference = pMap.SpatialReference : pEnd.SpatialReference = pMap.SpatialReference
-            Assert.AreEqual(Z(CInt(xy(0) - 1000) \ 10, CInt(2000 - xy(1)) \ 10), ToolHelpers.ET_GetVerticalPosition("dem", pStart), 0.0001, "start on the surface")
-            Assert.Greater(Line(pStart, pEnd).Length, 0)
-            MapDrawingHelpers.ETS_DeleteGraphicElements(c_sLSTmColl, True, False)
-            MapDrawingHelpers.ETS_DeleteGraphicElements(c_sLSEtrM, True, False)
-            AppGlobals.StartPoint = pStart : AppGlobals.EndPoint = pEnd
-            MapDrawingHelpers.ETS_DrawVisibilitySymbol(AppGlobals.StartPoint, c_sLSTmColl)
-            MapDrawingHelpers.ETS_DrawVisibilitySymbol(AppGlobals.EndPoint, c_sLSEtrM)
+        Dim pTool As New FenlaNia.ETS_DrawVisLine
+        pTool.OnClick()
+        For Each xy As Double() In {New Double() {1015, 1985, 1045, 1955}, New Double() {1025, 1975, 1055, 1945}, New Double() {1065, 1985, 1035, 1965}}
+            Press(pTool, xy(0), xy(1))
+            MoveTo(pTool, xy(2), xy(3))
+            Release(pTool, xy(2), xy(3))
         Next
         Dim g = Graphics()
-        Assert.AreEqual(2, g.Count)
-        Assert.AreEqual({1025.0, 1975.0}, {MarkersOf(g, c_sLSTmColl).Single().X, MarkersOf(g, c_sLSTmColl).Single().Y})
-        Assert.AreEqual({1055.0, 1945.0}, {MarkersOf(g, c_sLSEtrM).Single().X, MarkersOf(g, c_sLSEtrM).Single().Y})
-        Assert.AreEqual(AppGlobals.NullDistance, ToolHelpers.ET_GetVerticalPosition("dem", Click(1065, 1985)), "a start off the surface is refused")
+        Assert.AreEqual({1025.0, 1975.0}, MarkersOf(g, c_sLSTmColl).Single())
+        Assert.AreEqual({1055.0, 1945.0}, MarkersOf(g, c_sLSEtrM).Single())
+        Dim env As IEnvelope = g.Single(Function(e) Not TypeOf e Is IMarkerElement).Geometry.Envelope
+        Assert.AreEqual({1025.0, 1945.0, 1055.0, 1975.0}, {env.XMin, env.YMin, env.XMax, env.YMax}, "the visibility of the second line")
+        Assert.AreEqual(1, boxes.Count, "the third line refused")
+        Assert.AreEqual("dem", AppGlobals.ProfileForm.ProfileTreeList.Items(0).Text, "the profile window lists the surface's profile")
     End Sub
 
     <Test>
     Public Sub ObserverMovesAgainstAFixedTarget()
-        ' ETS_DrawVisObserver.OnMouseDown: the click is tested on the surface chosen in the surface combo; the observer
-        ' marker moves, the target marker stays.
+        ' ETS_DrawVisObserver: a click on the surface chosen in the surface combo moves the observer marker; the target
+        ' stays, and the line from observer to target goes to the profile window.
         DemLayer()
         AppGlobals.ProfileOptions.LayerComboBox.Items.Clear()
         AppGlobals.ProfileOptions.LayerComboBox.Items.Add("dem")
         AppGlobals.ProfileOptions.LayerComboBox.SelectedIndex = 0
         AppGlobals.EndPoint = Click(1055, 1945)
-        MapDrawingHelpers.ETS_DrawVisibilitySymbol(AppGlobals.EndPoint, c_sLSEtrM)
-        For Each xy As Double() In {New Double() {1005, 1995}, New Double() {1035, 1965}}
-            Dim p As IPoint = Click(xy(0), xy(1))
-            Assert.AreEqual(Z(CInt(xy(0) - 1000) \ 10, CInt(2000 - xy(1)) \ 10), ToolHelpers.ET_GetVerticalPosition(AppGlobals.ProfileOptions.LayerComboBox.Text, p), 0.0001)
-            MapDrawingHelpers.ETS_DeleteGraphicElements(c_sLSTmColl, True, False)
-            AppGlobals.StartPoint = p
-            AppGlobals.StartPoint.SpatialReference = pMap.SpatialReference
-            MapDrawingHelpers.ETS_DrawVisibilitySymbol(AppGlobals.StartPoint, c_sLSTmColl)
-        Next
-        Dim g = Graphics()
-        Assert.AreEqual(1035.0, MarkersOf(g, c_sLSTmColl).Single().X)
-        Assert.AreEqual(1055.0, MarkersOf(g, c_sLSEtrM).Single().X)
-        Assert.AreEqual(Math.Sqrt(2) * 20, Line(AppGlobals.StartPoint, AppGlobals.EndPoint).Length, 0.0001, "the line handed to the profile window")
+        Dim pTool As New FenlaNia.ETS_DrawVisObserver
+        pTool.OnClick()
+        Press(pTool, 1005, 1995)
+        Press(pTool, 1035, 1965)
+        Assert.AreEqual({1035.0, 1965.0}, MarkersOf(Graphics(), c_sLSTmColl).Single())
+        Assert.AreEqual({1035.0, 1965.0, 1055.0, 1945.0}, {AppGlobals.StartPoint.X, AppGlobals.StartPoint.Y, AppGlobals.EndPoint.X, AppGlobals.EndPoint.Y})
+        Assert.IsTrue(AppGlobals.ProfileForm.Visible, "the profile window")
     End Sub
 
     <Test>
-    Public Sub TargetMovesAndJoinsTheObserver()
-        ' ETS_DrawVisTarget.OnMouseDown: the target marker moves to the click; with an observer placed, the line from it to
-        ' the target goes to ETS_AddGraphicLine (whose default line symbol is picked by hidden strings, so it draws nothing).
+    Public Sub TargetMovesToTheClick()
+        ' ETS_DrawVisTarget: the target marker moves to each click; with an observer placed, the line from it goes to
+        ' ETS_AddGraphicLine (whose default line symbol is picked by hidden strings, so it draws nothing).
         DemLayer()
         Dim sTarget As String = g_resourcemanager.GetString("fenlaNia62.generalstrings.TargetGraphicLayerName")
         AppGlobals.StartPoint = Click(1005, 1995)
-        For Each xy As Double() In {New Double() {1045, 1955}, New Double() {1055, 1985}}
-            MapDrawingHelpers.ETS_DeleteGraphicElements(sTarget, True, False)
-            AppGlobals.EndPoint = Click(xy(0), xy(1))
-            AppGlobals.EndPoint.SpatialReference = pMap.SpatialReference
-            MapDrawingHelpers.ETS_DrawVisibilitySymbol(AppGlobals.EndPoint, sTarget)
-        Next
-        Dim g = Graphics()
-        Assert.AreEqual({1055.0, 1985.0}, {MarkersOf(g, sTarget).Single().X, MarkersOf(g, sTarget).Single().Y})
-        Assert.AreEqual(Math.Sqrt(50 * 50 + 10 * 10), Line(AppGlobals.StartPoint, AppGlobals.EndPoint).Length, 0.0001, "the line to the observer")
-    End Sub
-
-    <Test>
-    Public Sub PolylineDrapedOnTheSurface()
-        ' ETS_PolylineOnSurface: clicks build the line (NewLineFeedback), the double click drapes it on the surface layer
-        ' into a 3D line (then drawn by ETS_DrawPolylineGraphic, whose symbol is picked by hidden strings).
-        Dim pSR As ISpatialReference = CType(DemLayer(), IGeoDataset).SpatialReference
-        Dim pFeedback As INewLineFeedback = New NewLineFeedbackClass With {.Display = CType(pMap, IActiveView).ScreenDisplay}
-        pFeedback.Start(Click(1003, 1994))
-        pFeedback.AddPoint(Click(1031, 1951))
-        pFeedback.AddPoint(Click(1057, 1948))
-        Dim pLine As IPolyline = pFeedback.Stop()
-        pLine.SpatialReference = pMap.SpatialReference
-        pLine.Project(pSR)
-        Dim p3D As IPolyline = MapDrawingHelpers.ETS_ProfileAsPolyline(ProfileGenerator.ET_GzalsaZoFromLayerName("dem", pLine), pLine)
-        p3D.SpatialReference = pSR
-        p3D.Project(pMap.SpatialReference)
-        Dim v = Vertices(p3D)
-        Assert.Greater(v.Count, 5, "sampled along the line")
-        Assert.AreEqual({1003.0, 1994.0}, v(0).Take(2).ToArray())
-        Assert.AreEqual({1057.0, 1948.0}, v.Last().Take(2).ToArray())
-        For Each p In v
-            Assert.IsTrue(OnSurface(p), "vertex " & String.Join(",", p))
-        Next
-    End Sub
-
-    <Test>
-    Public Sub PolygonDrapedOnTheSurface()
-        ' ETS_PolygonOnSurface: clicks build the polygon (NewPolygonFeedback), the double click drapes its outline on the
-        ' surface layer into a 3D polygon (then drawn by ETS_DrawPolygonGraphic, whose symbol is picked by hidden strings).
-        Dim pSR As ISpatialReference = CType(DemLayer(), IGeoDataset).SpatialReference
-        Dim pFeedback As INewPolygonFeedback = New NewPolygonFeedbackClass With {.Display = CType(pMap, IActiveView).ScreenDisplay}
-        pFeedback.Start(Click(1003, 1997))
-        pFeedback.AddPoint(Click(1043, 1997))
-        pFeedback.AddPoint(Click(1043, 1957))
-        Dim pPolygon As IPolygon = pFeedback.Stop()
-        pPolygon.SpatialReference = pMap.SpatialReference
-        pPolygon.Project(pSR)
-        Dim pOutline As IPolyline = CType(CType(pPolygon, ITopologicalOperator2).Boundary, IPolyline)
-        Assert.AreEqual(40 + 40 + 40 * Math.Sqrt(2), pOutline.Length, 0.0001)
-        Dim p3D As IPolygon = MapDrawingHelpers.ETS_ProfileAsPolygon(ProfileGenerator.hc("dem", pOutline), pOutline)
-        p3D.SpatialReference = pSR
-        p3D.Project(pMap.SpatialReference)
-        Dim v = Vertices(p3D)
-        Assert.Greater(v.Count, 8, "sampled along the outline")
-        For Each p In v
-            Assert.IsTrue(OnSurface(p), "vertex " & String.Join(",", p))
-        Next
-        Assert.AreEqual(v(0), v.Last(), "closed")
-    End Sub
-
-    <Test>
-    Public Sub FeatureUnderTheClickGivesItsOutline()
-        ' ETS_ProfileFeature.OnMouseDown (after its layer type test, a hidden string): the polygon within the search
-        ' tolerance of the click is found and its outline is the profile line (drawn by ET_AddProfileElement, whose symbol
-        ' is picked by hidden strings); a click away finds nothing.
-        Dim pLayer As IFeatureLayer = AddShapes("parcels", wkbGeometryType.wkbPolygon, MakePolygon(1010, 1950, 1040, 1950, 1040, 1980, 1010, 1980))
-        ShowLayers()
-        AppGlobals.ProfileName = "parcels"
-        Dim pDoc As IMxDocument = CType(CType(ElevationTools.MxApplication, ESRI.ArcGIS.Framework.IApplication).Document, IMxDocument)
-        Dim pSR As ISpatialReference = CType(pLayer, IGeoDataset).SpatialReference
-        Dim Box = Function(x As Double, y As Double) As IEnvelope
-                      Dim p As IPoint = Click(x, y)
-                      p.SpatialReference = pMap.SpatialReference
-                      Dim env As IEnvelope = p.Envelope
-                      env.Expand(pDoc.SearchTolerance, pDoc.SearchTolerance, False)
-                      env.SpatialReference = pMap.SpatialReference
-                      env.Project(pSR)
-                      Return env
-                  End Function
-        Assert.AreEqual(0, ArcGisHelpers.ET_CountFeaturesSpatialy(Box(1005, 1965), pLayer.FeatureClass, pSR, ET_GetString(8341)), "nothing near")
-        Assert.AreEqual(1, ArcGisHelpers.ET_CountFeaturesSpatialy(Box(1009.5, 1965), pLayer.FeatureClass, pSR, ET_GetString(8341)))
-        Dim pFeature As IFeature = ArcGisHelpers.ET_FindFeaturesSpatialy(Box(1009.5, 1965), pLayer.FeatureClass, pSR, ET_GetString(8341)).NextFeature
-        Dim pOutline As IPolyline = CType(CType(pFeature.ShapeCopy, ITopologicalOperator2).Boundary, IPolyline)
-        Assert.AreEqual(1, CType(pOutline, IGeometryCollection).GeometryCount, "one path")
-        pOutline.SpatialReference = pFeature.Shape.SpatialReference
-        pOutline.Project(pSR)
-        Assert.AreEqual(120, pOutline.Length, 0.0001, "the profile line")
+        Dim pTool As New FenlaNia.ETS_DrawVisTarget
+        pTool.OnClick()
+        Press(pTool, 1045, 1955)
+        Press(pTool, 1055, 1985)
+        Assert.AreEqual({1055.0, 1985.0}, MarkersOf(Graphics(), sTarget).Single())
+        Assert.AreEqual({1055.0, 1985.0}, {AppGlobals.EndPoint.X, AppGlobals.EndPoint.Y})
     End Sub
 
     <Test>
     Public Sub GraphicUnderTheClickIsSelectedAndTagged()
-        ' ETS_ProfileGraphic.OnMouseDown: the graphic within the search tolerance of the click is selected alone and tagged
-        ' as the profile graphic; a polygon gives its outline as the line for the profile window.
+        ' ETS_ProfileGraphic: the graphic within the search tolerance of the click is selected alone and tagged as the
+        ' profile graphic (the tag leaves the one before), and the profile window opens on it; a click on nothing
+        ' selects nothing.
         DemLayer()
         MapDrawingHelpers.ETS_DrawPolyline(Line(Click(1005, 1995), Click(1055, 1995)), True, "a")
         Dim pSquare As IPointCollection = New PolygonClass
@@ -332,93 +284,102 @@ Public Class MapToolTests : Inherits MapFixture
         Next
         Dim pElement As IElement = New PolygonElementClass With {.Geometry = CType(pSquare, IGeometry)}
         CType(pMap, IGraphicsContainer).AddElement(pElement, 0)
-        Dim pDoc As IMxDocument = CType(CType(ElevationTools.MxApplication, ESRI.ArcGIS.Framework.IApplication).Document, IMxDocument)
-        Assert.IsNull(CType(pMap, IGraphicsContainer).LocateElements(Click(1025, 1940), pDoc.SearchTolerance), "nothing near")
-        Dim pEnum As IEnumElement = CType(pMap, IGraphicsContainer).LocateElements(Click(1040.5, 1965), pDoc.SearchTolerance)
-        pEnum.Reset()
-        Dim pFound As IElement = pEnum.Next()
-        Assert.AreSame(pElement, pFound)
+        Dim pTool As New FenlaNia.ETS_ProfileGraphic
+        pTool.OnClick()
         Dim pSel As IGraphicsContainerSelect = CType(pMap, IGraphicsContainerSelect)
-        pSel.UnselectAllElements()
-        pSel.SelectElement(pFound)
+        Press(pTool, 1025, 1940)
+        Assert.AreEqual(0, pSel.ElementSelectionCount, "nothing near")
+        Press(pTool, 1030, 1995.5)
+        Press(pTool, 1040.5, 1965)
         Assert.AreEqual(1, pSel.ElementSelectionCount)
-        Dim pOutline As IPolyline = CType(CType(pFound.Geometry, ITopologicalOperator2).Boundary, IPolyline)
-        Assert.AreEqual(1, CType(pOutline, IGeometryCollection).GeometryCount)
-        Assert.AreEqual(120, pOutline.Length, 0.0001)
+        Assert.AreSame(pElement, pSel.SelectedElement(0))
+        Dim tags = Graphics().Select(Function(e) CType(e, IElementProperties2).CustomProperty).ToArray()
+        Assert.AreEqual({Nothing, FenlaNia.ET_Constants.GraphicProfile}, tags, "the tag moved from the line to the square")
+        Assert.AreEqual(FenlaNia.ETS_Constants.sGRAPHICS, AppGlobals.ProfileCaption)
+        Assert.IsTrue(AppGlobals.ProfileForm.Visible, "the profile window")
+    End Sub
+
+    <Test>
+    Public Sub FlowTraceFromAClick()
+        ' ETS_FlowTrace on the flow direction layer chosen in the hydrologic combo: the path down from the clicked cell
+        ' (0,0) goes to a new layer of the map.
+        AddRaster("fdir", 5, 5, Function(c, r) StreamTests.Dirs(c + 5 * r), DataType.GDT_Int32)
+        ShowLayers()
+        AppGlobals.ProfileCaption = "fdir"
+        Dim pTool As New FenlaNia.ETS_FlowTrace
+        pTool.OnClick()
+        Press(pTool, 1004, 1996)
+        Assert.AreEqual(2, pMap.LayerCount, "the trace added")
+        Dim sFile As String = CType(pMap.Layer(0), IRasterLayer).FilePath
+        Try
+            Dim r() As Single = ReadSingles(sFile)
+            Assert.AreEqual({0, 6, 12, 17, 22}, Enumerable.Range(0, 25).Where(Function(i) r(i) = 1).ToArray())
+        Finally
+            For Each f As String In IO.Directory.GetFiles(IO.Path.GetDirectoryName(sFile), IO.Path.GetFileNameWithoutExtension(sFile) & ".*")
+                IO.File.Delete(f)
+            Next
+        End Try
+    End Sub
+
+    <Test>
+    Public Sub PointOnSurfaceLabelsTheHeight()
+        ' PRIVALIN_PointOnSurface (with the editor OnCreate looks up) outside an edit session: the surface height under
+        ' the click is written beside it with two decimals, with a marker at it; a click off the surface draws nothing.
+        AddRaster("dem", 6, 6, Function(c, r) 100 + 2.5 * c - r)
+        ShowLayers()
+        AppGlobals.ProfileName = "dem"
+        Dim pTool As New FenlaNia.PRIVALIN_PointOnSurface
+        SetMember(pTool, "m_application", App)
+        SetMember(pTool, "m_pEditor", App.Editor)
+        SetMember(pTool, "m_pEditorEvents", App.Editor)
+        pTool.OnClick()
+        Press(pTool, 1035, 1965)
+        Press(pTool, 1065, 1965)
+        Dim g = Graphics()
+        Assert.AreEqual(2, g.Count)
+        StringAssert.EndsWith(FormatNumber(104.5, 2), CType(g(0), ITextElement).Text)
+        Assert.AreEqual({1035.0, 1965.0}, {g(1).Geometry.Envelope.XMin, g(1).Geometry.Envelope.YMin})
+        Assert.AreEqual(1, boxes.Count, "NoData off the surface")
     End Sub
 
     <Test>
     Public Sub SurfaceComboDropsAChoiceNoLongerListed()
-        ' ETS_SurfaceLayerCombo (its combo is filled again on each change of the map): a choice is kept only while its layer
-        ' is listed. The surfaces and feature layers are asked for by hidden type strings, so none is listed here.
-        DemLayer()
+        ' ETS_SurfaceLayerCombo (the document and map events OnCreate hooks): a layer added to the map fills the combo
+        ' again, and a choice is kept only while its layer is listed. The surfaces are asked for by hidden type strings,
+        ' so none is listed here.
+        Dim pTool As New FenlaNia.ETS_SurfaceLayerCombo
+        Dim pDoc As IMxDocument = CType(App.Document, IMxDocument)
+        SetMember(pTool, "m_application", App)
+        SetMember(pTool, "m_mxDocument", pDoc)
+        SetMember(pTool, "m_map", pDoc.FocusMap)
+        AppGlobals.ProfileOptions.MxDocument = pDoc
+        Run(pTool, "SetupDocumentEvents")
+        AppGlobals.ProfileOptions.Application = App
         AppGlobals.ProfileOptions.LayerComboBox.Text = "removed"
-        Assert.IsTrue(ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions))
+        DemLayer()
         Assert.AreEqual(String.Empty, AppGlobals.ProfileOptions.LayerComboBox.Text)
     End Sub
 
     <Test>
     Public Sub HydroComboDropsAChoiceNoLongerListed()
-        ' PRIVALIN_HydroLayerCombo (its combo is filled again on each change of the map): as the surface combo, with the
-        ' hydrologic rasters asked for by a hidden type string.
-        DemLayer()
+        ' PRIVALIN_HydroLayerCombo (the document and map events OnCreate hooks): as the surface combo, with the hydrologic
+        ' rasters asked for by a hidden type string.
+        Dim pTool As New FenlaNia.PRIVALIN_HydroLayerCombo
+        Dim pDoc As IMxDocument = CType(App.Document, IMxDocument)
+        SetMember(pTool, "m_mxDocument", pDoc)
+        AppGlobals.RasterPicker.MxDocument = pDoc
+        Run(pTool, "PRIVALIN_RegisterDocumentEvents")
+        Run(pTool, "PRIVALIN_RegisterMapEvents")
+        AppGlobals.RasterPicker.ArcApplication = App
         AppGlobals.RasterPicker.RasterComboBox.Text = "removed"
-        Assert.IsTrue(ProfileGenerator.PRIVALIN_PopulateHydroCombo(AppGlobals.RasterPicker))
+        DemLayer()
         Assert.AreEqual(String.Empty, AppGlobals.RasterPicker.RasterComboBox.Text)
     End Sub
 
-    <Test>
-    Public Sub FlowTraceFromAClick()
-        ' ETS_FlowTrace.OnMouseDown: the path down from the clicked cell (0,0) goes to the layer named for the output.
-        Dim pDir As IRasterDataset2 = Nothing, sSaved As String = String.Empty
-        Dim pPoint As IPoint = ClickOnFlowDirections(1004, 1996, pDir)
-        Dim sName As String = TempRasterManager.ETG_GetHydroRasterName(g_resourcemanager.GetString("fenlaNia62.ETS_FlowTrace.PathName"), "")
-        StringAssert.EndsWith(".img", sName, "an output name")
-        ' The tool joins folder and name with the resource separator "\", which GDAL on this system takes as part of the name.
-        Dim sFull As String = IO.Path.Combine(TempPathTools.ET_CreateTempFolder(), sName)
-        Dim pOut As IRasterDataset2 = ModuleFlags2.ETG_Execute_FlowTrace(pDir, pPoint, sFull, sSaved)
-        TempRasterManager.ET_AddRasterLayerToMap(sName, pOut, pMap)
-        Assert.AreEqual(sName, pMap.Layer(0).Name)
-        Dim r() As Single = ReadSingles(CType(pMap.Layer(0), IRasterLayer).FilePath)
-        Assert.AreEqual({0, 6, 12, 17, 22}, Enumerable.Range(0, 25).Where(Function(i) r(i) = 1).ToArray())
-        For Each f As String In IO.Directory.GetFiles(IO.Path.GetDirectoryName(sFull), IO.Path.GetFileNameWithoutExtension(sName) & ".*")
-            IO.File.Delete(f)
-        Next
-    End Sub
-
-    <Test>
-    Public Sub PointWatershedFromAClick()
-        ' ETS_PointWatershed.OnMouseDown after its (hidden) layer type and output name: the cells draining to the
-        ' clicked junction (2,2) go to a layer of the map.
-        Dim pDir As IRasterDataset2 = Nothing, sSaved As String = String.Empty
-        Dim pPoint As IPoint = ClickOnFlowDirections(1021, 1979, pDir)
-        Dim pOut As IRasterDataset2 = ModuleFlags2.Raster_WatershedByPoint(pDir, pPoint, Out("ws.tif"), sSaved)
-        TempRasterManager.ET_AddRasterLayerToMap("ws", pOut, pMap)
-        Dim r() As Single = ReadSingles(CType(pMap.Layer(0), IRasterLayer).FilePath)
-        Assert.AreEqual(Enumerable.Range(0, 15).ToArray(), Enumerable.Range(0, 25).Where(Function(i) r(i) = 1).ToArray())
-    End Sub
-
-    <Test>
-    Public Sub PointOnSurfaceLabelsTheHeight()
-        ' PRIVALIN_PointOnSurface.OnMouseDown outside an edit session: the surface height under the click, written
-        ' beside it with two decimals, and a marker at it.
-        AddRaster("dem", 6, 6, Function(c, r) 100 + 2.5 * c - r)
-        ShowLayers()
-        AppGlobals.ProfileName = "dem"
-        Assert.AreEqual(CEtsSFC.RasterSurface, LayerQueries.FenlaNiaLayerType("dem"))
-        Dim p2 As IPoint = Click(1035, 1965)
-        p2.SpatialReference = pMap.SpatialReference
-        Dim dZ As Double = ProfileGenerator.PRIVALIN_Query_Point_Z("dem", p2)
-        Assert.AreEqual(100 + 2.5 * 3 - 3, dZ, 0.0001)
-        Dim pPoint As IPoint = New PointClass
-        pPoint.PutCoords(p2.X, p2.Y) : pPoint.Z = dZ
-        MapDrawingHelpers.PRIVALIN_DrawText(p2, FormatNumber(dZ, 2), True, "|", 0, "Points. 1", 10, True, False, False)
-        MapDrawingHelpers.PRIVALIN_DrawSymbol(pPoint, "Poly. 3")
-        Dim g = Graphics()
-        Assert.AreEqual(2, g.Count)
-        StringAssert.EndsWith(FormatNumber(104.5, 2), CType(g(0), ITextElement).Text)
-        Assert.AreEqual({1035.0, 1965.0}, {g(1).Geometry.Envelope.XMin, g(1).Geometry.Envelope.YMin})
-        Assert.AreEqual(-1000000000.0, ProfileGenerator.PRIVALIN_Query_Point_Z("dem", Click(1065, 1965)), "off the surface")
-    End Sub
+    Private Shared Function Line(ByVal p1 As IPoint, ByVal p2 As IPoint) As IPolyline
+        Dim pLine As IPolyline = New PolylineClass
+        pLine.FromPoint = p1 : pLine.ToPoint = p2
+        Return pLine
+    End Function
 End Class
 End Namespace

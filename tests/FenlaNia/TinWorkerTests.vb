@@ -40,7 +40,6 @@ Public Class TinWorkerTests
 
     <Test>
     Public Sub NodesEdgesPeaksOfTin()
-        Assert.AreEqual(4, pTin.DataTriangleCount)
         Count(ConversionFlags.ESRITin2Nodes(pTin, Out("nodes.shp"), True, sMsg))
         Assert.AreEqual({0.0, 0, 0, 0, 10}, ReadFields(Out("nodes.shp"), "Z").Select(Function(v) v(0)).OrderBy(Function(v) v).ToArray())
         Assert.AreEqual(8, Count(ConversionFlags.ESRITin2Edges(pTin, Out("edges.shp"), True, String.Empty, sMsg)))

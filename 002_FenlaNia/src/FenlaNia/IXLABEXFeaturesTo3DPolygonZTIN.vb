@@ -411,7 +411,7 @@ Public Class IXLABEXFeaturesTo3DPolygonZTIN
             ' If this sum of table entries is not 10, a log entry is written and the run ends
             ' without output and without adding any message.
             If 2 * LookupTables.SecondaryIndexes(5) + LookupTables.SecondaryIndexes(2) + LookupTables.SecondaryIndexes(9) <> 10 Then
-                bNoUse_Brother = LogFile.ET_WriteLogEntry(EmbeddedResources.GetAString(137), IGPFunction_DisplayName, True)
+                bNoUse_Brother = LogFile.ET_WriteLogEntry(EmbeddedResources.GetAString(137))
                 Exit Sub
             End If
 
@@ -419,7 +419,7 @@ Public Class IXLABEXFeaturesTo3DPolygonZTIN
             ' or a message.
             Dim IsBrown As Boolean = LookupTables2.CheckLicense(LookupTables2.GetLicenseInfo())
             If IsBrown = False Then
-                bNoUse_Brother = LogFile.ET_WriteLogEntry(EmbeddedResources.GetAString(137), IGPFunction_DisplayName, True)
+                bNoUse_Brother = LogFile.ET_WriteLogEntry(EmbeddedResources.GetAString(137))
                 Exit Sub
             End If
 

@@ -55,9 +55,9 @@ Public Class frmETS_InterPointOptions
                 Case 9 : Position9Radio.Checked = True
             End Select
 
-            ' Only surface entries are offered as surfaces.
+            ' Only InterProfile entries are offered as surfaces.
             For Each profile As ZalsaZo.layerDef In frmProf.cControl.colNames
-                If profile.pType = "surface" Then
+                If profile.pType = ZalsaZo.profileType.InterProfile Then
                     Me.SurfaceComboBox.Items.Add(profile.pName)
                 End If
             Next

@@ -85,8 +85,8 @@ Public Class frmETS_PointPointOptions
                     StackedCheck.Checked = pProfile.bStacked
             End Select
             For Each oLayerDef As FenlaNia.ZalsaZo.layerDef In fMainForm.cControl.colNames
-                ' Only layers whose pType is "surface" are offered as surfaces.
-                If oLayerDef.pType = "surface" Then SurfaceCombo.Items.Add(oLayerDef.pName)
+                ' Only layers whose pType is "5" are offered as surfaces.
+                If oLayerDef.pType = "5" Then SurfaceCombo.Items.Add(oLayerDef.pName)
             Next
             ' The combo is a DropDownList, so only a name already in the list above can be
             ' selected.

@@ -11,6 +11,7 @@ Partial Class frmETS_Profile
     Friend WithEvents CloseMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents OpenFileDialog As System.Windows.Forms.OpenFileDialog
     Friend WithEvents SaveProfileDialog As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents ProfileChart As FenlaNia.ZalsaZo.chartControl
     Friend WithEvents MainToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents ZoomInButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ZoomOutButton As System.Windows.Forms.ToolStripButton

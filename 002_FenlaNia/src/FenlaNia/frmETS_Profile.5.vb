@@ -196,7 +196,7 @@ Partial Public Class frmETS_Profile
             ' Profile, pPoint and pInter entries are looked up in ColProfiles by pName, and the
             ' cast must match pType or the tooltip falls back to an empty string.
             Select Case lyrObj.pType
-                Case "surface"
+                Case "profile"
                     obj = CType(Me.cControl.ColProfiles.Item(lyrObj.pName), ZalsaZo.Profile)
                     Return lyrObj.pName & " (" & obj.Type & " profile)"
                 Case "poi"

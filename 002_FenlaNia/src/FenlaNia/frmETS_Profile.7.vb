@@ -31,10 +31,10 @@ Partial Public Class frmETS_Profile
         If cControl.ColProfiles.Contains(lyrObj.pName) Then singlePoint = TryCast(cControl.ColProfiles(lyrObj.pName), ZalsaZo.pPoint)
         If singlePoint IsNot Nothing AndAlso singlePoint.definitionList IsNot Nothing AndAlso singlePoint.definitionList.Count > 0 Then
             For Each d As ZalsaZo.graphDefinition In singlePoint.definitionList
-                children.Add(New ZalsaZo.layerDef(d.pLabel, String.Empty, d.pImage))
+                children.Add(New ZalsaZo.legendDef(d.pLabel, String.Empty, d.pImage))
             Next
         Else
-            children.Add(New ZalsaZo.layerDef(String.Empty, String.Empty, lyrObj.pImage))
+            children.Add(New ZalsaZo.legendDef(String.Empty, String.Empty, lyrObj.pImage))
         End If
         Return children
     End Function

@@ -638,7 +638,7 @@ Partial Class frmETS_Profile
         '
         'ProfileColumn
         '
-        Me.ProfileColumn.AspectName = "pName"
+        Me.ProfileColumn.AspectName = "obj.Text"
         Me.ProfileColumn.FillsFreeSpace = True
         Me.ProfileColumn.IsEditable = False
         Me.ProfileColumn.MaximumWidth = 196

@@ -101,27 +101,15 @@ Module FormulaFunctions
     Private ReadOnly ParserRasterNames As String() = {"a", "b", "c", "d"}
     Private Const ParserNoDataName As String = "nodata"
 
-    ' A parser reading numbers with sDecSep as decimal sign, knowing the rasters A to D, NoData and
-    ' the functions of this module.
+    ' The engine's raster calculator parser (decimal sign sDecSep and its functions), knowing also
+    ' the rasters A to D and NoData.
     Public Function ET_InitParser(ByVal sDecSep As String) As Parser
-        Dim pParser As New Parser
-        If Not String.IsNullOrEmpty(sDecSep) Then pParser.SetDecSep(sDecSep.Chars(0))
-        pParser.SetArgSep(If(sDecSep = ",", ";"c, ","c))
+        Dim pParser As Parser = Global.Hydrology.MathFunctions.InitialiseParser(sDecSep)
         pParser.DefineVar(ParserNoDataName, ParserExtraVariable0)
         pParser.DefineVar(ParserRasterNames(0), ParserExtraVariable1)
         pParser.DefineVar(ParserRasterNames(1), ParserExtraVariable2)
         pParser.DefineVar(ParserRasterNames(2), ParserExtraVariable3)
         pParser.DefineVar(ParserRasterNames(3), ParserExtraVariable4)
-        pParser.DefineFun("ceil", AddressOf ceiling1)
-        pParser.DefineFun("round", AddressOf round1)
-        pParser.DefineFun("floor", AddressOf floor1)
-        pParser.DefineFun("not", AddressOf [Not])
-        pParser.DefineFun("sqr", AddressOf Square)
-        pParser.DefineFun("rad", AddressOf ToRadians)
-        pParser.DefineFun("if", AddressOf IfThen)
-        pParser.DefineFun("and", AddressOf [And])
-        pParser.DefineFun("or", AddressOf [Or])
-        pParser.DefineFun("xor", AddressOf [Xor])
         Return pParser
     End Function
 

@@ -175,7 +175,8 @@ Namespace ESRI.ArcGIS.Display
     End Class
     <Runtime.InteropServices.CoClass(GetType(AlgorithmicColorRampClass))> Public Interface AlgorithmicColorRamp : Inherits IAlgorithmicColorRamp : End Interface
 
-    ' Digitizing feedbacks: the vertices given so far; Stop hands back the shape.
+    ' Digitizing feedbacks: the vertices given so far; Stop hands back their shape (the stretch to the mouse
+    ' position of MoveTo is only drawn).
     Public MustInherit Class NewShapeFeedbackBase : Implements IDisplayFeedback
         Protected ReadOnly Points As New List(Of IPoint)
         Protected Current As IPoint
@@ -189,7 +190,7 @@ Namespace ESRI.ArcGIS.Display
             Points.Clear() : Points.Add(point) : Current = Nothing
         End Sub
         Protected Function Collect(g As PointListBase) As PointListBase
-            For Each p In Points.Concat(If(Current Is Nothing, New IPoint() {}, {Current}))
+            For Each p In Points
                 g.AddPoint(p)
             Next
             If Points.Count > 0 Then g.SpatialReference = Points(0).SpatialReference

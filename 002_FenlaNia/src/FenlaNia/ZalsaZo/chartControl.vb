@@ -105,7 +105,7 @@ Public Class chartControl
     Private Shared Function kindOf(ByVal o As Object) As String
         If TypeOf o Is pInter Then Return "inter"
         If TypeOf o Is pPoint Then Return "poi"
-        Return "surface"
+        Return profileType.InterProfile
     End Function
 
     ' Gives a profile its symbology and legend entry once.
@@ -114,12 +114,12 @@ Public Class chartControl
             Dim c = StyleParser.GetRandomColor()
             Dim ps As New profileSymbology(name, New BaseLine(c, 2, True), New Fill(c)) With {.Type = kind, .symbol = New Symbol(symbolType.Circle, c)}
             ps.fill.pTransparency = 60
-            ps.symbol.visible = kind <> "surface"
+            ps.symbol.visible = kind <> profileType.InterProfile
             ColSymbology.Add(ps, name)
         End If
         Dim def = colNames.Find(Function(l) l.pName = name)
         If def Is Nothing Then
-            def = New layerDef(name, kind, Nothing)
+            def = New legendDef(name, kind, Nothing)
             colNames.Add(def)
         End If
         def.pImage = createProfileImage(name)
@@ -144,7 +144,7 @@ Public Class chartControl
     ''' visibility analysis on it.
     ''' </summary>
     Public Sub analyzeProfile(ByVal prof As Profile)
-        register(prof.Name, "surface")
+        register(prof.Name, profileType.InterProfile)
         calculateExtent()
         anz(prof)
     End Sub
@@ -165,7 +165,7 @@ Public Class chartControl
         If Not ColSymbology.Contains(prName) Then Return bmp
         Dim ps As profileSymbology = ColSymbology(prName)
         Using g = Graphics.FromImage(bmp)
-            If ps.Type = "surface" Then ps.fill.Draw(g, New RectangleF(0, 8, 79, 11))
+            If ps.Type = profileType.InterProfile Then ps.fill.Draw(g, New RectangleF(0, 8, 79, 11))
             ps.line.Draw(g, New PointF() {New PointF(0, 8), New PointF(79, 8)})
             If ps.symbol IsNot Nothing AndAlso ps.symbol.visible Then ps.symbol.Draw(g, New Point(40, 10))
         End Using
@@ -466,5 +466,37 @@ Public Class chartControl
     End Sub
 #End Region
 
+End Class
+
+''' <summary>
+''' Legend types of the chart's entries (layerDef.pType). A surface profile, the profile that
+''' point and inter layers lie on, is "surface", as the profile window's surface lists ask.
+''' </summary>
+Public NotInheritable Class profileType
+    Public Const InterProfile As String = "surface"
+End Class
+
+''' <summary>
+''' A legend entry of the chart, a row of the profile window's list, whose column shows
+''' "obj.Text": obj is the entry and Text its name.
+''' </summary>
+Public Class legendDef
+    Inherits layerDef
+
+    Public Sub New(ByVal sName As String, ByVal sType As String, ByVal pLegend As Bitmap)
+        MyBase.New(sName, sType, pLegend)
+    End Sub
+
+    Public ReadOnly Property obj() As legendDef
+        Get
+            Return Me
+        End Get
+    End Property
+
+    Public ReadOnly Property Text() As String
+        Get
+            Return _name
+        End Get
+    End Property
 End Class
 End Namespace
