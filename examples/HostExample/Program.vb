@@ -209,23 +209,32 @@ Module Program
         ShowMap()
     End Sub
 
-    ' Selecting a tool calls its OnClick; then the mouse events at the screen point of each map coordinate.
+    ' Selecting a tool calls its OnClick; then the mouse events at the screen point of each map coordinate go to the map
+    ' window's mouse queue and from there to the tool, but for those a tracking call of the tool took on its own.
     Sub DragTool(progId As String, mouse As List(Of String()))
         Dim c = TryCast(Create(progId), BaseTool)
         If c Is Nothing Then Console.WriteLine("tool " & progId & ": no map tool of the product carries this ProgId") : Return
         If Not IsEnabled(c) Then Console.WriteLine("tool " & progId & ": disabled, ArcMap does not select it") : Return
         Try_(progId & ".OnClick", AddressOf c.OnClick)
         Dim b = CType(App.Document, IMxDocument).ActiveView.Extent
+        Dim sd = CType(CType(App.Document, IMxDocument).ActiveView.ScreenDisplay, ScreenDisplayClass)
         For Each m In mouse
             Dim xy = m(1).Split(","c).Select(Function(s) Double.Parse(s, CultureInfo.InvariantCulture)).ToArray()
-            Dim x = CInt((xy(0) - b.XMin) / b.Width * Pixels), y = CInt((b.YMax - xy(1)) / b.Height * Pixels)
-            Select Case m(0)
-                Case "--down" : Try_(progId & ".OnMouseDown", Sub() c.OnMouseDown(1, 0, x, y))
-                Case "--move" : Try_(progId & ".OnMouseMove", Sub() c.OnMouseMove(1, 0, x, y))
-                Case "--up" : Try_(progId & ".OnMouseUp", Sub() c.OnMouseUp(1, 0, x, y))
-            End Select
-            Console.WriteLine("tool " & progId & " " & m(0).Substring(2) & " at " & m(1) & " (screen " & x & "," & y & ")")
+            Dim action = If(m(0) = "--down", MouseAction.Press, If(m(0) = "--move", MouseAction.Move, MouseAction.Release))
+            sd.Mouse.Enqueue(New MouseEvent(action, CInt((xy(0) - b.XMin) / b.Width * Pixels), CInt((b.YMax - xy(1)) / b.Height * Pixels)))
         Next
+        Do While sd.Mouse.Count > 0
+            Dim e = sd.Mouse.Dequeue()
+            sd.MouseAt = e
+            Select Case e.Action
+                Case MouseAction.Press : Try_(progId & ".OnMouseDown", Sub() c.OnMouseDown(1, 0, e.X, e.Y))
+                Case MouseAction.Move : Try_(progId & ".OnMouseMove", Sub() c.OnMouseMove(1, 0, e.X, e.Y))
+                Case MouseAction.Release : Try_(progId & ".OnMouseUp", Sub() c.OnMouseUp(1, 0, e.X, e.Y))
+            End Select
+            Dim p = sd.DisplayTransformation.ToMapPoint(e.X, e.Y)
+            Console.WriteLine("tool " & progId & " " & e.Action.ToString().ToLowerInvariant() & " at " & p.X.ToString(CultureInfo.InvariantCulture) & "," & p.Y.ToString(CultureInfo.InvariantCulture) & " (screen " & e.X & "," & e.Y & ")" &
+                              If(sd.MouseAt IsNot e, "; the tool tracked the mouse to " & sd.MouseAt.X & "," & sd.MouseAt.Y, ""))
+        Loop
         ShowMap()
     End Sub
 

@@ -24,8 +24,10 @@ Public Class ConversionWorkerTests : Inherits WorkerFixture
     <Test>
     Public Sub DensityOfPoints()
         Dim sMsg As String = String.Empty, pPts As IFeatureClass = CellPoints("pts", {{0, 0}, {5, 5}}, {10, 20}, FieldType.OFTReal)
-        ' Radius one cell, coefficient 2: the point's cell gets 2 * 10 / (pi * 10^2).
-        Dim d() As Single = Cells(ModuleFlags.Density(pPts, Out("dens.tif"), "V", 10, 10, 2, sMsg), sMsg)
+        ' Radius one cell, coefficient 2: the point's cell gets 2 * 10 / (pi * 10^2). The tool's area units (1) are no cell
+        ' size: the cells take the default size for the points' 50 by 50 m extent, 10 m.
+        Dim d() As Single = Cells(ModuleFlags.Density(pPts, Out("dens.tif"), "V", 10, 1, 2, sMsg), sMsg)
+        Assert.AreEqual(36, d.Length)
         Assert.AreEqual(20 / (Math.PI * 100), d(0), 0.00001)
         Assert.AreEqual(40 / (Math.PI * 100), d(35), 0.00001)
     End Sub

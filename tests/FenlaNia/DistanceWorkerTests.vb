@@ -42,27 +42,31 @@ Public Class DistanceWorkerTests : Inherits WorkerFixture
         Dim sMsg As String = String.Empty, pSrc As IFeatureClass = Sources()
         Dim near() As Single = Cells(ModuleFlags.ETG_Voronoi(pSrc, Out("alloc.tif"), 10, "V", sMsg), sMsg)
         Assert.AreEqual(7, near(1)) : Assert.AreEqual(9, near(23))
-        ' Weight 3 shrinks the region of 9 to the cells next to it; cell 18 lies as far from both and is left out.
-        Dim weighted() As Single = Cells(ModuleFlags.ETG_Voronoi_Polygons(pSrc, Out("wv.tif"), "V", "W", 10, 0, sMsg), sMsg)
+        ' Weight 3 shrinks the region of 9 to the cells next to it; cell 18 lies as far from both and is left out. The
+        ' tool's cell reference coordinates (here the centre of cell 0) are no cell size: the cells are the default 10 m.
+        Dim weighted() As Single = Cells(ModuleFlags.ETG_Voronoi_Polygons(pSrc, Out("wv.tif"), "V", "W", 1005, 1995, sMsg), sMsg)
         Assert.AreEqual({19, 23, 24}, Enumerable.Range(0, 25).Where(Function(i) i <> 18 And weighted(i) = 9).ToArray())
     End Sub
 
     <Test>
     Public Sub CostFromWeightedSources()
+        ' The tools' optional data area and cell size left empty (0): the cells take the default size for the sources'
+        ' 40 by 40 m extent, 10 m.
         Dim sMsg As String = String.Empty, pSrc As IFeatureClass = Sources()
-        Dim alloc() As Single = Cells(ModuleFlags.CreateNewRaster(pSrc, Out("ca.tif"), "V", "W", 0, 10, sMsg), sMsg)
+        Dim alloc() As Single = Cells(ModuleFlags.CreateNewRaster(pSrc, Out("ca.tif"), "V", "W", 0, 0, sMsg), sMsg)
         Assert.AreEqual({19, 23, 24}, Enumerable.Range(0, 25).Where(Function(i) alloc(i) = 9).ToArray())
-        Dim dist() As Single = Cells(ModuleFlags.GetNewCostDistanceSourceRasterDataset(pSrc, Out("cd.tif"), "W", 0, 10, sMsg), sMsg)
+        Dim dist() As Single = Cells(ModuleFlags.GetNewCostDistanceSourceRasterDataset(pSrc, Out("cd.tif"), "W", 0, 0, sMsg), sMsg)
         Assert.AreEqual(40, dist(4), 0.0001) : Assert.AreEqual(30, dist(23), 0.0001)
     End Sub
 
     <Test>
     Public Sub CostOverACostRaster()
+        ' The cut-off left empty (0) spreads without limit.
         Dim sMsg As String = String.Empty, pCost As IRasterDataset2 = Cost()
-        Dim alloc() As Single = Cells(ModuleFlags.GPCostAllocationRaster(Sources(), pCost, Out("car.tif"), "V", 1000, sMsg), sMsg)
+        Dim alloc() As Single = Cells(ModuleFlags.GPCostAllocationRaster(Sources(), pCost, Out("car.tif"), "V", 0, sMsg), sMsg)
         Assert.AreEqual(7, alloc(6)) : Assert.AreEqual(9, alloc(18)) : Assert.AreEqual(Int16.MinValue, alloc(7))
         Dim pOne As IFeatureClass = CellPoints("one", {{2, 2}}, {1})
-        Dim dist() As Single = Cells(ModuleFlags.ETG_CostDistanceRasterFromPtCount(pOne, pCost, Out("cdr.tif"), 1000, sMsg), sMsg)
+        Dim dist() As Single = Cells(ModuleFlags.ETG_CostDistanceRasterFromPtCount(pOne, pCost, Out("cdr.tif"), 0, sMsg), sMsg)
         Assert.AreEqual(0, dist(12), 0.0001)
         Assert.AreEqual(2 * D, dist(2), 0.0001, "straight north is blocked")
     End Sub

@@ -39,7 +39,7 @@ Public Class FormTests : Inherits MapFixture
     <SetUp>
     Public Sub MakeMap()
         AddRaster("dem", 20, 20, Function(c, r) c + r)
-        AddRaster("d8", 20, 20, Function(c, r) 1, DataType.GDT_Byte)
+        AddRaster("d8", 20, 20, Function(c, r) 1, DataType.GDT_Int32)
         Dim pts() As Geometry = {New Geometry(wkbGeometryType.wkbPoint25D), New Geometry(wkbGeometryType.wkbPoint25D), New Geometry(wkbGeometryType.wkbPoint25D)}
         pts(0).AddPoint(1050, 1950, 3) : pts(1).AddPoint(1100, 1900, 5) : pts(2).AddPoint(1150, 1990, 4)
         Dim pPoints As IFeatureLayer = AddShapes("pts", wkbGeometryType.wkbPoint25D, pts)
@@ -121,6 +121,15 @@ Public Class FormTests : Inherits MapFixture
         End Using
         Assert.AreEqual(1, wizards.Count, String.Join(vbLf, wizards))
         StringAssert.StartsWith("frmETG_Watershed:", wizards(0))
+    End Sub
+
+    <Test>
+    Public Sub StreamLinkOffersTheD8Raster()
+        ' frmETG_StreamLink lists the map's flow-direction rasters as the engine writes them (Int32, the host's PT_LONG 8);
+        ' the Float32 DEM is none.
+        Using f As New FenlaNia.frmETG_StreamLink
+            Assert.AreEqual({"d8"}, f.LayerComboBox.Items.Cast(Of Object)().ToArray(), String.Join("|", boxes))
+        End Using
     End Sub
 
     <Test>

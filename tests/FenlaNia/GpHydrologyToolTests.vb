@@ -8,13 +8,14 @@ Namespace FenlaNiaTests
 Public Class GpHydrologyToolTests
     Inherits GpGridFixture
 
-    ' Flow direction, stream and accumulation grids must be integer rasters: integer inputs pass, a Float32 last input is refused.
+    ' Flow direction, stream and accumulation grids must be integer rasters: integer inputs pass, a Float64 last input is refused
+    ' (the host's pixel types 4 to 9 pass, which takes in Float32).
     <TestCase("FlowAccumulationD8", 1), TestCase("StrahlerStreamOrder", 2), TestCase("StreamLink", 2)>
     Public Sub IntegerInputs(ByVal sTool As String, ByVal nIn As Integer)
         Dim values() As String = Enumerable.Repeat(Raster("int.tif", DataType.GDT_Int32), nIn).ToArray()
         Dim idx() As Integer = Enumerable.Range(0, nIn).ToArray()
         Assert.AreEqual(New String("."c, nIn), Flags(Check(sTool, values), idx))
-        values(nIn - 1) = Raster("dem.tif", DataType.GDT_Float32)
+        values(nIn - 1) = Raster("dbl.tif", DataType.GDT_Float64)
         Assert.AreEqual(New String("."c, nIn - 1) & "E", Flags(Check(sTool, values), idx))
     End Sub
 
@@ -32,7 +33,7 @@ Public Class GpHydrologyToolTests
         Assert.AreEqual(esriGeometryType.esriGeometryPoint, pOut.ShapeType)
         Assert.IsTrue(CType(pOut, IDETable).Fields.FindField("GRID_CODE") >= 0)
         Assert.AreEqual(1060, CType(pOut, IDEGeoDataset).Extent.XMax, "the input's extent")
-        Assert.AreEqual("E", Flags(Check("ExtractOutlets", Raster("dem.tif", DataType.GDT_Float32)), 0))
+        Assert.AreEqual("E", Flags(Check("ExtractOutlets", Raster("dbl.tif", DataType.GDT_Float64)), 0))
     End Sub
 
     <Test>
@@ -48,7 +49,7 @@ Public Class GpHydrologyToolTests
         Assert.AreEqual("....", Flags(Check("StreamRasterToFeatures", r, r, Out("streams.shp"), Out("nodes.shp")), 0, 1, 2, 3))
         Assert.AreEqual(esriGeometryType.esriGeometryPolyline, CType(Value(2), IDEFeatureClass).ShapeType)
         Assert.AreEqual(esriGeometryType.esriGeometryPoint, CType(Value(3), IDEFeatureClass).ShapeType)
-        Assert.AreEqual("E", Flags(Check("StreamRasterToFeatures", Raster("dem.tif", DataType.GDT_Float32), r), 0))
+        Assert.AreEqual("E", Flags(Check("StreamRasterToFeatures", Raster("dbl.tif", DataType.GDT_Float64), r), 0))
     End Sub
 
     <Test>

@@ -8,7 +8,7 @@ Namespace FenlaNiaTests
 Public Class GpPart0RasterTests
     Inherits GpPart0Fixture
 
-    <TestCase("CleanBoundaries", -1, 0, "{dem}", "{intdem}")>
+    <TestCase("CleanBoundaries", -1, 0, "{dbldem}", "{intdem}")>
     <TestCase("ChangeRasterType", -1, 1, "out.tif", "{dem}", "", "8_Bit_Unsigned")>
     <TestCase("ClipRasterWithPolygons", -1, 2, "out.tif", "{dem}", "{poly}")>
     <TestCase("ClipRasterWithEnvelope", -1, 1, "out.tif", "{dem}", "", "{dem}")>

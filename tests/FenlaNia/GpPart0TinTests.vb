@@ -8,7 +8,7 @@ Imports OSGeo.OGR
 
 Namespace FenlaNiaTests
 ''' <summary>Tools of part 0 validated as the host calls them. Parameter texts may hold tokens that name test data made on
-''' first use: {dem}/{intdem} a Float32/Int32 raster, {poly}/{polyz} a 2D polygon/Polygon Z TIN (triangles) shapefile with
+''' first use: {dem}/{intdem}/{dbldem} a Float32/Int32/Float64 raster, {poly}/{polyz} a 2D polygon/Polygon Z TIN (triangles) shapefile with
 ''' field H, {lines}/{pts} lines/points with field V, {tin} a TIN folder, {mp} a multipatch shapefile, {wide} a polygon
 ''' shapefile of 40 fields, {dir} the test folder.</summary>
 Public MustInherit Class GpPart0Fixture
@@ -42,7 +42,7 @@ Public MustInherit Class GpPart0Fixture
 
     Private Function Token(ByVal v As String) As String
         If v Is Nothing OrElse Not v.Contains("{") Then Return v
-        For Each t In {"dem", "intdem", "poly", "polyz", "lines", "pts", "tin", "mp", "wide"}
+        For Each t In {"dem", "intdem", "dbldem", "poly", "polyz", "lines", "pts", "tin", "mp", "wide"}
             If v.Contains("{" & t & "}") Then v = v.Replace("{" & t & "}", Make(t))
         Next
         Return v.Replace("{dir}", sDir)
@@ -54,6 +54,7 @@ Public MustInherit Class GpPart0Fixture
         Select Case t
             Case "dem" : Dem("dem.tif", Function(x, y) x + y)
             Case "intdem" : WriteTif(sPath, N, N, Enumerable.Range(0, N * N).ToArray(), DataType.GDT_Int32, Grid(1000, 2000, 10), -9999)
+            Case "dbldem" : WriteTif(sPath, N, N, Enumerable.Range(0, N * N).Select(Function(i) CDbl(i)).ToArray(), DataType.GDT_Float64, Grid(1000, 2000, 10), -9999)
             Case "poly" : Features("poly", wkbGeometryType.wkbPolygon, {MakePolygon(0, 0, 20, 0, 20, 20, 0, 20)}, "H", {5})
             Case "polyz" ' the pyramid: four triangles from the corners of a 20 m square at 0 to its centre at 10
                 Features("polyz", wkbGeometryType.wkbPolygon25D, {MakePolygonZ(0, 0, 0, 20, 0, 0, 10, 10, 10), MakePolygonZ(20, 0, 0, 20, 20, 0, 10, 10, 10),

@@ -72,8 +72,15 @@ Public Class GpRasterAnalysisToolTests
 
     <Test>
     Public Sub GeneralCurvatureWantsFloat()
-        Assert.AreEqual(".", Flags(Check("GeneralCurvature", Raster("dem.tif", DataType.GDT_Float32)), 0))
+        ' Pixel types above the host's PT_FLOAT (9) pass.
+        Assert.AreEqual(".", Flags(Check("GeneralCurvature", Raster("dbl.tif", DataType.GDT_Float64)), 0))
         Assert.AreEqual("E", Flags(Check("GeneralCurvature", Raster("int.tif", DataType.GDT_Int32)), 0))
+    End Sub
+
+    <Test>
+    Public Sub AspectOpensARasterFileAsADataset()
+        ' A raster file is a raster dataset (DERasterDatasetType): opened as one, its Float64 cells pass the pixel check.
+        Assert.AreEqual(".", Flags(Check("RasterAspect", Raster("dbl.tif", DataType.GDT_Float64)), 0))
     End Sub
 
     <Test>
@@ -85,9 +92,10 @@ Public Class GpRasterAnalysisToolTests
 
     <Test>
     Public Sub CostAllocationCostRaster()
+        ' Cost rasters up to the host's PT_FLOAT (9) pass: a Float32 DEM is a cost raster, a Float64 one is not.
         Dim pts As String = Points()
-        Assert.AreEqual("...", Flags(Check("CostAllocationRaster", pts, Raster("int.tif", DataType.GDT_Int32), "", "V"), 0, 1, 3))
-        Assert.AreEqual("E", Flags(Check("CostAllocationRaster", pts, Raster("dem.tif", DataType.GDT_Float32), "", "V"), 1))
+        Assert.AreEqual("...", Flags(Check("CostAllocationRaster", pts, Raster("dem.tif", DataType.GDT_Float32), "", "V"), 0, 1, 3))
+        Assert.AreEqual("E", Flags(Check("CostAllocationRaster", pts, Raster("dbl.tif", DataType.GDT_Float64), "", "V"), 1))
     End Sub
 
     <Test>
@@ -127,6 +135,15 @@ Public Class GpRasterAnalysisToolTests
         Dim msgs As IGPMessages = Check("PointStatistics", pts, r, "", "Mean", "4", "ab")
         Assert.AreEqual("W", Flags(msgs, 4))
         StringAssert.Contains("5", msgs.GetMessage(4).Description, "an even distance is raised to the next odd one")
+    End Sub
+
+    <Test>
+    Public Sub PointStatisticsHistogramBins()
+        ' An output named for a histogram of 12 bins gets the bin fields; one of 30 bins is refused (25 at most).
+        Dim pts As String = Points(), r As String = Raster("dem.tif", DataType.GDT_Float32)
+        Assert.AreEqual(".", Flags(Check("PointStatistics", pts, r, Out("histogram12.shp"), "Mean", "5"), 2))
+        Assert.GreaterOrEqual(CType(Value(2), IDETable).Fields.FindField("_BIN12"), 0)
+        Assert.AreEqual("E", Flags(Check("PointStatistics", pts, r, Out("histogram30.shp"), "Mean", "5"), 2))
     End Sub
 
     <Test>

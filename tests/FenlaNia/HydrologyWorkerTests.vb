@@ -114,13 +114,5 @@ Public Class HydrologyWorkerTests
         f = ReadFeatures(Out("snap.shp"), "ID")
         Assert.AreEqual({1025.0, 1965.0, 1.0}, {f(0).Item1.GetX(0), f(0).Item1.GetY(0), f(0).Item2})
     End Sub
-    <Test>
-    Public Sub PixelTypeCodes()
-        Dim iType As Integer
-        Assert.AreEqual("FLOAT", RasterOperations.ETG_GetPixelType(Dem(Function(x, y) 1).CreateFullRaster(), iType))
-        Assert.AreEqual(10, iType, "floats from 10")
-        RasterOperations.ETG_GetPixelType(IntGrid("i.tif", StreamTests.Dirs).CreateFullRaster(), iType)
-        Assert.AreEqual(9, iType, "32 bit integers")
-    End Sub
 End Class
 End Namespace

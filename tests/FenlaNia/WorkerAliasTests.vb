@@ -11,12 +11,16 @@ Public Class WorkerAliasTests : Inherits WorkerFixture
 
     <Test>
     Public Sub PointStatisticsToolUsesSquareWindowAndAnnouncedFields()
-        ' A point on cell 8 (column 2, row 1) of z = column + 6 * row: the 3 by 3 square around it holds 1..3, 7..9, 13..15.
+        ' A point on cell 8 (column 2, row 1) of z = column^2 + 6 * row: the 3 by 3 square around it holds 1, 4, 9, 7, 10,
+        ' 15, 13, 16, 21 (sum 96, median 10); the chosen statistic, the mean 96 / 9, is the surface's height SURF_Z.
         Dim pPts As IFeatureClass = CellPoints("pts", {{2, 1}}, {1})
         Dim sMsg As String = String.Empty
-        Dim pOut As IFeatureClass = WorkerAliases.ETX_CreatePointStatistics(pPts, Dem("in.tif", Function(c, r) c + N * r), Out("stats.shp"), "Median", 3, "", sMsg)
+        Dim pOut As IFeatureClass = WorkerAliases.ETX_CreatePointStatistics(pPts, Dem("in.tif", Function(c, r) c * c + N * r), Out("stats.shp"), "Mean", 3, "", sMsg)
         Dim sFile As String = FileOf(pOut, sMsg)
-        Assert.AreEqual(New Double() {8, 9, 72, 8, 8}, ReadFields(sFile, "_VALUE", "_COUNT", "_SUM", "_MEAN", "_MEDIAN")(0))
+        Dim v() As Double = ReadFields(sFile, "_VALUE", "_COUNT", "_SUM", "_MEDIAN", "_MEAN", "SURF_Z")(0)
+        Assert.AreEqual(New Double() {10, 9, 96, 10}, v.Take(4).ToArray())
+        Assert.AreEqual(96 / 9, v(4), 0.0001)
+        Assert.AreEqual(96 / 9, v(5), 0.0001, "the chosen statistic")
         ' The schema the tool shows before the run names fields the worker writes.
         Dim pFields As IFields = WorkerAliases.ETG_SetFieldsStats(New FieldsClass)
         Using ds As DataSource = Ogr.Open(sFile, 0)

@@ -189,10 +189,10 @@ Public Class IXLABEXRasterAspect
                             Dim pGPMessage As IGPMessage = z_ValuePackaged.SetAsText(pInField)
                         End If
                         Select Case z_ValuePackaged.DataType.Name
-                            Case "DERasterDatasetType"
+                            Case "GPRasterLayerType"
                                 pLayer2D = z_GPUtilities.OpenDataset(z_ValuePackaged)
                                 pRaster = RasterOperations.ETG_OpenRasterFromLayer(pLayer2D)
-                            Case "GPRasterLayerType"
+                            Case "DERasterDatasetType"
                                 pRasterDataset = z_GPUtilities.OpenDataset(z_ValuePackaged)
                                 pRaster = pRasterDataset.CreateFullRaster()
                         End Select
@@ -224,11 +224,11 @@ Public Class IXLABEXRasterAspect
                     Dim blnPathIsValid As Boolean = True
                     Dim strReplaceError As String = TempRasterManager.ETG_IsValidRasterName(strOutRasterValue, strOutDirectory, strOutRasterName, strOutRaster, blnWorkspaceRasterName, blnPathIsValid)
 
-                    ' The helper returns the literal text "True" when the name is valid; otherwise
+                    ' The helper returns ETG_VALID_RASTER when the name is valid; otherwise
                     ' it returns error text, which is appended to the display name. A workspace
                     ' raster name with a valid path is not flagged here, so it still falls through
                     ' to packing the output.
-                    If (strReplaceError <> "True") Then
+                    If (strReplaceError <> ETG_VALID_RASTER) Then
                         If (blnWorkspaceRasterName) Then
                             If (blnPathIsValid = False) Then
                                 pMessages.ReplaceError(i, 2, pParamRecord.DisplayName & " invalid raster name.")
@@ -293,10 +293,10 @@ Public Class IXLABEXRasterAspect
                 z_ValuePackaged = z_GPUtilities.UnpackGPValue(z_ValuePackaged)
             End If
             Select Case z_ValuePackaged.DataType.Name
-                Case "DERasterDatasetType"
+                Case "GPRasterLayerType"
                     pLayer2D = z_GPUtilities.OpenDataset(z_ValuePackaged)
                     pRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(pLayer2D)
-                Case "GPRasterLayerType"
+                Case "DERasterDatasetType"
                     pRasterDataset = z_GPUtilities.OpenDataset(z_ValuePackaged)
                 Case Else
                     message.AddError(2, pParam.Name & " is not a Raster")

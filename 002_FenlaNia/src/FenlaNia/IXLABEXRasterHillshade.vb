@@ -269,7 +269,7 @@ Public Class IXLABEXRasterHillshade
                     Dim bToShort As Boolean = True
                     'Validate string is acceptable and set params
                     sStringValidation = TempRasterManager.ETG_IsValidRasterName(sgpPath, sWorkspace, sPath, sRasterName, bShort, bToShort)
-                    If sStringValidation = "T" Then
+                    If sStringValidation = ETG_VALID_RASTER Then
                         'Create the output description from the input extent and spatial reference
                         pClone = pHillshadeVar
                         ' The copy is edited and packed back into the parameter. BandCount is 1

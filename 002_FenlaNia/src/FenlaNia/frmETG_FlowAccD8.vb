@@ -132,10 +132,10 @@ Public Class frmETG_FlowAccD8
 
          'Check for valid dataset name
          bTempName = True
-         ' Returns "Valid" or a message for the user. It also fills sOutPath and sOutName;
+         ' Returns ETG_VALID_RASTER or a message for the user. It also fills sOutPath and sOutName;
          ' sOutName later names the layer added to the map.
          sResult = TempRasterManager.ETG_IsValidRasterName(sSource, sOutPath, sOutName, sInName, bHasHash, bTempName)
-         If sResult <> "Valid" Then
+         If sResult <> ETG_VALID_RASTER Then
             Dim iRet As MsgBoxResult = MsgBox(sResult)
             Exit Sub
          End If

@@ -98,12 +98,12 @@ Public Class frmETG_FlowDirD8
     strLongName = String.Empty
     strLongPathName = String.Empty
     bRasterExists = False
-    ' Only the exact text "Success" passes; any other status is shown to the user as the reason
+    ' Only ETG_VALID_RASTER passes; any other status is shown to the user as the reason
     ' the run stops.
     strStatus = TempRasterManager.ETG_IsValidRasterName(strResult, strLongName, strLongPathName, _
                              strShortName, bRasterExists, True)
     Try
-      If strStatus <> "Success" Then
+      If strStatus <> ETG_VALID_RASTER Then
         MsgBox(strStatus)
         Return
       End If

@@ -171,11 +171,11 @@ Public Class frmETG_Watershed
         Dim pRasterResultLayer As IRasterLayer
 
         ' Runs before the Try, so an exception here is not caught below. Any result other than
-        ' "TXT_SUCCESS" is shown to the user as the message. sOutputName is filled by reference
+        ' ETG_VALID_RASTER is shown to the user as the message. sOutputName is filled by reference
         ' and later used as the new layer's name.
         sCheck = TempRasterManager.ETG_IsValidRasterName(sCheck, sOutputDir, sOutputName, sNewOutputName, bIsnotValid, True)
         Try
-            If sCheck <> "TXT_SUCCESS" Then
+            If sCheck <> ETG_VALID_RASTER Then
                 Dim R = MsgBox(sCheck, MsgBoxStyle.OkOnly)
                 Exit Sub
             End If

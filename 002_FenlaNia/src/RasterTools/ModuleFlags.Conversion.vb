@@ -43,10 +43,11 @@ Partial Friend Module ModuleFlags
         Return SourceStep(pFC, sField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.RasterConversions.ETR_DensityRaster(l, o, dRadius, dCoef, Nothing), sMsg)
     End Function
 
-    ' The tool gives the radius first; its numeric "area units" value is the only one left for the cell size.
-    Friend Function Density(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dRadius As Double, ByVal dCell As Double, _
+    ' The tool gives the radius first; its numeric "area units" value is no cell size, so the cells take the default size
+    ' for the points (GridHelpers.ETG_GetDefaultCellSize), as the density wizard offers it.
+    Friend Function Density(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dRadius As Double, ByVal dAreaUnits As Double, _
                             ByVal dCoef As Double, ByRef sMsg As String) As IRasterDataset2
-        Return ETG_Densities(pFC, sOut, sField, dCell, dRadius, dCoef, sMsg)
+        Return ETG_Densities(pFC, sOut, sField, GridHelpers.ETG_GetDefaultCellSize(pFC), dRadius, dCoef, sMsg)
     End Function
 
     ' Inverse distance weighted surface of sField: power dPower, at most iNumPoints points within dRadius (InverseDistanceWeightedRaster).

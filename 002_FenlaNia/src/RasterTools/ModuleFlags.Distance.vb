@@ -61,10 +61,11 @@ Partial Friend Module ModuleFlags
         Return SourceStep(pFC, sIDField, sOut, dCell, DataType.GDT_Unknown, True, Function(l, o) Hydro.RasterConversions.ETR_WeightedVoronoi(l, o, sWeightField, dCutOff, Nothing), sMsg)
     End Function
 
-    ' The tool's optional second value stands where the scripting call has its cut-off.
+    ' The tool's cell reference coordinates are no cell size and no cut-off: the cells take the default size for the
+    ' sources (GridHelpers.ETG_GetDefaultCellSize) and the regions spread without limit.
     Friend Function ETG_Voronoi_Polygons(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sIDField As String, ByVal sWeightField As String, _
                                          ByVal dCellX As Double, ByVal dCellY As Double, ByRef sMsg As String) As IRasterDataset2
-        Return ET_Allocation_WeightedVoronoiAllocation(pFC, sOut, sIDField, sWeightField, dCellX, dCellY, sMsg)
+        Return ET_Allocation_WeightedVoronoiAllocation(pFC, sOut, sIDField, sWeightField, GridHelpers.ETG_GetDefaultCellSize(pFC), 0, sMsg)
     End Function
 
     ' The source of least accumulated cost, the costs of the sources weighted with sWeightField (giCostAllocSource).
@@ -73,10 +74,11 @@ Partial Friend Module ModuleFlags
         Return SourceStep(pFC, sIDField, sOut, dCell, DataType.GDT_Unknown, True, Function(l, o) Hydro.CostDistanceModule.ETR_CostAllocationSource(l, o, sWeightField, dCutOff, Nothing), sMsg)
     End Function
 
-    ' The tool's search radius is the cut-off and its data area the cell size, as in its cost distance sibling.
+    ' The tool's search radius is the cut-off; its data area is no cell size, so the cells take the default size for the
+    ' sources (GridHelpers.ETG_GetDefaultCellSize).
     Friend Function CreateNewRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sIDField As String, ByVal sWeightField As String, _
                                     ByVal dSearchRadius As Double, ByVal dDataArea As Double, ByRef sMsg As String) As IRasterDataset2
-        Return ET_CostAllocationSource(pFC, sOut, sIDField, sWeightField, dDataArea, dSearchRadius, sMsg)
+        Return ET_CostAllocationSource(pFC, sOut, sIDField, sWeightField, GridHelpers.ETG_GetDefaultCellSize(pFC), dSearchRadius, sMsg)
     End Function
 
     ' Least accumulated cost to the sources, the costs taken from sWeightField (giCostDistSource).
@@ -85,8 +87,10 @@ Partial Friend Module ModuleFlags
         Return SourceStep(pFC, sWeightField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.CostDistanceModule.ETR_CostDistanceSource(l, o, dCutOff, Nothing), sMsg)
     End Function
 
+    ' The tool's optional cell size left empty (0) takes the default size for the sources.
     Friend Function GetNewCostDistanceSourceRasterDataset(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sWeightField As String, ByVal dCutOff As Double, _
                                                           ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        If dCell = 0 Then dCell = GridHelpers.ETG_GetDefaultCellSize(pFC)
         Return ET_CostDistanceSource(pFC, sOut, sWeightField, dCell, dCutOff, sMsg)
     End Function
 
@@ -105,9 +109,11 @@ Partial Friend Module ModuleFlags
         Return RunStep(sOut, Function() NewRasterLike(sOut, oCost, eType, NoDataOf(eType)), Function(o) work(oLayer, o, oCost), sMsg, oLayer, oCost)
     End Function
 
-    ' The source of least accumulated cost over the cost raster (giCostAllocRaster).
+    ' The source of least accumulated cost over the cost raster (giCostAllocRaster); a cut-off of 0 is no limit, as in the
+    ' source forms of the engine.
     Friend Function ET_CostAllocationRaster(ByVal pFC As IFeatureClass, ByVal pCost As IRasterDataset2, ByVal sOut As String, ByVal sIDField As String, _
                                             ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
+        If dCutOff = 0 Then dCutOff = Single.MaxValue
         Return CostStep(pFC, sIDField, pCost, sOut, True, Function(l, o, c) Hydro.CostDistanceModule.ETR_CostAllocationRaster(l, o, c, dCutOff, Nothing), sMsg)
     End Function
 
@@ -116,8 +122,9 @@ Partial Friend Module ModuleFlags
         Return ET_CostAllocationRaster(pFC, pCost, sOut, sIDField, dCutOff, sMsg)
     End Function
 
-    ' Least accumulated cost to the sources over the cost raster (giCostDistRaster).
+    ' Least accumulated cost to the sources over the cost raster (giCostDistRaster); a cut-off of 0 is no limit.
     Friend Function ET_CostDistanceRaster(ByVal pFC As IFeatureClass, ByVal pCost As IRasterDataset2, ByVal sOut As String, ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
+        If dCutOff = 0 Then dCutOff = Single.MaxValue
         Return CostStep(pFC, String.Empty, pCost, sOut, False, Function(l, o, c) Hydro.CostDistanceModule.ETR_CostDistanceRaster(l, o, c, dCutOff, Nothing), sMsg)
     End Function
 

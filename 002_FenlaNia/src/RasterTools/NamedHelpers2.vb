@@ -27,11 +27,11 @@ Namespace RasterTools
             ArcGisHelpers.StartTool()
         End Sub
 
-        ' The statistic named by the output's base name, in capitals ("PERCENTILE", "HISTOGRAM");
-        ' empty when the name is empty or not a valid path.
+        ' The statistic named by the output's base name, in capitals ("PERCENTILE", "HISTOGRAM"), without the bin
+        ' count a histogram name may end in ("histogram12"); empty when the name is empty or not a valid path.
         Friend Function ParseName(ByVal sName As String) As String
             Try
-                Return Path.GetFileNameWithoutExtension(WorkspaceTypeResolver.RemoveQuotes(sName)).ToUpperInvariant()
+                Return Path.GetFileNameWithoutExtension(WorkspaceTypeResolver.RemoveQuotes(sName)).ToUpperInvariant().TrimEnd("0123456789".ToCharArray())
             Catch ex As Exception
                 Return String.Empty
             End Try

@@ -284,10 +284,10 @@ Partial Module ProfileGenerator
         Return ETS_PopulateHydroCombo(frmSLCombo)
     End Function
 
-    ' Opens (or reuses) the profile window and profiles the line; sSource names where it came from.
+    ' Opens (or reuses) the profile window and profiles the line; sSource names where it came from. The hydrology
+    ' raster chosen in PRIVALIN_HydroLayerCombo (AppGlobals.ProfileCaption) is left as it is.
     Public Sub ET_SelectLayer(ByVal pPolyline As IPolyline, ByVal sSource As String)
         If AppGlobals.ProfileForm Is Nothing OrElse AppGlobals.ProfileForm.IsDisposed Then AppGlobals.ProfileForm = New FenlaNia.frmETS_Profile
-        AppGlobals.ProfileCaption = sSource
         AppGlobals.ProfileForm.Show()
         AppGlobals.ProfileForm.newProfile(pPolyline)
     End Sub

@@ -37,15 +37,15 @@ Namespace RasterTools
             End Try
         End Function
 
-        ' The pixel type of a raster (or of a dataset's full raster) without its "PT_" prefix; iType gets the
-        ' rstPixelType number plus one (1 to 3 for 1, 2 and 4 bit, 4 to 9 for the 8 to 32 bit integers, 10 and up
-        ' for floats, as the callers' checks read it), or 99 with "UNKNOWN" when the type cannot be read.
+        ' The pixel type of a raster (or of a dataset's full raster) without its "PT_" prefix; iType gets the host's
+        ' rstPixelType number (0 to 2 for 1, 2 and 4 bit, 3 to 8 for the 8 to 32 bit integers, 9 for Float32, 10 for
+        ' Float64, as the callers' checks against PT_FLOAT read it), or 99 with "UNKNOWN" when the type cannot be read.
         Public Function ETG_GetPixelType(ByVal pRaster As Object, ByRef iType As Integer) As String
             Try
                 If TypeOf pRaster Is IRasterDataset2 Then pRaster = CType(pRaster, IRasterDataset2).CreateFullRaster()
                 Dim ePixel As rstPixelType = CType(pRaster, IRasterProps).PixelType
                 If ePixel <> rstPixelType.PT_UNKNOWN Then
-                    iType = ePixel + 1
+                    iType = ePixel
                     Return ePixel.ToString().Substring(3)
                 End If
             Catch

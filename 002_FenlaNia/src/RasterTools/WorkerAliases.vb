@@ -118,10 +118,35 @@ Friend Module WorkerAliases
     ' real); integer rasters also get MAJORITY, MINORITY and VARIETY.
     Private ReadOnly PointStatFields() As String = {"VALUE", "COUNT", "SUM", "MIN", "MAX", "RANGE", "MEAN", "MEDIAN", "STD"}
 
-    ' The tool's statistic (Mean or Median) chooses no window: the worker writes both, over the square of iSize cells.
+    ' The most bins a histogram output may ask for (the tool's message: "should be 25 or less").
+    Private Const MaxHistogramBins As Integer = 25
+
+    ' The worker's statistics over the square of iSize cells around each point; the tool's statistic (Mean or Median)
+    ' of that square goes to the SURF_Z field its schema announces, named after sPrefix as the tool shortens it.
     Friend Function ETX_CreatePointStatistics(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sStatistic As String, _
                                               ByVal iSize As Integer, ByVal sPrefix As String, ByRef sMsg As String) As IFeatureClass
-        Return ModuleFlags.FM_PointStatistics(pFC, pIn, sOut, "square", iSize, sPrefix, sMsg)
+        Dim pOut As IFeatureClass = ModuleFlags.FM_PointStatistics(pFC, pIn, sOut, "square", iSize, sPrefix, sMsg)
+        If pOut Is Nothing Then Return Nothing
+        Dim sSurfField As String = "SURF_Z"
+        If Len(sPrefix) > 0 Then sSurfField = Left(sPrefix, 3) & "_" & sSurfField
+        Dim pField As IFieldEdit = New FieldClass
+        pField.Name = sSurfField
+        pField.Type = esriFieldType.esriFieldTypeDouble
+        pOut.AddField(pField)
+        Dim iFrom As Integer = pOut.FindField(sPrefix & "_" & UCase(sStatistic))
+        Dim iTo As Integer = pOut.FindField(sSurfField)
+        Dim pFeatures As New List(Of IFeature)
+        Dim pCursor As IFeatureCursor = pOut.Search(Nothing, False)
+        Dim pFeature As IFeature = pCursor.NextFeature
+        Do Until pFeature Is Nothing
+            pFeatures.Add(pFeature)
+            pFeature = pCursor.NextFeature
+        Loop
+        For Each pFeature In pFeatures
+            pFeature.Value(iTo) = pFeature.Value(iFrom)
+            pFeature.Store()
+        Next
+        Return pOut
     End Function
 
     ' The output's schema before the run: the worker's fields for the empty prefix ("_VALUE", ...) added to newFields.
@@ -133,14 +158,29 @@ Friend Module WorkerAliases
         Return newFields
     End Function
 
-    ' The worker writes the same fields whatever the output is named.
+    ' The schema of a histogram output: the count of cells in each bin, "_BIN1" up to the most bins a histogram may have.
     Friend Function ETG_SetFieldsHistogram(ByVal newFields As IFieldsEdit) As IFields
-        Return ETG_SetFieldsStats(newFields)
+        Dim pField As IFieldEdit
+        Dim iBin As Integer
+        For iBin = 1 To MaxHistogramBins
+            If newFields.FindField("_BIN" & iBin) < 0 Then
+                pField = New FieldClass
+                pField.Name = "_BIN" & iBin
+                pField.Type = esriFieldType.esriFieldTypeInteger
+                newFields.AddField(pField)
+            End If
+        Next
+        Return newFields
     End Function
 
-    ' The worker makes no histogram bins, so there is no bin count to check: False, bGood left as it is.
+    ' The bin count a histogram output gives after its statistic ("histogram12" asks for 12 bins): False when the name
+    ' gives none, so there is nothing to check; else True, with bGood False when it asks for more than MaxHistogramBins.
     Friend Function ETG_ValidHistogram(ByVal sName As String, ByRef bGood As Boolean) As Boolean
-        Return False
+        Dim sBase As String = IO.Path.GetFileNameWithoutExtension(WorkspaceTypeResolver.RemoveQuotes(sName))
+        Dim sBins As String = Mid(sBase, Len(sBase.TrimEnd("0123456789".ToCharArray())) + 1)
+        If sBins = String.Empty Then Return False
+        bGood = CDbl(sBins) <= MaxHistogramBins
+        Return True
     End Function
 #End Region
 

@@ -83,9 +83,26 @@ Namespace ESRI.ArcGIS.Display
         Function TrackNew(ScreenDisplay As IScreenDisplay, symbol As ISymbol) As IGeometry
     End Interface
 
-    ' The host's map window: the visible map bounds drawn on a device of DeviceWidth x DeviceHeight pixels.
+    ' The host's map window: the visible map bounds drawn on a device of DeviceWidth x DeviceHeight pixels, and the
+    ' user's mouse over it. The host posts the events of a gesture to Mouse and hands them on from there one by one,
+    ' MouseAt being the one it hands on; a call that tracks the mouse (IRubberBand.TrackNew) takes the events that
+    ' follow from the queue, as ArcMap's window does, so the tool's own handlers do not get them.
     Public Class ScreenDisplayClass : Implements IScreenDisplay
         Public ReadOnly Property DisplayTransformation As IDisplayTransformation = New DisplayTransformationClass Implements IDisplay.DisplayTransformation
+        Public ReadOnly Property Mouse As New Queue(Of MouseEvent)
+        Public Property MouseAt As MouseEvent
+    End Class
+    Public Enum MouseAction
+        Press = 0
+        Move = 1
+        Release = 2
+    End Enum
+    ' One event of the user's mouse at a screen pixel of the map window.
+    Public Class MouseEvent
+        Public ReadOnly Action As MouseAction, X As Integer, Y As Integer
+        Public Sub New(action As MouseAction, x As Integer, y As Integer)
+            Me.Action = action : Me.X = x : Me.Y = y
+        End Sub
     End Class
     Public Class DisplayTransformationClass : Implements IDisplayTransformation
         Public Property VisibleBounds As IEnvelope = New EnvelopeClass
@@ -223,10 +240,22 @@ Namespace ESRI.ArcGIS.Display
         End Function
     End Class
     <Runtime.InteropServices.CoClass(GetType(NewPolygonFeedbackClass))> Public Interface NewPolygonFeedback : Inherits INewPolygonFeedback, IDisplayFeedback : End Interface
-    ' Tracking a rubber band needs ArcMap's interactive map window.
+    ' The line the user drags: from the pointer where tracking starts (the press being handled) to where the button is
+    ' released, the moves and the release taken from the window's mouse queue (the last event when no release is
+    ' posted). Without a mouse from the host there is nothing to track.
     Public Class RubberLineClass : Implements IRubberBand, RubberLine
         Public Function TrackNew(ScreenDisplay As IScreenDisplay, symbol As ISymbol) As IGeometry Implements IRubberBand.TrackNew
-            Throw New NotSupportedException("IRubberBand.TrackNew")
+            Dim sd = TryCast(ScreenDisplay, ScreenDisplayClass)
+            If sd Is Nothing OrElse sd.MouseAt Is Nothing Then Throw New NotSupportedException("IRubberBand.TrackNew without the host's mouse")
+            Dim start = sd.MouseAt
+            Do While sd.Mouse.Count > 0 AndAlso sd.MouseAt.Action <> MouseAction.Release
+                sd.MouseAt = sd.Mouse.Dequeue()
+            Loop
+            Dim line As New PolylineClass
+            line.AddPoint(sd.DisplayTransformation.ToMapPoint(start.X, start.Y))
+            line.AddPoint(sd.DisplayTransformation.ToMapPoint(sd.MouseAt.X, sd.MouseAt.Y))
+            line.SpatialReference = line.Point(0).SpatialReference
+            Return line
         End Function
     End Class
     <Runtime.InteropServices.CoClass(GetType(RubberLineClass))> Public Interface RubberLine : Inherits IRubberBand : End Interface
