@@ -9,87 +9,116 @@ Namespace RasterTools
 Partial Module ConversionFlags
 
 #Region "Surfaces"
-    Private Function PointZ(ByVal x As Double, ByVal y As Double, ByVal z As Double, Optional ByVal bZ As Boolean = True) As IPoint
-        Dim p As IPoint = New Point
-        p.PutCoords(x, y)
-        If bZ Then p.Z = z
-        CType(p, IZAware).ZAware = bZ
-        Return p
+    Private Function PointZ(ByVal dX As Double, ByVal dY As Double, ByVal dZ As Double, Optional ByVal bZ As Boolean = True) As IPoint
+        Dim pPoint As IPoint = New Point
+        pPoint.PutCoords(dX, dY)
+        If bZ Then pPoint.Z = dZ
+        CType(pPoint, IZAware).ZAware = bZ
+        Return pPoint
     End Function
 
     ' The triangles of a TIN's data area, each as its three nodes.
     Private Function Triangles(ByVal pTin As ITin) As List(Of IPoint())
-        Dim pAdv As ITinAdvanced = CType(pTin, ITinAdvanced), lst As New List(Of IPoint())
+        Dim pAdv As ITinAdvanced = CType(pTin, ITinAdvanced), pTris As New List(Of IPoint())
         For i As Integer = 1 To pAdv.TriangleCount
-            Dim t As ITinTriangle = pAdv.GetTriangle(i)
-            If t.IsInsideDataArea AndAlso Not t.IsEmpty Then lst.Add({0, 1, 2}.Select(Function(k) PointZ(t.Node(k).X, t.Node(k).Y, t.Node(k).Z)).ToArray())
+            Dim pTri As ITinTriangle = pAdv.GetTriangle(i)
+            If pTri.IsInsideDataArea AndAlso Not pTri.IsEmpty Then
+                Dim pNodes(2) As IPoint
+                For k As Integer = 0 To 2
+                    pNodes(k) = PointZ(pTri.Node(k).X, pTri.Node(k).Y, pTri.Node(k).Z)
+                Next
+                pTris.Add(pNodes)
+            End If
         Next
-        Return lst
+        Return pTris
     End Function
 
     ' The triangles of a PolygonZ TIN: the first three vertices of each shape.
     Private Function Triangles(ByVal pFC As IFeatureClass) As List(Of IPoint())
-        Dim lst As New List(Of IPoint()), pCursor As IFeatureCursor = pFC.Search(Nothing, False)
+        Dim pTris As New List(Of IPoint()), pCursor As IFeatureCursor = pFC.Search(Nothing, False)
         Dim pFeature As IFeature = pCursor.NextFeature
         Do Until pFeature Is Nothing
-            Dim pc As IPointCollection = TryCast(pFeature.Shape, IPointCollection)
-            If pc IsNot Nothing AndAlso pc.PointCount >= 3 Then lst.Add({pc.Point(0), pc.Point(1), pc.Point(2)})
+            Dim pPoints As IPointCollection = TryCast(pFeature.Shape, IPointCollection)
+            If pPoints IsNot Nothing AndAlso pPoints.PointCount >= 3 Then pTris.Add({pPoints.Point(0), pPoints.Point(1), pPoints.Point(2)})
             pFeature = pCursor.NextFeature
         Loop
-        Return lst
+        Return pTris
     End Function
 
     Private Function SRefOf(ByVal pDataset As Object) As ISpatialReference
         Return CType(pDataset, IGeoDataset).SpatialReference
     End Function
 
-    Private Function NodeKey(ByVal p As IPoint) As String
-        Return p.X.ToString("R") & " " & p.Y.ToString("R")
+    Private Function NodeKey(ByVal pPoint As IPoint) As String
+        Return pPoint.X.ToString("R") & " " & pPoint.Y.ToString("R")
     End Function
 
     ' Each node once, by its key.
-    Private Function Nodes(ByVal tris As List(Of IPoint())) As Dictionary(Of String, IPoint)
-        Dim d As New Dictionary(Of String, IPoint)
-        For Each p As IPoint In tris.SelectMany(Function(t) t)
-            d(NodeKey(p)) = p
+    Private Function Nodes(ByVal pTris As List(Of IPoint())) As Dictionary(Of String, IPoint)
+        Dim pNodes As New Dictionary(Of String, IPoint)
+        For Each pTri As IPoint() In pTris
+            For Each pPoint As IPoint In pTri
+                pNodes(NodeKey(pPoint)) = pPoint
+            Next
         Next
-        Return d
+        Return pNodes
     End Function
 
     ' Each edge once, by its key, with the number of triangles that hold it (1 on the hull).
-    Private Function Edges(ByVal tris As List(Of IPoint()), ByVal counts As Dictionary(Of String, Integer)) As Dictionary(Of String, IPoint())
-        Dim d As New Dictionary(Of String, IPoint())
-        For Each t As IPoint() In tris
+    Private Function Edges(ByVal pTris As List(Of IPoint()), ByVal pCounts As Dictionary(Of String, Integer)) As Dictionary(Of String, IPoint())
+        Dim pEdges As New Dictionary(Of String, IPoint())
+        For Each pTri As IPoint() In pTris
             For k As Integer = 0 To 2
-                Dim a As IPoint = t(k), b As IPoint = t((k + 1) Mod 3)
-                Dim sA As String = NodeKey(a), sB As String = NodeKey(b)
-                Dim sKey As String = If(String.CompareOrdinal(sA, sB) < 0, sA & "|" & sB, sB & "|" & sA)
-                d(sKey) = {a, b}
-                counts(sKey) = If(counts.ContainsKey(sKey), counts(sKey), 0) + 1
+                Dim pA As IPoint = pTri(k), pB As IPoint = pTri((k + 1) Mod 3)
+                Dim sA As String = NodeKey(pA), sB As String = NodeKey(pB)
+                Dim sKey As String
+                If String.CompareOrdinal(sA, sB) < 0 Then
+                    sKey = sA & "|" & sB
+                Else
+                    sKey = sB & "|" & sA
+                End If
+                pEdges(sKey) = {pA, pB}
+                If pCounts.ContainsKey(sKey) Then
+                    pCounts(sKey) = pCounts(sKey) + 1
+                Else
+                    pCounts(sKey) = 1
+                End If
             Next
         Next
-        Return d
+        Return pEdges
     End Function
 
-    ' Z at (x, y) on the plane of the triangle holding it; NaN off the surface.
-    Private Function SurfaceZ(ByVal tris As List(Of IPoint()), ByVal x As Double, ByVal y As Double) As Double
-        For Each t As IPoint() In tris
-            Dim p As IPoint = t(0), q As IPoint = t(1), r As IPoint = t(2)
-            Dim d As Double = (q.Y - r.Y) * (p.X - r.X) + (r.X - q.X) * (p.Y - r.Y)
-            If d = 0 Then Continue For
-            Dim a As Double = ((q.Y - r.Y) * (x - r.X) + (r.X - q.X) * (y - r.Y)) / d, b As Double = ((r.Y - p.Y) * (x - r.X) + (p.X - r.X) * (y - r.Y)) / d
-            If a >= -0.000000001 AndAlso b >= -0.000000001 AndAlso a + b <= 1.000000001 Then Return a * p.Z + b * q.Z + (1 - a - b) * r.Z
+    ' Z at (dX, dY) on the plane of the triangle holding it; NaN off the surface.
+    Private Function SurfaceZ(ByVal pTris As List(Of IPoint()), ByVal dX As Double, ByVal dY As Double) As Double
+        For Each pTri As IPoint() In pTris
+            Dim pP As IPoint = pTri(0), pQ As IPoint = pTri(1), pR As IPoint = pTri(2)
+            Dim dDen As Double = (pQ.Y - pR.Y) * (pP.X - pR.X) + (pR.X - pQ.X) * (pP.Y - pR.Y)
+            If dDen = 0 Then Continue For
+            Dim dA As Double = ((pQ.Y - pR.Y) * (dX - pR.X) + (pR.X - pQ.X) * (dY - pR.Y)) / dDen, dB As Double = ((pR.Y - pP.Y) * (dX - pR.X) + (pP.X - pR.X) * (dY - pR.Y)) / dDen
+            If dA >= -0.000000001 AndAlso dB >= -0.000000001 AndAlso dA + dB <= 1.000000001 Then Return dA * pP.Z + dB * pQ.Z + (1 - dA - dB) * pR.Z
         Next
         Return Double.NaN
     End Function
 
-    ' Where segment a-b crosses segment c-d, as a fraction of a-b; -1 when they don't cross.
-    Private Function Crossing(ByVal a As IPoint, ByVal b As IPoint, ByVal c As IPoint, ByVal d As IPoint) As Double
-        Dim den As Double = (b.X - a.X) * (d.Y - c.Y) - (b.Y - a.Y) * (d.X - c.X)
-        If den = 0 Then Return -1
-        Dim t As Double = ((c.X - a.X) * (d.Y - c.Y) - (c.Y - a.Y) * (d.X - c.X)) / den
-        Dim u As Double = ((c.X - a.X) * (b.Y - a.Y) - (c.Y - a.Y) * (b.X - a.X)) / den
-        Return If(u >= 0 AndAlso u <= 1 AndAlso t >= 0 AndAlso t <= 1, t, -1)
+    ' Where segment pA-pB crosses segment pC-pD, as a fraction of pA-pB; -1 when they don't cross.
+    Private Function Crossing(ByVal pA As IPoint, ByVal pB As IPoint, ByVal pC As IPoint, ByVal pD As IPoint) As Double
+        Dim dDen As Double = (pB.X - pA.X) * (pD.Y - pC.Y) - (pB.Y - pA.Y) * (pD.X - pC.X)
+        If dDen = 0 Then Return -1
+        Dim dT As Double = ((pC.X - pA.X) * (pD.Y - pC.Y) - (pC.Y - pA.Y) * (pD.X - pC.X)) / dDen
+        Dim dU As Double = ((pC.X - pA.X) * (pB.Y - pA.Y) - (pC.Y - pA.Y) * (pB.X - pA.X)) / dDen
+        If dU >= 0 AndAlso dU <= 1 AndAlso dT >= 0 AndAlso dT <= 1 Then Return dT
+        Return -1
+    End Function
+
+    ' The fractions of pA-pB, strictly between its ends, where it crosses the segments, each once and in order.
+    Private Function Crossings(ByVal pA As IPoint, ByVal pB As IPoint, ByVal pSegments As List(Of IPoint())) As List(Of Double)
+        Dim pFractions As New List(Of Double)
+        For Each pSegment As IPoint() In pSegments
+            Dim dT As Double = Crossing(pA, pB, pSegment(0), pSegment(1))
+            If dT > 0 AndAlso dT < 1 AndAlso Not pFractions.Contains(dT) Then pFractions.Add(dT)
+        Next
+        pFractions.Sort()
+        Return pFractions
     End Function
 
     ' The TIN of the map's TIN layer named sName.
@@ -99,16 +128,11 @@ Partial Module ConversionFlags
         Return pLayer.Dataset
     End Function
 
-    ' Runs work, giving Nothing and its error in sMsg when it throws.
-    Private Function Run(Of T As Class)(ByVal work As Func(Of T), ByRef sMsg As String) As T
-        Try
-            Return work()
-        Catch ex As Exception
-            sMsg = ex.Message
-            LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), "ConversionFlags", False)
-            Return Nothing
-        End Try
-    End Function
+    ' A worker that threw: its error goes to sMsg and to the log.
+    Private Sub ReportTinError(ByVal ex As Exception, ByRef sMsg As String)
+        sMsg = ex.Message
+        LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), "ConversionFlags", False)
+    End Sub
 #End Region
 
 #Region "Writing"
@@ -118,26 +142,30 @@ Partial Module ConversionFlags
                               ByVal ParamArray sFields() As String) As IFeatureClass
         Dim pFC As IFeatureClass = FieldConverter.CreateFeatureClass(sOut, String.Empty, sShape, pSRef, String.Empty, bZ, False)
         If pFC Is Nothing Then Throw New IO.IOException("Cannot create " & sOut)
-        For Each s As String In sFields
-            WorkspaceTypeResolver.ET_AddField(pFC, s, If(s = "TYPE", "Text", "Double"), 16, If(s = "TYPE", 0, 5), String.Empty, 0)
+        For Each sField As String In sFields
+            If sField = "TYPE" Then
+                WorkspaceTypeResolver.ET_AddField(pFC, sField, "Text", 16, 0, String.Empty, 0)
+            Else
+                WorkspaceTypeResolver.ET_AddField(pFC, sField, "Double", 16, 5, String.Empty, 0)
+            End If
         Next
         Return pFC
     End Function
 
     ' Adds one feature: its shape, then pairs of field name and value.
-    Private Sub AddFeature(ByVal pFC As IFeatureClass, ByVal pShape As IGeometry, ByVal ParamArray nv() As Object)
+    Private Sub AddFeature(ByVal pFC As IFeatureClass, ByVal pShape As IGeometry, ByVal ParamArray oNameValues() As Object)
         Dim pBuffer As IFeatureBuffer = pFC.CreateFeatureBuffer
         pBuffer.Shape = pShape
-        For i As Integer = 0 To nv.Length - 2 Step 2
-            pBuffer.Value(pFC.FindField(CStr(nv(i)))) = nv(i + 1)
+        For i As Integer = 0 To oNameValues.Length - 2 Step 2
+            pBuffer.Value(pFC.FindField(CStr(oNameValues(i)))) = oNameValues(i + 1)
         Next
         pFC.Insert(True).InsertFeature(pBuffer)
     End Sub
 
-    Private Function MakeLine(ByVal pts As IEnumerable(Of IPoint), ByVal bZ As Boolean) As IPolyline
+    Private Function MakeLine(ByVal pPoints As IEnumerable(Of IPoint), ByVal bZ As Boolean) As IPolyline
         Dim pLine As IPointCollection = New Polyline
-        For Each p As IPoint In pts
-            pLine.AddPoint(PointZ(p.X, p.Y, p.Z, bZ))
+        For Each pPoint As IPoint In pPoints
+            pLine.AddPoint(PointZ(pPoint.X, pPoint.Y, pPoint.Z, bZ))
         Next
         CType(pLine, IZAware).ZAware = bZ
         Return CType(pLine, IPolyline)
@@ -145,14 +173,19 @@ Partial Module ConversionFlags
 
     ' The triangles as PolygonZ features of sOut; with bAnalyse also their Z range, slope, aspect, hillshade for the
     ' sun at dAz/dAlt and areas (ClassBreakTools).
-    Private Function WriteTriangles(ByVal tris As List(Of IPoint()), ByVal pSRef As ISpatialReference, ByVal sOut As String, _
+    Private Function WriteTriangles(ByVal pTris As List(Of IPoint()), ByVal pSRef As ISpatialReference, ByVal sOut As String, _
                                     ByVal dAz As Double, ByVal dAlt As Double, ByVal bAnalyse As Boolean) As IFeatureClass
-        Dim sFile As String = If(bAnalyse, FieldConverter.ET_GetTempLayerFilename("tmpFC", sOut), sOut)
+        Dim sFile As String
+        If bAnalyse Then
+            sFile = FieldConverter.ET_GetTempLayerFilename("tmpFC", sOut)
+        Else
+            sFile = sOut
+        End If
         Dim pFC As IFeatureClass = NewClass(sFile, "Polygon", pSRef, True)
-        For Each t As IPoint() In tris
+        For Each pTri As IPoint() In pTris
             Dim pRing As IPointCollection = New Polygon
             For Each k As Integer In {0, 1, 2, 0}
-                pRing.AddPoint(PointZ(t(k).X, t(k).Y, t(k).Z))
+                pRing.AddPoint(PointZ(pTri(k).X, pTri(k).Y, pTri(k).Z))
             Next
             CType(pRing, IZAware).ZAware = True
             AddFeature(pFC, CType(pRing, IGeometry))
@@ -169,70 +202,98 @@ Partial Module ConversionFlags
     End Function
 
     ' Each node as a point (3D when bZ) with its height in Z.
-    Private Function WriteNodes(ByVal tris As List(Of IPoint()), ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal bZ As Boolean) As IFeatureClass
+    Private Function WriteNodes(ByVal pTris As List(Of IPoint()), ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal bZ As Boolean) As IFeatureClass
         Dim pFC As IFeatureClass = NewClass(sOut, "Point", pSRef, bZ, "Z")
-        For Each p As IPoint In Nodes(tris).Values
-            AddFeature(pFC, PointZ(p.X, p.Y, p.Z, bZ), "Z", p.Z)
+        For Each pPoint As IPoint In Nodes(pTris).Values
+            AddFeature(pFC, PointZ(pPoint.X, pPoint.Y, pPoint.Z, bZ), "Z", pPoint.Z)
         Next
         Return pFC
     End Function
 
     ' Each edge as a line (3D when bZ): all of them (iHull 0), only those on the hull (1) or only the inner ones (-1).
-    Private Function WriteEdges(ByVal tris As List(Of IPoint()), ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal bZ As Boolean, _
+    Private Function WriteEdges(ByVal pTris As List(Of IPoint()), ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal bZ As Boolean, _
                                 ByVal iHull As Integer) As IFeatureClass
         Dim pFC As IFeatureClass = NewClass(sOut, "Polyline", pSRef, bZ)
-        Dim counts As New Dictionary(Of String, Integer)
-        For Each e As KeyValuePair(Of String, IPoint()) In Edges(tris, counts)
-            If iHull = 0 OrElse (iHull = 1) = (counts(e.Key) = 1) Then AddFeature(pFC, MakeLine(e.Value, bZ))
+        Dim pCounts As New Dictionary(Of String, Integer)
+        For Each pEdge As KeyValuePair(Of String, IPoint()) In Edges(pTris, pCounts)
+            If iHull = 0 OrElse (iHull = 1) = (pCounts(pEdge.Key) = 1) Then AddFeature(pFC, MakeLine(pEdge.Value, bZ))
         Next
         Return pFC
     End Function
 
+    ' True when every neighbour height lies below dZ (or level with it, unless bNoFlat) and one lies below it.
+    Private Function IsPeakNode(ByVal pAround As List(Of Double), ByVal dZ As Double, ByVal bNoFlat As Boolean) As Boolean
+        Dim bLower As Boolean = False
+        For Each dV As Double In pAround
+            If bNoFlat Then
+                If Not dV < dZ Then Return False
+            Else
+                If Not dV <= dZ Then Return False
+            End If
+            If dV < dZ Then bLower = True
+        Next
+        Return bLower
+    End Function
+
+    ' True when every neighbour height lies above dZ (or level with it, unless bNoFlat) and one lies above it.
+    Private Function IsSinkNode(ByVal pAround As List(Of Double), ByVal dZ As Double, ByVal bNoFlat As Boolean) As Boolean
+        Dim bHigher As Boolean = False
+        For Each dV As Double In pAround
+            If bNoFlat Then
+                If Not dV > dZ Then Return False
+            Else
+                If Not dV >= dZ Then Return False
+            End If
+            If dV > dZ Then bHigher = True
+        Next
+        Return bHigher
+    End Function
+
     ' The inner nodes above (PEAK) or below (SINK) all their neighbours, with TYPE and Z; level neighbours are allowed
     ' unless bNoFlat (one must differ); nodes at height 0 are left out with bSkipZero.
-    Private Function WritePeaksAndSinks(ByVal tris As List(Of IPoint()), ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal bZ As Boolean, _
+    Private Function WritePeaksAndSinks(ByVal pTris As List(Of IPoint()), ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal bZ As Boolean, _
                                         ByVal bPeaks As Boolean, ByVal bSinks As Boolean, ByVal bNoFlat As Boolean, ByVal bSkipZero As Boolean) As IFeatureClass
-        Dim counts As New Dictionary(Of String, Integer), allNodes As Dictionary(Of String, IPoint) = Nodes(tris)
-        Dim around As New Dictionary(Of String, List(Of Double)), hull As New HashSet(Of String)
-        For Each e As KeyValuePair(Of String, IPoint()) In Edges(tris, counts)
+        Dim pCounts As New Dictionary(Of String, Integer), pAllNodes As Dictionary(Of String, IPoint) = Nodes(pTris)
+        Dim pAround As New Dictionary(Of String, List(Of Double)), pHull As New HashSet(Of String)
+        For Each pEdge As KeyValuePair(Of String, IPoint()) In Edges(pTris, pCounts)
             For k As Integer = 0 To 1
-                Dim sKey As String = NodeKey(e.Value(k))
-                If Not around.ContainsKey(sKey) Then around(sKey) = New List(Of Double)
-                around(sKey).Add(e.Value(1 - k).Z)
-                If counts(e.Key) = 1 Then hull.Add(sKey)
+                Dim sKey As String = NodeKey(pEdge.Value(k))
+                If Not pAround.ContainsKey(sKey) Then pAround(sKey) = New List(Of Double)
+                pAround(sKey).Add(pEdge.Value(1 - k).Z)
+                If pCounts(pEdge.Key) = 1 Then pHull.Add(sKey)
             Next
         Next
         Dim pFC As IFeatureClass = NewClass(sOut, "Point", pSRef, bZ, "TYPE", "Z")
-        For Each n As KeyValuePair(Of String, IPoint) In allNodes
-            Dim z As Double = n.Value.Z, zs As List(Of Double) = around(n.Key)
-            If hull.Contains(n.Key) OrElse (bSkipZero AndAlso z = 0) Then Continue For
+        For Each pNode As KeyValuePair(Of String, IPoint) In pAllNodes
+            Dim dZ As Double = pNode.Value.Z, pHeights As List(Of Double) = pAround(pNode.Key)
+            If pHull.Contains(pNode.Key) OrElse (bSkipZero AndAlso dZ = 0) Then Continue For
             Dim sType As String = Nothing
-            If bPeaks AndAlso zs.All(Function(v) If(bNoFlat, v < z, v <= z)) AndAlso zs.Any(Function(v) v < z) Then sType = "PEAK"
-            If bSinks AndAlso zs.All(Function(v) If(bNoFlat, v > z, v >= z)) AndAlso zs.Any(Function(v) v > z) Then sType = "SINK"
-            If sType IsNot Nothing Then AddFeature(pFC, PointZ(n.Value.X, n.Value.Y, z, bZ), "TYPE", sType, "Z", z)
+            If bPeaks AndAlso IsPeakNode(pHeights, dZ, bNoFlat) Then sType = "PEAK"
+            If bSinks AndAlso IsSinkNode(pHeights, dZ, bNoFlat) Then sType = "SINK"
+            If sType IsNot Nothing Then AddFeature(pFC, PointZ(pNode.Value.X, pNode.Value.Y, dZ, bZ), "TYPE", sType, "Z", dZ)
         Next
         Return pFC
     End Function
 
     ' The vertices of a part with their surface Z and, unless bVertexOnly, a vertex where a segment crosses an edge.
-    Private Function DrapePart(ByVal pc As IPointCollection, ByVal tris As List(Of IPoint()), ByVal edgeList As List(Of IPoint()), ByVal bVertexOnly As Boolean) As List(Of IPoint)
-        Dim pts As New List(Of IPoint)
-        For i As Integer = 0 To pc.PointCount - 1
-            Dim a As IPoint = pc.Point(i)
-            pts.Add(PointZ(a.X, a.Y, SurfaceZ(tris, a.X, a.Y)))
-            If bVertexOnly OrElse i = pc.PointCount - 1 Then Continue For
-            Dim b As IPoint = pc.Point(i + 1)
-            For Each t As Double In edgeList.Select(Function(e) Crossing(a, b, e(0), e(1))).Where(Function(v) v > 0 AndAlso v < 1).Distinct().OrderBy(Function(v) v)
-                Dim x As Double = a.X + t * (b.X - a.X), y As Double = a.Y + t * (b.Y - a.Y)
-                pts.Add(PointZ(x, y, SurfaceZ(tris, x, y)))
+    Private Function DrapePart(ByVal pPart As IPointCollection, ByVal pTris As List(Of IPoint()), ByVal pEdgeList As List(Of IPoint()), ByVal bVertexOnly As Boolean) As List(Of IPoint)
+        Dim pPoints As New List(Of IPoint)
+        For i As Integer = 0 To pPart.PointCount - 1
+            Dim pA As IPoint = pPart.Point(i)
+            pPoints.Add(PointZ(pA.X, pA.Y, SurfaceZ(pTris, pA.X, pA.Y)))
+            If bVertexOnly OrElse i = pPart.PointCount - 1 Then Continue For
+            Dim pB As IPoint = pPart.Point(i + 1)
+            For Each dT As Double In Crossings(pA, pB, pEdgeList)
+                Dim dX As Double = pA.X + dT * (pB.X - pA.X), dY As Double = pA.Y + dT * (pB.Y - pA.Y)
+                pPoints.Add(PointZ(dX, dY, SurfaceZ(pTris, dX, dY)))
             Next
         Next
-        Return pts
+        Return pPoints
     End Function
 
     ' Copies of the features of pFC (points, lines, polygons) in sOut with Z from the surface (DrapePart).
-    Private Function DrapeClass(ByVal pFC As IFeatureClass, ByVal tris As List(Of IPoint()), ByVal sOut As String, ByVal bVertexOnly As Boolean) As IFeatureClass
-        Dim edgeList As List(Of IPoint()) = Edges(tris, New Dictionary(Of String, Integer)).Values.ToList()
+    Private Function DrapeClass(ByVal pFC As IFeatureClass, ByVal pTris As List(Of IPoint()), ByVal sOut As String, ByVal bVertexOnly As Boolean) As IFeatureClass
+        Dim pEdgeList As New List(Of IPoint())(Edges(pTris, New Dictionary(Of String, Integer)).Values)
         Dim fieldDic As New Dictionary(Of String, String)
         Dim pOut As IFeatureClass = FieldConverter.ET_CreateFeatureClassByTemplate(pFC, sOut, String.Empty, String.Empty, fieldDic, SRefOf(pFC), True, False)
         If pOut Is Nothing Then Throw New IO.IOException("Cannot create " & sOut)
@@ -241,15 +302,25 @@ Partial Module ConversionFlags
         Do Until pFeature Is Nothing
             Dim pShape As IGeometry = pFeature.ShapeCopy, pNew As IGeometry = Nothing
             If TypeOf pShape Is IPoint Then
-                Dim p As IPoint = CType(pShape, IPoint)
-                pNew = PointZ(p.X, p.Y, SurfaceZ(tris, p.X, p.Y))
+                Dim pPoint As IPoint = CType(pShape, IPoint)
+                pNew = PointZ(pPoint.X, pPoint.Y, SurfaceZ(pTris, pPoint.X, pPoint.Y))
             ElseIf TypeOf pShape Is IPolyline OrElse TypeOf pShape Is IPolygon Then
                 Dim bPolygon As Boolean = TypeOf pShape Is IPolygon, pIn As IGeometryCollection = CType(pShape, IGeometryCollection)
-                Dim pParts As IGeometryCollection = If(bPolygon, CType(New Polygon, IGeometryCollection), CType(New Polyline, IGeometryCollection))
+                Dim pParts As IGeometryCollection
+                If bPolygon Then
+                    pParts = CType(New Polygon, IGeometryCollection)
+                Else
+                    pParts = CType(New Polyline, IGeometryCollection)
+                End If
                 For i As Integer = 0 To pIn.GeometryCount - 1
-                    Dim pPart As IPointCollection = If(bPolygon, CType(New Ring, IPointCollection), CType(New Path, IPointCollection))
-                    For Each p As IPoint In DrapePart(CType(pIn.Geometry(i), IPointCollection), tris, edgeList, bVertexOnly)
-                        pPart.AddPoint(p)
+                    Dim pPart As IPointCollection
+                    If bPolygon Then
+                        pPart = CType(New Ring, IPointCollection)
+                    Else
+                        pPart = CType(New Path, IPointCollection)
+                    End If
+                    For Each pPoint As IPoint In DrapePart(CType(pIn.Geometry(i), IPointCollection), pTris, pEdgeList, bVertexOnly)
+                        pPart.AddPoint(pPoint)
                     Next
                     pParts.AddGeometry(CType(pPart, IGeometry))
                 Next
@@ -264,34 +335,42 @@ Partial Module ConversionFlags
     End Function
 
     Private Function SurfaceType(ByVal sMode As String) As esriTinSurfaceType
-        Dim s As String = LCase(sMode)
-        Return If(s.Contains("hard"), esriTinSurfaceType.esriTinHardLine, If(s.Contains("soft"), esriTinSurfaceType.esriTinSoftLine, esriTinSurfaceType.esriTinMassPoint))
+        Dim sLower As String = LCase(sMode)
+        If sLower.Contains("hard") Then
+            Return esriTinSurfaceType.esriTinHardLine
+        ElseIf sLower.Contains("soft") Then
+            Return esriTinSurfaceType.esriTinSoftLine
+        End If
+        Return esriTinSurfaceType.esriTinMassPoint
     End Function
 
     ' A TIN at sOutTin triangulated from the points and the shapes of pFC as eType (heights from sHeightField, or the
     ' shapes' Z when it isn't a field of pFC).
-    Private Function BuildTin(ByVal sOutTin As String, ByVal pSRef As ISpatialReference, ByVal points As IEnumerable(Of IPoint), ByVal pFC As IFeatureClass, _
+    Private Function BuildTin(ByVal sOutTin As String, ByVal pSRef As ISpatialReference, ByVal pPoints As IEnumerable(Of IPoint), ByVal pFC As IFeatureClass, _
                               ByVal sHeightField As String, ByVal eType As esriTinSurfaceType) As ITin
         Dim pEdit As ITinEdit = New Tin, pEnv As IEnvelope = New Envelope
         pEnv.SpatialReference = pSRef
         pEdit.InitNew(pEnv)
-        For Each p As IPoint In points
-            pEdit.AddPointZ(p, 0)
+        For Each pPoint As IPoint In pPoints
+            pEdit.AddPointZ(pPoint, 0)
         Next
         If pFC IsNot Nothing Then
-            Dim i As Integer = If(String.IsNullOrEmpty(sHeightField), -1, pFC.FindField(sHeightField))
-            pEdit.AddFromFeatureClass(pFC, Nothing, If(i < 0, Nothing, pFC.Fields.Field(i)), Nothing, eType)
+            Dim iField As Integer = -1
+            If Not String.IsNullOrEmpty(sHeightField) Then iField = pFC.FindField(sHeightField)
+            Dim pHeightField As IField = Nothing
+            If iField >= 0 Then pHeightField = pFC.Fields.Field(iField)
+            pEdit.AddFromFeatureClass(pFC, Nothing, pHeightField, Nothing, eType)
         End If
         pEdit.SaveAs(sOutTin, True)
         Return CType(pEdit, ITin)
     End Function
 
     ' The triangles of a TIN built in a temporary folder from the points and pFC, written by WriteTriangles.
-    Private Function TinClassFrom(ByVal points As IEnumerable(Of IPoint), ByVal pFC As IFeatureClass, ByVal sHeightField As String, ByVal pSRef As ISpatialReference, _
+    Private Function TinClassFrom(ByVal pPoints As IEnumerable(Of IPoint), ByVal pFC As IFeatureClass, ByVal sHeightField As String, ByVal pSRef As ISpatialReference, _
                                   ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, ByVal bAnalyse As Boolean) As IFeatureClass
         Dim sTin As String = FieldConverter.ET_GetTempLayerFilename("tmpTin", IO.Path.ChangeExtension(sOut, Nothing))
         Try
-            Return WriteTriangles(Triangles(BuildTin(sTin, pSRef, points, pFC, sHeightField, esriTinSurfaceType.esriTinMassPoint)), pSRef, sOut, dAz, dAlt, bAnalyse)
+            Return WriteTriangles(Triangles(BuildTin(sTin, pSRef, pPoints, pFC, sHeightField, esriTinSurfaceType.esriTinMassPoint)), pSRef, sOut, dAz, dAlt, bAnalyse)
         Finally
             If IO.Directory.Exists(sTin) Then IO.Directory.Delete(sTin, True)
         End Try
@@ -307,7 +386,12 @@ Partial Module ConversionFlags
     ' The triangles of the map's TIN named sTinName as a PolygonZ TIN (dAz, dAlt unused here).
     Friend Function ET_TinToFC(ByVal sTinName As String, ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, _
                                ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WriteTriangles(Triangles(TinByName(sTinName)), pSRef, sOut, dAz, dAlt, False), sMsg)
+        Try
+            Return WriteTriangles(Triangles(TinByName(sTinName)), pSRef, sOut, dAz, dAlt, False)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     Friend Function ET_Tin2PFC(ByVal sTinName As String, ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, _
@@ -318,7 +402,12 @@ Partial Module ConversionFlags
     ' As ET_TinToFC, with each triangle's slope, aspect, areas and hillshade for the sun at dAz and altitude dAlt.
     Friend Function EsriTINToPolygon(ByVal sTinName As String, ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, _
                                      ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WriteTriangles(Triangles(TinByName(sTinName)), pSRef, sOut, dAz, dAlt, True), sMsg)
+        Try
+            Return WriteTriangles(Triangles(TinByName(sTinName)), pSRef, sOut, dAz, dAlt, True)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     Friend Function CreateTinToPolygon(ByVal sTinName As String, ByVal pSRef As ISpatialReference, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, _
@@ -329,7 +418,12 @@ Partial Module ConversionFlags
 
 #Region "Nodes and edges"
     Friend Function ESRITin2Nodes(ByVal pTin As ITin, ByVal sOut As String, ByVal bZ As Boolean, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WriteNodes(Triangles(pTin), SRefOf(pTin), sOut, bZ), sMsg)
+        Try
+            Return WriteNodes(Triangles(pTin), SRefOf(pTin), sOut, bZ)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     ' sType, the wizard's node type, chooses nothing: the stand-in's TIN nodes are all mass points.
@@ -338,7 +432,12 @@ Partial Module ConversionFlags
     End Function
 
     Friend Function PolygonZTinNodes2Feature(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal bZ As Boolean, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WriteNodes(Triangles(pFC), SRefOf(pFC), sOut, bZ), sMsg)
+        Try
+            Return WriteNodes(Triangles(pFC), SRefOf(pFC), sOut, bZ)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     Friend Function Grid2Nodes(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal bZ As Boolean, ByRef sMsg As String) As IFeatureClass
@@ -351,8 +450,18 @@ Partial Module ConversionFlags
 
     ' sOption "only_hull" or "no_hull" limits the edges to the hull or to the inner ones; any other gives all.
     Friend Function ESRITin2Edges(ByVal pTin As ITin, ByVal sOut As String, ByVal bZ As Boolean, ByVal sOption As String, ByRef sMsg As String) As IFeatureClass
-        Dim iHull As Integer = If(LCase(sOption) = "only_hull", 1, If(LCase(sOption) = "no_hull", -1, 0))
-        Return Run(Function() WriteEdges(Triangles(pTin), SRefOf(pTin), sOut, bZ, iHull), sMsg)
+        Dim iHull As Integer = 0
+        If LCase(sOption) = "only_hull" Then
+            iHull = 1
+        ElseIf LCase(sOption) = "no_hull" Then
+            iHull = -1
+        End If
+        Try
+            Return WriteEdges(Triangles(pTin), SRefOf(pTin), sOut, bZ, iHull)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     Friend Function Tin2Edges(ByVal pTin As ITin, ByVal sOut As String, ByVal bZ As Boolean, ByRef sMsg As String) As IFeatureClass
@@ -365,7 +474,12 @@ Partial Module ConversionFlags
     End Function
 
     Friend Function PolygonZTinEdges2Feature(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal bZ As Boolean, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WriteEdges(Triangles(pFC), SRefOf(pFC), sOut, bZ, 0), sMsg)
+        Try
+            Return WriteEdges(Triangles(pFC), SRefOf(pFC), sOut, bZ, 0)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     Friend Function Grid2Edges(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal bZ As Boolean, ByRef sMsg As String) As IFeatureClass
@@ -390,35 +504,65 @@ Partial Module ConversionFlags
 
 #Region "Peaks and sinks"
     Friend Function PeakAndSinkCentersTin(ByVal pTin As ITin, ByVal sOut As String, ByVal bZ As Boolean, ByVal bNoFlat As Boolean, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WritePeaksAndSinks(Triangles(pTin), SRefOf(pTin), sOut, bZ, True, True, bNoFlat, False), sMsg)
+        Try
+            Return WritePeaksAndSinks(Triangles(pTin), SRefOf(pTin), sOut, bZ, True, True, bNoFlat, False)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     Friend Function PeakAndSinkCentersPolygonZTin(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal bZ As Boolean, ByVal bNoFlat As Boolean, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WritePeaksAndSinks(Triangles(pFC), SRefOf(pFC), sOut, bZ, True, True, bNoFlat, False), sMsg)
+        Try
+            Return WritePeaksAndSinks(Triangles(pFC), SRefOf(pFC), sOut, bZ, True, True, bNoFlat, False)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     ' The sinks (bFindSinks) or the peaks; bFillPit is not used.
     Friend Function ET_TinSinksAndPeaks(ByVal pTin As ITin, ByVal sOut As String, ByVal bFindSinks As Boolean, ByVal bFillPit As Boolean, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WritePeaksAndSinks(Triangles(pTin), SRefOf(pTin), sOut, True, Not bFindSinks, bFindSinks, True, False), sMsg)
+        Try
+            Return WritePeaksAndSinks(Triangles(pTin), SRefOf(pTin), sOut, True, Not bFindSinks, bFindSinks, True, False)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     ' Peaks and sinks of a PolygonZ TIN; bIgnoreNoData leaves out nodes at height 0 (nulls disguised as zeroes). Nodes
     ' without height never qualify, so bRemoveNull needs no step of its own.
     Friend Function CreatePeaksAndSinksFromZTIN(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal bIgnoreNoData As Boolean, ByVal bRemoveNull As Boolean, _
                                                 ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() WritePeaksAndSinks(Triangles(pFC), SRefOf(pFC), sOut, True, True, True, True, bIgnoreNoData), sMsg)
+        Try
+            Return WritePeaksAndSinks(Triangles(pFC), SRefOf(pFC), sOut, True, True, True, True, bIgnoreNoData)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 #End Region
 
 #Region "New TINs"
     ' A TIN from the shapes of pFC added as sType (mass points, hard or soft lines), heights from sZField.
     Friend Function ET_BuildTin(ByVal pFC As IFeatureClass, ByVal sOutTin As String, ByVal sZField As String, ByVal sType As String, ByRef sMsg As String) As ITin
-        Return Run(Function() BuildTin(sOutTin, SRefOf(pFC), {}, pFC, sZField, SurfaceType(sType)), sMsg)
+        Try
+            Return BuildTin(sOutTin, SRefOf(pFC), {}, pFC, sZField, SurfaceType(sType))
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     ' A TIN on the nodes of a PolygonZ TIN.
     Friend Function PolygonFCToTIN(ByVal pFC As IFeatureClass, ByVal sOutTin As String, ByRef sMsg As String) As ITin
-        Return Run(Function() BuildTin(sOutTin, SRefOf(pFC), Nodes(Triangles(pFC)).Values, Nothing, String.Empty, esriTinSurfaceType.esriTinMassPoint), sMsg)
+        Try
+            Return BuildTin(sOutTin, SRefOf(pFC), Nodes(Triangles(pFC)).Values, Nothing, String.Empty, esriTinSurfaceType.esriTinMassPoint)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     Friend Function PolygonZ2ESRITin(ByVal pFC As IFeatureClass, ByVal sOutTin As String, ByRef sMsg As String) As ITin
@@ -428,36 +572,66 @@ Partial Module ConversionFlags
     ' A TIN sOutTin on the nodes of the TIN pTinDs with the shapes of pFC added as sMode.
     Friend Function ET_ModifyESRITIN(ByVal sTinName As String, ByVal pFC As IFeatureClass, ByVal sOutTin As String, ByVal pTinDs As IGeoDataset, _
                                      ByVal sHeightField As String, ByVal sMode As String, ByRef sMsg As String) As ITin
-        Return Run(Function() BuildTin(sOutTin, pTinDs.SpatialReference, Nodes(Triangles(CType(pTinDs, ITin))).Values, pFC, sHeightField, SurfaceType(sMode)), sMsg)
+        Try
+            Return BuildTin(sOutTin, pTinDs.SpatialReference, Nodes(Triangles(CType(pTinDs, ITin))).Values, pFC, sHeightField, SurfaceType(sMode))
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     ' A PolygonZ TIN triangulated from the shapes of pFC, with slope, aspect, areas and hillshade for the sun at dAz/dAlt.
     Friend Function ET_CreatePolygonTIN(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sHeightField As String, ByVal dAz As Double, ByVal dAlt As Double, _
                                         ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() TinClassFrom({}, pFC, sHeightField, SRefOf(pFC), sOut, dAz, dAlt, True), sMsg)
+        Try
+            Return TinClassFrom({}, pFC, sHeightField, SRefOf(pFC), sOut, dAz, dAlt, True)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     ' As ET_CreatePolygonTIN, on the nodes of the PolygonZ TIN pZTin with the shapes of pFC added.
     Friend Function ET_ModifyPolygonWithZTIN(ByVal pFC As IFeatureClass, ByVal pZTin As IFeatureClass, ByVal sOut As String, ByVal sHeightField As String, _
                                              ByVal dAz As Double, ByVal dAlt As Double, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() TinClassFrom(Nodes(Triangles(pZTin)).Values, pFC, sHeightField, SRefOf(pZTin), sOut, dAz, dAlt, True), sMsg)
+        Try
+            Return TinClassFrom(Nodes(Triangles(pZTin)).Values, pFC, sHeightField, SRefOf(pZTin), sOut, dAz, dAlt, True)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     ' A PolygonZ TIN of the shapes (with Z) of pFC; sKey and the two numbers are not used.
     Friend Function TIN_ET_GenTIN(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sKey As String, ByVal d1 As Double, ByVal d2 As Double, _
                                   ByRef sStatus As String) As IFeatureClass
-        Return Run(Function() TinClassFrom({}, pFC, String.Empty, SRefOf(pFC), sOut, 0, 0, False), sStatus)
+        Try
+            Return TinClassFrom({}, pFC, String.Empty, SRefOf(pFC), sOut, 0, 0, False)
+        Catch ex As Exception
+            ReportTinError(ex, sStatus)
+            Return Nothing
+        End Try
     End Function
 #End Region
 
 #Region "Features on surfaces"
     ' The features with heights from a TIN, at their vertices only (bVertex) or also where they cross its edges.
     Friend Function ETG_AddFeaturesTo3DTin(ByVal pFC As IFeatureClass, ByVal pTin As ITin, ByVal sOut As String, ByVal bVertex As Boolean, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() DrapeClass(pFC, Triangles(pTin), sOut, bVertex), sMsg)
+        Try
+            Return DrapeClass(pFC, Triangles(pTin), sOut, bVertex)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     Friend Function ETG_AddFeaturesToPolygonZTin(ByVal pFC As IFeatureClass, ByVal pZTin As IFeatureClass, ByVal sOut As String, ByVal bVertex As Boolean, ByRef sMsg As String) As IFeatureClass
-        Return Run(Function() DrapeClass(pFC, Triangles(pZTin), sOut, bVertex), sMsg)
+        Try
+            Return DrapeClass(pFC, Triangles(pZTin), sOut, bVertex)
+        Catch ex As Exception
+            ReportTinError(ex, sMsg)
+            Return Nothing
+        End Try
     End Function
 
     ' bBreaklines: heights also where the features cross the TIN's edges.
@@ -479,37 +653,51 @@ Partial Module ConversionFlags
         Return ETG_AddFeaturesToPolygonZTin(pLines, pZTin, sOut, bVertex, sTitle)
     End Function
 
+
     ' The lines of pFC cut where they cross one another, as lines of sOut without Z; sName gets sOut and nStartUID is
     ' raised by the number of pieces. bFlag, dFuzz and nMax are not used.
     Friend Function ET_FCLineCut(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal bFlag As Boolean, ByVal dFuzz As Double, ByVal nMax As Integer, _
                                  ByRef sName As String, ByRef nStartUID As Integer) As IFeatureClass
         sName = sOut
         Try
-            Dim paths As New List(Of List(Of IPoint))
+            Dim pPaths As New List(Of List(Of IPoint))
             Dim pCursor As IFeatureCursor = pFC.Search(Nothing, False), pFeature As IFeature = pCursor.NextFeature
             Do Until pFeature Is Nothing
-                Dim pc As IGeometryCollection = TryCast(pFeature.Shape, IGeometryCollection)
-                For i As Integer = 0 To If(pc Is Nothing, 0, pc.GeometryCount) - 1
-                    Dim pts As IPointCollection = CType(pc.Geometry(i), IPointCollection)
-                    paths.Add(Enumerable.Range(0, pts.PointCount).Select(Function(k) pts.Point(k)).ToList())
+                Dim pParts As IGeometryCollection = TryCast(pFeature.Shape, IGeometryCollection)
+                Dim iParts As Integer = 0
+                If pParts IsNot Nothing Then iParts = pParts.GeometryCount
+                For i As Integer = 0 To iParts - 1
+                    Dim pPoints As IPointCollection = CType(pParts.Geometry(i), IPointCollection)
+                    Dim pPath As New List(Of IPoint)
+                    For k As Integer = 0 To pPoints.PointCount - 1
+                        pPath.Add(pPoints.Point(k))
+                    Next
+                    pPaths.Add(pPath)
                 Next
                 pFeature = pCursor.NextFeature
             Loop
-            Dim segs As List(Of IPoint()) = paths.SelectMany(Function(p) Enumerable.Range(0, p.Count - 1).Select(Function(k) New IPoint() {p(k), p(k + 1)})).ToList()
-            Dim pNew As IFeatureClass = NewClass(sOut, "Polyline", SRefOf(pFC), False)
-            For Each p As List(Of IPoint) In paths
-                Dim piece As New List(Of IPoint) From {p(0)}
-                For k As Integer = 0 To p.Count - 2
-                    Dim a As IPoint = p(k), b As IPoint = p(k + 1)
-                    For Each t As Double In segs.Select(Function(sg) Crossing(a, b, sg(0), sg(1))).Where(Function(v) v > 0 AndAlso v < 1).Distinct().OrderBy(Function(v) v)
-                        piece.Add(PointZ(a.X + t * (b.X - a.X), a.Y + t * (b.Y - a.Y), 0, False))
-                        AddFeature(pNew, MakeLine(piece, False))
-                        nStartUID += 1
-                        piece = New List(Of IPoint) From {piece.Last()}
-                    Next
-                    piece.Add(b)
+            Dim pSegments As New List(Of IPoint())
+            For Each pPath As List(Of IPoint) In pPaths
+                Dim pPrev As IPoint = pPath(0)
+                For k As Integer = 1 To pPath.Count - 1
+                    pSegments.Add(New IPoint() {pPrev, pPath(k)})
+                    pPrev = pPath(k)
                 Next
-                AddFeature(pNew, MakeLine(piece, False))
+            Next
+            Dim pNew As IFeatureClass = NewClass(sOut, "Polyline", SRefOf(pFC), False)
+            For Each pPath As List(Of IPoint) In pPaths
+                Dim pPiece As New List(Of IPoint) From {pPath(0)}
+                For k As Integer = 0 To pPath.Count - 2
+                    Dim pA As IPoint = pPath(k), pB As IPoint = pPath(k + 1)
+                    For Each dT As Double In Crossings(pA, pB, pSegments)
+                        pPiece.Add(PointZ(pA.X + dT * (pB.X - pA.X), pA.Y + dT * (pB.Y - pA.Y), 0, False))
+                        AddFeature(pNew, MakeLine(pPiece, False))
+                        nStartUID += 1
+                        pPiece = New List(Of IPoint) From {pPiece(pPiece.Count - 1)}
+                    Next
+                    pPiece.Add(pB)
+                Next
+                AddFeature(pNew, MakeLine(pPiece, False))
                 nStartUID += 1
             Next
             Return pNew

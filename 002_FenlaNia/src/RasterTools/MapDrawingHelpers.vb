@@ -1529,8 +1529,8 @@ Module MapDrawingHelpers
     End Sub
 
     ' The module's hidden strings (EmbeddedResources).
-    Private Function ReString(ByVal id As Integer) As String
-        Return EmbeddedResources.GetString(id)
+    Private Function ReString(ByVal iID As Integer) As String
+        Return EmbeddedResources.GetString(iID)
     End Function
 
 End Module

@@ -14,33 +14,69 @@ Partial Friend Module ModuleFlags
     ' pExtentRaster when given (giFeaturesToRaster); polygons as thickness when bThick.
     Friend Function FeaturesToRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, _
                                      ByVal sPriorityField As String, ByVal pExtentRaster As IRaster, ByVal bThick As Boolean, ByRef sMsg As String) As IRasterDataset2
-        Dim oLayer As clsLayer = Nothing, eType As DataType, dNoData As Double, ext As clsExtent = Nothing
+        Dim oLayer As clsLayer = Nothing, eType As DataType, dNoData As Double, oExtent As clsExtent = Nothing
         Try
             oLayer = New clsLayer(DatasetFile(pFC), sField, sPriorityField)
             eType = FieldRasterType(oLayer, sField, dNoData)
             If eType = DataType.GDT_Unknown Then Throw New ArgumentException("The field " & sField & " holds no numbers.")
             If pExtentRaster IsNot Nothing Then
-                Dim e = CType(pExtentRaster, IRasterProps).Extent
+                Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope = CType(pExtentRaster, IRasterProps).Extent
                 ' As in gi*, an extent counts only when none of its bounds is 0.
-                If e.XMin <> 0 And e.XMax <> 0 And e.YMin <> 0 And e.YMax <> 0 Then ext = New clsExtent(e.XMin, e.XMax, e.YMin, e.YMax)
+                If pEnv.XMin <> 0 And pEnv.XMax <> 0 And pEnv.YMin <> 0 And pEnv.YMax <> 0 Then oExtent = New clsExtent(pEnv.XMin, pEnv.XMax, pEnv.YMin, pEnv.YMax)
             End If
         Catch ex As Exception
             Release({oLayer})
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterFromLayer(sOut, oLayer, ext, dCell, eType, dNoData),
-                       Function(o) Hydro.RasterConversions.ETR_FeaturesToRaster(oLayer, o, bThick, Nothing), sMsg, oLayer)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, oExtent, dCell, eType, dNoData)
+            If Hydro.RasterConversions.ETR_FeaturesToRaster(oLayer, oOut, bThick, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     ' A surface interpolated between the contour lines, heights from sField (giContoursToRaster).
     Friend Function ETS_ContourToRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, sField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.RasterConversions.ETR_ContoursToRaster(l, o, False, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, sField, False, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.RasterConversions.ETR_ContoursToRaster(oLayer, oOut, False, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     ' Density of the values of sField within dRadius, scaled by dCoef (giDensityRaster).
     Friend Function ETG_Densities(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByVal dRadius As Double, _
                                   ByVal dCoef As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, sField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.RasterConversions.ETR_DensityRaster(l, o, dRadius, dCoef, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, sField, False, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.RasterConversions.ETR_DensityRaster(oLayer, oOut, dRadius, dCoef, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     ' The tool gives the radius first; its numeric "area units" value is no cell size, so the cells take the default size
@@ -53,7 +89,20 @@ Partial Friend Module ModuleFlags
     ' Inverse distance weighted surface of sField: power dPower, at most iNumPoints points within dRadius (InverseDistanceWeightedRaster).
     Friend Function CreateIdwRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByVal dPower As Double, _
                                     ByVal iNumPoints As Integer, ByVal dRadius As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, sField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.RasterConversions.ETR_IDW(l, o, dPower, iNumPoints, dRadius, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, sField, False, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.RasterConversions.ETR_IDW(oLayer, oOut, dPower, iNumPoints, dRadius, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     ' The TIN's surface on cells of dCell over its extent, each cell from the triangle under its centre (giTinToRaster).
@@ -64,32 +113,42 @@ Partial Friend Module ModuleFlags
         Try
             Dim pTinAdv As ITinAdvanced = CType(pTin, ITinAdvanced)
             Ogr.RegisterAll()
-            Using ds As DataSource = Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(sTri, Nothing)
-                Dim l As Layer = ds.CreateLayer("tin", Nothing, wkbGeometryType.wkbPolygon25D, Nothing)
+            Using pDS As DataSource = Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(sTri, Nothing)
+                Dim pLayer As Layer = pDS.CreateLayer("tin", Nothing, wkbGeometryType.wkbPolygon25D, Nothing)
                 For i As Integer = 1 To pTinAdv.TriangleCount
-                    Dim t As ITinTriangle = pTinAdv.GetTriangle(i)
-                    If Not t.IsInsideDataArea Then Continue For
-                    Dim ring As New Geometry(wkbGeometryType.wkbLinearRing), g As New Geometry(wkbGeometryType.wkbPolygon25D)
+                    Dim pTri As ITinTriangle = pTinAdv.GetTriangle(i)
+                    If Not pTri.IsInsideDataArea Then Continue For
+                    Dim pRing As New Geometry(wkbGeometryType.wkbLinearRing), pPolygon As New Geometry(wkbGeometryType.wkbPolygon25D)
                     For k As Integer = 0 To 3
-                        ring.AddPoint(t.Node(k Mod 3).X, t.Node(k Mod 3).Y, t.Node(k Mod 3).Z)
+                        pRing.AddPoint(pTri.Node(k Mod 3).X, pTri.Node(k Mod 3).Y, pTri.Node(k Mod 3).Z)
                     Next
-                    g.AddGeometry(ring)
-                    Using f As New Feature(l.GetLayerDefn())
-                        f.SetGeometry(g)
-                        l.CreateFeature(f)
+                    pPolygon.AddGeometry(pRing)
+                    Using pFeature As New Feature(pLayer.GetLayerDefn())
+                        pFeature.SetGeometry(pPolygon)
+                        pLayer.CreateFeature(pFeature)
                     End Using
                 Next
             End Using
             If Not oTin.readTin(sTri, Nothing) Then Throw New ArgumentException("The TIN has no triangles.")
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         Finally
-            For Each f As String In Directory.GetFiles(Path.GetTempPath(), Path.GetFileNameWithoutExtension(sTri) & ".*")
-                File.Delete(f)
+            For Each sFile As String In Directory.GetFiles(Path.GetTempPath(), Path.GetFileNameWithoutExtension(sTri) & ".*")
+                File.Delete(sFile)
             Next
         End Try
-        Return RunStep(sOut, Function() NewRasterOnExtent(sOut, New clsExtent(oTin.xMin, oTin.xMax, oTin.yMin, oTin.yMax), dCell, True, DataType.GDT_Float32, Single.MinValue, String.Empty),
-                       Function(o) Hydro.RasterAlgorithms.ETR_TinToRaster(oTin, o, Nothing), sMsg)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterOnExtent(sOut, New clsExtent(oTin.xMin, oTin.xMax, oTin.yMin, oTin.yMax), dCell, True, DataType.GDT_Float32, Single.MinValue, String.Empty)
+            If Hydro.RasterAlgorithms.ETR_TinToRaster(oTin, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ET_TINToRaster(ByVal pTin As ITin, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2

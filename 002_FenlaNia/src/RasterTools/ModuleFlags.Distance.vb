@@ -7,30 +7,46 @@ Imports Hydro = Hydrology
 Namespace RasterTools
 Partial Friend Module ModuleFlags
 
-    ' Opens the sources with the value field sField and runs an engine step into a new raster of dCell over them
-    ' (createFromLayer as gi* calls it); eType Unknown takes the type of the field, Int16 or Int32 by its largest
-    ' value when bAllocation.
-    Private Function SourceStep(ByVal pFC As IFeatureClass, ByVal sField As String, ByVal sOut As String, ByVal dCell As Double, ByVal eType As DataType, _
-                                ByVal bAllocation As Boolean, ByVal work As Func(Of clsLayer, clsRaster, Boolean), ByRef sMsg As String) As IRasterDataset2
-        Dim oLayer As clsLayer = Nothing, dNoData As Double = NoDataOf(eType)
+    ' The sources of pFC with the value field sField, opened as gi* opens them for createFromLayer, or Nothing with the
+    ' reason in sMsg; eType Unknown becomes the type of the field, Int16 or Int32 by its largest value when bAllocation,
+    ' and dNoData gets the nodata of eType.
+    Private Function OpenSources(ByVal pFC As IFeatureClass, ByVal sField As String, ByVal bAllocation As Boolean, ByRef eType As DataType, _
+                                 ByRef dNoData As Double, ByRef sMsg As String) As clsLayer
+        Dim oLayer As clsLayer = Nothing
+        dNoData = NoDataOf(eType)
         Try
             oLayer = New clsLayer(DatasetFile(pFC), sField, String.Empty)
             If bAllocation Then
-                eType = AllocationType(oLayer, sField) : dNoData = NoDataOf(eType)
+                eType = AllocationType(oLayer, sField)
+                dNoData = NoDataOf(eType)
             ElseIf eType = DataType.GDT_Unknown Then
                 eType = FieldRasterType(oLayer, sField, dNoData)
                 If eType = DataType.GDT_Unknown Then Throw New ArgumentException("The field " & sField & " holds no numbers.")
             End If
         Catch ex As Exception
             Release({oLayer})
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData), Function(o) work(oLayer, o), sMsg, oLayer)
+        Return oLayer
     End Function
 
     ' Straight-line distance to the nearest source (giEucledeanDistance).
     Friend Function ET_DistanceMapping_EucledeanDistance(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, String.Empty, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.DistanceTools.ETR_EuclideanDistance(l, o, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, String.Empty, False, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.DistanceTools.ETR_EuclideanDistance(oLayer, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_CreateTempRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
@@ -39,7 +55,20 @@ Partial Friend Module ModuleFlags
 
     ' Direction in degrees to the nearest source (giEucledeanDirection).
     Friend Function ET_DistanceMapping_EucledeanDirection(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, String.Empty, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.DistanceTools.ETR_EuclideanDirection(l, o, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, String.Empty, False, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.DistanceTools.ETR_EuclideanDirection(oLayer, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_GPWeight(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
@@ -48,7 +77,20 @@ Partial Friend Module ModuleFlags
 
     ' The value of sIDField of the nearest source (giEucledeanAllocation).
     Friend Function ET_Allocation_VoronoiAllocation(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByVal sIDField As String, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, sIDField, sOut, dCell, DataType.GDT_Unknown, False, Function(l, o) Hydro.DistanceTools.ETR_EuclideanAllocation(l, o, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Unknown, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, sIDField, False, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.DistanceTools.ETR_EuclideanAllocation(oLayer, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_Voronoi(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByVal sIDField As String, ByRef sMsg As String) As IRasterDataset2
@@ -58,7 +100,20 @@ Partial Friend Module ModuleFlags
     ' The value of sIDField of the source nearest by distance weighted with sWeightField (giWeightedVoronoi).
     Friend Function ET_Allocation_WeightedVoronoiAllocation(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sIDField As String, ByVal sWeightField As String, _
                                                             ByVal dCell As Double, ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, sIDField, sOut, dCell, DataType.GDT_Unknown, True, Function(l, o) Hydro.RasterConversions.ETR_WeightedVoronoi(l, o, sWeightField, dCutOff, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Unknown, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, sIDField, True, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.RasterConversions.ETR_WeightedVoronoi(oLayer, oOut, sWeightField, dCutOff, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     ' The tool's cell reference coordinates are no cell size and no cut-off: the cells take the default size for the
@@ -71,7 +126,20 @@ Partial Friend Module ModuleFlags
     ' The source of least accumulated cost, the costs of the sources weighted with sWeightField (giCostAllocSource).
     Friend Function ET_CostAllocationSource(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sIDField As String, ByVal sWeightField As String, _
                                             ByVal dCell As Double, ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, sIDField, sOut, dCell, DataType.GDT_Unknown, True, Function(l, o) Hydro.CostDistanceModule.ETR_CostAllocationSource(l, o, sWeightField, dCutOff, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Unknown, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, sIDField, True, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.CostDistanceModule.ETR_CostAllocationSource(oLayer, oOut, sWeightField, dCutOff, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     ' The tool's search radius is the cut-off; its data area is no cell size, so the cells take the default size for the
@@ -84,7 +152,20 @@ Partial Friend Module ModuleFlags
     ' Least accumulated cost to the sources, the costs taken from sWeightField (giCostDistSource).
     Friend Function ET_CostDistanceSource(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sWeightField As String, ByVal dCell As Double, _
                                           ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SourceStep(pFC, sWeightField, sOut, dCell, DataType.GDT_Float32, False, Function(l, o) Hydro.CostDistanceModule.ETR_CostDistanceSource(l, o, dCutOff, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, sWeightField, False, eType, dNoData, sMsg)
+        If oLayer Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
+            If Hydro.CostDistanceModule.ETR_CostDistanceSource(oLayer, oOut, dCutOff, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer)
+        End Try
+        Return Nothing
     End Function
 
     ' The tool's optional cell size left empty (0) takes the default size for the sources.
@@ -94,9 +175,10 @@ Partial Friend Module ModuleFlags
         Return ET_CostDistanceSource(pFC, sOut, sWeightField, dCell, dCutOff, sMsg)
     End Function
 
-    ' Runs an engine step from the sources and the cost raster into a new raster on the cost raster's grid.
+    ' Runs the engine's cost allocation (bAllocation) or cost distance from the sources over the cost raster, with the
+    ' cut-off dCutOff, into a new raster on the cost raster's grid.
     Private Function CostStep(ByVal pFC As IFeatureClass, ByVal sField As String, ByVal pCost As IRasterDataset2, ByVal sOut As String, ByVal bAllocation As Boolean, _
-                              ByVal work As Func(Of clsLayer, clsRaster, clsRaster, Boolean), ByRef sMsg As String) As IRasterDataset2
+                              ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
         Dim oLayer As clsLayer = Nothing, oCost As clsRaster, eType As DataType = DataType.GDT_Float32
         Try
             oLayer = New clsLayer(DatasetFile(pFC), sField, String.Empty)
@@ -104,9 +186,25 @@ Partial Friend Module ModuleFlags
             If bAllocation Then eType = AllocationType(oLayer, sField)
         Catch ex As Exception
             Release({oLayer})
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterLike(sOut, oCost, eType, NoDataOf(eType)), Function(o) work(oLayer, o, oCost), sMsg, oLayer, oCost)
+        Dim oOut As clsRaster = Nothing, bOK As Boolean
+        Try
+            oOut = NewRasterLike(sOut, oCost, eType, NoDataOf(eType))
+            If bAllocation Then
+                bOK = Hydro.CostDistanceModule.ETR_CostAllocationRaster(oLayer, oOut, oCost, dCutOff, Nothing)
+            Else
+                bOK = Hydro.CostDistanceModule.ETR_CostDistanceRaster(oLayer, oOut, oCost, dCutOff, Nothing)
+            End If
+            If bOK Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer, oCost)
+        End Try
+        Return Nothing
     End Function
 
     ' The source of least accumulated cost over the cost raster (giCostAllocRaster); a cut-off of 0 is no limit, as in the
@@ -114,7 +212,7 @@ Partial Friend Module ModuleFlags
     Friend Function ET_CostAllocationRaster(ByVal pFC As IFeatureClass, ByVal pCost As IRasterDataset2, ByVal sOut As String, ByVal sIDField As String, _
                                             ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
         If dCutOff = 0 Then dCutOff = Single.MaxValue
-        Return CostStep(pFC, sIDField, pCost, sOut, True, Function(l, o, c) Hydro.CostDistanceModule.ETR_CostAllocationRaster(l, o, c, dCutOff, Nothing), sMsg)
+        Return CostStep(pFC, sIDField, pCost, sOut, True, dCutOff, sMsg)
     End Function
 
     Friend Function GPCostAllocationRaster(ByVal pFC As IFeatureClass, ByVal pCost As IRasterDataset2, ByVal sOut As String, ByVal sIDField As String, _
@@ -125,7 +223,7 @@ Partial Friend Module ModuleFlags
     ' Least accumulated cost to the sources over the cost raster (giCostDistRaster); a cut-off of 0 is no limit.
     Friend Function ET_CostDistanceRaster(ByVal pFC As IFeatureClass, ByVal pCost As IRasterDataset2, ByVal sOut As String, ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
         If dCutOff = 0 Then dCutOff = Single.MaxValue
-        Return CostStep(pFC, String.Empty, pCost, sOut, False, Function(l, o, c) Hydro.CostDistanceModule.ETR_CostDistanceRaster(l, o, c, dCutOff, Nothing), sMsg)
+        Return CostStep(pFC, String.Empty, pCost, sOut, False, dCutOff, sMsg)
     End Function
 
     Friend Function ETG_CostDistanceRasterFromPtCount(ByVal pFC As IFeatureClass, ByVal pCost As IRasterDataset2, ByVal sOut As String, ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2

@@ -8,20 +8,39 @@ Namespace RasterTools
 Partial Friend Module ModuleFlags
 
     ' Copies the features (bCopy) or only the fields of pFC into the shapefile sOut as gi* does, runs the engine
-    ' step from the raster into it and opens the result; Nothing with the reason in sMsg.
+    ' step sStep from the raster into it and opens the result; Nothing with the reason in sMsg. sStep "point" gives
+    ' point statistics (sKernel, iSize, sPrefix), "zonal" zonal statistics (sPrefix), any other the features in 3D
+    ' (dSample).
     Private Function FeatureStep(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal bCopy As Boolean, _
-                                 ByVal work As Func(Of clsLayer, clsRaster, clsLayer, Boolean), ByRef sMsg As String) As IFeatureClass
+                                 ByVal sStep As String, ByVal sKernel As String, ByVal iSize As Integer, ByVal sPrefix As String, _
+                                 ByVal dSample As Double, ByRef sMsg As String) As IFeatureClass
         Dim oLayerA As clsLayer = Nothing, oIn As clsRaster = Nothing, oLayerB As clsLayer = Nothing
         Dim sFile As String = ShapeFile(sOut)
         Try
             oLayerA = New clsLayer(DatasetFile(pFC), String.Empty, String.Empty)
             oIn = New clsRaster(DatasetFile(pIn))
             Dim oNew As New clsLayer
-            If Not If(bCopy, oNew.createFromLayerCopy(sFile, oLayerA), oNew.createFromLayer(sFile, oLayerA)) Then Throw New InvalidOperationException("Cannot create " & sFile)
+            Dim bMade As Boolean
+            If bCopy Then
+                bMade = oNew.createFromLayerCopy(sFile, oLayerA)
+            Else
+                bMade = oNew.createFromLayer(sFile, oLayerA)
+            End If
+            If Not bMade Then Throw New InvalidOperationException("Cannot create " & sFile)
             oLayerB = oNew
-            Dim bOK As Boolean = work(oLayerA, oIn, oLayerB)
+            Dim bOK As Boolean
+            Select Case sStep
+                Case "point"
+                    bOK = Hydro.RasterOperations.ETR_PointStatistics(oIn, oLayerB, sKernel, iSize, sPrefix, Nothing)
+                Case "zonal"
+                    bOK = Hydro.RasterOperations.ETR_ZonalStatistics(oIn, oLayerB, sPrefix, Nothing)
+                Case Else
+                    bOK = Hydro.RasterConversions.ETR_FeaturesTo3DRaster(oLayerA, oIn, oLayerB, dSample, Nothing)
+            End Select
             Release({oLayerB, oLayerA, oIn})
-            oLayerA = Nothing : oIn = Nothing : oLayerB = Nothing
+            oLayerA = Nothing
+            oIn = Nothing
+            oLayerB = Nothing
             If bOK Then Return OpenShapeFile(sFile)
             sMsg = "The computation of " & IO.Path.GetFileName(sFile) & " did not complete."
         Catch ex As Exception
@@ -35,7 +54,7 @@ Partial Friend Module ModuleFlags
     ' fields named after sPrefix (giPointStatistics).
     Friend Function FM_PointStatistics(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sKernel As String, _
                                        ByVal iSize As Integer, ByVal sPrefix As String, ByRef sMsg As String) As IFeatureClass
-        Return FeatureStep(pFC, pIn, sOut, True, Function(a, r, b) Hydro.RasterOperations.ETR_PointStatistics(r, b, sKernel, iSize, sPrefix, Nothing), sMsg)
+        Return FeatureStep(pFC, pIn, sOut, True, "point", sKernel, iSize, sPrefix, 0, sMsg)
     End Function
 
     Friend Function ETG_PointStat(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sKernel As String, _
@@ -45,7 +64,7 @@ Partial Friend Module ModuleFlags
 
     ' The polygons with statistics of the cells inside each, in fields named after sPrefix (giZonalStatistics).
     Friend Function FM_ZonalStatistics(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sPrefix As String, ByRef sMsg As String) As IFeatureClass
-        Return FeatureStep(pFC, pIn, sOut, True, Function(a, r, b) Hydro.RasterOperations.ETR_ZonalStatistics(r, b, sPrefix, Nothing), sMsg)
+        Return FeatureStep(pFC, pIn, sOut, True, "zonal", String.Empty, 0, sPrefix, 0, sMsg)
     End Function
 
     Friend Function ETG_Calculate(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sPrefix As String, ByRef sMsg As String) As IFeatureClass
@@ -58,7 +77,7 @@ Partial Friend Module ModuleFlags
 
     ' The features as 3D features taking z from the DEM, lines sampled every dSample (giFeaturesTo3DRaster).
     Friend Function ETG_AddFeaturesToRaster(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dSample As Double, ByRef sMsg As String) As IFeatureClass
-        Return FeatureStep(pFC, pIn, sOut, False, Function(a, r, b) Hydro.RasterConversions.ETR_FeaturesTo3DRaster(a, r, b, dSample, Nothing), sMsg)
+        Return FeatureStep(pFC, pIn, sOut, False, "3d", String.Empty, 0, String.Empty, dSample, sMsg)
     End Function
 
     Friend Function ETG_FeaturesTo3DRaster(ByVal pFC As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dSample As Double, ByRef sMsg As String) As IFeatureClass

@@ -15,10 +15,21 @@ Partial Friend Module ModuleFlags
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Dim ext As New clsExtent(Math.Max(oIn.xMin, pExtent.XMin), Math.Min(oIn.xMax, pExtent.XMax), Math.Max(oIn.yMin, pExtent.YMin), Math.Min(oIn.yMax, pExtent.YMax))
-        Return RunStep(sOut, Function() NewRasterWindow(sOut, oIn, ext), Function(o) Hydro.RasterConversions.ETR_ClipRaster(oIn, o, Nothing), sMsg, oIn)
+        Dim oExtent As New clsExtent(Math.Max(oIn.xMin, pExtent.XMin), Math.Min(oIn.xMax, pExtent.XMax), Math.Max(oIn.yMin, pExtent.YMin), Math.Min(oIn.yMax, pExtent.YMax))
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterWindow(sOut, oIn, oExtent)
+            If Hydro.RasterConversions.ETR_ClipRaster(oIn, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ClipRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal pExtent As IEnvelope, ByRef sMsg As String) As IRasterDataset2
@@ -31,19 +42,30 @@ Partial Friend Module ModuleFlags
 
     ' The cells of the raster inside the polygons, over the part of the raster the polygons cover (giRasterClipWithPolygons).
     Friend Function ET_ClipRasterWithPolygons(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim oLayer As clsLayer = Nothing, oIn As clsRaster, ext As clsExtent
+        Dim oLayer As clsLayer = Nothing, oIn As clsRaster, oExtent As clsExtent
         Try
             oLayer = New clsLayer(DatasetFile(pPolygons), String.Empty, String.Empty)
             oIn = New clsRaster(DatasetFile(pIn))
-            Dim env As New OSGeo.OGR.Envelope
-            oLayer.hLayer.GetExtent(env, 0)
-            ext = oIn.getExtent().intersect(New clsExtent(env.MinX, env.MaxX, env.MinY, env.MaxY))
-            If ext Is Nothing Then Throw New ArgumentException("The polygons do not overlap the raster.")
+            Dim pEnv As New OSGeo.OGR.Envelope
+            oLayer.hLayer.GetExtent(pEnv, 0)
+            oExtent = oIn.getExtent().intersect(New clsExtent(pEnv.MinX, pEnv.MaxX, pEnv.MinY, pEnv.MaxY))
+            If oExtent Is Nothing Then Throw New ArgumentException("The polygons do not overlap the raster.")
         Catch ex As Exception
             Release({oLayer})
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterWindow(sOut, oIn, ext), Function(o) Hydro.RasterConversions.ETR_ClipRasterPg(oLayer, oIn, o, Nothing), sMsg, oLayer, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterWindow(sOut, oIn, oExtent)
+            If Hydro.RasterConversions.ETR_ClipRasterPg(oLayer, oIn, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETS_ClipRasterDatasetWithPolygons(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -58,9 +80,20 @@ Partial Friend Module ModuleFlags
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
             Release({oLayer})
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterCopyGrid(sOut, oIn), Function(o) Hydro.RasterConversions.ETR_EraseRasterPg(oLayer, oIn, o, Nothing), sMsg, oLayer, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterCopyGrid(sOut, oIn)
+            If Hydro.RasterConversions.ETR_EraseRasterPg(oLayer, oIn, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETS_EraseRasterWithPolygons(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -74,11 +107,26 @@ Partial Friend Module ModuleFlags
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Dim ext As clsExtent = If(pExtent Is Nothing, oIn.getExtent(), New clsExtent(pExtent.XMin, pExtent.XMax, pExtent.YMin, pExtent.YMax))
-        Return RunStep(sOut, Function() NewRasterOnExtent(sOut, ext, dCell, False, oIn.rasDataType, oIn.bandList(0).noDataValue, oIn.dataProj),
-                       Function(o) Hydro.RasterResampler.ETR_ResampleRaster(oIn, o, String.Empty, Nothing), sMsg, oIn)
+        Dim oExtent As clsExtent
+        If pExtent Is Nothing Then
+            oExtent = oIn.getExtent()
+        Else
+            oExtent = New clsExtent(pExtent.XMin, pExtent.XMax, pExtent.YMin, pExtent.YMax)
+        End If
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterOnExtent(sOut, oExtent, dCell, False, oIn.rasDataType, oIn.bandList(0).noDataValue, oIn.dataProj)
+            If Hydro.RasterResampler.ETR_ResampleRaster(oIn, oOut, String.Empty, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_ResampleRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dCell As Double, ByVal pExtent As IEnvelope, ByRef sMsg As String) As IRasterDataset2
@@ -89,20 +137,40 @@ Partial Friend Module ModuleFlags
         Return ResampleRaster(pIn, sOut, dCell, pExtent, sMsg)
     End Function
 
-    ' Runs an engine step from the raster to a new raster of the same grid, type and nodata.
-    Private Function SameGridStep(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal work As Func(Of clsRaster, clsRaster, Boolean), ByRef sMsg As String) As IRasterDataset2
+    ' Runs the engine step sStep ("invert", "smooth" with a window of iSize, "clean") from the raster to a new raster
+    ' of the same grid, type and nodata.
+    Private Function SameGridStep(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sStep As String, ByVal iSize As Integer, ByRef sMsg As String) As IRasterDataset2
         Dim oIn As clsRaster
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterCopyGrid(sOut, oIn), Function(o) work(oIn, o), sMsg, oIn)
+        Dim oOut As clsRaster = Nothing, bOK As Boolean
+        Try
+            oOut = NewRasterCopyGrid(sOut, oIn)
+            Select Case sStep
+                Case "invert"
+                    bOK = Hydro.RasterOperations.ETR_RasterInvert(oIn, oOut, Nothing)
+                Case "smooth"
+                    bOK = Hydro.RasterOperations.ETR_RasterSmooth(oIn, oOut, iSize, Nothing)
+                Case Else
+                    bOK = Hydro.RasterOperations.ETR_RasterCleanBoundaries(oIn, oOut, Nothing)
+            End Select
+            If bOK Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     ' The DEM turned upside down (giRasterInvert).
     Friend Function InvertRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return SameGridStep(pIn, sOut, Function(i, o) Hydro.RasterOperations.ETR_RasterInvert(i, o, Nothing), sMsg)
+        Return SameGridStep(pIn, sOut, "invert", 0, sMsg)
     End Function
 
     Friend Function ETG_CreateEmptyRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -111,7 +179,7 @@ Partial Friend Module ModuleFlags
 
     ' Smoothing with a 3 by 3 or 5 by 5 window (giRasterSmooth).
     Friend Function ET_SmoothRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal iSize As Integer, ByRef sMsg As String) As IRasterDataset2
-        Return SameGridStep(pIn, sOut, Function(i, o) Hydro.RasterOperations.ETR_RasterSmooth(i, o, iSize, Nothing), sMsg)
+        Return SameGridStep(pIn, sOut, "smooth", iSize, sMsg)
     End Function
 
     Friend Function ET_GetSeq(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal iSize As Integer, ByRef sMsg As String) As IRasterDataset2
@@ -124,7 +192,7 @@ Partial Friend Module ModuleFlags
 
     ' Zone borders cleaned by the majority of the neighbours (giRasterCleanBoundaries).
     Friend Function CleanBoundaries(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return SameGridStep(pIn, sOut, Function(i, o) Hydro.RasterOperations.ETR_RasterCleanBoundaries(i, o, Nothing), sMsg)
+        Return SameGridStep(pIn, sOut, "clean", 0, sMsg)
     End Function
 
     Friend Function ETG_CleanBoundaries(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -139,11 +207,16 @@ Partial Friend Module ModuleFlags
     ' (float, single, double, integer, unsignedint) and the pixel type "32_BIT_FLOAT".
     Private Function TypeByName(ByVal sType As String) As DataType
         Select Case LCase(sType)
-            Case "1_bit", "4_bit", "8_bit_unsigned" : Return DataType.GDT_Byte
-            Case "8_bit_signed" : Return DataType.GDT_Int16
-            Case "16_bit_unsigned", "unsignedint" : Return DataType.GDT_UInt16
-            Case "integer" : Return DataType.GDT_Int32
-            Case "double" : Return DataType.GDT_Float64
+            Case "1_bit", "4_bit", "8_bit_unsigned"
+                Return DataType.GDT_Byte
+            Case "8_bit_signed"
+                Return DataType.GDT_Int16
+            Case "16_bit_unsigned", "unsignedint"
+                Return DataType.GDT_UInt16
+            Case "integer"
+                Return DataType.GDT_Int32
+            Case "double"
+                Return DataType.GDT_Float64
         End Select
         Return DataType.GDT_Float32
     End Function
@@ -154,9 +227,20 @@ Partial Friend Module ModuleFlags
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, eType, NoDataOf(eType)), Function(o) Hydro.RasterOperations.ETR_RasterChangeDataType(oIn, o, Nothing), sMsg, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterLike(sOut, oIn, eType, NoDataOf(eType))
+            If Hydro.RasterOperations.ETR_RasterChangeDataType(oIn, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_ChangeRasterType(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sType As String, ByRef sMsg As String) As IRasterDataset2
@@ -169,18 +253,26 @@ Partial Friend Module ModuleFlags
         Try
             If pFiller IsNot Nothing Then oFiller = New clsRaster(DatasetFile(pFiller))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function()
-                                 Dim oIn As New clsRaster(DatasetFile(pIn))
-                                 Dim oOut As clsRaster = NewRasterCopyGrid(sOut, oIn)
-                                 Dim data(oIn.sizeX * oIn.sizeY - 1) As Double
-                                 oIn.dataset.GetRasterBand(1).ReadRaster(0, 0, oIn.sizeX, oIn.sizeY, data, oIn.sizeX, oIn.sizeY, 0, 0)
-                                 oOut.dataset.GetRasterBand(1).WriteRaster(0, 0, oIn.sizeX, oIn.sizeY, data, oIn.sizeX, oIn.sizeY, 0, 0)
-                                 oIn.CloseDataset()
-                                 Return oOut
-                             End Function,
-                       Function(o) Hydro.RasterCalculator.ETR_ReplaceNoData(o, oFiller, dValue, Nothing), sMsg, oFiller)
+        Dim oOut As clsRaster = Nothing
+        Try
+            Dim oIn As New clsRaster(DatasetFile(pIn))
+            Dim oCopy As clsRaster = NewRasterCopyGrid(sOut, oIn)
+            Dim dData(oIn.sizeX * oIn.sizeY - 1) As Double
+            oIn.dataset.GetRasterBand(1).ReadRaster(0, 0, oIn.sizeX, oIn.sizeY, dData, oIn.sizeX, oIn.sizeY, 0, 0)
+            oCopy.dataset.GetRasterBand(1).WriteRaster(0, 0, oIn.sizeX, oIn.sizeY, dData, oIn.sizeX, oIn.sizeY, 0, 0)
+            oIn.CloseDataset()
+            oOut = oCopy
+            If Hydro.RasterCalculator.ETR_ReplaceNoData(oOut, oFiller, dValue, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oFiller)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETR_ReplaceNoDataProcessing(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal pFiller As IRasterDataset2, ByVal dValue As Double, ByRef sMsg As String) As IRasterDataset2
@@ -192,18 +284,43 @@ Partial Friend Module ModuleFlags
     Friend Function CreateConstantRaster(ByVal sOut As String, ByVal sType As String, ByVal dCell As Double, ByVal sngValue As Single, _
                                          ByVal pExtent As IEnvelope, ByVal pSpatialReference As ISpatialReference2, ByRef sMsg As String) As IRasterDataset2
         Dim eType As DataType = TypeByName(sType)
-        Dim ext As New clsExtent(pExtent.XMin, pExtent.XMax, pExtent.YMin, pExtent.YMax)
-        Return RunStep(sOut, Function() NewRasterOnExtent(sOut, ext, dCell, True, eType, If(eType = DataType.GDT_Float64, Double.MinValue, NoDataOf(eType)), String.Empty),
-                       Function(o) o.FillAllCells(sngValue, Nothing), sMsg)
+        Dim oExtent As New clsExtent(pExtent.XMin, pExtent.XMax, pExtent.YMin, pExtent.YMax)
+        Dim oOut As clsRaster = Nothing
+        Try
+            Dim dNoData As Double
+            If eType = DataType.GDT_Float64 Then
+                dNoData = Double.MinValue
+            Else
+                dNoData = NoDataOf(eType)
+            End If
+            oOut = NewRasterOnExtent(sOut, oExtent, dCell, True, eType, dNoData, String.Empty)
+            If oOut.FillAllCells(sngValue, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut)
+        End Try
+        Return Nothing
     End Function
 
     ' A raster over pExtent with random whole numbers from iMin to iMax, Int16 when they fit, else Int32 (giCreateRandomRaster).
     Friend Function CreateRandomRaster(ByVal sOut As String, ByVal dCell As Double, ByVal pExtent As IEnvelope, ByVal iMin As Integer, ByVal iMax As Integer, _
                                        ByVal pSpatialReference As ISpatialReference2, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = If(iMin > Int16.MinValue And iMax < Int16.MaxValue, DataType.GDT_Int16, DataType.GDT_Int32)
-        Dim ext As New clsExtent(pExtent.XMin, pExtent.XMax, pExtent.YMin, pExtent.YMax)
-        Return RunStep(sOut, Function() NewRasterOnExtent(sOut, ext, dCell, True, eType, NoDataOf(eType), String.Empty),
-                       Function(o) o.FillRandomInRange(iMin, iMax, Nothing), sMsg)
+        Dim eType As DataType = DataType.GDT_Int32
+        If iMin > Int16.MinValue And iMax < Int16.MaxValue Then eType = DataType.GDT_Int16
+        Dim oExtent As New clsExtent(pExtent.XMin, pExtent.XMax, pExtent.YMin, pExtent.YMax)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterOnExtent(sOut, oExtent, dCell, True, eType, NoDataOf(eType), String.Empty)
+            If oOut.FillRandomInRange(iMin, iMax, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut)
+        End Try
+        Return Nothing
     End Function
 
     ' Focal statistic sStats over a sNeighborhood window of iSize cells (giFocalStatistics).
@@ -213,10 +330,20 @@ Partial Friend Module ModuleFlags
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
-                       Function(o) Hydro.RasterOperations.ETR_FocalStatistics(oIn, o, sStats, sNeighborhood, iSize, Nothing), sMsg, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue)
+            If Hydro.RasterOperations.ETR_FocalStatistics(oIn, oOut, sStats, sNeighborhood, iSize, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_FocalStatistic(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sNeighborhood As String, ByVal sStats As String, _
@@ -228,15 +355,21 @@ Partial Friend Module ModuleFlags
     Friend Function GP_RasterCalculator(ByVal sOut As String, ByVal pA As IRasterDataset2, ByVal pB As IRasterDataset2, ByVal pC As IRasterDataset2, _
                                         ByVal pD As IRasterDataset2, ByVal sExpression As String, ByVal bPerm As Boolean, ByVal bInt As Boolean, _
                                         ByVal bSilent As Boolean) As IRasterDataset2
-        Dim r() As clsRaster = Nothing
+        Dim oRasters() As clsRaster = Nothing
         Try
-            r = {pA, pB, pC, pD}.Select(Function(p) If(p Is Nothing, Nothing, New clsRaster(DatasetFile(p)))).ToArray()
-            Dim bOK As Boolean = Hydro.RasterCalculator.ETR_CalcRasters(sOut, r(0), r(1), r(2), r(3), sExpression, Nothing, bPerm, bInt, bSilent)
-            Release(r)
-            r = Nothing
-            Return If(bOK, OpenRasterFile(sOut), Nothing)
+            Dim pInputs() As IRasterDataset2 = {pA, pB, pC, pD}
+            Dim oOpened(3) As clsRaster
+            For i As Integer = 0 To 3
+                If pInputs(i) IsNot Nothing Then oOpened(i) = New clsRaster(DatasetFile(pInputs(i)))
+            Next
+            oRasters = oOpened
+            Dim bOK As Boolean = Hydro.RasterCalculator.ETR_CalcRasters(sOut, oRasters(0), oRasters(1), oRasters(2), oRasters(3), sExpression, Nothing, bPerm, bInt, bSilent)
+            Release(oRasters)
+            oRasters = Nothing
+            If bOK Then Return OpenRasterFile(sOut)
+            Return Nothing
         Catch ex As Exception
-            If r IsNot Nothing Then Release(r)
+            If oRasters IsNot Nothing Then Release(oRasters)
             Return Nothing
         End Try
     End Function

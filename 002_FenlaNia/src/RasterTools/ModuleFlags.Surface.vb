@@ -15,10 +15,20 @@ Partial Friend Module ModuleFlags
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
-                       Function(o) Hydro.RasterOperations.ETR_Slope(oIn, o, bDegrees, Nothing), sMsg, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue)
+            If Hydro.RasterOperations.ETR_Slope(oIn, oOut, bDegrees, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_Slopes(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal bPercentRise As Boolean, ByRef sMsg As String) As IRasterDataset2
@@ -31,10 +41,20 @@ Partial Friend Module ModuleFlags
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
-                       Function(o) Hydro.RasterOperations.ETR_Aspect(oIn, o, Nothing), sMsg, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue)
+            If Hydro.RasterOperations.ETR_Aspect(oIn, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_Raster_Aspect(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -47,10 +67,20 @@ Partial Friend Module ModuleFlags
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
-                       Function(o) Hydro.RasterOperations.ETR_Hillshade(oIn, o, dAz, dAlt, Nothing), sMsg, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue)
+            If Hydro.RasterOperations.ETR_Hillshade(oIn, oOut, dAz, dAlt, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_CreateHillshade(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, ByRef sMsg As String) As IRasterDataset2
@@ -63,10 +93,20 @@ Partial Friend Module ModuleFlags
         Try
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue),
-                       Function(o) Hydro.RasterOperations.ETR_RasterCurvature(oIn, o, sOption, Nothing), sMsg, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue)
+            If Hydro.RasterOperations.ETR_RasterCurvature(oIn, oOut, sOption, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_CreateDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOption As String, ByRef sMsg As String) As IRasterDataset2
@@ -90,11 +130,15 @@ Partial Friend Module ModuleFlags
         Dim oIn As clsRaster = Nothing, oLayer As clsLayer = Nothing, sFile As String = ShapeFile(sOut)
         Try
             oIn = New clsRaster(DatasetFile(pIn))
-            oLayer = NewShapeLayer(sFile, If(bZ, wkbGeometryType.wkbLineString25D, wkbGeometryType.wkbLineString), oIn.dataProj, "ELEVATION", OSGeo.OGR.FieldType.OFTReal)
+            Dim eGeom As wkbGeometryType = wkbGeometryType.wkbLineString
+            If bZ Then eGeom = wkbGeometryType.wkbLineString25D
+            oLayer = NewShapeLayer(sFile, eGeom, oIn.dataProj, "ELEVATION", OSGeo.OGR.FieldType.OFTReal)
             Dim bOK As Boolean = Hydro.ContourGenerator.ETR_RasterToContours(oIn, oLayer, dBase, dInterval, iSmooth, bZ, Nothing)
             Release({oLayer, oIn})
-            oLayer = Nothing : oIn = Nothing
-            Return If(bOK, OpenShapeFile(sFile), Nothing)
+            oLayer = Nothing
+            oIn = Nothing
+            If bOK Then Return OpenShapeFile(sFile)
+            Return Nothing
         Catch ex As Exception
             Release({oLayer, oIn})
             Return Nothing
@@ -119,10 +163,20 @@ Partial Friend Module ModuleFlags
             oIn = New clsRaster(DatasetFile(pIn))
         Catch ex As Exception
             Release({oLayer})
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         End Try
-        Return RunStep(sOut, Function() NewRasterLike(sOut, oIn, DataType.GDT_Int16, Int16.MinValue),
-                       Function(o) Hydro.ViewshedAnalysis.ETR_ViewshedRaster(oLayer, oIn, o, dTargetOffset, bCurv, dRetraction, dRadio, dCutOff, Nothing), sMsg, oLayer, oIn)
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = NewRasterLike(sOut, oIn, DataType.GDT_Int16, Int16.MinValue)
+            If Hydro.ViewshedAnalysis.ETR_ViewshedRaster(oLayer, oIn, oOut, dTargetOffset, bCurv, dRetraction, dRadio, dCutOff, Nothing) Then Return EngineStepResult(sOut, oOut)
+            sMsg = EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            EngineStepCleanUp(sOut, oOut, oLayer, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETS_ViewshedMaker(ByVal pObservers As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOffsetField As String, _
@@ -141,7 +195,8 @@ Partial Friend Module ModuleFlags
             If pAfter IsNot Nothing Then oAfter = New clsRaster(DatasetFile(pAfter))
             Return EngineOutput(Hydro.RasterOperations.ETR_RasterVolume(oIn, oVolume, sOut, oAfter, sOption, dLevel, Nothing), oVolume, sOut, sMsg)
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         Finally
             Release({oIn, oAfter})
         End Try
@@ -161,7 +216,8 @@ Partial Friend Module ModuleFlags
             oIn = New clsRaster(DatasetFile(pIn))
             Return EngineOutput(Hydro.RasterOperations.ETR_CutFillRasterPg(oLayer, oIn, oOut, sOut, sElField, Nothing), oOut, sOut, sMsg)
         Catch ex As Exception
-            sMsg = ex.Message : Return Nothing
+            sMsg = ex.Message
+            Return Nothing
         Finally
             Release({oLayer, oIn})
         End Try

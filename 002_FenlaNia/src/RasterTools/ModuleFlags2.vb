@@ -11,24 +11,41 @@ Imports Hydro = Hydrology
 Namespace RasterTools
 Partial Friend Module ModuleFlags2
 
-    ' Runs work on the rasters of pInputs into a new raster sOut on the grid of the first, of type eType with nodata
-    ' dNoData (the first raster's own when eType is Unknown), and opens sOut.
-    Private Function GridStep(ByVal sOut As String, ByVal eType As DataType, ByVal dNoData As Double, ByVal work As Func(Of clsRaster(), clsRaster, Boolean), _
-                              ByRef sMsg As String, ByVal ParamArray pInputs() As IRasterDataset2) As IRasterDataset2
-        Dim oIn() As clsRaster
+    ' The engine's rasters of pInputs (Nothing for a missing one) as the gi* call opens them, or Nothing with the reason
+    ' in sMsg. eType Unknown becomes the first raster's type, and dNoData its nodata.
+    Private Function OpenGridInputs(ByRef eType As DataType, ByRef dNoData As Double, ByRef sMsg As String, ByVal ParamArray pInputs() As IRasterDataset2) As clsRaster()
+        Dim oIn(pInputs.Length - 1) As clsRaster
         Try
-            oIn = pInputs.Select(Function(p) If(p Is Nothing, Nothing, New clsRaster(ModuleFlags.DatasetFile(p)))).ToArray()
-            If eType = DataType.GDT_Unknown Then eType = oIn(0).rasDataType : dNoData = oIn(0).bandList(0).noDataValue
+            For i As Integer = 0 To pInputs.Length - 1
+                If pInputs(i) IsNot Nothing Then oIn(i) = New clsRaster(ModuleFlags.DatasetFile(pInputs(i)))
+            Next
+            If eType = DataType.GDT_Unknown Then
+                eType = oIn(0).rasDataType
+                dNoData = oIn(0).bandList(0).noDataValue
+            End If
         Catch ex As Exception
             sMsg = ex.Message
             Return Nothing
         End Try
-        Return ModuleFlags.RunStep(sOut, Function() ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData), Function(o) work(oIn, o), sMsg, oIn)
+        Return oIn
     End Function
 
     ' Cells without a downslope neighbour: 1 on flats, 2 in pits (giNoFlowAreas).
     Friend Function NoFlowAreas(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Int16, Int16.MinValue, Function(i, o) Hydro.RasterFlowTools.ETR_NoFlowAreas(i(0), o, Nothing) >= 0, sMsg, pDem)
+        Dim eType As DataType = DataType.GDT_Int16, dNoData As Double = Int16.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDem)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.RasterFlowTools.ETR_NoFlowAreas(oIn(0), oOut, Nothing) >= 0 Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function adp(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -37,7 +54,20 @@ Partial Friend Module ModuleFlags2
 
     ' The DEM with its depressions filled up to their spill height (giFillDepressions).
     Friend Function FillDepressions(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Float32, Single.MinValue, Function(i, o) Hydro.RasterFlowTools.ETR_FillDepressions(i(0), o, Nothing), sMsg, pDem)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double = Single.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDem)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.RasterFlowTools.ETR_FillDepressions(oIn(0), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_FillRasterSink(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -50,7 +80,20 @@ Partial Friend Module ModuleFlags2
 
     ' D8 flow directions of a DEM (giFlowDirD8).
     Friend Function FlowDirectionD8(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Int32, Int32.MinValue, Function(i, o) Hydro.D8FlowTools.ETR_FlowDirD8(i(0), o, Nothing), sMsg, pDem)
+        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDem)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.D8FlowTools.ETR_FlowDirD8(oIn(0), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function adr(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -63,7 +106,20 @@ Partial Friend Module ModuleFlags2
 
     ' D-infinity flow directions of a DEM, on its grid, type and nodata (giFlowDirDinf).
     Friend Function AppFlowDirectionDinf(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Unknown, 0, Function(i, o) Hydro.DinfFlow.ETR_FlowDirDinf(i(0), o, Nothing), sMsg, pDem)
+        Dim eType As DataType = DataType.GDT_Unknown, dNoData As Double = 0
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDem)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.DinfFlow.ETR_FlowDirDinf(oIn(0), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function CalculateFlowDirection(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -76,7 +132,20 @@ Partial Friend Module ModuleFlags2
 
     ' D8 flow accumulation from D8 directions (giFlowAccD8).
     Friend Function AppFlowAccumulationD8(ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Float32, Single.MinValue, Function(i, o) Hydro.D8FlowTools.ETR_FlowAccD8(i(0), o, Nothing), sMsg, pDir)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double = Single.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDir)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.D8FlowTools.ETR_FlowAccD8(oIn(0), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function adt(ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -90,9 +159,26 @@ Partial Friend Module ModuleFlags2
     ' D-infinity flow accumulation; with D8 directions given, the mixed form with its threshold (giFlowAccDinf).
     Friend Function AppFlowAccumulationDinf(ByVal pDinf As IRasterDataset2, ByVal sOut As String, ByVal iThreshold As Integer, _
                                             ByVal pD8 As IRasterDataset2, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Float32, Single.MinValue, _
-                        Function(i, o) If(i(1) Is Nothing, Hydro.DinfFlow.ETR_FlowAccDinf(i(0), o, Nothing), Hydro.DinfFlow.ETR_FlowAccDinfM(i(0), o, iThreshold, i(1), Nothing)), _
-                        sMsg, pDinf, pD8)
+        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double = Single.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDinf, pD8)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            Dim bOK As Boolean
+            If oIn(1) Is Nothing Then
+                bOK = Hydro.DinfFlow.ETR_FlowAccDinf(oIn(0), oOut, Nothing)
+            Else
+                bOK = Hydro.DinfFlow.ETR_FlowAccDinfM(oIn(0), oOut, iThreshold, oIn(1), Nothing)
+            End If
+            If bOK Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_GetFlowAccDinf(ByVal pDinf As IRasterDataset2, ByVal sOut As String, ByVal iThreshold As Integer, _
@@ -102,7 +188,20 @@ Partial Friend Module ModuleFlags2
 
     ' Stream cells (1) where the accumulation reaches dThreshold (giCreateStreamRaster).
     Friend Function AppCreateStreamRaster(ByVal pAcc As IRasterDataset2, ByVal sOut As String, ByVal dThreshold As Double, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Int32, Int32.MinValue, Function(i, o) Hydro.RasterHydrologyTools.ETR_CreateStreamRaster(i(0), o, dThreshold, Nothing), sMsg, pAcc)
+        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pAcc)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.RasterHydrologyTools.ETR_CreateStreamRaster(oIn(0), oOut, dThreshold, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_CreateStreamRaster(ByVal pAcc As IRasterDataset2, ByVal sOut As String, ByVal dThreshold As Double, ByRef sMsg As String) As IRasterDataset2
@@ -115,7 +214,20 @@ Partial Friend Module ModuleFlags2
 
     ' Strahler order of the stream cells along D8 directions (giStrahlerStreamOrder).
     Friend Function AppStrahlerStreamOrder(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Int32, Int32.MinValue, Function(i, o) Hydro.RasterHydrologyTools.ETR_StrahlerStreamOrder(i(0), i(1), o, Nothing), sMsg, pStream, pDir)
+        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pStream, pDir)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.RasterHydrologyTools.ETR_StrahlerStreamOrder(oIn(0), oIn(1), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_CreateStrahlerStreamOrderRaster(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -124,7 +236,20 @@ Partial Friend Module ModuleFlags2
 
     ' One number per stream link between junctions (giStreamLink).
     Friend Function AppStreamLink(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return GridStep(sOut, DataType.GDT_Int32, Int32.MinValue, Function(i, o) Hydro.RasterHydrologyTools.ETR_StreamLink(i(0), i(1), o, Nothing) > 0, sMsg, pStream, pDir)
+        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pStream, pDir)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.RasterHydrologyTools.ETR_StreamLink(oIn(0), oIn(1), oOut, Nothing) > 0 Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     Friend Function ETG_CreateStreamLinkDataset(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -137,7 +262,20 @@ Partial Friend Module ModuleFlags2
         Dim oOutlets As clsLayer = Nothing
         Try
             If pOutlets IsNot Nothing Then oOutlets = New clsLayer(ModuleFlags.DatasetFile(pOutlets), sField, String.Empty)
-            Return GridStep(sOut, DataType.GDT_Int32, Int32.MinValue, Function(i, o) Hydro.RasterHydrologyTools.ETR_Watershed(i(0), o, oOutlets, Nothing), sMsg, pDir)
+            Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
+            Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDir)
+            If oIn Is Nothing Then Return Nothing
+            Dim oOut As clsRaster = Nothing
+            Try
+                oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+                If Hydro.RasterHydrologyTools.ETR_Watershed(oIn(0), oOut, oOutlets, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+                sMsg = ModuleFlags.EngineStepFailure(sOut)
+            Catch ex As Exception
+                sMsg = ex.Message
+            Finally
+                ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+            End Try
+            Return Nothing
         Catch ex As Exception
             sMsg = ex.Message
             Return Nothing
@@ -155,14 +293,40 @@ Partial Friend Module ModuleFlags2
     Friend Function Raster_WatershedByPoint(ByVal pDir As IRasterDataset2, ByVal pPoint As ESRI.ArcGIS.Geometry.IPoint, ByVal sOut As String, ByRef sName As String) As IRasterDataset2
         Dim sMsg As String = String.Empty
         sName = sOut
-        Return GridStep(sOut, DataType.GDT_Int32, Int32.MinValue, Function(i, o) Hydro.RasterHydrologyTools.ETR_PointWatershed(i(0), o, pPoint.X, pPoint.Y, Nothing), sMsg, pDir)
+        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDir)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.RasterHydrologyTools.ETR_PointWatershed(oIn(0), oOut, pPoint.X, pPoint.Y, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     ' The D8 path downstream of the cell under pPoint (giFlowTrace); sName gets the output's name.
     Friend Function ETG_Execute_FlowTrace(ByVal pDir As IRasterDataset2, ByVal pPoint As ESRI.ArcGIS.Geometry.IPoint, ByVal sOut As String, ByRef sName As String) As IRasterDataset2
         Dim sMsg As String = String.Empty
         sName = sOut
-        Return GridStep(sOut, DataType.GDT_Int32, Int32.MinValue, Function(i, o) Hydro.RasterHydrologyTools.ETR_FlowTrace(i(0), o, pPoint.X, pPoint.Y, Nothing), sMsg, pDir)
+        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDir)
+        If oIn Is Nothing Then Return Nothing
+        Dim oOut As clsRaster = Nothing
+        Try
+            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
+            If Hydro.RasterHydrologyTools.ETR_FlowTrace(oIn(0), oOut, pPoint.X, pPoint.Y, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            sMsg = ModuleFlags.EngineStepFailure(sOut)
+        Catch ex As Exception
+            sMsg = ex.Message
+        Finally
+            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
+        End Try
+        Return Nothing
     End Function
 
     ' A point at each outlet cell of D8 directions (giExtractOutlets).
@@ -172,7 +336,9 @@ Partial Friend Module ModuleFlags2
             oDir = New clsRaster(ModuleFlags.DatasetFile(pDir))
             oOut = ModuleFlags.NewShapeLayer(sOut, OGR.wkbGeometryType.wkbPoint, oDir.dataProj, "Id", OGR.FieldType.OFTInteger)
             Dim bOK As Boolean = Hydro.RasterHydrologyTools.ETR_ExtractOutlets(oDir, oOut, Nothing)
-            ModuleFlags.Release(oOut, oDir) : oOut = Nothing : oDir = Nothing
+            ModuleFlags.Release(oOut, oDir)
+            oOut = Nothing
+            oDir = Nothing
             If bOK Then Return ModuleFlags.OpenShapeFile(sOut)
             sMsg = "The outlets could not be extracted."
         Catch ex As Exception
@@ -205,7 +371,10 @@ Partial Friend Module ModuleFlags2
             oOut.hLayer.ResetReading()
             oOut.addField("Failed", OGR.FieldType.OFTReal)
             Dim bOK As Boolean = Hydro.RasterHydrologyTools.ETR_SnapPourPoints(oRaster, oOut, sOption, dDistance, Nothing)
-            ModuleFlags.Release(oOut, oIn, oRaster) : oOut = Nothing : oIn = Nothing : oRaster = Nothing
+            ModuleFlags.Release(oOut, oIn, oRaster)
+            oOut = Nothing
+            oIn = Nothing
+            oRaster = Nothing
             If bOK Then Return ModuleFlags.OpenShapeFile(sOut)
             sMsg = "The pour points could not be snapped."
         Catch ex As Exception
@@ -236,7 +405,11 @@ Partial Friend Module ModuleFlags2
             oLines = ModuleFlags.NewShapeLayer(sOutStream, OGR.wkbGeometryType.wkbLineString, oStream.dataProj, "Id", OGR.FieldType.OFTInteger)
             If sOutNode <> String.Empty Then oNodes = ModuleFlags.NewShapeLayer(sOutNode, OGR.wkbGeometryType.wkbPoint, oStream.dataProj, "Id", OGR.FieldType.OFTInteger)
             Dim bOK As Boolean = Hydro.RasterHydrologyTools.ETR_StreamRasterToFeatures(oStream, oDir, oLines, oNodes, Nothing)
-            ModuleFlags.Release(oLines, oNodes, oStream, oDir) : oLines = Nothing : oNodes = Nothing : oStream = Nothing : oDir = Nothing
+            ModuleFlags.Release(oLines, oNodes, oStream, oDir)
+            oLines = Nothing
+            oNodes = Nothing
+            oStream = Nothing
+            oDir = Nothing
             If bOK Then Return ModuleFlags.OpenShapeFile(sOutStream)
             sMsg = "The stream features could not be created."
         Catch ex As Exception
@@ -263,8 +436,15 @@ Partial Friend Module ModuleFlags2
             If sOutNode <> String.Empty Then oNodes = ModuleFlags.NewShapeLayer(sOutNode, OGR.wkbGeometryType.wkbPoint, oDem.dataProj, "Id", OGR.FieldType.OFTInteger)
             If sWatershed <> String.Empty Then oBasins = ModuleFlags.NewRasterLike(sWatershed, oDem, DataType.GDT_Int32, Int32.MinValue)
             Dim bOK As Boolean = Hydro.RasterHydrologyTools.ETR_StreamsAndWatershed(oDem, oLines, sMethod, dThreshold, oNodes, oBasins, Nothing)
-            If bOK AndAlso oBasins IsNot Nothing Then oBasins.ComputeStatsAndClose() : oBasins = Nothing
-            ModuleFlags.Release(oLines, oNodes, oDem, oBasins) : oLines = Nothing : oNodes = Nothing : oDem = Nothing : oBasins = Nothing
+            If bOK AndAlso oBasins IsNot Nothing Then
+                oBasins.ComputeStatsAndClose()
+                oBasins = Nothing
+            End If
+            ModuleFlags.Release(oLines, oNodes, oDem, oBasins)
+            oLines = Nothing
+            oNodes = Nothing
+            oDem = Nothing
+            oBasins = Nothing
             If bOK AndAlso sOutStream <> String.Empty Then Return ModuleFlags.OpenShapeFile(sOutStream)
             sMsg = "The streams and watersheds could not be created."
         Catch ex As Exception

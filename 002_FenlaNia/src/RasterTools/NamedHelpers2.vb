@@ -6,18 +6,18 @@ Namespace RasterTools
     Friend Module NamedHelpers2
 
         ' Key filters of numeric text boxes: True rejects the key (see ArcGisHelpers.ET_KeyPress).
-        Friend Function IsNotNumberInput(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
-            Return ArcGisHelpers.ET_KeyPress(tBox, ch, bMinus)
+        Friend Function IsNotNumberInput(ByVal txtBox As TextBox, ByVal cKey As Char, ByVal bMinus As Boolean) As Boolean
+            Return ArcGisHelpers.ET_KeyPress(txtBox, cKey, bMinus)
         End Function
-        Friend Function Prj_OnlyNumbersWithDot(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
-            Return ArcGisHelpers.ET_KeyPress(tBox, ch, bMinus)
+        Friend Function Prj_OnlyNumbersWithDot(ByVal txtBox As TextBox, ByVal cKey As Char, ByVal bMinus As Boolean) As Boolean
+            Return ArcGisHelpers.ET_KeyPress(txtBox, cKey, bMinus)
         End Function
 
         ' IXLABEXPointStatistics: the licence checks refuse; the notice goes to the user.
         Friend Function LicenseAvail() As Boolean
             Return False
         End Function
-        Friend Function MakeGo(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function MakeGo(Optional ByVal oCode As Object = Nothing) As Boolean
             Return False
         End Function
         Friend Function SetUsrMsg(ByVal sMsg As String) As Boolean
@@ -38,24 +38,25 @@ Namespace RasterTools
         End Function
 
         ' Compass direction of an aspect in degrees clockwise from north; a negative aspect is flat.
-        Friend Function GetAspectDirection(ByVal aspect As Double) As String
-            If aspect < 0 Then Return "FLAT"
-            Dim names() As String = {"N", "NE", "E", "SE", "S", "SW", "W", "NW"}
-            Return names(CInt(Math.Floor(((aspect + 22.5) Mod 360) / 45)) Mod 8)
+        Friend Function GetAspectDirection(ByVal dAspect As Double) As String
+            If dAspect < 0 Then Return "FLAT"
+            Dim sNames() As String = {"N", "NE", "E", "SE", "S", "SW", "W", "NW"}
+            Return sNames(CInt(Math.Floor(((dAspect + 22.5) Mod 360) / 45)) Mod 8)
         End Function
 
-        ' Bearing in degrees clockwise from north, from (x1, y1) to (x2, y2).
-        Friend Function GetBearingAngle(ByVal x1 As Double, ByVal y1 As Double, ByVal x2 As Double, ByVal y2 As Double) As Double
-            Dim d As Double = Math.Atan2(x2 - x1, y2 - y1) * 180 / Math.PI
-            Return If(d < 0, d + 360, d)
+        ' Bearing in degrees clockwise from north, from (dX1, dY1) to (dX2, dY2).
+        Friend Function GetBearingAngle(ByVal dX1 As Double, ByVal dY1 As Double, ByVal dX2 As Double, ByVal dY2 As Double) As Double
+            Dim dBearing As Double = Math.Atan2(dX2 - dX1, dY2 - dY1) * 180 / Math.PI
+            If dBearing < 0 Then Return dBearing + 360
+            Return dBearing
         End Function
 
         ' TripleDesCipher: the SHA-1 hash of a key, cut or zero-padded to the byte length asked for.
-        Friend Function HashToLength(ByVal key As String, ByVal length As Integer) As Byte()
-            Using sha As New SHA1CryptoServiceProvider
-                Dim hash() As Byte = sha.ComputeHash(System.Text.Encoding.Unicode.GetBytes(key))
-                ReDim Preserve hash(length - 1)
-                Return hash
+        Friend Function HashToLength(ByVal sKey As String, ByVal iLength As Integer) As Byte()
+            Using pSHA As New SHA1CryptoServiceProvider
+                Dim aHash() As Byte = pSHA.ComputeHash(System.Text.Encoding.Unicode.GetBytes(sKey))
+                ReDim Preserve aHash(iLength - 1)
+                Return aHash
             End Using
         End Function
 
@@ -68,10 +69,10 @@ Namespace RasterTools
 
     ' EmbeddedAssemblyLoader: reads a resource stream to its end.
     Friend Module NoOpHelper
-        Friend Function StreamToByteArray(ByVal s As Stream) As Byte()
-            Using ms As New MemoryStream
-                s.CopyTo(ms)
-                Return ms.ToArray()
+        Friend Function StreamToByteArray(ByVal pStream As Stream) As Byte()
+            Using pMemory As New MemoryStream
+                pStream.CopyTo(pMemory)
+                Return pMemory.ToArray()
             End Using
         End Function
     End Module

@@ -17,42 +17,49 @@ Partial Module TinVolumeCalculator
             Dim pOut As IFeatureClass = FieldConverter.ET_CreateFeatureClassByTemplate(pFC, sOutFName, "Polygon", String.Empty, fieldDic, _
                                                                                          CType(pFC, IGeoDataset).SpatialReference, bPerTriangle, False)
             If pOut Is Nothing Then Return Nothing
-            For Each s As String In sFields
-                WorkspaceTypeResolver.ET_AddField(pOut, s, "Double", 16, 5, String.Empty, 0)
+            For Each sField As String In sFields
+                WorkspaceTypeResolver.ET_AddField(pOut, sField, "Double", 16, 5, String.Empty, 0)
             Next
-            Dim tris As New List(Of IPolygon)
+            Dim pTris As New List(Of IPolygon)
             Dim pCursor As IFeatureCursor = pTinFC.Search(Nothing, False), pFeature As IFeature = pCursor.NextFeature
             Do Until pFeature Is Nothing
-                If TypeOf pFeature.Shape Is IPolygon Then tris.Add(CType(pFeature.ShapeCopy, IPolygon))
+                If TypeOf pFeature.Shape Is IPolygon Then pTris.Add(CType(pFeature.ShapeCopy, IPolygon))
                 pFeature = pCursor.NextFeature
             Loop
-            Dim iLevel As Integer = If(String.IsNullOrEmpty(sLevelField), -1, pFC.FindField(sLevelField))
+            Dim iLevel As Integer = -1
+            If Not String.IsNullOrEmpty(sLevelField) Then iLevel = pFC.FindField(sLevelField)
             Dim pInsert As IFeatureCursor = pOut.Insert(True), pBuffer As IFeatureBuffer = pOut.CreateFeatureBuffer
             pCursor = pFC.Search(Nothing, False)
             pFeature = pCursor.NextFeature
             Do Until pFeature Is Nothing
-                Dim d As Double = If(iLevel >= 0, CDbl(pFeature.Value(iLevel)), dLevel)
+                Dim dFeatureLevel As Double
+                If iLevel >= 0 Then
+                    dFeatureLevel = CDbl(pFeature.Value(iLevel))
+                Else
+                    dFeatureLevel = dLevel
+                End If
                 Dim pPolygon As IRelationalOperator = CType(pFeature.ShapeCopy, IRelationalOperator)
-                Dim totals(3) As Double
-                For Each pTri As IPolygon In tris.Where(Function(t) pPolygon.Contains(TinVolumeTools.ET_GetTriangleCenter(t)))
-                    Dim v(3) As Double
-                    If Not TinVolumeTools.ET_GetVolume(CType(pTri, IPointCollection), CType(pTri, IArea).Area, d, v(1), v(0), v(3), v(2)) Then Continue For
+                Dim dTotals(3) As Double
+                For Each pTri As IPolygon In pTris
+                    If Not pPolygon.Contains(TinVolumeTools.ET_GetTriangleCenter(pTri)) Then Continue For
+                    Dim dValues(3) As Double
+                    If Not TinVolumeTools.ET_GetVolume(CType(pTri, IPointCollection), CType(pTri, IArea).Area, dFeatureLevel, dValues(1), dValues(0), dValues(3), dValues(2)) Then Continue For
                     If bPerTriangle Then
                         For i As Integer = 0 To 3
-                            pBuffer.Value(pOut.FindField(sFields(i + 1))) = v(i)
+                            pBuffer.Value(pOut.FindField(sFields(i + 1))) = dValues(i)
                         Next
-                        pBuffer.Value(pOut.FindField("LEVEL")) = d
+                        pBuffer.Value(pOut.FindField("LEVEL")) = dFeatureLevel
                         FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pFeature, pTri, -1, fieldDic, String.Empty, Nothing)
                     End If
                     For i As Integer = 0 To 3
-                        totals(i) += v(i)
+                        dTotals(i) += dValues(i)
                     Next
                 Next
                 If Not bPerTriangle Then
                     For i As Integer = 0 To 3
-                        pBuffer.Value(pOut.FindField(sFields(i + 1))) = totals(i)
+                        pBuffer.Value(pOut.FindField(sFields(i + 1))) = dTotals(i)
                     Next
-                    pBuffer.Value(pOut.FindField("LEVEL")) = d
+                    pBuffer.Value(pOut.FindField("LEVEL")) = dFeatureLevel
                     FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pFeature, pFeature.ShapeCopy, -1, fieldDic, String.Empty, Nothing)
                 End If
                 pFeature = pCursor.NextFeature

@@ -11,23 +11,23 @@ Partial Module TinVolumeTools
         Try
             If pPl Is Nothing OrElse pPl.IsEmpty OrElse pPl.Length = 0 Then Return Nothing
             Dim pIn As IPointCollection = CType(pPl, IPointCollection)
-            Dim n As Integer = pIn.PointCount
-            Dim d As Double = dConv * dFactor
+            Dim nPoints As Integer = pIn.PointCount
+            Dim dShift As Double = dConv * dFactor
             Dim pRing As IPointCollection = New Polygon
-            Dim shifted As New List(Of IPoint)
-            For i As Integer = 0 To n - 1
-                Dim p As IPoint = pIn.Point(i)
-                Dim pA As IPoint = pIn.Point(Math.Max(i - 1, 0)), pB As IPoint = pIn.Point(Math.Min(i + 1, n - 1))
-                Dim dx As Double = pB.X - pA.X, dy As Double = pB.Y - pA.Y
-                Dim dLen As Double = Math.Sqrt(dx * dx + dy * dy)
+            Dim pShifted As New List(Of IPoint)
+            For i As Integer = 0 To nPoints - 1
+                Dim pPoint As IPoint = pIn.Point(i)
+                Dim pA As IPoint = pIn.Point(Math.Max(i - 1, 0)), pB As IPoint = pIn.Point(Math.Min(i + 1, nPoints - 1))
+                Dim dDeltaX As Double = pB.X - pA.X, dDeltaY As Double = pB.Y - pA.Y
+                Dim dLen As Double = Math.Sqrt(dDeltaX * dDeltaX + dDeltaY * dDeltaY)
                 If dLen = 0 Then Continue For
-                pRing.AddPoint(p)
-                Dim q As IPoint = New ESRI.ArcGIS.Geometry.Point
-                q.PutCoords(p.X - dy / dLen * d, p.Y + dx / dLen * d)
-                shifted.Add(q)
+                pRing.AddPoint(pPoint)
+                Dim pLeft As IPoint = New ESRI.ArcGIS.Geometry.Point
+                pLeft.PutCoords(pPoint.X - dDeltaY / dLen * dShift, pPoint.Y + dDeltaX / dLen * dShift)
+                pShifted.Add(pLeft)
             Next
-            For i As Integer = shifted.Count - 1 To 0 Step -1
-                pRing.AddPoint(shifted(i))
+            For i As Integer = pShifted.Count - 1 To 0 Step -1
+                pRing.AddPoint(pShifted(i))
             Next
             Dim pPolygon As IPolygon = CType(pRing, IPolygon)
             pPolygon.SpatialReference = pPl.SpatialReference

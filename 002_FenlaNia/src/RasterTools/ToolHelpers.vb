@@ -13,38 +13,38 @@ Namespace RasterTools
             Return False
         End Function
 
-        ' The wizards' licence gates: they refuse, with the reason in message.
-        Public Function ET_GetTmpName(ByRef message As String, Optional ByVal hook As Object = Nothing) As Boolean
-            Return LookupTables2.ET_GetTempName(message, hook)
+        ' The wizards' licence gates: they refuse, with the reason in sMessage.
+        Public Function ET_GetTmpName(ByRef sMessage As String, Optional ByVal pHook As Object = Nothing) As Boolean
+            Return LookupTables2.ET_GetTempName(sMessage, pHook)
         End Function
-        Public Function ET_StartLogging(ByRef message As String, Optional ByVal hook As Object = Nothing) As Boolean
-            Return LookupTables2.CheckFunction(message, hook)
+        Public Function ET_StartLogging(ByRef sMessage As String, Optional ByVal pHook As Object = Nothing) As Boolean
+            Return LookupTables2.CheckFunction(sMessage, pHook)
         End Function
-        Public Function ET_CreateLogFile(ByRef message As String, Optional ByVal hook As Object = Nothing) As Boolean
-            Return LookupTables2.CheckFunction(message, hook)
+        Public Function ET_CreateLogFile(ByRef sMessage As String, Optional ByVal pHook As Object = Nothing) As Boolean
+            Return LookupTables2.CheckFunction(sMessage, pHook)
         End Function
-        Public Function ET_Progress_Initialise_Form(ByRef message As String, Optional ByVal hook As Object = Nothing) As Boolean
-            Return LookupTables2.CheckFunction(message, hook)
+        Public Function ET_Progress_Initialise_Form(ByRef sMessage As String, Optional ByVal pHook As Object = Nothing) As Boolean
+            Return LookupTables2.CheckFunction(sMessage, pHook)
         End Function
-        Public Function ETG_CreateProgressMessage(ByRef message As String, Optional ByVal hook As Object = Nothing) As Boolean
-            Return LookupTables2.CheckFunction(message, hook)
+        Public Function ETG_CreateProgressMessage(ByRef sMessage As String, Optional ByVal pHook As Object = Nothing) As Boolean
+            Return LookupTables2.CheckFunction(sMessage, pHook)
         End Function
 
         ' Size limits of the unregistered product.
-        Public Function ET_MaxAllowedNumInEdit(ByVal limit As Integer, ByVal count As Integer, ByRef message As String, Optional ByVal hook As Object = Nothing) As Boolean
-            Return LookupTables2.ET_IsProcessable(limit, count, message, hook)
+        Public Function ET_MaxAllowedNumInEdit(ByVal iLimit As Integer, ByVal iCount As Integer, ByRef sMessage As String, Optional ByVal pHook As Object = Nothing) As Boolean
+            Return LookupTables2.ET_IsProcessable(iLimit, iCount, sMessage, pHook)
         End Function
-        Public Function ET_CalcSampleSize(ByVal limit As Integer, ByVal count As Integer) As String
-            Return LookupTables2.ET_TestingOptionOn(limit, count)
+        Public Function ET_CalcSampleSize(ByVal iLimit As Integer, ByVal iCount As Integer) As String
+            Return LookupTables2.ET_TestingOptionOn(iLimit, iCount)
         End Function
-        Public Function ET_TotalGridSize(ByVal limit As Integer, ByVal count As Integer) As String
-            Return LookupTables2.ET_TestingOptionOn(limit, count)
+        Public Function ET_TotalGridSize(ByVal iLimit As Integer, ByVal iCount As Integer) As String
+            Return LookupTables2.ET_TestingOptionOn(iLimit, iCount)
         End Function
-        Public Function ET_Valid_Sample(ByVal warning As String) As Boolean
-            Return LookupTables2.ET_TestingAccepted(warning)
+        Public Function ET_Valid_Sample(ByVal sWarning As String) As Boolean
+            Return LookupTables2.ET_TestingAccepted(sWarning)
         End Function
-        Public Function ET_ApproveExtentSizeRunTime(ByVal warning As String) As Boolean
-            Return LookupTables2.ET_TestingAccepted(warning)
+        Public Function ET_ApproveExtentSizeRunTime(ByVal sWarning As String) As Boolean
+            Return LookupTables2.ET_TestingAccepted(sWarning)
         End Function
 
         ' A run stopped at a limit is reported as cancelled under the task title.
@@ -57,27 +57,27 @@ Namespace RasterTools
 #End Region
 
 #Region "Input checks"
-        ' The PolygonZ input of the TIN wizard must be Z aware; otherwise message says why.
-        Public Function ET_GetSchemaName(ByVal featureClass As IFeatureClass, ByRef message As String, Optional ByVal hook As Object = Nothing) As Boolean
-            Return LookupTables2.ET_CheckforDisplay(featureClass, message, hook)
+        ' The PolygonZ input of the TIN wizard must be Z aware; otherwise sMessage says why.
+        Public Function ET_GetSchemaName(ByVal pFeatureClass As IFeatureClass, ByRef sMessage As String, Optional ByVal pHook As Object = Nothing) As Boolean
+            Return LookupTables2.ET_CheckforDisplay(pFeatureClass, sMessage, pHook)
         End Function
 
-        ' Every feature must have a shape; otherwise message says why.
-        Public Function ET_CheckPointFCforNulls(ByVal featureClass As IFeatureClass, ByRef message As String, Optional ByVal hook As Object = Nothing) As Boolean
+        ' Every feature must have a shape; otherwise sMessage says why.
+        Public Function ET_CheckPointFCforNulls(ByVal pFeatureClass As IFeatureClass, ByRef sMessage As String, Optional ByVal pHook As Object = Nothing) As Boolean
             Dim pCursor As IFeatureCursor = Nothing
             Try
-                pCursor = featureClass.Search(Nothing, False)
+                pCursor = pFeatureClass.Search(Nothing, False)
                 Dim pFeature As IFeature = pCursor.NextFeature
                 Do Until pFeature Is Nothing
                     If pFeature.Shape Is Nothing OrElse pFeature.Shape.IsEmpty Then
-                        message = "The input feature class has features without a shape."
+                        sMessage = "The input feature class has features without a shape."
                         Return False
                     End If
                     pFeature = pCursor.NextFeature
                 Loop
                 Return True
             Catch ex As Exception
-                message = ex.Message
+                sMessage = ex.Message
                 Return False
             Finally
                 ArcGisHelpers.ET_ReleaseObject(pCursor)
@@ -105,28 +105,28 @@ Namespace RasterTools
 
 #Region "Key filters (True rejects the key)"
         ' Characters that no file name may hold.
-        Public Function ET_CheckFilenameChars(ByVal tBox As TextBox, ByVal ch As Char, ByVal bMinus As Boolean) As Boolean
-            Return Not Char.IsControl(ch) AndAlso "<>|""*?".IndexOf(ch) >= 0
+        Public Function ET_CheckFilenameChars(ByVal txtBox As TextBox, ByVal cKey As Char, ByVal bMinus As Boolean) As Boolean
+            Return Not Char.IsControl(cKey) AndAlso "<>|""*?".IndexOf(cKey) >= 0
         End Function
 #End Region
 
 #Region "Output dialogs"
-        Public Function ET_GetOutFCname(ByVal sTitle As String, ByRef fc As ElevationTools.FCdetails, ByVal pForm As Form) As Boolean
-            Return ElevationTools.ET_BrowseOutputFC(sTitle, fc, pForm)
+        Public Function ET_GetOutFCname(ByVal sTitle As String, ByRef pFCdetails As ElevationTools.FCdetails, ByVal pForm As Form) As Boolean
+            Return ElevationTools.ET_BrowseOutputFC(sTitle, pFCdetails, pForm)
         End Function
-        Public Function ET_BrowseSaveShapefile(ByVal sTitle As String, ByRef fc As ElevationTools.FCdetails, ByVal pForm As Form) As Boolean
-            Return ElevationTools.ET_BrowseOutputFC(sTitle, fc, pForm)
+        Public Function ET_BrowseSaveShapefile(ByVal sTitle As String, ByRef pFCdetails As ElevationTools.FCdetails, ByVal pForm As Form) As Boolean
+            Return ElevationTools.ET_BrowseOutputFC(sTitle, pFCdetails, pForm)
         End Function
 
         ' Lets the user name the output TIN (a folder); wsResult.wsName gets its path, sName the layer name.
         Public Function ET_BrowseEditTin(ByVal sTitle As String, ByRef wsResult As ElevationTools.FWdetails, ByRef sDesc As String, _
                                          ByRef sName As String, ByVal pForm As Form) As Boolean
-            Using dlg As New SaveFileDialog With {.Title = sTitle, .Filter = "TIN|*", .OverwritePrompt = False}
-                If dlg.ShowDialog(pForm) <> DialogResult.OK Then Return False
-                wsResult.wsName = dlg.FileName
+            Using pDialog As New SaveFileDialog With {.Title = sTitle, .Filter = "TIN|*", .OverwritePrompt = False}
+                If pDialog.ShowDialog(pForm) <> DialogResult.OK Then Return False
+                wsResult.wsName = pDialog.FileName
                 wsResult.wsCategory = "TIN"
-                wsResult.wsValid = IO.Directory.Exists(IO.Path.GetDirectoryName(dlg.FileName))
-                sName = IO.Path.GetFileName(dlg.FileName)
+                wsResult.wsValid = IO.Directory.Exists(IO.Path.GetDirectoryName(pDialog.FileName))
+                sName = IO.Path.GetFileName(pDialog.FileName)
                 sDesc = wsResult.wsCategory
                 Return wsResult.wsValid
             End Using
@@ -153,37 +153,49 @@ Namespace RasterTools
                         pBag.AddGeometry(NewZPolygon(pMP, {pPts.Point(k), pPts.Point(k + 1), pPts.Point(k + 2), pPts.Point(k)}))
                     Next
                 ElseIf pPart.GeometryType = esriGeometryType.esriGeometryRing Then
-                    pBag.AddGeometry(NewZPolygon(pMP, Enumerable.Range(0, pPts.PointCount).Select(Function(k) pPts.Point(k)).ToArray()))
+                    Dim pRing(pPts.PointCount - 1) As IPoint
+                    For k As Integer = 0 To pPts.PointCount - 1
+                        pRing(k) = pPts.Point(k)
+                    Next
+                    pBag.AddGeometry(NewZPolygon(pMP, pRing))
                 End If
             Next
             Return pBag
         End Function
 
-        Private Function NewZPolygon(ByVal pTemplate As IGeometry, ByVal pts() As IPoint) As IGeometry
+        Private Function NewZPolygon(ByVal pTemplate As IGeometry, ByVal pPoints() As IPoint) As IGeometry
             Dim pPoly As IPointCollection = New Polygon
             CType(pPoly, IZAware).ZAware = True
-            For Each pt As IPoint In pts
-                pPoly.AddPoint(pt)
+            For Each pPoint As IPoint In pPoints
+                pPoly.AddPoint(pPoint)
             Next
             CType(pPoly, IGeometry).SpatialReference = pTemplate.SpatialReference
             Return CType(pPoly, IGeometry)
         End Function
 
         ' Z range, mean Z, slope and aspect (degrees; -1 for a flat triangle) and 3D area of a triangle.
-        Public Function CalculateSlopeAspect(ByVal pts() As PointFileConverter.pointStruct, ByRef dZMin As Double, ByRef dZMax As Double, ByRef dZMean As Double, _
+        Public Function CalculateSlopeAspect(ByVal pPoints() As PointFileConverter.pointStruct, ByRef dZMin As Double, ByRef dZMax As Double, ByRef dZMean As Double, _
                                              ByRef dSlope As Double, ByRef dAspect As Double, ByRef dArea3D As Double) As Boolean
-            Dim x1 As Double = pts(1).CoordX - pts(0).CoordX, y1 As Double = pts(1).CoordY - pts(0).CoordY, z1 As Double = pts(1).CoordZ - pts(0).CoordZ
-            Dim x2 As Double = pts(2).CoordX - pts(0).CoordX, y2 As Double = pts(2).CoordY - pts(0).CoordY, z2 As Double = pts(2).CoordZ - pts(0).CoordZ
-            Dim nx As Double = y1 * z2 - z1 * y2, ny As Double = z1 * x2 - x1 * z2, nz As Double = x1 * y2 - y1 * x2
-            dZMin = Math.Min(pts(0).CoordZ, Math.Min(pts(1).CoordZ, pts(2).CoordZ))
-            dZMax = Math.Max(pts(0).CoordZ, Math.Max(pts(1).CoordZ, pts(2).CoordZ))
-            dZMean = (CDbl(pts(0).CoordZ) + pts(1).CoordZ + pts(2).CoordZ) / 3
-            dArea3D = Math.Sqrt(nx * nx + ny * ny + nz * nz) / 2
-            If nz = 0 Then Return False
+            Dim dX1 As Double = pPoints(1).CoordX - pPoints(0).CoordX, dY1 As Double = pPoints(1).CoordY - pPoints(0).CoordY, dZ1 As Double = pPoints(1).CoordZ - pPoints(0).CoordZ
+            Dim dX2 As Double = pPoints(2).CoordX - pPoints(0).CoordX, dY2 As Double = pPoints(2).CoordY - pPoints(0).CoordY, dZ2 As Double = pPoints(2).CoordZ - pPoints(0).CoordZ
+            Dim dNX As Double = dY1 * dZ2 - dZ1 * dY2, dNY As Double = dZ1 * dX2 - dX1 * dZ2, dNZ As Double = dX1 * dY2 - dY1 * dX2
+            dZMin = Math.Min(pPoints(0).CoordZ, Math.Min(pPoints(1).CoordZ, pPoints(2).CoordZ))
+            dZMax = Math.Max(pPoints(0).CoordZ, Math.Max(pPoints(1).CoordZ, pPoints(2).CoordZ))
+            dZMean = (CDbl(pPoints(0).CoordZ) + pPoints(1).CoordZ + pPoints(2).CoordZ) / 3
+            dArea3D = Math.Sqrt(dNX * dNX + dNY * dNY + dNZ * dNZ) / 2
+            If dNZ = 0 Then Return False
             ' The normal points up; its horizontal part points downhill.
-            If nz < 0 Then nx = -nx : ny = -ny : nz = -nz
-            dSlope = Math.Atan2(Math.Sqrt(nx * nx + ny * ny), nz) * 180 / Math.PI
-            dAspect = If(nx = 0 AndAlso ny = 0, -1, (Math.Atan2(nx, ny) * 180 / Math.PI + 360) Mod 360)
+            If dNZ < 0 Then
+                dNX = -dNX
+                dNY = -dNY
+                dNZ = -dNZ
+            End If
+            dSlope = Math.Atan2(Math.Sqrt(dNX * dNX + dNY * dNY), dNZ) * 180 / Math.PI
+            If dNX = 0 AndAlso dNY = 0 Then
+                dAspect = -1
+            Else
+                dAspect = (Math.Atan2(dNX, dNY) * 180 / Math.PI + 360) Mod 360
+            End If
             Return True
         End Function
 

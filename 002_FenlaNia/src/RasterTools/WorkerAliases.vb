@@ -58,10 +58,13 @@ Friend Module WorkerAliases
 
     ' The wizard asks no field for allocation; the cells take the first numeric field of the sources (the "Id" of a shapefile).
     Friend Function ETGet_GridAllocation(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim numeric() As esriFieldType = {esriFieldType.esriFieldTypeSmallInteger, esriFieldType.esriFieldTypeInteger, esriFieldType.esriFieldTypeSingle, esriFieldType.esriFieldTypeDouble}
+        Dim eNumeric() As esriFieldType = {esriFieldType.esriFieldTypeSmallInteger, esriFieldType.esriFieldTypeInteger, esriFieldType.esriFieldTypeSingle, esriFieldType.esriFieldTypeDouble}
         Dim sField As String = String.Empty
         For i As Integer = 0 To pFC.Fields.FieldCount - 1
-            If numeric.Contains(pFC.Fields.Field(i).Type) Then sField = pFC.Fields.Field(i).Name : Exit For
+            If Array.IndexOf(eNumeric, pFC.Fields.Field(i).Type) >= 0 Then
+                sField = pFC.Fields.Field(i).Name
+                Exit For
+            End If
         Next
         Return ModuleFlags.ET_Allocation_VoronoiAllocation(pFC, sOut, dCell, sField, sMsg)
     End Function
@@ -149,28 +152,30 @@ Friend Module WorkerAliases
         Return pOut
     End Function
 
-    ' The output's schema before the run: the worker's fields for the empty prefix ("_VALUE", ...) added to newFields.
-    Friend Function ETG_SetFieldsStats(ByVal newFields As IFieldsEdit) As IFields
-        For Each s As String In PointStatFields
-            If newFields.FindField("_" & s) >= 0 Then Continue For
-            newFields.AddField(New FieldClass With {.Name = "_" & s, .Type = If(s = "COUNT", esriFieldType.esriFieldTypeInteger, esriFieldType.esriFieldTypeDouble)})
+    ' The output's schema before the run: the worker's fields for the empty prefix ("_VALUE", ...) added to pNewFields.
+    Friend Function ETG_SetFieldsStats(ByVal pNewFields As IFieldsEdit) As IFields
+        For Each sStat As String In PointStatFields
+            If pNewFields.FindField("_" & sStat) >= 0 Then Continue For
+            Dim eType As esriFieldType = esriFieldType.esriFieldTypeDouble
+            If sStat = "COUNT" Then eType = esriFieldType.esriFieldTypeInteger
+            pNewFields.AddField(New FieldClass With {.Name = "_" & sStat, .Type = eType})
         Next
-        Return newFields
+        Return pNewFields
     End Function
 
     ' The schema of a histogram output: the count of cells in each bin, "_BIN1" up to the most bins a histogram may have.
-    Friend Function ETG_SetFieldsHistogram(ByVal newFields As IFieldsEdit) As IFields
+    Friend Function ETG_SetFieldsHistogram(ByVal pNewFields As IFieldsEdit) As IFields
         Dim pField As IFieldEdit
         Dim iBin As Integer
         For iBin = 1 To MaxHistogramBins
-            If newFields.FindField("_BIN" & iBin) < 0 Then
+            If pNewFields.FindField("_BIN" & iBin) < 0 Then
                 pField = New FieldClass
                 pField.Name = "_BIN" & iBin
                 pField.Type = esriFieldType.esriFieldTypeInteger
-                newFields.AddField(pField)
+                pNewFields.AddField(pField)
             End If
         Next
-        Return newFields
+        Return pNewFields
     End Function
 
     ' The bin count a histogram output gives after its statistic ("histogram12" asks for 12 bins): False when the name

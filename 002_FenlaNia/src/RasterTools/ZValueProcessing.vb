@@ -494,21 +494,29 @@ Friend Module ZValueProcessing
         Try
             Dim bZ As Boolean = ET_FCHasZ(pInFC)
             Dim iHeight As Integer = pInFC.FindField(sHeightField)
-            Dim lines As New List(Of List(Of IPoint)), heights As New List(Of Double), owners As New List(Of IFeature)
+            Dim pLines As New List(Of List(Of IPoint)), pHeights As New List(Of Double), pOwners As New List(Of IFeature)
             pCursor = pInFC.Search(Nothing, False)
             Dim pFeature As IFeature = pCursor.NextFeature
             Do Until pFeature Is Nothing
                 Dim pParts As IGeometryCollection = TryCast(pFeature.ShapeCopy, IGeometryCollection)
-                For i As Integer = 0 To If(pParts Is Nothing, -1, pParts.GeometryCount - 1)
+                Dim iLastPart As Integer = -1
+                If pParts IsNot Nothing Then iLastPart = pParts.GeometryCount - 1
+                For i As Integer = 0 To iLastPart
                     Dim pPath As IPointCollection = CType(pParts.Geometry(i), IPointCollection)
-                    Dim pts As New List(Of IPoint)
+                    Dim pPts As New List(Of IPoint)
                     For j As Integer = 0 To pPath.PointCount - 1
-                        pts.Add(pPath.Point(j))
+                        pPts.Add(pPath.Point(j))
                     Next
-                    If pts.Count < 2 Then Continue For
-                    lines.Add(pts)
-                    heights.Add(If(iHeight >= 0, CDbl(pFeature.Value(iHeight)), If(bZ, pts(0).Z, 0)))
-                    owners.Add(pFeature)
+                    If pPts.Count < 2 Then Continue For
+                    pLines.Add(pPts)
+                    If iHeight >= 0 Then
+                        pHeights.Add(CDbl(pFeature.Value(iHeight)))
+                    ElseIf bZ Then
+                        pHeights.Add(pPts(0).Z)
+                    Else
+                        pHeights.Add(0)
+                    End If
+                    pOwners.Add(pFeature)
                 Next
                 pFeature = pCursor.NextFeature
             Loop
@@ -516,42 +524,56 @@ Friend Module ZValueProcessing
             Dim bJoined As Boolean = True
             Do While bJoined
                 bJoined = False
-                For i As Integer = 0 To lines.Count - 1
-                    Dim pEnd As IPoint = lines(i)(lines(i).Count - 1)
+                For i As Integer = 0 To pLines.Count - 1
+                    Dim pEnd As IPoint = pLines(i)(pLines(i).Count - 1)
                     Dim iBest As Integer = -1, bBestAtStart As Boolean, dBest As Double = dGap
-                    For j As Integer = 0 To lines.Count - 1
-                        If j = i OrElse Math.Abs(heights(j) - heights(i)) > 0.000000001 Then Continue For
+                    For j As Integer = 0 To pLines.Count - 1
+                        If j = i OrElse Math.Abs(pHeights(j) - pHeights(i)) > 0.000000001 Then Continue For
                         For Each bAtStart As Boolean In {True, False}
-                            Dim pOther As IPoint = If(bAtStart, lines(j)(0), lines(j)(lines(j).Count - 1))
-                            Dim d As Double = Math.Sqrt((pOther.X - pEnd.X) ^ 2 + (pOther.Y - pEnd.Y) ^ 2)
-                            If d <= dBest Then iBest = j : bBestAtStart = bAtStart : dBest = d
+                            Dim pOther As IPoint
+                            If bAtStart Then
+                                pOther = pLines(j)(0)
+                            Else
+                                pOther = pLines(j)(pLines(j).Count - 1)
+                            End If
+                            Dim dDist As Double = Math.Sqrt((pOther.X - pEnd.X) ^ 2 + (pOther.Y - pEnd.Y) ^ 2)
+                            If dDist <= dBest Then
+                                iBest = j
+                                bBestAtStart = bAtStart
+                                dBest = dDist
+                            End If
                         Next
                     Next
                     If iBest < 0 Then
                         ' Try the start of line i by turning it round once.
-                        Dim pStart As IPoint = lines(i)(0)
-                        For j As Integer = 0 To lines.Count - 1
-                            If j = i OrElse Math.Abs(heights(j) - heights(i)) > 0.000000001 Then Continue For
-                            For Each pOther As IPoint In {lines(j)(0), lines(j)(lines(j).Count - 1)}
+                        Dim pStart As IPoint = pLines(i)(0)
+                        For j As Integer = 0 To pLines.Count - 1
+                            If j = i OrElse Math.Abs(pHeights(j) - pHeights(i)) > 0.000000001 Then Continue For
+                            For Each pOther As IPoint In {pLines(j)(0), pLines(j)(pLines(j).Count - 1)}
                                 If Math.Sqrt((pOther.X - pStart.X) ^ 2 + (pOther.Y - pStart.Y) ^ 2) <= dGap Then iBest = j
                             Next
                         Next
-                        If iBest >= 0 Then lines(i).Reverse() : bJoined = True
+                        If iBest >= 0 Then
+                            pLines(i).Reverse()
+                            bJoined = True
+                        End If
                         Continue For
                     End If
-                    Dim pNext As List(Of IPoint) = lines(iBest)
+                    Dim pNext As List(Of IPoint) = pLines(iBest)
                     If Not bBestAtStart Then pNext.Reverse()
-                    lines(i).AddRange(pNext)
-                    lines.RemoveAt(iBest) : heights.RemoveAt(iBest) : owners.RemoveAt(iBest)
+                    pLines(i).AddRange(pNext)
+                    pLines.RemoveAt(iBest)
+                    pHeights.RemoveAt(iBest)
+                    pOwners.RemoveAt(iBest)
                     bJoined = True
                     Exit For
                 Next
             Loop
             ' Close lines whose ends lie within dGap of each other.
-            For Each pts As List(Of IPoint) In lines
-                Dim p0 As IPoint = pts(0), p1 As IPoint = pts(pts.Count - 1)
-                Dim d As Double = Math.Sqrt((p1.X - p0.X) ^ 2 + (p1.Y - p0.Y) ^ 2)
-                If pts.Count > 2 AndAlso d > 0 AndAlso d <= dGap Then pts.Add(CType(CType(p0, ESRI.ArcGIS.esriSystem.IClone).Clone, IPoint))
+            For Each pPts As List(Of IPoint) In pLines
+                Dim pFirst As IPoint = pPts(0), pLast As IPoint = pPts(pPts.Count - 1)
+                Dim dDist As Double = Math.Sqrt((pLast.X - pFirst.X) ^ 2 + (pLast.Y - pFirst.Y) ^ 2)
+                If pPts.Count > 2 AndAlso dDist > 0 AndAlso dDist <= dGap Then pPts.Add(CType(CType(pFirst, ESRI.ArcGIS.esriSystem.IClone).Clone, IPoint))
             Next
 
             Dim fieldDic As New Dictionary(Of String, String)
@@ -559,13 +581,13 @@ Friend Module ZValueProcessing
             If pOutFC Is Nothing Then Return Nothing
             pInsert = pOutFC.Insert(True)
             Dim pBuffer As IFeatureBuffer = pOutFC.CreateFeatureBuffer
-            For k As Integer = 0 To lines.Count - 1
+            For k As Integer = 0 To pLines.Count - 1
                 Dim pLine As IPointCollection = New Polyline
                 CType(pLine, IZAware).ZAware = bZ
-                For Each pt As IPoint In lines(k)
-                    pLine.AddPoint(pt)
+                For Each pVertex As IPoint In pLines(k)
+                    pLine.AddPoint(pVertex)
                 Next
-                ET_InsertFeature(pInsert, pBuffer, owners(k), CType(pLine, IGeometry), -1, fieldDic, "", Nothing)
+                ET_InsertFeature(pInsert, pBuffer, pOwners(k), CType(pLine, IGeometry), -1, fieldDic, "", Nothing)
             Next
             pInsert.Flush()
             Return pOutFC
@@ -612,28 +634,37 @@ Friend Module ZValueProcessing
             Dim pFeature As IFeature = pCursor.NextFeature
             Do Until pFeature Is Nothing
                 Dim pParts As IGeometryCollection = TryCast(pFeature.ShapeCopy, IGeometryCollection)
-                For i As Integer = 0 To If(pParts Is Nothing, -1, pParts.GeometryCount - 1)
+                Dim iLastPart As Integer = -1
+                If pParts IsNot Nothing Then iLastPart = pParts.GeometryCount - 1
+                For i As Integer = 0 To iLastPart
                     Dim pPath As IPointCollection = CType(pParts.Geometry(i), IPointCollection)
                     Dim dAlong As Double = 0
                     For j As Integer = 0 To pPath.PointCount - 1
-                        Dim pt As IPoint = pPath.Point(j)
-                        If j > 0 Then dAlong += Math.Sqrt((pt.X - pPath.Point(j - 1).X) ^ 2 + (pt.Y - pPath.Point(j - 1).Y) ^ 2)
+                        Dim pVertex As IPoint = pPath.Point(j)
+                        If j > 0 Then dAlong += Math.Sqrt((pVertex.X - pPath.Point(j - 1).X) ^ 2 + (pVertex.Y - pPath.Point(j - 1).Y) ^ 2)
                         Dim dSlope As Double = dNoData
                         If j < pPath.PointCount - 1 Then
                             Dim pNext As IPoint = pPath.Point(j + 1)
-                            Dim dRun As Double = Math.Sqrt((pNext.X - pt.X) ^ 2 + (pNext.Y - pt.Y) ^ 2)
-                            If dRun > 0 AndAlso Not Double.IsNaN(pt.Z) AndAlso Not Double.IsNaN(pNext.Z) Then
-                                dSlope = Math.Round(Math.Atan((pNext.Z - pt.Z) / dRun) * 180 / Math.PI, iAngPrec)
+                            Dim dRun As Double = Math.Sqrt((pNext.X - pVertex.X) ^ 2 + (pNext.Y - pVertex.Y) ^ 2)
+                            If dRun > 0 AndAlso Not Double.IsNaN(pVertex.Z) AndAlso Not Double.IsNaN(pNext.Z) Then
+                                dSlope = Math.Round(Math.Atan((pNext.Z - pVertex.Z) / dRun) * 180 / Math.PI, iAngPrec)
                             End If
                         End If
                         Dim pOut As IPoint = New PointClass
-                        pOut.PutCoords(pt.X, pt.Y)
-                        If bZ Then CType(pOut, IZAware).ZAware = True : pOut.Z = pt.Z
+                        pOut.PutCoords(pVertex.X, pVertex.Y)
+                        If bZ Then
+                            CType(pOut, IZAware).ZAware = True
+                            pOut.Z = pVertex.Z
+                        End If
                         If bKeepFields Then
                             ET_InsertFeatureValues(pBuffer, pFeature, fieldDic)
                         End If
                         pBuffer.Shape = pOut
-                        pBuffer.Value(iZ) = If(Double.IsNaN(pt.Z), dNoData, Math.Round(pt.Z, iLinPrec))
+                        If Double.IsNaN(pVertex.Z) Then
+                            pBuffer.Value(iZ) = dNoData
+                        Else
+                            pBuffer.Value(iZ) = Math.Round(pVertex.Z, iLinPrec)
+                        End If
                         pBuffer.Value(iSlope) = dSlope
                         pBuffer.Value(iDist) = Math.Round(dAlong, iLinPrec)
                         pInsert.InsertFeature(pBuffer)
@@ -658,8 +689,8 @@ Friend Module ZValueProcessing
         For i As Integer = 0 To pInFields.FieldCount - 1
             Dim sName As String = pInFields.Field(i).Name
             If Not fieldDic.ContainsKey(sName) Then Continue For
-            Dim j As Integer = pBuffer.Fields.FindField(fieldDic(sName))
-            If j >= 0 AndAlso pBuffer.Fields.Field(j).Editable Then pBuffer.Value(j) = pFeature.Value(i)
+            Dim iTarget As Integer = pBuffer.Fields.FindField(fieldDic(sName))
+            If iTarget >= 0 AndAlso pBuffer.Fields.Field(iTarget).Editable Then pBuffer.Value(iTarget) = pFeature.Value(i)
         Next
     End Sub
 
