@@ -41,7 +41,11 @@ Namespace RasterTools
             Try
                 Dim oValue As Object = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ESRI\ArcGIS", sName, Nothing)
                 If oValue Is Nothing Then oValue = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\ESRI\ArcGIS", sName, Nothing)
-                Return If(oValue Is Nothing, String.Empty, CStr(oValue))
+                If oValue Is Nothing Then
+                    Return String.Empty
+                Else
+                    Return CStr(oValue)
+                End If
             Catch ex As Exception
                 Return String.Empty
             End Try
@@ -59,13 +63,13 @@ Namespace RasterTools
             Return IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location)
         End Function
 
-        ' Moves x/y so that a w x h window lies inside the primary screen's working area; False when
-        ' the window is larger than that area.
-        Public Function CheckBounds(ByRef x As Integer, ByRef y As Integer, ByVal w As Integer, ByVal h As Integer) As Boolean
-            Dim rArea As System.Drawing.Rectangle = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea
-            If w > rArea.Width OrElse h > rArea.Height Then Return False
-            x = Math.Min(Math.Max(x, rArea.Left), rArea.Right - w)
-            y = Math.Min(Math.Max(y, rArea.Top), rArea.Bottom - h)
+        ' Moves iX/iY so that an iWidth x iHeight window lies inside the primary screen's working area;
+        ' False when the window is larger than that area.
+        Public Function CheckBounds(ByRef iX As Integer, ByRef iY As Integer, ByVal iWidth As Integer, ByVal iHeight As Integer) As Boolean
+            Dim pArea As System.Drawing.Rectangle = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea
+            If iWidth > pArea.Width OrElse iHeight > pArea.Height Then Return False
+            iX = Math.Min(Math.Max(iX, pArea.Left), pArea.Right - iWidth)
+            iY = Math.Min(Math.Max(iY, pArea.Top), pArea.Bottom - iHeight)
             Return True
         End Function
 #End Region

@@ -9,7 +9,11 @@ Namespace RasterTools
         ' Features of pFC whose shape meets pGeom grown by dTol (when above 0).
         Private Function ET_SearchMeeting(ByVal pFC As IFeatureClass, ByVal pGeom As IGeometry, ByVal dTol As Double) As IFeatureCursor
             Dim pFilter As ISpatialFilter = New SpatialFilter
-            pFilter.Geometry = If(dTol > 0, CType(pGeom, ITopologicalOperator).Buffer(dTol), pGeom)
+            If dTol > 0 Then
+                pFilter.Geometry = CType(pGeom, ITopologicalOperator).Buffer(dTol)
+            Else
+                pFilter.Geometry = pGeom
+            End If
             pFilter.GeometryField = pFC.ShapeFieldName
             pFilter.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
             Return pFC.Search(pFilter, False)
@@ -38,9 +42,11 @@ Namespace RasterTools
                     Do Until pOther Is Nothing
                         Dim pMeet As IPointCollection = TryCast(CType(pGeom, ITopologicalOperator).Intersect(pOther.Shape,
                                                             esriGeometryDimension.esriGeometry0Dimension), IPointCollection)
-                        For i As Integer = 0 To If(pMeet Is Nothing, -1, pMeet.PointCount - 1)
-                            FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pFeature, pMeet.Point(i), -1, fieldDic, "", Nothing)
-                        Next
+                        If pMeet IsNot Nothing Then
+                            For i As Integer = 0 To pMeet.PointCount - 1
+                                FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pFeature, pMeet.Point(i), -1, fieldDic, "", Nothing)
+                            Next
+                        End If
                         pOther = pOthers.NextFeature
                     Loop
                     ArcGisHelpers.ET_ReleaseObject(pOthers)
@@ -70,14 +76,14 @@ Namespace RasterTools
                 If pOutFC Is Nothing Then Return Nothing
                 pInsert = pOutFC.Insert(True)
                 Dim pBuffer As IFeatureBuffer = pOutFC.CreateFeatureBuffer
-                Dim copied As New HashSet(Of Integer)
+                Dim pCopiedOIDs As New HashSet(Of Integer)
                 pCursor = pFC2.Search(Nothing, False)
                 Dim pFeature As IFeature = pCursor.NextFeature
                 Do Until pFeature Is Nothing
                     Dim pMatches As IFeatureCursor = ET_SearchMeeting(pFC1, pFeature.ShapeCopy, dTol)
                     Dim pMatch As IFeature = pMatches.NextFeature
                     Do Until pMatch Is Nothing
-                        If copied.Add(pMatch.OID) Then FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pMatch, pMatch.ShapeCopy, -1, fieldDic, "", Nothing)
+                        If pCopiedOIDs.Add(pMatch.OID) Then FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pMatch, pMatch.ShapeCopy, -1, fieldDic, "", Nothing)
                         pMatch = pMatches.NextFeature
                     Loop
                     ArcGisHelpers.ET_ReleaseObject(pMatches)

@@ -43,11 +43,22 @@ Namespace RasterTools
                     Dim dSlope, dZMin, dZMax, dArea, dAreaZ, dAspect, dHill As Double
                     Dim dSunAlt As Double = dAltitude, dSunAz As Double = dAzimuth
                     If pTri IsNot Nothing AndAlso TinVolumeTools.ET_GetTriangleChars(pTri, dSlope, dZMin, dZMax, dArea, dAreaZ, dAspect, dHill, dSunAlt, dSunAz) Then
-                        Dim values As New Dictionary(Of String, Object) From {
-                            {"ZMIN", dZMin}, {"ZMAX", dZMax}, {"ASPECT", dAspect}, {"HILLSHADE", dHill}, {"AREA", dArea}, {"AREA3D", dAreaZ},
-                            {"SLOPE", If(bPer, Math.Tan(dSlope * Math.PI / 180) * 100, dSlope)}}
+                        Dim dSlopeOut As Double
+                        If bPer Then
+                            dSlopeOut = Math.Tan(dSlope * Math.PI / 180) * 100
+                        Else
+                            dSlopeOut = dSlope
+                        End If
+                        Dim dicValues As New Dictionary(Of String, Object)
+                        dicValues.Add("ZMIN", dZMin)
+                        dicValues.Add("ZMAX", dZMax)
+                        dicValues.Add("ASPECT", dAspect)
+                        dicValues.Add("HILLSHADE", dHill)
+                        dicValues.Add("AREA", dArea)
+                        dicValues.Add("AREA3D", dAreaZ)
+                        dicValues.Add("SLOPE", dSlopeOut)
                         For Each sField As String In sFields
-                            pBuffer.Value(pOutFC.FindField(sField)) = values(sField)
+                            pBuffer.Value(pOutFC.FindField(sField)) = dicValues(sField)
                         Next
                         If bClasses Then pBuffer.Value(pOutFC.FindField("SLOPE_CLS")) = ET_GetSlopeCode(breakDic, dSlope, bPer)
                         FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pFeature, pTri, -1, fieldDic, "", Nothing)

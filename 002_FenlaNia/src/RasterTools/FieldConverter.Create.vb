@@ -22,9 +22,12 @@ Partial Module FieldConverter
 
     Private Function FactoryFor(ByVal sWs As String) As IWorkspaceFactory
         Select Case IO.Path.GetExtension(sWs).ToLowerInvariant()
-            Case ".gdb" : Return New FileGDBWorkspaceFactory
-            Case ".mdb" : Return New AccessWorkspaceFactory
-            Case Else : Return New ShapefileWorkspaceFactory
+            Case ".gdb"
+                Return New FileGDBWorkspaceFactory
+            Case ".mdb"
+                Return New AccessWorkspaceFactory
+            Case Else
+                Return New ShapefileWorkspaceFactory
         End Select
     End Function
 
@@ -71,11 +74,11 @@ Partial Module FieldConverter
     ' class, table or raster in a geodatabase.
     Friend Function ET_DatasetExists(ByVal sPath As String) As Boolean
         Try
-            Dim s As String = WorkspaceTypeResolver.ET_PlainPath(sPath)
-            If s = "" Then Return False
-            If File.Exists(s) OrElse Directory.Exists(s) Then Return True
+            Dim sPlain As String = WorkspaceTypeResolver.ET_PlainPath(sPath)
+            If sPlain = "" Then Return False
+            If File.Exists(sPlain) OrElse Directory.Exists(sPlain) Then Return True
             Dim sName As String = ""
-            Dim sWs As String = SplitTarget(s, sName)
+            Dim sWs As String = SplitTarget(sPlain, sName)
             If sName = "" Then Return False
             If Not IsGdbPath(sWs) Then Return File.Exists(IO.Path.Combine(PhysicalWorkspace(sWs), sName & ".shp"))
             Dim pWS As IWorkspace2 = CType(ET_OpenWorkspace(sWs, False), IWorkspace2)
@@ -86,29 +89,29 @@ Partial Module FieldConverter
             Return False
         End Try
     End Function
-    Public Function ET_FileExist(ByVal s As String) As Boolean
-        Return ET_DatasetExists(s)
+    Public Function ET_FileExist(ByVal sPath As String) As Boolean
+        Return ET_DatasetExists(sPath)
     End Function
-    Public Function ET_FileExists(ByVal s As String) As Boolean
-        Return ET_DatasetExists(s)
+    Public Function ET_FileExists(ByVal sPath As String) As Boolean
+        Return ET_DatasetExists(sPath)
     End Function
-    Public Function ET_FileOrDirExists(ByVal s As String) As Boolean
-        Return ET_DatasetExists(s)
+    Public Function ET_FileOrDirExists(ByVal sPath As String) As Boolean
+        Return ET_DatasetExists(sPath)
     End Function
-    Public Function ET_TinOrDirExists(ByVal s As String) As Boolean
-        Return ET_DatasetExists(s)
+    Public Function ET_TinOrDirExists(ByVal sPath As String) As Boolean
+        Return ET_DatasetExists(sPath)
     End Function
-    Public Function ET_FindOutputFile(ByVal s As String) As Boolean
-        Return ET_DatasetExists(s)
+    Public Function ET_FindOutputFile(ByVal sPath As String) As Boolean
+        Return ET_DatasetExists(sPath)
     End Function
-    Public Function ET_OutFileExists(ByVal s As String) As Boolean
-        Return ET_DatasetExists(s)
+    Public Function ET_OutFileExists(ByVal sPath As String) As Boolean
+        Return ET_DatasetExists(sPath)
     End Function
-    Public Function ETG_IsValidShp(ByVal s As String) As Boolean
-        Return ET_DatasetExists(s)
+    Public Function ETG_IsValidShp(ByVal sPath As String) As Boolean
+        Return ET_DatasetExists(sPath)
     End Function
-    Public Function IsInAPackage(ByVal s As String) As Boolean
-        Return WorkspaceTypeResolver.ET_IsInPackage(s)
+    Public Function IsInAPackage(ByVal sPath As String) As Boolean
+        Return WorkspaceTypeResolver.ET_IsInPackage(sPath)
     End Function
 #End Region
 
@@ -123,7 +126,11 @@ Partial Module FieldConverter
         Dim sName As String = ""
         Dim sWs As String = WorkspaceTypeResolver.ET_WorkspaceOf(WorkspaceTypeResolver.ET_PlainPath(sOutFName), sName)
         If sWs = "" Then sWs = IO.Path.GetTempPath()
-        Return IO.Path.Combine(sWs, sBase & If(IsGdbPath(sWs), "", ".shp"))
+        If IsGdbPath(sWs) Then
+            Return IO.Path.Combine(sWs, sBase)
+        Else
+            Return IO.Path.Combine(sWs, sBase & ".shp")
+        End If
     End Function
 
     Public Function ET_CreateGUIDName(ByVal sPrefix As String, ByVal sOutFName As String) As String
@@ -138,18 +145,22 @@ Partial Module FieldConverter
     ' A new name for sOutFName in the temporary workspace sTempWS (relative names are in the temp folder).
     Public Function ET_GetTempFC(ByVal sTempWS As String, ByVal sOutFName As String) As String
         If Not IO.Path.IsPathRooted(sTempWS) Then sTempWS = IO.Path.Combine(IO.Path.GetTempPath(), sTempWS)
-        Return IO.Path.Combine(sTempWS, WorkspaceTypeResolver.ET_NameNoExt(sOutFName) & "_" & Guid8() & If(IsGdbPath(sTempWS), "", ".shp"))
+        If IsGdbPath(sTempWS) Then
+            Return IO.Path.Combine(sTempWS, WorkspaceTypeResolver.ET_NameNoExt(sOutFName) & "_" & Guid8())
+        Else
+            Return IO.Path.Combine(sTempWS, WorkspaceTypeResolver.ET_NameNoExt(sOutFName) & "_" & Guid8() & ".shp")
+        End If
     End Function
 #End Region
 
 #Region "Creating feature classes"
     Friend Function ET_GeometryTypeOf(ByVal sShapeType As String, ByVal pTemplate As IFeatureClass) As esriGeometryType
-        Dim s As String = UCase(sShapeType)
-        If s.Contains("MULTIPATCH") Then Return esriGeometryType.esriGeometryMultiPatch
-        If s.Contains("MULTIPOINT") Then Return esriGeometryType.esriGeometryMultipoint
-        If s.Contains("POLYGON") Then Return esriGeometryType.esriGeometryPolygon
-        If s.Contains("LINE") Then Return esriGeometryType.esriGeometryPolyline
-        If s.Contains("POINT") Then Return esriGeometryType.esriGeometryPoint
+        Dim sType As String = UCase(sShapeType)
+        If sType.Contains("MULTIPATCH") Then Return esriGeometryType.esriGeometryMultiPatch
+        If sType.Contains("MULTIPOINT") Then Return esriGeometryType.esriGeometryMultipoint
+        If sType.Contains("POLYGON") Then Return esriGeometryType.esriGeometryPolygon
+        If sType.Contains("LINE") Then Return esriGeometryType.esriGeometryPolyline
+        If sType.Contains("POINT") Then Return esriGeometryType.esriGeometryPoint
         If pTemplate IsNot Nothing Then Return pTemplate.ShapeType
         Return esriGeometryType.esriGeometryNull
     End Function
@@ -160,7 +171,11 @@ Partial Module FieldConverter
                                ByVal bZ As Boolean, ByVal bM As Boolean, ByVal bFolder As Boolean, ByVal fieldDic As Dictionary(Of String, String)) As IFields
         Dim pOut As IFieldsEdit = New Fields
         Dim pOID As IFieldEdit = New Field
-        pOID.Name_2 = If(bFolder, "FID", "OBJECTID")
+        If bFolder Then
+            pOID.Name_2 = "FID"
+        Else
+            pOID.Name_2 = "OBJECTID"
+        End If
         pOID.Type_2 = esriFieldType.esriFieldTypeOID
         pOut.AddField(CType(pOID, IField))
         Dim pDef As IGeometryDefEdit = New GeometryDef
@@ -175,7 +190,12 @@ Partial Module FieldConverter
         pOut.AddField(CType(pShape, IField))
         If pTemplate Is Nothing Then Return CType(pOut, IFields)
         If fieldDic Is Nothing Then fieldDic = New Dictionary(Of String, String)
-        Dim pConv As IFields = If(bFolder, ET_ConvertToDbfFields(pTemplate, fieldDic, ""), ET_ConvertToPGDBFields(pTemplate, fieldDic, ""))
+        Dim pConv As IFields
+        If bFolder Then
+            pConv = ET_ConvertToDbfFields(pTemplate, fieldDic, "")
+        Else
+            pConv = ET_ConvertToPGDBFields(pTemplate, fieldDic, "")
+        End If
         If pConv Is Nothing Then Return Nothing
         For i As Integer = 0 To pConv.FieldCount - 1
             Dim pF As IField = pConv.Field(i)
@@ -219,7 +239,13 @@ Partial Module FieldConverter
                 CType(pOld, IDataset).Delete()
             End If
             Dim bFolder As Boolean = Not IsGdbPath(PhysicalWorkspace(sWs))
-            Dim pFields As IFields = NewFields(If(pTemplate Is Nothing, pExtraFields, pTemplate.Fields), gType, pSRef, bZ, bM, bFolder, fieldDic)
+            Dim pSourceFields As IFields
+            If pTemplate Is Nothing Then
+                pSourceFields = pExtraFields
+            Else
+                pSourceFields = pTemplate.Fields
+            End If
+            Dim pFields As IFields = NewFields(pSourceFields, gType, pSRef, bZ, bM, bFolder, fieldDic)
             If pFields Is Nothing Then Return Nothing
             Return pFWS.CreateFeatureClass(sName, pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
         Catch ex As Exception
@@ -339,8 +365,8 @@ Partial Module FieldConverter
             Dim pF As IField = pInFields.Field(i)
             If pF.Type = esriFieldType.esriFieldTypeOID OrElse pF.Type = esriFieldType.esriFieldTypeGeometry Then Continue For
             If fieldDic Is Nothing OrElse Not fieldDic.ContainsKey(pF.Name) Then Continue For
-            Dim j As Integer = pOutFields.FindField(fieldDic(pF.Name))
-            If j >= 0 AndAlso pOutFields.Field(j).Editable Then pBuffer.Value(j) = pFeature.Value(i)
+            Dim iOut As Integer = pOutFields.FindField(fieldDic(pF.Name))
+            If iOut >= 0 AndAlso pOutFields.Field(iOut).Editable Then pBuffer.Value(iOut) = pFeature.Value(i)
         Next
         pCursor.InsertFeature(pBuffer)
     End Sub
@@ -348,33 +374,33 @@ Partial Module FieldConverter
     ' Field names of an existing dBASE table of sOutFName, keyed by the index of the matching
     ' attribute field in pFields; bOverwrite tells whether such names were found.
     Friend Function gn(ByVal sOutFName As String, ByVal pFields As IFields, ByRef bOverwrite As Boolean) As Dictionary(Of Integer, String)
-        Dim dic As New Dictionary(Of Integer, String)
+        Dim dicNames As New Dictionary(Of Integer, String)
         bOverwrite = False
         Try
-            Dim s As String = WorkspaceTypeResolver.ET_PlainPath(sOutFName)
-            If s = "" OrElse Not File.Exists(IO.Path.ChangeExtension(s, ".dbf")) Then Return dic
-            Dim names As New List(Of String)
-            Using br As New BinaryReader(File.OpenRead(IO.Path.ChangeExtension(s, ".dbf")))
-                br.BaseStream.Seek(32, SeekOrigin.Begin)
+            Dim sPath As String = WorkspaceTypeResolver.ET_PlainPath(sOutFName)
+            If sPath = "" OrElse Not File.Exists(IO.Path.ChangeExtension(sPath, ".dbf")) Then Return dicNames
+            Dim lstNames As New List(Of String)
+            Using binReader As New BinaryReader(File.OpenRead(IO.Path.ChangeExtension(sPath, ".dbf")))
+                binReader.BaseStream.Seek(32, SeekOrigin.Begin)
                 Do
-                    Dim rec As Byte() = br.ReadBytes(32)
-                    If rec.Length < 32 OrElse rec(0) = &HD Then Exit Do
-                    names.Add(Text.Encoding.ASCII.GetString(rec, 0, 11).TrimEnd(ChrW(0), " "c))
+                    Dim arrRecord As Byte() = binReader.ReadBytes(32)
+                    If arrRecord.Length < 32 OrElse arrRecord(0) = &HD Then Exit Do
+                    lstNames.Add(Text.Encoding.ASCII.GetString(arrRecord, 0, 11).TrimEnd(ChrW(0), " "c))
                 Loop
             End Using
-            Dim k As Integer = 0
+            Dim iName As Integer = 0
             For i As Integer = 0 To pFields.FieldCount - 1
-                Dim t As esriFieldType = pFields.Field(i).Type
-                If t = esriFieldType.esriFieldTypeOID OrElse t = esriFieldType.esriFieldTypeGeometry Then Continue For
-                If k >= names.Count Then Exit For
-                dic(i) = names(k)
-                k += 1
+                Dim eType As esriFieldType = pFields.Field(i).Type
+                If eType = esriFieldType.esriFieldTypeOID OrElse eType = esriFieldType.esriFieldTypeGeometry Then Continue For
+                If iName >= lstNames.Count Then Exit For
+                dicNames(i) = lstNames(iName)
+                iName += 1
             Next
-            bOverwrite = dic.Count > 0
+            bOverwrite = dicNames.Count > 0
         Catch ex As Exception
             LogFile.ET_WriteLogEntry(ex.Message, "gn", False)
         End Try
-        Return dic
+        Return dicNames
     End Function
 #End Region
 

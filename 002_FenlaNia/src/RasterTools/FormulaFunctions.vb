@@ -147,11 +147,11 @@ Module FormulaFunctions
                                        ByRef sFourthName As String) As String
         Dim bHas As Boolean() = {bHas1, bHas2, bHas3, bHas4}
         Dim bUsed As Boolean = False
-        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(LCase(sExpr), "[a-z_][a-z0-9_]*")
-            Dim i As Integer = Array.IndexOf(ParserRasterNames, m.Value)
-            If i < 0 Then Continue For
-            If Not bHas(i) Then
-                sVarName = m.Value
+        For Each pMatch As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(LCase(sExpr), "[a-z_][a-z0-9_]*")
+            Dim iRaster As Integer = Array.IndexOf(ParserRasterNames, pMatch.Value)
+            If iRaster < 0 Then Continue For
+            If Not bHas(iRaster) Then
+                sVarName = pMatch.Value
                 Return "Error"
             End If
             bUsed = True

@@ -5,16 +5,16 @@ Namespace RasterTools
 
     Partial Module GeometryTools
 
-        ' Area of the triangle p1-p2-p3: in space (with Z) when bZ, else in plan.
-        Public Function ET_area(ByVal p1 As IPoint, ByVal p2 As IPoint, ByVal p3 As IPoint, ByVal bZ As Boolean) As Double
-            Dim ux As Double = p2.X - p1.X, uy As Double = p2.Y - p1.Y
-            Dim vx As Double = p3.X - p1.X, vy As Double = p3.Y - p1.Y
-            If Not bZ Then Return Math.Abs(ux * vy - uy * vx) / 2
-            Dim uz As Double = p2.Z - p1.Z, vz As Double = p3.Z - p1.Z
-            Dim nx As Double = uy * vz - uz * vy
-            Dim ny As Double = uz * vx - ux * vz
-            Dim nz As Double = ux * vy - uy * vx
-            Return Math.Sqrt(nx * nx + ny * ny + nz * nz) / 2
+        ' Area of the triangle pPoint1-pPoint2-pPoint3: in space (with Z) when bZ, else in plan.
+        Public Function ET_area(ByVal pPoint1 As IPoint, ByVal pPoint2 As IPoint, ByVal pPoint3 As IPoint, ByVal bZ As Boolean) As Double
+            Dim dUx As Double = pPoint2.X - pPoint1.X, dUy As Double = pPoint2.Y - pPoint1.Y
+            Dim dVx As Double = pPoint3.X - pPoint1.X, dVy As Double = pPoint3.Y - pPoint1.Y
+            If Not bZ Then Return Math.Abs(dUx * dVy - dUy * dVx) / 2
+            Dim dUz As Double = pPoint2.Z - pPoint1.Z, dVz As Double = pPoint3.Z - pPoint1.Z
+            Dim dNx As Double = dUy * dVz - dUz * dVy
+            Dim dNy As Double = dUz * dVx - dUx * dVz
+            Dim dNz As Double = dUx * dVy - dUy * dVx
+            Return Math.Sqrt(dNx * dNx + dNy * dNy + dNz * dNz) / 2
         End Function
 
         ' A point inside the polygon (ET_GetLabelPoint2).

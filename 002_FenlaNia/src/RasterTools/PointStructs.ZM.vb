@@ -9,7 +9,12 @@ Namespace RasterTools
         ' False for Nothing and for a missing (NaN) or infinite value.
         Public Function IsValidZM(ByVal pPoint As IPoint, ByVal bZ As Boolean) As Boolean
             If pPoint Is Nothing Then Return False
-            Dim dValue As Double = If(bZ, pPoint.Z, pPoint.M)
+            Dim dValue As Double
+            If bZ Then
+                dValue = pPoint.Z
+            Else
+                dValue = pPoint.M
+            End If
             Return Not Double.IsNaN(dValue) AndAlso Not Double.IsInfinity(dValue)
         End Function
 
@@ -25,8 +30,8 @@ Namespace RasterTools
         Public Function ET_CheckForPathErrors(ByVal pPointColl As IPointCollection, ByVal sMsg As String) As IPointCollection
             Dim pPath As IPointCollection = New Path
             For i As Integer = 0 To pPointColl.PointCount - 1
-                Dim p As IPoint = pPointColl.Point(i)
-                If pPath.PointCount = 0 OrElse p.X <> pPath.Point(pPath.PointCount - 1).X OrElse p.Y <> pPath.Point(pPath.PointCount - 1).Y Then pPath.AddPoint(p)
+                Dim pPoint As IPoint = pPointColl.Point(i)
+                If pPath.PointCount = 0 OrElse pPoint.X <> pPath.Point(pPath.PointCount - 1).X OrElse pPoint.Y <> pPath.Point(pPath.PointCount - 1).Y Then pPath.AddPoint(pPoint)
             Next
             Return pPath
         End Function
@@ -42,29 +47,38 @@ Namespace RasterTools
             Return CType(pPolyline, IPolyline)
         End Function
 
+        ' True when pPoint lies in or on one of the clip polygons.
+        Private Function ET_PointInClipPolygons(ByVal pClipList As List(Of IRelationalOperator), ByVal pPoint As IPoint) As Boolean
+            For Each pClip As IRelationalOperator In pClipList
+                If pClip.Contains(pPoint) OrElse pClip.Touches(pPoint) Then Return True
+            Next
+            Return False
+        End Function
+
         ' The vertices of the triangle polygons in pSurfaceFC that lie in the polygons of pClipFC, each once, as a
         ' point class with Z named after sOutFName.
         Public Function ET_TINVerticesFromPolygonFC(ByVal pSurfaceFC As IFeatureClass, ByVal pClipFC As IFeatureClass, ByVal sOutFName As String, _
                 ByVal dTolerance As Double, ByVal sStatus As String, ByVal sMsg As String, ByVal sDesc As String) As IFeatureClass
             Dim pOutFC As IFeatureClass = FieldConverter.ET_FCExists(sOutFName, ETClasses.ModDeclarations.c_sDef_Temp_Point_Feat, "Point", CType(pSurfaceFC, IGeoDataset).SpatialReference, sStatus, True, False)
             If pOutFC Is Nothing Then Return Nothing
-            Dim clips As New List(Of IRelationalOperator)
+            Dim pClipList As New List(Of IRelationalOperator)
             Dim pCur As IFeatureCursor = pClipFC.Search(Nothing, False)
             Dim pF As IFeature = pCur.NextFeature()
             Do Until pF Is Nothing
-                clips.Add(CType(pF.ShapeCopy, IRelationalOperator)) : pF = pCur.NextFeature()
+                pClipList.Add(CType(pF.ShapeCopy, IRelationalOperator))
+                pF = pCur.NextFeature()
             Loop
-            Dim seen As New HashSet(Of String)
+            Dim pSeenKeys As New HashSet(Of String)
             pCur = pSurfaceFC.Search(Nothing, False)
             pF = pCur.NextFeature()
             Do Until pF Is Nothing
-                Dim pts As IPointCollection = CType(pF.Shape, IPointCollection)
-                For i As Integer = 0 To pts.PointCount - 1
-                    Dim p As IPoint = pts.Point(i)
-                    Dim sKey As String = Math.Round(p.X / dTolerance) & "|" & Math.Round(p.Y / dTolerance)
-                    If clips.Any(Function(c) c.Contains(p) OrElse c.Touches(p)) AndAlso seen.Add(sKey) Then
+                Dim pPoints As IPointCollection = CType(pF.Shape, IPointCollection)
+                For i As Integer = 0 To pPoints.PointCount - 1
+                    Dim pPoint As IPoint = pPoints.Point(i)
+                    Dim sKey As String = Math.Round(pPoint.X / dTolerance) & "|" & Math.Round(pPoint.Y / dTolerance)
+                    If ET_PointInClipPolygons(pClipList, pPoint) AndAlso pSeenKeys.Add(sKey) Then
                         Dim pNew As IFeature = pOutFC.CreateFeature()
-                        pNew.Shape = p
+                        pNew.Shape = pPoint
                         pNew.Store()
                     End If
                 Next

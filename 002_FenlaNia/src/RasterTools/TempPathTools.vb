@@ -51,7 +51,12 @@ Namespace RasterTools
         ' Value of an environment variable; empty when unset.
         Public Function GetEnvironmentValue(ByVal sName As String) As String
             If String.IsNullOrEmpty(sName) Then Return String.Empty
-            Return If(Environment.GetEnvironmentVariable(sName), String.Empty)
+            Dim sValue As String = Environment.GetEnvironmentVariable(sName)
+            If sValue Is Nothing Then
+                Return String.Empty
+            Else
+                Return sValue
+            End If
         End Function
 
         ' Name of the focus map's spatial reference; empty when the map has none.

@@ -25,159 +25,159 @@ Partial Module WorkspaceTypeResolver
     End Function
 
     ' Kinds named by the helper.
-    Public Function PrepareFieldsForShapefile(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function PrepareFieldsForShapefile(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function GetShapefileFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function GetShapefileFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function addZFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function addZFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function PrepareFieldsForGeodatabase(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function PrepareFieldsForGeodatabase(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function ConvertFieldsForGeodatabase(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function ConvertFieldsForGeodatabase(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function GetGeodatabaseFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function GetGeodatabaseFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function addZField(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function addZField(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function SetMemoryOutputFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function SetMemoryOutputFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function SetOutputFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function SetOutputFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
 
     ' "Use the current (default) output field list and remove the undefined fields (>20)";
     ' the extra-fields choice keeps 35.
-    Public Function ET_GetSimpleOutFieldsList(ByVal f As IFields) As IFields
-        Return FirstFields(f, 20)
+    Public Function ET_GetSimpleOutFieldsList(ByVal pFields As IFields) As IFields
+        Return FirstFields(pFields, 20)
     End Function
-    Public Function ET_GetExtraOutFieldsList(ByVal f As IFields) As IFields
-        Return FirstFields(f, 35)
+    Public Function ET_GetExtraOutFieldsList(ByVal pFields As IFields) As IFields
+        Return FirstFields(pFields, 35)
     End Function
 
     ' First branch of the validation (token 2614, folder output).
-    Public Function AddNormalsField(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function AddNormalsField(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function AddTextField(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function AddTextField(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function AddStringField(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function AddStringField(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function AdjustFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function AdjustFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function AsFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function AsFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function CheckTinFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function CheckTinFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function ConvertFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function ConvertFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function ConvertFieldsForFirstType(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function ConvertFieldsForFirstType(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function CreateETSplitPolyLineFCFieldsV10(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function CreateETSplitPolyLineFCFieldsV10(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function CreateOutputFields2(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function CreateOutputFields2(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function CreatePolygonFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function CreatePolygonFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function CreateTemplateFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function CreateTemplateFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function ET_AddVolFieldsAsNoneZInFieldsAsIFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function ET_AddVolFieldsAsNoneZInFieldsAsIFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function ET_ESRI_TIN_Visibility_ValidateFieldDefs(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function ET_ESRI_TIN_Visibility_ValidateFieldDefs(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function ET_GP_Field_Required_Double(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function ET_GP_Field_Required_Double(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function GetArchitecturalSymbolFieldList(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function GetArchitecturalSymbolFieldList(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function GetContourFields(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function GetContourFields(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function MajorityString(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function MajorityString(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function sf(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function sf(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
-    Public Function Utils_SetFields2D(ByVal f As IFields) As IFields
-        Return ForShapefile(f)
+    Public Function Utils_SetFields2D(ByVal pFields As IFields) As IFields
+        Return ForShapefile(pFields)
     End Function
 
     ' Second branch (token 2724, geodatabase output).
-    Public Function AddControlPointsField(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function AddControlPointsField(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function AddDoubleField(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function AddDoubleField(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function AddFeatureCodeFieldsToFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function AddFeatureCodeFieldsToFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function AdjustFieldsChecked(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function AdjustFieldsChecked(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function AsFieldsEdge(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function AsFieldsEdge(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function CheckPoFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function CheckPoFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function ConvertFieldsForSecondType(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function ConvertFieldsForSecondType(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function CreateFenlaNiaSPLitPolyLineFCFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function CreateFenlaNiaSPLitPolyLineFCFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function CreateOutputFields3(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function CreateOutputFields3(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function CreatePolygonFieldsModified(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function CreatePolygonFieldsModified(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function ET_AddVolFieldsAsIFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function ET_AddVolFieldsAsIFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function ET_ESRI_TIN_Visibility_ValidateFieldDefIDOnly(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function ET_ESRI_TIN_Visibility_ValidateFieldDefIDOnly(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function ET_GP_Field_Required_Integer(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function ET_GP_Field_Required_Integer(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function GetSnapshotContourFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function GetSnapshotContourFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function LoadWorkspaceDefaultFields(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function LoadWorkspaceDefaultFields(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function MinorityString(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function MinorityString(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function sp(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function sp(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
-    Public Function Utils_SetFields3D(ByVal f As IFields) As IFields
-        Return ForGeodatabase(f)
+    Public Function Utils_SetFields3D(ByVal pFields As IFields) As IFields
+        Return ForGeodatabase(pFields)
     End Function
 #End Region
 
@@ -185,12 +185,18 @@ Partial Module WorkspaceTypeResolver
     ' Type names used by the callers ("Double", "Text", "Integer", ...); anything else is Double.
     Friend Function ET_FieldTypeOf(ByVal sType As String) As esriFieldType
         Select Case UCase(Trim(sType))
-            Case "TEXT", "STRING" : Return esriFieldType.esriFieldTypeString
-            Case "LONG", "INTEGER", "LONG INTEGER" : Return esriFieldType.esriFieldTypeInteger
-            Case "SHORT", "SHORT INTEGER", "SMALLINTEGER" : Return esriFieldType.esriFieldTypeSmallInteger
-            Case "FLOAT", "SINGLE" : Return esriFieldType.esriFieldTypeSingle
-            Case "DATE" : Return esriFieldType.esriFieldTypeDate
-            Case Else : Return esriFieldType.esriFieldTypeDouble
+            Case "TEXT", "STRING"
+                Return esriFieldType.esriFieldTypeString
+            Case "LONG", "INTEGER", "LONG INTEGER"
+                Return esriFieldType.esriFieldTypeInteger
+            Case "SHORT", "SHORT INTEGER", "SMALLINTEGER"
+                Return esriFieldType.esriFieldTypeSmallInteger
+            Case "FLOAT", "SINGLE"
+                Return esriFieldType.esriFieldTypeSingle
+            Case "DATE"
+                Return esriFieldType.esriFieldTypeDate
+            Case Else
+                Return esriFieldType.esriFieldTypeDouble
         End Select
     End Function
 
@@ -204,7 +210,10 @@ Partial Module WorkspaceTypeResolver
             Dim pField As IFieldEdit = New Field
             pField.Name_2 = sName
             pField.Type_2 = ET_FieldTypeOf(sType)
-            If lLength > 0 Then pField.Length_2 = lLength : pField.Precision_2 = lLength
+            If lLength > 0 Then
+                pField.Length_2 = lLength
+                pField.Precision_2 = lLength
+            End If
             pField.Scale_2 = lPrecision
             pFC.AddField(CType(pField, IField))
             Return True
