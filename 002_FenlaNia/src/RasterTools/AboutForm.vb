@@ -39,7 +39,9 @@ Friend Class AboutForm
 	' The product labels and the web label open the address the web label shows.
 	Private Sub WebLabel_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 		Try
-			Process.Start(New ProcessStartInfo(WebLabel.Text) With {.UseShellExecute = True})
+			Dim pStartInfo As New ProcessStartInfo(WebLabel.Text)
+			pStartInfo.UseShellExecute = True
+			Process.Start(pStartInfo)
 		Catch ex As Exception
 			MsgBox(WebLabel.Text)
 		End Try

@@ -204,15 +204,15 @@ Namespace FenlaNia
 
     ' Messages by name, read from My/Resources.resx.
     Friend NotInheritable Class gApp
-        Public Shared Function Messages(ByVal key As String) As String
-            Return Global.My.Resources.Resources.ResourceManager.GetString(key)
+        Public Shared Function Messages(ByVal sKey As String) As String
+            Return Global.My.Resources.Resources.ResourceManager.GetString(sKey)
         End Function
     End Class
 
     ' Numbered hidden strings.
     Friend NotInheritable Class rstMsgs
-        Public Shared Function GetMsg(ByVal id As Integer) As String
-            Return Global.RasterTools.EmbeddedResources.GetString(id)
+        Public Shared Function GetMsg(ByVal iID As Integer) As String
+            Return Global.RasterTools.EmbeddedResources.GetString(iID)
         End Function
     End Class
 
@@ -244,11 +244,14 @@ Namespace FenlaNia
 
     ' The location of a label on the profile line, by the tens digit of labelPosition.
     Friend NotInheritable Class Lookup
-        Public Shared Function getLocationOnLine(ByVal position As Integer) As String
-            Select Case position
-                Case 10 : Return "After"
-                Case 20 : Return "Before"
-                Case Else : Return "None"
+        Public Shared Function getLocationOnLine(ByVal iPosition As Integer) As String
+            Select Case iPosition
+                Case 10
+                    Return "After"
+                Case 20
+                    Return "Before"
+                Case Else
+                    Return "None"
             End Select
         End Function
     End Class
@@ -282,8 +285,8 @@ Namespace FenlaNia.ET
     End Class
 
     Friend NotInheritable Class localize
-        Public Shared Function ct(ByVal id As Integer) As String
-            Return Global.RasterTools.EmbeddedResources.GetString(id)
+        Public Shared Function ct(ByVal iID As Integer) As String
+            Return Global.RasterTools.EmbeddedResources.GetString(iID)
         End Function
     End Class
 
@@ -373,8 +376,8 @@ Namespace FenlaNia50
     Friend NotInheritable Class modMain
         Friend Shared ReadOnly pLanguageFile As New LanguageFile
         Friend NotInheritable Class LanguageFile
-            Public Function Lookup(ByVal id As Integer) As String
-                Return Global.RasterTools.EmbeddedResources.GetString(id)
+            Public Function Lookup(ByVal iID As Integer) As String
+                Return Global.RasterTools.EmbeddedResources.GetString(iID)
             End Function
         End Class
     End Class

@@ -6,64 +6,64 @@ Namespace RasterTools
     ''' </summary>
     Friend Module EmbeddedResources
 
-        Friend Function GetString(ByVal id As Integer) As String
+        Friend Function GetString(ByVal iID As Integer) As String
             Return String.Empty
         End Function
 
-        Friend Function aex(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function aex(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function LoadResString(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function LoadResString(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function GetText(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function GetText(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function GetResourceString(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function GetResourceString(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function GetDictionaryValue(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function GetDictionaryValue(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function LoadFenlaNiaLanguageString(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function LoadFenlaNiaLanguageString(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function GetDescription(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function GetDescription(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function msg(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function msg(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function LocalizeString(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function LocalizeString(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function GetSTR(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function GetSTR(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function GetAString(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function GetAString(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function ac_GetMsg(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function ac_GetMsg(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function ET_Msg(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function ET_Msg(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
-        Friend Function ET_Language_String(ByVal id As Integer) As String
-            Return GetString(id)
+        Friend Function ET_Language_String(ByVal iID As Integer) As String
+            Return GetString(iID)
         End Function
 
         ' Named hidden strings of the profile export (frmETS_SaveNewLayer).

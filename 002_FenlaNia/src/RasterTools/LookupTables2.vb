@@ -8,232 +8,232 @@ Namespace RasterTools
     Partial Friend Module LookupTables2
 
         ' Checks that callers also hand a code, key, level or extension.
-        Friend Function aiy(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function aiy(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckAANLicense_Verbose(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckAANLicense_Verbose(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckArea(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckArea(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckExtension(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckExtension(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckExtensionLicensed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckExtensionLicensed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckFeature(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckFeature(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckForAnalystExtensions(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckForAnalystExtensions(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckFunctionalityLevel(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckFunctionalityLevel(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckGeoOp(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckGeoOp(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckIn(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckIn(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckLicenseCode(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckLicenseCode(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckOutExtension(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckOutExtension(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckOutFenlaNiaLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckOutFenlaNiaLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckOutSAExt(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckOutSAExt(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function CheckSpatialAnalystLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function CheckSpatialAnalystLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_AddExtensionToMap(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_AddExtensionToMap(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_ArcMapOpened(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_ArcMapOpened(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_CheckExtension3D(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_CheckExtension3D(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_CheckLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_CheckLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_CheckMinimumLevel(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_CheckMinimumLevel(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_CheckOut(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_CheckOut(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_CheckOutRasterExtension(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_CheckOutRasterExtension(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_DoIHaveThis(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_DoIHaveThis(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_GetSpatialExt(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_GetSpatialExt(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_IsAnyValueInBin(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_IsAnyValueInBin(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_IsArcView(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_IsArcView(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_IsLevelAvailable(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_IsLevelAvailable(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_IsLevelLicensed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_IsLevelLicensed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_IsLicensed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_IsLicensed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_IsValidLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_IsValidLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_SA_LicensedFromID(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_SA_LicensedFromID(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ET_TestLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ET_TestLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETClassLicenseCheck(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETClassLicenseCheck(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETG_GetSpatialAnalystState(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETG_GetSpatialAnalystState(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETG_IsSALicensed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETG_IsSALicensed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETP_IsValidLicensedSession(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETP_IsValidLicensedSession(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETS_CheckExtensionCapabilities(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETS_CheckExtensionCapabilities(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETS_CheckLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETS_CheckLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETS_CheckOutExtension(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETS_CheckOutExtension(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETS_IsLicenseValid(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETS_IsLicenseValid(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETS_IsToolEnabled(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETS_IsToolEnabled(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETS_IsValidRasterLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETS_IsValidRasterLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETSHasProductLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETSHasProductLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function ETSisExtensionAuthorized(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function ETSisExtensionAuthorized(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function FindExtension(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function FindExtension(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function HasETGPLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function HasETGPLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function HasExtensionLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function HasExtensionLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function HasExtensionPermission(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function HasExtensionPermission(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function HasFeatureAccess(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function HasFeatureAccess(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function HasLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function HasLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function HasRequiredLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function HasRequiredLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsAdvancedLicensed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsAdvancedLicensed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsAvailable(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsAvailable(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsCodeValid(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsCodeValid(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsExtensionAvailable(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsExtensionAvailable(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsExtensionEnabled(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsExtensionEnabled(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsExtensionLicensed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsExtensionLicensed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsGoodLicense(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsGoodLicense(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsKeyValid(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsKeyValid(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLevelAllowed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLevelAllowed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLevelSupported(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLevelSupported(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLicenceValid(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLicenceValid(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLicenseAvailable(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLicenseAvailable(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLicensed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLicensed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLicensedFor(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLicensedFor(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLicensedToUse(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLicensedToUse(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLicenseLevelAllowed(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLicenseLevelAllowed(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsLicenseValid(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsLicenseValid(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsRegistrationValid(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsRegistrationValid(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsValid(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsValid(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsValidCode(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsValidCode(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function IsValidProductCode(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function IsValidProductCode(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function LicenseValid(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function LicenseValid(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function RequiredApplicationBuildIsInstalled(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function RequiredApplicationBuildIsInstalled(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
-        Friend Function XT_UnlockDemoIsRegistered(Optional ByVal code As Object = Nothing) As Boolean
+        Friend Function XT_UnlockDemoIsRegistered(Optional ByVal vCode As Object = Nothing) As Boolean
             Return False
         End Function
 
@@ -365,14 +365,14 @@ Namespace RasterTools
         Friend ReadOnly Property XT_GetRegistrationInfo As Object = Nothing
 
         ' The stored licence setting of the About box: nothing is stored, so nothing is read.
-        Friend Function ReadSetting(ByVal section As String, ByVal key As String, ByVal regKey As String, ByVal check As Integer) As Object
+        Friend Function ReadSetting(ByVal sSection As String, ByVal sKey As String, ByVal sRegKey As String, ByVal iCheck As Integer) As Object
             Return Nothing
         End Function
 
         ' No registration exists: both texts stay empty.
-        Friend Function GetRegistrationInfo(ByRef regInfo As String, ByRef licensedTo As String) As Boolean
-            regInfo = String.Empty
-            licensedTo = String.Empty
+        Friend Function GetRegistrationInfo(ByRef sRegInfo As String, ByRef sLicensedTo As String) As Boolean
+            sRegInfo = String.Empty
+            sLicensedTo = String.Empty
             Return False
         End Function
 

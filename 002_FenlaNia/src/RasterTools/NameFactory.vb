@@ -30,207 +30,207 @@ Namespace RasterTools
             "StreamRasterToFeatures", "SnapPourPoints", "Watershed", "StreamsAndWatershed", "VolumeBetweenRasters"}
 
         ' The name object the factory opens by its key, as its GetFunctionName hands it out.
-        Private Function GPNameOf(ByVal index As Integer) As IName
-            Dim gpName As IGPName = New GPFunctionNameClass
-            gpName.Name = ToolNames(index)
-            gpName.Factory = New Global.FenlaNia.IXLABEXFactory
-            Return CType(gpName, IName)
+        Private Function GPNameOf(ByVal iIndex As Integer) As IName
+            Dim pGPName As IGPName = New GPFunctionNameClass
+            pGPName.Name = ToolNames(iIndex)
+            pGPName.Factory = New Global.FenlaNia.IXLABEXFactory
+            Return CType(pGPName, IName)
         End Function
 
-        Friend Function CreateName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function CreateName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function CreateFunctionName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function CreateFunctionName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function CreateGPFunctionName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function CreateGPFunctionName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function CreateGPToolFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function CreateGPToolFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function CreateToolName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function CreateToolName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function CreateToolboxName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function CreateToolboxName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function CastIName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function CastIName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ETFunctionName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ETFunctionName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ETG_GetFunctionName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ETG_GetFunctionName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ETS_GetFuncName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ETS_GetFuncName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ETS_GetGPToolName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ETS_GetGPToolName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ETS_MakeToolName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ETS_MakeToolName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ETTargetFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ETTargetFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ET_FullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ET_FullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ET_FunctionName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ET_FunctionName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ET_GetFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ET_GetFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ET_GetNameObj_FromName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ET_GetNameObj_FromName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ET_GetToolFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ET_GetToolFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ET_GetToolName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ET_GetToolName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ET_Info(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ET_Info(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function FullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function FullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GPT_GetName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GPT_GetName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetATool(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetATool(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetDomainEnvironment(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetDomainEnvironment(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetETName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetETName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetFullNam(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetFullNam(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetFullNameObject(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetFullNameObject(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetFunctionFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetFunctionFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetFunctionName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetFunctionName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetGPFunctionName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetGPFunctionName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetIGPFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetIGPFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetLocalizedName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetLocalizedName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetNameObject(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetNameObject(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetToolInfo(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetToolInfo(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetToolName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function GetToolName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function IXLABEXToolNameObject(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function IXLABEXToolNameObject(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function IXLABEX_ToolByID(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function IXLABEX_ToolByID(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function LoadNativeTool_FullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function LoadNativeTool_FullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function MakeFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function MakeFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function Pub_gFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function Pub_gFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ToolFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ToolFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ToolboxGPFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ToolboxGPFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function XQ_GetName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function XQ_GetName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function ap_GetGPFuncName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function ap_GetGPFuncName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function getEditorName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function getEditorName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function get_ToolboxGPFullName(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function get_ToolboxGPFullName(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
-        Friend Function qy(ByVal index As Integer) As IName
-            Return GPNameOf(index)
+        Friend Function qy(ByVal iIndex As Integer) As IName
+            Return GPNameOf(iIndex)
         End Function
 
     End Module

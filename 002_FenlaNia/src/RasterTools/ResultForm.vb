@@ -24,9 +24,9 @@ Friend Class ResultForm
 	End Sub
 
 	Private Sub ResultShapeButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-		Using dlg As New FolderBrowserDialog
-			dlg.SelectedPath = ResultTextBox.Text
-			If dlg.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then ResultTextBox.Text = dlg.SelectedPath
+		Using pFolderDialog As New FolderBrowserDialog
+			pFolderDialog.SelectedPath = ResultTextBox.Text
+			If pFolderDialog.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then ResultTextBox.Text = pFolderDialog.SelectedPath
 		End Using
 	End Sub
 

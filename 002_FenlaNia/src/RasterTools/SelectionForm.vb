@@ -34,9 +34,12 @@ Friend Class SelectionForm
 	Private Function TypeMatches(ByVal pGeometry As ESRI.ArcGIS.Geometry.IGeometry) As Boolean
 		If pGeometry Is Nothing Then Return TypesComboBox.SelectedIndex <= 0
 		Select Case TypesComboBox.SelectedIndex
-			Case 1 : Return pGeometry.GeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint
-			Case 2 : Return pGeometry.GeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline
-			Case 3 : Return pGeometry.GeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon
+			Case 1
+				Return pGeometry.GeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint
+			Case 2
+				Return pGeometry.GeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline
+			Case 3
+				Return pGeometry.GeometryType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon
 		End Select
 		Return True
 	End Function

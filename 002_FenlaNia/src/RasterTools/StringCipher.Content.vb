@@ -6,16 +6,16 @@ Namespace RasterTools
 
     Partial Friend Class StringCipher
 
-        Private Shared Function EncryptContent(ByVal Content As String) As Byte()
+        Private Shared Function EncryptContent(ByVal sContent As String) As Byte()
             Throw New CryptographicException(NoKeyMessage)
         End Function
 
-        Private Shared Function DecryptContent(ByVal Content As String) As Byte()
+        Private Shared Function DecryptContent(ByVal sContent As String) As Byte()
             Throw New CryptographicException(NoKeyMessage)
         End Function
 
-        Private Shared Function EncodeBytes(ByVal bytes As Byte()) As String
-            Return Convert.ToBase64String(bytes)
+        Private Shared Function EncodeBytes(ByVal arrBytes As Byte()) As String
+            Return Convert.ToBase64String(arrBytes)
         End Function
 
     End Class

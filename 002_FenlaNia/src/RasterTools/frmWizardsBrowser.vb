@@ -151,9 +151,9 @@ Friend Class WizardLauncherForm
     ''' </summary>
     Private Sub myLoadWizards()
         wizardPanel.Clear()
-        For Each t As Type In GetType(WizardLauncherForm).Assembly.GetTypes()
-            If Not t.Name.StartsWith("frmETG_") OrElse Not GetType(Form).IsAssignableFrom(t) OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
-            Dim sName As String = t.Name.Substring(7)
+        For Each pType As Type In GetType(WizardLauncherForm).Assembly.GetTypes()
+            If Not pType.Name.StartsWith("frmETG_") OrElse Not GetType(Form).IsAssignableFrom(pType) OrElse pType.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
+            Dim sName As String = pType.Name.Substring(7)
             Dim sCategory As String = "Misc"
             For i As Integer = 0 To CategoryWords.GetLength(0) - 1
                 If sName.Contains(CategoryWords(i, 0)) Then
@@ -169,21 +169,30 @@ Friend Class WizardLauncherForm
     ''' Marks the category button of index (1 to 10) as the active one and makes its category the
     ''' active category.
     ''' </summary>
-    Private Sub handleBtns(ByVal index As Integer)
-        Dim btns = CategoryButtons()
-        If index < 1 OrElse index > btns.Length Then Exit Sub
-        For i As Integer = 0 To btns.Length - 1
-            btns(i).BackgroundImage = If(i = index - 1, buttonImageTwentyFive, buttonImageFive)
+    Private Sub handleBtns(ByVal iIndex As Integer)
+        Dim arrButtons As Button() = CategoryButtons()
+        If iIndex < 1 OrElse iIndex > arrButtons.Length Then Exit Sub
+        For i As Integer = 0 To arrButtons.Length - 1
+            If i = iIndex - 1 Then
+                arrButtons(i).BackgroundImage = buttonImageTwentyFive
+            Else
+                arrButtons(i).BackgroundImage = buttonImageFive
+            End If
         Next
-        activeIndex = index
-        activeCategory = btns(index - 1).Name.Replace("Button", String.Empty)
+        activeIndex = iIndex
+        activeCategory = arrButtons(iIndex - 1).Name.Replace("Button", String.Empty)
     End Sub
 
     ' Fills the grid with the wizards of the category, by name.
-    Private Sub findForEvents(ByVal category As String)
+    Private Sub findForEvents(ByVal sCategory As String)
+        Dim lstNames As New List(Of String)
         WizardsGrid.Rows.Clear()
-        For Each w In wizardPanel.Where(Function(kv) kv.Value = category).OrderBy(Function(kv) kv.Key)
-            WizardsGrid.Rows.Add(buttonImageWhite, w.Key, ImageResources.Run)
+        For Each pWizard As KeyValuePair(Of String, String) In wizardPanel
+            If pWizard.Value = sCategory Then lstNames.Add(pWizard.Key)
+        Next
+        lstNames.Sort()
+        For Each sName As String In lstNames
+            WizardsGrid.Rows.Add(buttonImageWhite, sName, ImageResources.Run)
         Next
     End Sub
 
@@ -206,8 +215,8 @@ Friend Class WizardLauncherForm
     ' Opens the chosen wizard, which runs its step itself.
     Private Sub GoButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles GoButton.Click
         If activeRow < 0 Then Exit Sub
-        Dim t As Type = GetType(WizardLauncherForm).Assembly.GetType("FenlaNia.frmETG_" & CStr(WizardsGrid.Rows(activeRow).Cells(1).Value))
-        Dim dr As DialogResult = CType(Activator.CreateInstance(t), Form).ShowDialog()
+        Dim pType As Type = GetType(WizardLauncherForm).Assembly.GetType("FenlaNia.frmETG_" & CStr(WizardsGrid.Rows(activeRow).Cells(1).Value))
+        Dim dlgResult As DialogResult = CType(Activator.CreateInstance(pType), Form).ShowDialog()
     End Sub
 End Class
 End Namespace
