@@ -34,18 +34,33 @@ Public Class frmETS_AddLayer
         gko.Items.Clear()
         gkc.Items.Clear()
         gkc.Items.Add(String.Empty)
-        Dim pFC As IFeatureClass = LayerQueries.ET_getLayer(cmbLay.Text)?.FeatureClass
+        Dim pFC As IFeatureClass = Nothing
+        Dim pFL As ESRI.ArcGIS.Carto.IFeatureLayer = LayerQueries.ET_getLayer(cmbLay.Text)
+        If pFL IsNot Nothing Then pFC = pFL.FeatureClass
         If pFC Is Nothing Then Exit Sub
         For i As Integer = 0 To pFC.Fields.FieldCount - 1
             gko.Items.Add(pFC.Fields.Field(i).Name)
             gkc.Items.Add(pFC.Fields.Field(i).Name)
         Next
         Dim bPoint As Boolean = (pFC.ShapeType = esriGeometryType.esriGeometryPoint)
-        gkc.Enabled = bPoint : gkr.Enabled = bPoint : gkp.Enabled = bPoint : GraphTypeCombo.Enabled = bPoint
+        gkc.Enabled = bPoint
+        gkr.Enabled = bPoint
+        gkp.Enabled = bPoint
+        GraphTypeCombo.Enabled = bPoint
     End Sub
 
+    ' True when defList has a graph definition for the value sValue.
+    Private Function HasDefinition(ByVal sValue As String) As Boolean
+        For Each pDef As ZalsaZo.graphDefinition In defList
+            If pDef.pField = sValue Then Return True
+        Next
+        Return False
+    End Function
+
     Private Sub AddButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddButton.Click
-        Dim pFC As IFeatureClass = LayerQueries.ET_getLayer(cmbLay.Text)?.FeatureClass
+        Dim pFC As IFeatureClass = Nothing
+        Dim pFL As ESRI.ArcGIS.Carto.IFeatureLayer = LayerQueries.ET_getLayer(cmbLay.Text)
+        If pFL IsNot Nothing Then pFC = pFL.FeatureClass
         If pFC Is Nothing OrElse cmbSurface.Text = String.Empty Then
             MsgBox("Please choose a layer and a surface.")
             Exit Sub
@@ -56,14 +71,20 @@ Public Class frmETS_AddLayer
                 MsgBox("Please enter a numeric buffer distance.")
                 Exit Sub
             End If
-            Dim iFld As Integer = If(gko.Text = String.Empty, -1, pFC.FindField(gko.Text))
+            Dim iFld As Integer = -1
+            If gko.Text <> String.Empty Then iFld = pFC.FindField(gko.Text)
             If iFld >= 0 Then
                 Dim pCur As IFeatureCursor = pFC.Search(Nothing, False)
                 Dim pF As IFeature = pCur.NextFeature
                 Do While pF IsNot Nothing
-                    Dim v As Object = pF.Value(iFld)
-                    Dim sValue As String = If(IsDBNull(v) OrElse v Is Nothing, String.Empty, CStr(v))
-                    If Not defList.Exists(Function(d) d.pField = sValue) Then defList.Add(New ZalsaZo.graphDefinition(sValue, displayType, sValue))
+                    Dim pValue As Object = pF.Value(iFld)
+                    Dim sValue As String
+                    If IsDBNull(pValue) OrElse pValue Is Nothing Then
+                        sValue = String.Empty
+                    Else
+                        sValue = CStr(pValue)
+                    End If
+                    If Not HasDefinition(sValue) Then defList.Add(New ZalsaZo.graphDefinition(sValue, displayType, sValue))
                     pF = pCur.NextFeature
                 Loop
                 ArcGisHelpers.ET_ReleaseObject(pCur)

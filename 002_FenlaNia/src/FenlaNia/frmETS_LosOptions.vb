@@ -9,9 +9,9 @@ Public Class frmETS_LosOptions
 
     Private m_profileForm As frmETS_Profile
 
-    Public Sub New(ByRef mainForm As frmETS_Profile)
+    Public Sub New(ByRef frmMain As frmETS_Profile)
         InitializeComponent()
-        m_profileForm = mainForm
+        m_profileForm = frmMain
     End Sub
 
     Public Sub initProperties()
@@ -38,17 +38,17 @@ Public Class frmETS_LosOptions
     End Sub
 
     Private Sub ColorButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VisibleColorButton.Click, InvisibleColorButton.Click
-        Dim btn As Button = CType(sender, Button)
-        ColorDialog.Color = btn.BackColor
-        If ColorDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then btn.BackColor = ColorDialog.Color
+        Dim btnColor As Button = CType(sender, Button)
+        ColorDialog.Color = btnColor.BackColor
+        If ColorDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then btnColor.BackColor = ColorDialog.Color
     End Sub
 
     ' The rotation angle must be above 0, since a full turn is made of steps of that size.
     Private Sub OkButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
-        For Each t As TextBox In New TextBox() {ObserverTextBox, TargetTextBox, RefractionTextBox, RadioTextBox, RotationTextBox}
-            If Not IsNumeric(t.Text) Then
+        For Each txtValue As TextBox In New TextBox() {ObserverTextBox, TargetTextBox, RefractionTextBox, RadioTextBox, RotationTextBox}
+            If Not IsNumeric(txtValue.Text) Then
                 MsgBox("Please enter a number.")
-                t.Focus()
+                txtValue.Focus()
                 Exit Sub
             End If
         Next

@@ -6,12 +6,12 @@ Partial Public Class frmETS_Profile
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' displayType is the window's display type (DisplayType): a profile window by default, the
+    ''' sDisplayType is the window's display type (DisplayType): a profile window by default, the
     ''' orientation profile type for visibility profiles.
     ''' </summary>
-    Public Sub New(Optional ByVal displayType As String = ETS_Constants.Profile)
+    Public Sub New(Optional ByVal sDisplayType As String = ETS_Constants.Profile)
         InitializeComponent()
-        _profileType = displayType
+        _profileType = sDisplayType
         ' The stepping toolbar belongs to a cross-section; CrossSectionClick shows it.
         TreeToolStrip.Visible = False
         ConfigureTreeList()
@@ -24,19 +24,19 @@ Partial Public Class frmETS_Profile
     ''' Legend rows under a chart entry: one per graph definition of a point layer, else the entry's
     ''' own legend image. Child rows have an empty type.
     ''' </summary>
-    Private Function treeGetChildren(ByVal a As Object) As IEnumerable
-        Dim lyrObj As ZalsaZo.layerDef = CType(a, ZalsaZo.layerDef)
-        Dim children As New List(Of ZalsaZo.layerDef)
-        Dim singlePoint As ZalsaZo.pPoint = Nothing
-        If cControl.ColProfiles.Contains(lyrObj.pName) Then singlePoint = TryCast(cControl.ColProfiles(lyrObj.pName), ZalsaZo.pPoint)
-        If singlePoint IsNot Nothing AndAlso singlePoint.definitionList IsNot Nothing AndAlso singlePoint.definitionList.Count > 0 Then
-            For Each d As ZalsaZo.graphDefinition In singlePoint.definitionList
-                children.Add(New ZalsaZo.legendDef(d.pLabel, String.Empty, d.pImage))
+    Private Function treeGetChildren(ByVal pObj As Object) As IEnumerable
+        Dim pLayerDef As ZalsaZo.layerDef = CType(pObj, ZalsaZo.layerDef)
+        Dim lstChildren As New List(Of ZalsaZo.layerDef)
+        Dim pSinglePoint As ZalsaZo.pPoint = Nothing
+        If cControl.ColProfiles.Contains(pLayerDef.pName) Then pSinglePoint = TryCast(cControl.ColProfiles(pLayerDef.pName), ZalsaZo.pPoint)
+        If pSinglePoint IsNot Nothing AndAlso pSinglePoint.definitionList IsNot Nothing AndAlso pSinglePoint.definitionList.Count > 0 Then
+            For Each pDef As ZalsaZo.graphDefinition In pSinglePoint.definitionList
+                lstChildren.Add(New ZalsaZo.legendDef(pDef.pLabel, String.Empty, pDef.pImage))
             Next
         Else
-            children.Add(New ZalsaZo.legendDef(String.Empty, String.Empty, lyrObj.pImage))
+            lstChildren.Add(New ZalsaZo.legendDef(String.Empty, String.Empty, pLayerDef.pImage))
         End If
-        Return children
+        Return lstChildren
     End Function
 
     ''' <summary>
@@ -54,14 +54,14 @@ Partial Public Class frmETS_Profile
             pLine.QueryPoint(esriSegmentExtension.esriNoExtension, Math.Max(dAt - dNear, 0), False, pBefore)
             pLine.QueryPoint(esriSegmentExtension.esriNoExtension, Math.Min(dAt + dNear, pLine.Length), False, pAfter)
             pLine.QueryPoint(esriSegmentExtension.esriNoExtension, dAt, False, pAt)
-            Dim dx As Double = pAfter.X - pBefore.X, dy As Double = pAfter.Y - pBefore.Y
-            Dim dLen As Double = Math.Sqrt(dx * dx + dy * dy)
+            Dim dDeltaX As Double = pAfter.X - pBefore.X, dDeltaY As Double = pAfter.Y - pBefore.Y
+            Dim dLen As Double = Math.Sqrt(dDeltaX * dDeltaX + dDeltaY * dDeltaY)
             If dLen = 0 Then Exit Sub
             Dim dHalf As Double = AppGlobals.StartDistance / 2
             ' From the left of the line to its right.
             Dim pFrom As IPoint = New PointClass, pTo As IPoint = New PointClass
-            pFrom.PutCoords(pAt.X - dy / dLen * dHalf, pAt.Y + dx / dLen * dHalf)
-            pTo.PutCoords(pAt.X + dy / dLen * dHalf, pAt.Y - dx / dLen * dHalf)
+            pFrom.PutCoords(pAt.X - dDeltaY / dLen * dHalf, pAt.Y + dDeltaX / dLen * dHalf)
+            pTo.PutCoords(pAt.X + dDeltaY / dLen * dHalf, pAt.Y - dDeltaX / dLen * dHalf)
             Dim pCross As IPointCollection = New PolylineClass
             pCross.AddPoint(pFrom)
             pCross.AddPoint(pTo)

@@ -15,19 +15,50 @@ Partial Module ProfileGenerator
 #Region "Surface profiles"
     ' Profile with the stationing of the line and the height range of its valid points
     ' (MinHeight 999999999 / MaxHeight -999999999 when there is none).
-    Private Function MakeProfile(ByVal sName As String, ByVal lst As List(Of profPoint), ByVal dLength As Double) As Profile
+    Private Function MakeProfile(ByVal sName As String, ByVal lstPoints As List(Of profPoint), ByVal dLength As Double) As Profile
         Dim pProf As New Profile(sName)
-        pProf.pointList = lst
+        pProf.pointList = lstPoints
         pProf.MinStationing = 0
         pProf.MaxStationing = dLength
         pProf.MinHeight = 999999999
         pProf.MaxHeight = -999999999
-        For Each p As profPoint In lst
-            If p.Height = AppGlobals.NullDistance Then Continue For
-            pProf.MinHeight = Math.Min(pProf.MinHeight, p.Height)
-            pProf.MaxHeight = Math.Max(pProf.MaxHeight, p.Height)
+        For Each obPt As profPoint In lstPoints
+            If obPt.Height = AppGlobals.NullDistance Then Continue For
+            pProf.MinHeight = Math.Min(pProf.MinHeight, obPt.Height)
+            pProf.MaxHeight = Math.Max(pProf.MaxHeight, obPt.Height)
         Next
         Return pProf
+    End Function
+
+    ' The items in the order of their keys (arrKeys(i) is the key of lstItems(i), and is sorted in
+    ' place); items of equal keys keep their order.
+    Private Function ProfilesOrderByKeys(Of T)(ByVal lstItems As IList(Of T), ByVal arrKeys() As Double) As List(Of T)
+        Dim arrIndex(arrKeys.Length - 1) As Integer
+        Dim iStart As Integer = 0
+        Dim lstOrdered As New List(Of T)
+        For i As Integer = 0 To arrKeys.Length - 1
+            arrIndex(i) = i
+        Next
+        Array.Sort(arrKeys, arrIndex)
+        For i As Integer = 1 To arrKeys.Length
+            If i = arrKeys.Length OrElse arrKeys(i).CompareTo(arrKeys(iStart)) <> 0 Then
+                Array.Sort(arrIndex, iStart, i - iStart)
+                iStart = i
+            End If
+        Next
+        For i As Integer = 0 To arrIndex.Length - 1
+            lstOrdered.Add(lstItems(arrIndex(i)))
+        Next
+        Return lstOrdered
+    End Function
+
+    ' The points in station order; points of one station keep their order.
+    Friend Function ETS_ProfPointsByStation(ByVal lstPoints As List(Of profPoint)) As List(Of profPoint)
+        Dim arrKeys(lstPoints.Count - 1) As Double
+        For i As Integer = 0 To lstPoints.Count - 1
+            arrKeys(i) = lstPoints(i).Station
+        Next
+        Return ProfilesOrderByKeys(lstPoints, arrKeys)
     End Function
 
     ' Profile of the surface layer (raster, TIN or polygon-Z TIN) named sName along pPl; Nothing when
@@ -53,9 +84,15 @@ Partial Module ProfileGenerator
                 End If
             End If
             If arr Is Nothing Then Return Nothing
-            Dim lst As List(Of profPoint) = arr.OrderBy(Function(p) p.station).Select( _
-                Function(p) New profPoint With {.Station = CSng(p.station), .Height = CSng(p.height), .Type = p.Kind}).ToList()
-            Return MakeProfile(sName, lst, pPl.Length)
+            Dim arrKeys(arr.Length - 1) As Double
+            For i As Integer = 0 To arr.Length - 1
+                arrKeys(i) = arr(i).station
+            Next
+            Dim lstPoints As New List(Of profPoint)
+            For Each obStruct As profileStruct In ProfilesOrderByKeys(arr, arrKeys)
+                lstPoints.Add(New profPoint With {.Station = CSng(obStruct.station), .Height = CSng(obStruct.height), .Type = obStruct.Kind})
+            Next
+            Return MakeProfile(sName, lstPoints, pPl.Length)
         Catch ex As Exception
             LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), "SurfaceProfile " & sName, False)
             Return Nothing
@@ -80,17 +117,22 @@ Partial Module ProfileGenerator
         If pPl Is Nothing OrElse pPl.IsEmpty Then Return Nothing
         Dim pPts As IPointCollection = CType(pPl, IPointCollection)
         Dim bZ As Boolean = CType(pPl, IZAware).ZAware
-        Dim lst As New List(Of profPoint)
+        Dim lstPoints As New List(Of profPoint)
         Dim dStation As Double = 0
         Dim pPrev As IPoint = Nothing
         For i As Integer = 0 To pPts.PointCount - 1
-            Dim p As IPoint = pPts.Point(i)
-            If pPrev IsNot Nothing Then dStation += Math.Sqrt((p.X - pPrev.X) ^ 2 + (p.Y - pPrev.Y) ^ 2)
-            Dim dZ As Double = If(bZ AndAlso Not Double.IsNaN(p.Z), p.Z, AppGlobals.NullDistance)
-            lst.Add(New profPoint With {.Station = CSng(dStation), .Height = CSng(dZ), .Type = 1})
-            pPrev = p
+            Dim pPt As IPoint = pPts.Point(i)
+            If pPrev IsNot Nothing Then dStation += Math.Sqrt((pPt.X - pPrev.X) ^ 2 + (pPt.Y - pPrev.Y) ^ 2)
+            Dim dZ As Double
+            If bZ AndAlso Not Double.IsNaN(pPt.Z) Then
+                dZ = pPt.Z
+            Else
+                dZ = AppGlobals.NullDistance
+            End If
+            lstPoints.Add(New profPoint With {.Station = CSng(dStation), .Height = CSng(dZ), .Type = 1})
+            pPrev = pPt
         Next
-        Return MakeProfile("", lst, pPl.Length)
+        Return MakeProfile("", lstPoints, pPl.Length)
     End Function
     Public Function ET_GetVisibilityProfile(ByVal pPl As IPolyline) As Profile
         Return getZProfile(pPl)
@@ -132,13 +174,14 @@ Partial Module ProfileGenerator
     ' Stretches of pPl inside the polygons (or crossings with the lines) of layer sLayer, described by
     ' the value of sField.
     Public Function ET_GetInterfaceProfile(ByVal pPl As IPolyline, ByVal sLayer As String, ByVal sField As String) As List(Of sInter)
-        Dim lst As New List(Of sInter)
+        Dim lstInter As New List(Of sInter)
         Dim pCur As IFeatureCursor = Nothing
         Try
             Dim pFL As IFeatureLayer = LayerQueries.ET_getLayer(sLayer)
-            If pFL Is Nothing OrElse pPl Is Nothing Then Return lst
+            If pFL Is Nothing OrElse pPl Is Nothing Then Return lstInter
             Dim pFC As IFeatureClass = pFL.FeatureClass
-            Dim iFld As Integer = If(String.IsNullOrEmpty(sField), -1, pFC.FindField(sField))
+            Dim iFld As Integer = -1
+            If Not String.IsNullOrEmpty(sField) Then iFld = pFC.FindField(sField)
             Dim pSF As ISpatialFilter = New SpatialFilter
             pSF.Geometry = pPl
             pSF.SpatialRel = esriSpatialRelEnum.esriSpatialRelIntersects
@@ -154,13 +197,13 @@ Partial Module ProfileGenerator
                     Dim pParts As IGeometryCollection = CType(pTopo.Intersect(pShape, esriGeometryDimension.esriGeometry1Dimension), IGeometryCollection)
                     For k As Integer = 0 To pParts.GeometryCount - 1
                         Dim pPart As ICurve = CType(pParts.Geometry(k), ICurve)
-                        lst.Add(NewInter(StationOf(pPl, pPart.FromPoint), StationOf(pPl, pPart.ToPoint), sDesc))
+                        lstInter.Add(NewInter(StationOf(pPl, pPart.FromPoint), StationOf(pPl, pPart.ToPoint), sDesc))
                     Next
                 Else
                     Dim pPts As IPointCollection = CType(pTopo.Intersect(pShape, esriGeometryDimension.esriGeometry0Dimension), IPointCollection)
                     For k As Integer = 0 To pPts.PointCount - 1
-                        Dim d As Double = StationOf(pPl, pPts.Point(k))
-                        lst.Add(NewInter(d, d, sDesc))
+                        Dim dStation As Double = StationOf(pPl, pPts.Point(k))
+                        lstInter.Add(NewInter(dStation, dStation, sDesc))
                     Next
                 End If
                 pF = pCur.NextFeature
@@ -170,7 +213,11 @@ Partial Module ProfileGenerator
         Finally
             ArcGisHelpers.ET_ReleaseObject(pCur)
         End Try
-        Return lst.OrderBy(Function(s) s.startStation).ToList()
+        Dim arrKeys(lstInter.Count - 1) As Double
+        For i As Integer = 0 To lstInter.Count - 1
+            arrKeys(i) = lstInter(i).startStation
+        Next
+        Return ProfilesOrderByKeys(lstInter, arrKeys)
     End Function
     Private Function NewInter(ByVal d1 As Double, ByVal d2 As Double, ByVal sDesc As String) As sInter
         Return New sInter With {.startStation = CSng(Math.Min(d1, d2)), .endStation = CSng(Math.Max(d1, d2)), .Description = sDesc, .Category = sDesc}
@@ -182,35 +229,39 @@ Partial Module ProfileGenerator
     ' Surface height at a station by linear interpolation between valid profile points.
     Private Function HeightAt(ByVal pProf As Profile, ByVal dStation As Double) As Single
         If pProf Is Nothing OrElse pProf.pointList Is Nothing Then Return CSng(AppGlobals.NullDistance)
-        Dim pts As List(Of profPoint) = pProf.pointList.Where(Function(p) p.Height <> AppGlobals.NullDistance).OrderBy(Function(p) p.Station).ToList()
-        If pts.Count = 0 Then Return CSng(AppGlobals.NullDistance)
-        If dStation <= pts(0).Station Then Return pts(0).Height
-        For i As Integer = 1 To pts.Count - 1
-            If dStation <= pts(i).Station Then
-                Dim dSpan As Double = pts(i).Station - pts(i - 1).Station
-                If dSpan <= 0 Then Return pts(i).Height
-                Return CSng(pts(i - 1).Height + (pts(i).Height - pts(i - 1).Height) * (dStation - pts(i - 1).Station) / dSpan)
+        Dim lstValid As New List(Of profPoint)
+        For Each obPt As profPoint In pProf.pointList
+            If obPt.Height <> AppGlobals.NullDistance Then lstValid.Add(obPt)
+        Next
+        Dim lstPts As List(Of profPoint) = ETS_ProfPointsByStation(lstValid)
+        If lstPts.Count = 0 Then Return CSng(AppGlobals.NullDistance)
+        If dStation <= lstPts(0).Station Then Return lstPts(0).Height
+        For i As Integer = 1 To lstPts.Count - 1
+            If dStation <= lstPts(i).Station Then
+                Dim dSpan As Double = lstPts(i).Station - lstPts(i - 1).Station
+                If dSpan <= 0 Then Return lstPts(i).Height
+                Return CSng(lstPts(i - 1).Height + (lstPts(i).Height - lstPts(i - 1).Height) * (dStation - lstPts(i - 1).Station) / dSpan)
             End If
         Next
-        Return pts(pts.Count - 1).Height
+        Return lstPts(lstPts.Count - 1).Height
     End Function
 
     ' Gives every interface stretch the path of the surface profile between its start and end station.
     Public Sub ETSetInterfaceHeights(ByVal pInt As pInter, ByVal pSurface As Profile)
         If pInt Is Nothing OrElse pInt.pointList Is Nothing Then Exit Sub
         For i As Integer = 0 To pInt.pointList.Count - 1
-            Dim s As sInter = pInt.pointList(i)
-            Dim pts As New List(Of PointF)
-            pts.Add(New PointF(s.startStation, HeightAt(pSurface, s.startStation)))
+            Dim obInter As sInter = pInt.pointList(i)
+            Dim lstPts As New List(Of PointF)
+            lstPts.Add(New PointF(obInter.startStation, HeightAt(pSurface, obInter.startStation)))
             If pSurface IsNot Nothing AndAlso pSurface.pointList IsNot Nothing Then
-                For Each p As profPoint In pSurface.pointList.OrderBy(Function(q) q.Station)
-                    If p.Station > s.startStation AndAlso p.Station < s.endStation AndAlso p.Height <> AppGlobals.NullDistance Then pts.Add(New PointF(p.Station, p.Height))
+                For Each obPt As profPoint In ETS_ProfPointsByStation(pSurface.pointList)
+                    If obPt.Station > obInter.startStation AndAlso obPt.Station < obInter.endStation AndAlso obPt.Height <> AppGlobals.NullDistance Then lstPts.Add(New PointF(obPt.Station, obPt.Height))
                 Next
             End If
-            pts.Add(New PointF(s.endStation, HeightAt(pSurface, s.endStation)))
-            s.grPath = New Drawing2D.GraphicsPath
-            s.grPath.AddLines(pts.ToArray())
-            pInt.pointList(i) = s
+            lstPts.Add(New PointF(obInter.endStation, HeightAt(pSurface, obInter.endStation)))
+            obInter.grPath = New Drawing2D.GraphicsPath
+            obInter.grPath.AddLines(lstPts.ToArray())
+            pInt.pointList(i) = obInter
         Next
     End Sub
     Public Sub Update_Inter_Symbol(ByVal pInt As pInter, ByVal pSurface As Profile)
@@ -227,14 +278,16 @@ Partial Module ProfileGenerator
     Public Function ET_GetPointsProfile(ByVal pPl As IPolyline, ByVal sLayer As String, ByVal sSurface As String, ByVal sField As String, _
                                         ByVal dBuffer As Single, ByVal sType As String, ByVal sElevField As String, ByVal bStacked As Boolean, _
                                         ByVal pDefs As List(Of graphDefinition)) As List(Of sPoint)
-        Dim lst As New List(Of sPoint)
+        Dim lstPoints As New List(Of sPoint)
         Dim pCur As IFeatureCursor = Nothing
         Try
             Dim pFL As IFeatureLayer = LayerQueries.ET_getLayer(sLayer)
-            If pFL Is Nothing OrElse pPl Is Nothing Then Return lst
+            If pFL Is Nothing OrElse pPl Is Nothing Then Return lstPoints
             Dim pFC As IFeatureClass = pFL.FeatureClass
-            Dim iFld As Integer = If(String.IsNullOrEmpty(sField), -1, pFC.FindField(sField))
-            Dim iElev As Integer = If(String.IsNullOrEmpty(sElevField), -1, pFC.FindField(sElevField))
+            Dim iFld As Integer = -1
+            If Not String.IsNullOrEmpty(sField) Then iFld = pFC.FindField(sField)
+            Dim iElev As Integer = -1
+            If Not String.IsNullOrEmpty(sElevField) Then iElev = pFC.FindField(sElevField)
             Dim bZ As Boolean = ArcGisHelpers.ET_FCHasZ(pFC)
             pCur = pFC.Search(Nothing, False)
             Dim pF As IFeature = pCur.NextFeature
@@ -242,21 +295,25 @@ Partial Module ProfileGenerator
                 Dim pPt As IPoint = CType(pF.ShapeCopy, IPoint)
                 pPt.Project(pPl.SpatialReference)
                 Dim dFrom As Double, pOn As IPoint = Nothing
-                Dim sp As New sPoint
-                sp.Station = CSng(StationOf(pPl, pPt, dFrom, pOn))
+                Dim obPoint As New sPoint
+                obPoint.Station = CSng(StationOf(pPl, pPt, dFrom, pOn))
                 If dFrom <= dBuffer Then
-                    sp.bHeight = CSng(PRIVALIN_Query_Point_Z(sSurface, pOn))
-                    Dim dH As Double = sp.bHeight
+                    obPoint.bHeight = CSng(PRIVALIN_Query_Point_Z(sSurface, pOn))
+                    Dim dH As Double = obPoint.bHeight
                     If iElev >= 0 AndAlso IsNumeric(pF.Value(iElev)) Then
                         dH = CDbl(pF.Value(iElev))
-                        If bStacked AndAlso sp.bHeight <> AppGlobals.NullDistance Then dH += sp.bHeight
+                        If bStacked AndAlso obPoint.bHeight <> AppGlobals.NullDistance Then dH += obPoint.bHeight
                     ElseIf bZ AndAlso Not Double.IsNaN(pPt.Z) Then
                         dH = pPt.Z
                     End If
-                    sp.pHeight = CSng(dH)
-                    sp.Description = ValueText(pF, iFld)
-                    sp.pCategory = If(pDefs IsNot Nothing AndAlso pDefs.Any(Function(d) d.pField = sp.Description), sp.Description, "")
-                    lst.Add(sp)
+                    obPoint.pHeight = CSng(dH)
+                    obPoint.Description = ValueText(pF, iFld)
+                    If HasGraphDefinition(pDefs, obPoint.Description) Then
+                        obPoint.pCategory = obPoint.Description
+                    Else
+                        obPoint.pCategory = ""
+                    End If
+                    lstPoints.Add(obPoint)
                 End If
                 pF = pCur.NextFeature
             Loop
@@ -265,7 +322,20 @@ Partial Module ProfileGenerator
         Finally
             ArcGisHelpers.ET_ReleaseObject(pCur)
         End Try
-        Return lst.OrderBy(Function(p) p.Station).ToList()
+        Dim arrKeys(lstPoints.Count - 1) As Double
+        For i As Integer = 0 To lstPoints.Count - 1
+            arrKeys(i) = lstPoints(i).Station
+        Next
+        Return ProfilesOrderByKeys(lstPoints, arrKeys)
+    End Function
+
+    ' True when one of pDefs is defined for the value sValue.
+    Private Function HasGraphDefinition(ByVal pDefs As List(Of graphDefinition), ByVal sValue As String) As Boolean
+        If pDefs Is Nothing Then Return False
+        For Each pDef As graphDefinition In pDefs
+            If pDef.pField = sValue Then Return True
+        Next
+        Return False
     End Function
     Public Function getLayerProfile(ByVal pPl As IPolyline, ByVal sLayer As String, ByVal sSurface As String, ByVal sField As String, _
                                     ByVal dBuffer As Single, ByVal sType As String, ByVal sElevField As String, ByVal bStacked As Boolean, _
@@ -321,31 +391,31 @@ Partial Module ProfileGenerator
     Public Function getLayerFromList(ByVal pTypes As List(Of esriGeometryType), ByVal bVisible As Boolean, ByVal bZ As Boolean) As IFeatureLayer
         Dim pMxDoc As IMxDocument = CType(CType(ElevationTools.MxApplication, IApplication).Document, IMxDocument)
         Dim pMap As IMap = pMxDoc.FocusMap
-        Dim names As New List(Of String)
+        Dim lstNames As New List(Of String)
         For i As Integer = 0 To pMap.LayerCount - 1
             Dim pFL As IFeatureLayer = TryCast(pMap.Layer(i), IFeatureLayer)
             If pFL Is Nothing OrElse pFL.FeatureClass Is Nothing Then Continue For
             If Not pTypes.Contains(pFL.FeatureClass.ShapeType) Then Continue For
             If bVisible AndAlso Not pFL.Visible Then Continue For
             If bZ AndAlso Not ArcGisHelpers.ET_FCHasZ(pFL.FeatureClass) Then Continue For
-            names.Add(pFL.Name)
+            lstNames.Add(pFL.Name)
         Next
-        If names.Count = 0 Then Return Nothing
-        Using dlg As New Form, cbo As New ComboBox, btn As New Button
-            dlg.FormBorderStyle = FormBorderStyle.FixedDialog
-            dlg.StartPosition = FormStartPosition.CenterScreen
-            dlg.ClientSize = New Size(260, 70)
-            cbo.DropDownStyle = ComboBoxStyle.DropDownList
-            cbo.SetBounds(10, 10, 240, 21)
-            cbo.Items.AddRange(names.ToArray())
-            cbo.SelectedIndex = 0
-            btn.Text = "OK"
-            btn.DialogResult = DialogResult.OK
-            btn.SetBounds(175, 40, 75, 23)
-            dlg.Controls.AddRange(New Control() {cbo, btn})
-            dlg.AcceptButton = btn
-            If dlg.ShowDialog() <> DialogResult.OK Then Return Nothing
-            Return LayerQueries.ET_getLayer(cbo.Text)
+        If lstNames.Count = 0 Then Return Nothing
+        Using frmPick As New Form, cboLayers As New ComboBox, btnOK As New Button
+            frmPick.FormBorderStyle = FormBorderStyle.FixedDialog
+            frmPick.StartPosition = FormStartPosition.CenterScreen
+            frmPick.ClientSize = New Size(260, 70)
+            cboLayers.DropDownStyle = ComboBoxStyle.DropDownList
+            cboLayers.SetBounds(10, 10, 240, 21)
+            cboLayers.Items.AddRange(lstNames.ToArray())
+            cboLayers.SelectedIndex = 0
+            btnOK.Text = "OK"
+            btnOK.DialogResult = DialogResult.OK
+            btnOK.SetBounds(175, 40, 75, 23)
+            frmPick.Controls.AddRange(New Control() {cboLayers, btnOK})
+            frmPick.AcceptButton = btnOK
+            If frmPick.ShowDialog() <> DialogResult.OK Then Return Nothing
+            Return LayerQueries.ET_getLayer(cboLayers.Text)
         End Using
     End Function
 #End Region

@@ -52,53 +52,60 @@ Partial Module ProjectKeys
     ''' Writes the chart's settings, legend entries and symbology to sFile; sType is the profile window's
     ''' display type. False when the file cannot be written.
     ''' </summary>
-    Public Function ETS_SaveProfile(ByVal sFile As String, ByVal sType As String, ByVal chart As chartControl) As Boolean
+    Public Function ETS_SaveProfile(ByVal sFile As String, ByVal sType As String, ByVal pChart As chartControl) As Boolean
         Try
-            Dim doc As New XmlDocument
-            Dim root As XmlElement = doc.AppendChild(doc.CreateElement(MY_PROJECT))
-            AddEl(root, MY_VERSION, PROJECT_VERSION)
-            AddEl(root, MY_PROJECTTYPE, sType)
-            AddEl(root, MY_TITLE, IO.Path.GetFileNameWithoutExtension(sFile))
-            For Each g In SettingGroups
-                Dim el = AddEl(root, g(0))
-                For i = 1 To g.Length - 1
-                    AddEl(el, g(i), ToText(AppSettingsModule.Settings(g(i))))
+            Dim pDoc As New XmlDocument
+            Dim pRoot As XmlElement = pDoc.AppendChild(pDoc.CreateElement(MY_PROJECT))
+            AddEl(pRoot, MY_VERSION, PROJECT_VERSION)
+            AddEl(pRoot, MY_PROJECTTYPE, sType)
+            AddEl(pRoot, MY_TITLE, IO.Path.GetFileNameWithoutExtension(sFile))
+            For Each arrGroup As String() In SettingGroups
+                Dim pGroupEl As XmlElement = AddEl(pRoot, arrGroup(0))
+                For i As Integer = 1 To arrGroup.Length - 1
+                    AddEl(pGroupEl, arrGroup(i), ToText(AppSettingsModule.Settings(arrGroup(i))))
                 Next
             Next
-            Dim layers = AddEl(root, MY_LAYERS)
-            For Each ld As layerDef In chart.colNames
-                Dim o As Object = chart.ColProfiles(ld.pName)
-                Dim el = AddEl(layers, MY_LAYER)
-                AddEl(el, MY_NAME, ld.pName)
-                AddEl(el, MY_LAYERTYPE, ld.pType)
-                AddEl(el, MY_DISPLAYTYPE, o.Type)
-                AddEl(el, MY_SOURCE, o.Source)
-                If TypeOf o Is pInter OrElse TypeOf o Is pPoint Then
-                    AddEl(el, MY_SURFACE, o.Surface)
-                    AddEl(el, MY_NAMEFIELD, o.NameField)
+            Dim pLayers As XmlElement = AddEl(pRoot, MY_LAYERS)
+            For Each pLayerDef As layerDef In pChart.colNames
+                Dim pObj As Object = pChart.ColProfiles(pLayerDef.pName)
+                Dim pEl As XmlElement = AddEl(pLayers, MY_LAYER)
+                AddEl(pEl, MY_NAME, pLayerDef.pName)
+                AddEl(pEl, MY_LAYERTYPE, pLayerDef.pType)
+                AddEl(pEl, MY_DISPLAYTYPE, pObj.Type)
+                AddEl(pEl, MY_SOURCE, pObj.Source)
+                If TypeOf pObj Is pInter OrElse TypeOf pObj Is pPoint Then
+                    AddEl(pEl, MY_SURFACE, pObj.Surface)
+                    AddEl(pEl, MY_NAMEFIELD, pObj.NameField)
                 End If
-                Dim pp = TryCast(o, pPoint)
-                If pp IsNot Nothing Then
-                    AddEl(el, MY_BUFFER, ToText(pp.Buffer))
-                    AddEl(el, MY_ELEVATIONTYPE, pp.elevationType)
-                    AddEl(el, MY_STACKED, ToText(pp.bStacked))
-                    Dim dl = AddEl(el, MY_DEFINITIONLIST)
-                    For Each d As graphDefinition In If(pp.definitionList, New List(Of graphDefinition))
-                        Dim g = AddEl(dl, MY_GRAPHDEFINITION)
-                        AddEl(g, MY_FIELD, d.pField) : AddEl(g, MY_TYPE, d.pType) : AddEl(g, MY_LABEL, d.pLabel)
-                        AddEl(g, MY_SYMBOL, d.pSymbol) : AddEl(g, MY_LINETYPE, d.lineType)
-                        AddEl(g, MY_FILLCOLOR, ToText(d.pColor.ToArgb)) : AddEl(g, MY_LINECOLOR, ToText(d.pColor2.ToArgb)) : AddEl(g, MY_SIZE, ToText(d.pSize))
+                Dim pPnt As pPoint = TryCast(pObj, pPoint)
+                If pPnt IsNot Nothing Then
+                    AddEl(pEl, MY_BUFFER, ToText(pPnt.Buffer))
+                    AddEl(pEl, MY_ELEVATIONTYPE, pPnt.elevationType)
+                    AddEl(pEl, MY_STACKED, ToText(pPnt.bStacked))
+                    Dim pDefList As XmlElement = AddEl(pEl, MY_DEFINITIONLIST)
+                    Dim lstDefs As List(Of graphDefinition) = pPnt.definitionList
+                    If lstDefs Is Nothing Then lstDefs = New List(Of graphDefinition)
+                    For Each pDef As graphDefinition In lstDefs
+                        Dim pDefEl As XmlElement = AddEl(pDefList, MY_GRAPHDEFINITION)
+                        AddEl(pDefEl, MY_FIELD, pDef.pField)
+                        AddEl(pDefEl, MY_TYPE, pDef.pType)
+                        AddEl(pDefEl, MY_LABEL, pDef.pLabel)
+                        AddEl(pDefEl, MY_SYMBOL, pDef.pSymbol)
+                        AddEl(pDefEl, MY_LINETYPE, pDef.lineType)
+                        AddEl(pDefEl, MY_FILLCOLOR, ToText(pDef.pColor.ToArgb))
+                        AddEl(pDefEl, MY_LINECOLOR, ToText(pDef.pColor2.ToArgb))
+                        AddEl(pDefEl, MY_SIZE, ToText(pDef.pSize))
                     Next
                 End If
-                If chart.ColSymbology.Contains(ld.pName) Then
-                    Dim ps As Object = chart.ColSymbology(ld.pName)
-                    Dim sy = AddEl(el, MY_SYMBOLOGY)
-                    For i = 0 To SymbologyKeys.GetLength(0) - 1
-                        AddEl(GroupOf(sy, SymbologyKeys(i, 0), True), SymbologyKeys(i, 1), ToText(GetPath(ps, SymbologyKeys(i, 2))))
+                If pChart.ColSymbology.Contains(pLayerDef.pName) Then
+                    Dim pSymb As Object = pChart.ColSymbology(pLayerDef.pName)
+                    Dim pSymbEl As XmlElement = AddEl(pEl, MY_SYMBOLOGY)
+                    For i As Integer = 0 To SymbologyKeys.GetLength(0) - 1
+                        AddEl(GroupOf(pSymbEl, SymbologyKeys(i, 0), True), SymbologyKeys(i, 1), ToText(GetPath(pSymb, SymbologyKeys(i, 2))))
                     Next
                 End If
             Next
-            doc.Save(sFile)
+            pDoc.Save(sFile)
             Return True
         Catch ex As Exception
             LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), "ETS_SaveProfile", False)
@@ -111,48 +118,57 @@ Partial Module ProjectKeys
     ''' computed again along pPolyline (surfaces first, since the other entries take their heights from
     ''' them), with the saved symbology and order. Entries whose layer is not in the map are left out.
     ''' </summary>
-    Public Function ETS_OpenProfile(ByVal sFile As String, ByVal chart As chartControl, ByVal pPolyline As IPolyline) As Boolean
+    Public Function ETS_OpenProfile(ByVal sFile As String, ByVal pChart As chartControl, ByVal pPolyline As IPolyline) As Boolean
         Try
-            Dim root = LoadProject(sFile)
-            If root Is Nothing OrElse pPolyline Is Nothing Then Return False
-            For Each g In SettingGroups
-                Dim el = root(g(0))
-                If el Is Nothing Then Continue For
-                For i = 1 To g.Length - 1
-                    Dim v = el(g(i))
-                    If v IsNot Nothing AndAlso v.InnerText <> String.Empty Then
-                        AppSettingsModule.Settings(g(i)) = FromText(v.InnerText, AppSettingsModule.Settings.Properties(g(i)).PropertyType)
+            Dim pRoot As XmlElement = LoadProject(sFile)
+            If pRoot Is Nothing OrElse pPolyline Is Nothing Then Return False
+            For Each arrGroup As String() In SettingGroups
+                Dim pGroupEl As XmlElement = pRoot(arrGroup(0))
+                If pGroupEl Is Nothing Then Continue For
+                For i As Integer = 1 To arrGroup.Length - 1
+                    Dim pValue As XmlElement = pGroupEl(arrGroup(i))
+                    If pValue IsNot Nothing AndAlso pValue.InnerText <> String.Empty Then
+                        AppSettingsModule.Settings(arrGroup(i)) = FromText(pValue.InnerText, AppSettingsModule.Settings.Properties(arrGroup(i)).PropertyType)
                     End If
                 Next
             Next
-            chart.configChart()
-            chart.ColProfiles.Clear() : chart.ColSymbology.Clear() : chart.colNames.Clear() : chart.ColLabelPoints.Clear()
-            chart.activeProfile = String.Empty
-            Dim layers As New List(Of XmlElement)
-            For Each el As XmlElement In root.SelectNodes(MY_LAYERS & "/" & MY_LAYER)
-                layers.Add(el)
+            pChart.configChart()
+            pChart.ColProfiles.Clear()
+            pChart.ColSymbology.Clear()
+            pChart.colNames.Clear()
+            pChart.ColLabelPoints.Clear()
+            pChart.activeProfile = String.Empty
+            Dim lstLayers As New List(Of XmlElement)
+            For Each pEl As XmlElement In pRoot.SelectNodes(MY_LAYERS & "/" & MY_LAYER)
+                lstLayers.Add(pEl)
             Next
-            For Each surfaces In New Boolean() {True, False}
-                For Each el In layers.Where(Function(l) (Txt(l, MY_LAYERTYPE) = "surface") = surfaces)
-                    Dim o = RebuildLayer(el, pPolyline)
-                    If o Is Nothing Then Continue For
-                    chart.addProfile(o)
-                    Dim sy = el(MY_SYMBOLOGY)
-                    If sy Is Nothing Then Continue For
-                    Dim ps As Object = chart.ColSymbology(Txt(el, MY_NAME))
-                    For i = 0 To SymbologyKeys.GetLength(0) - 1
-                        Dim v = GroupOf(sy, SymbologyKeys(i, 0), False)?.Item(SymbologyKeys(i, 1))
-                        If v IsNot Nothing AndAlso v.InnerText <> String.Empty Then SetPath(ps, SymbologyKeys(i, 2), v.InnerText)
+            For Each bSurfaces As Boolean In New Boolean() {True, False}
+                For Each pEl As XmlElement In lstLayers
+                    If (Txt(pEl, MY_LAYERTYPE) = "surface") <> bSurfaces Then Continue For
+                    Dim pObj As Object = RebuildLayer(pEl, pPolyline)
+                    If pObj Is Nothing Then Continue For
+                    pChart.addProfile(pObj)
+                    Dim pSymbEl As XmlElement = pEl(MY_SYMBOLOGY)
+                    If pSymbEl Is Nothing Then Continue For
+                    Dim pSymb As Object = pChart.ColSymbology(Txt(pEl, MY_NAME))
+                    For i As Integer = 0 To SymbologyKeys.GetLength(0) - 1
+                        Dim pValue As XmlElement = Nothing
+                        Dim pGroupEl As XmlElement = GroupOf(pSymbEl, SymbologyKeys(i, 0), False)
+                        If pGroupEl IsNot Nothing Then pValue = pGroupEl.Item(SymbologyKeys(i, 1))
+                        If pValue IsNot Nothing AndAlso pValue.InnerText <> String.Empty Then SetPath(pSymb, SymbologyKeys(i, 2), pValue.InnerText)
                     Next
                 Next
             Next
             ' The legend keeps the order of the file.
-            Dim order = layers.Select(Function(l) Txt(l, MY_NAME)).ToList()
-            chart.colNames.Sort(Function(a, b) order.IndexOf(a.pName).CompareTo(order.IndexOf(b.pName)))
-            For Each ld In chart.colNames
-                ld.pImage = chart.createProfileImage(ld.pName)
+            Dim lstOrder As New List(Of String)
+            For Each pEl As XmlElement In lstLayers
+                lstOrder.Add(Txt(pEl, MY_NAME))
             Next
-            chart.zoomAll()
+            pChart.colNames.Sort(New ProjectLayerOrderComparer(lstOrder))
+            For Each pLayerDef As layerDef In pChart.colNames
+                pLayerDef.pImage = pChart.createProfileImage(pLayerDef.pName)
+            Next
+            pChart.zoomAll()
             Return True
         Catch ex As Exception
             LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), "ETS_OpenProfile", False)
@@ -160,116 +176,156 @@ Partial Module ProjectKeys
         End Try
     End Function
 
+    ' Compares legend entries by the place of their names in the project file.
+    Private Class ProjectLayerOrderComparer
+        Implements IComparer(Of layerDef)
+
+        Private ReadOnly m_lstOrder As List(Of String)
+
+        Public Sub New(ByVal lstOrder As List(Of String))
+            m_lstOrder = lstOrder
+        End Sub
+
+        Public Function Compare(ByVal pFirst As layerDef, ByVal pSecond As layerDef) As Integer Implements IComparer(Of layerDef).Compare
+            Return m_lstOrder.IndexOf(pFirst.pName).CompareTo(m_lstOrder.IndexOf(pSecond.pName))
+        End Function
+    End Class
+
     ''' <summary>
-    ''' Lists the legend entries of a project in layerCollection (importDef: name, type and an empty
+    ''' Lists the legend entries of a project in pLayerCollection (importDef: name, type and an empty
     ''' status when the layer is in the map, else the reason) and gives its project type. False, with
-    ''' the reason in message, when the file is not a profile project.
+    ''' the reason in sMessage, when the file is not a profile project.
     ''' </summary>
-    Public Function ET_OpenImportProjFile(ByVal sFile As String, ByVal layerCollection As Collection, ByRef projType As String, ByRef message As String) As Boolean
+    Public Function ET_OpenImportProjFile(ByVal sFile As String, ByVal pLayerCollection As Collection, ByRef sProjType As String, ByRef sMessage As String) As Boolean
         Try
-            layerCollection.Clear()
-            Dim root = LoadProject(sFile)
-            If root Is Nothing Then
-                message = "The file is not a profile project."
+            pLayerCollection.Clear()
+            Dim pRoot As XmlElement = LoadProject(sFile)
+            If pRoot Is Nothing Then
+                sMessage = "The file is not a profile project."
                 Return False
             End If
-            projType = Txt(root, MY_PROJECTTYPE)
-            Dim inMap As Dictionary(Of String, String) = If(ProfileGenerator.ETS_GetMapLayers(), New Dictionary(Of String, String))
-            For Each el As XmlElement In root.SelectNodes(MY_LAYERS & "/" & MY_LAYER)
-                Dim sName = Txt(el, MY_NAME)
-                Dim sStatus = If(inMap.ContainsKey(sName), String.Empty, "The layer '" & sName & "' is not in the map.")
-                layerCollection.Add(New importDef(sName, Txt(el, MY_LAYERTYPE), sStatus))
+            sProjType = Txt(pRoot, MY_PROJECTTYPE)
+            Dim pInMap As Dictionary(Of String, String) = ProfileGenerator.ETS_GetMapLayers()
+            If pInMap Is Nothing Then pInMap = New Dictionary(Of String, String)
+            For Each pEl As XmlElement In pRoot.SelectNodes(MY_LAYERS & "/" & MY_LAYER)
+                Dim sName As String = Txt(pEl, MY_NAME)
+                Dim sStatus As String
+                If pInMap.ContainsKey(sName) Then
+                    sStatus = String.Empty
+                Else
+                    sStatus = "The layer '" & sName & "' is not in the map."
+                End If
+                pLayerCollection.Add(New importDef(sName, Txt(pEl, MY_LAYERTYPE), sStatus))
             Next
-            message = String.Empty
+            sMessage = String.Empty
             Return True
         Catch ex As Exception
-            message = ex.Message
+            sMessage = ex.Message
             Return False
         End Try
     End Function
 
     ' A legend entry computed along the line from its saved definition; Nothing when its layer is missing.
-    Private Function RebuildLayer(ByVal el As XmlElement, ByVal pPl As IPolyline) As Object
-        Dim sName = Txt(el, MY_NAME)
-        Select Case Txt(el, MY_LAYERTYPE)
+    Private Function RebuildLayer(ByVal pEl As XmlElement, ByVal pPl As IPolyline) As Object
+        Dim sName As String = Txt(pEl, MY_NAME)
+        Select Case Txt(pEl, MY_LAYERTYPE)
             Case "surface"
                 If sName = EmbeddedResources.GetString(94370) Then Return ProfileGenerator.getZProfile(pPl)
                 Return ProfileGenerator.gfenlaNiaProfile(sName, pPl)
             Case "inter"
                 If LayerQueries.ET_getLayer(sName) Is Nothing Then Return Nothing
-                Dim pi As New pInter(sName) With {.NameField = Txt(el, MY_NAMEFIELD), .Type = Txt(el, MY_DISPLAYTYPE),
-                                                 .Source = Txt(el, MY_SOURCE), .Surface = Txt(el, MY_SURFACE)}
-                pi.pointList = ProfileGenerator.getLayerProfile(pPl, sName, pi.NameField)
-                Return pi
+                Dim pInt As New pInter(sName) With {.NameField = Txt(pEl, MY_NAMEFIELD), .Type = Txt(pEl, MY_DISPLAYTYPE),
+                                                 .Source = Txt(pEl, MY_SOURCE), .Surface = Txt(pEl, MY_SURFACE)}
+                pInt.pointList = ProfileGenerator.getLayerProfile(pPl, sName, pInt.NameField)
+                Return pInt
             Case "poi"
                 If LayerQueries.ET_getLayer(sName) Is Nothing Then Return Nothing
-                Dim pp As New pPoint(sName) With {.NameField = Txt(el, MY_NAMEFIELD), .Type = Txt(el, MY_DISPLAYTYPE), .Source = Txt(el, MY_SOURCE),
-                                                 .Surface = Txt(el, MY_SURFACE), .Buffer = CSng(Val(Txt(el, MY_BUFFER))),
-                                                 .elevationType = Txt(el, MY_ELEVATIONTYPE), .bStacked = (Txt(el, MY_STACKED) = "True"),
+                Dim pPnt As New pPoint(sName) With {.NameField = Txt(pEl, MY_NAMEFIELD), .Type = Txt(pEl, MY_DISPLAYTYPE), .Source = Txt(pEl, MY_SOURCE),
+                                                 .Surface = Txt(pEl, MY_SURFACE), .Buffer = CSng(Val(Txt(pEl, MY_BUFFER))),
+                                                 .elevationType = Txt(pEl, MY_ELEVATIONTYPE), .bStacked = (Txt(pEl, MY_STACKED) = "True"),
                                                  .definitionList = New List(Of graphDefinition)}
-                For Each g As XmlElement In el.SelectNodes(MY_DEFINITIONLIST & "/" & MY_GRAPHDEFINITION)
-                    pp.definitionList.Add(New graphDefinition(Txt(g, MY_FIELD), Txt(g, MY_TYPE), Txt(g, MY_LABEL), Txt(g, MY_SYMBOL), Txt(g, MY_LINETYPE),
-                                                              CInt(Val(Txt(g, MY_FILLCOLOR))), CInt(Val(Txt(g, MY_LINECOLOR))), CInt(Val(Txt(g, MY_SIZE)))))
+                For Each pDefEl As XmlElement In pEl.SelectNodes(MY_DEFINITIONLIST & "/" & MY_GRAPHDEFINITION)
+                    pPnt.definitionList.Add(New graphDefinition(Txt(pDefEl, MY_FIELD), Txt(pDefEl, MY_TYPE), Txt(pDefEl, MY_LABEL), Txt(pDefEl, MY_SYMBOL), Txt(pDefEl, MY_LINETYPE),
+                                                              CInt(Val(Txt(pDefEl, MY_FILLCOLOR))), CInt(Val(Txt(pDefEl, MY_LINECOLOR))), CInt(Val(Txt(pDefEl, MY_SIZE)))))
                 Next
-                pp.pointList = ProfileGenerator.getLayerProfile(pPl, sName, pp.Surface, pp.NameField, pp.Buffer, pp.Type, pp.elevationType, pp.bStacked, pp.definitionList)
+                pPnt.pointList = ProfileGenerator.getLayerProfile(pPl, sName, pPnt.Surface, pPnt.NameField, pPnt.Buffer, pPnt.Type, pPnt.elevationType, pPnt.bStacked, pPnt.definitionList)
                 ' Only points with both heights count for the height range, as when the layer is added.
-                Dim valid = pp.pointList.Where(Function(s) s.pHeight <> NODATA AndAlso s.bHeight <> NODATA).ToList()
-                pp.MinHeight = If(valid.Count > 0, valid.Min(Function(s) Math.Min(s.bHeight, s.pHeight)), NODATA)
-                pp.MaxHeight = If(valid.Count > 0, valid.Max(Function(s) Math.Max(s.bHeight, s.pHeight)), NODATA)
-                Return pp
+                ' A NaN height makes the lowest NaN and is passed over for the highest.
+                Dim sngMin As Single = NODATA
+                Dim sngMax As Single = NODATA
+                Dim bFound As Boolean = False
+                For Each obPoint As sPoint In pPnt.pointList
+                    If obPoint.pHeight = NODATA OrElse obPoint.bHeight = NODATA Then Continue For
+                    Dim sngLow As Single = Math.Min(obPoint.bHeight, obPoint.pHeight)
+                    Dim sngHigh As Single = Math.Max(obPoint.bHeight, obPoint.pHeight)
+                    If Not bFound Then
+                        sngMin = sngLow
+                        sngMax = sngHigh
+                        bFound = True
+                    Else
+                        If sngLow < sngMin OrElse Single.IsNaN(sngLow) Then sngMin = sngLow
+                        If sngHigh > sngMax OrElse Single.IsNaN(sngMax) Then sngMax = sngHigh
+                    End If
+                Next
+                pPnt.MinHeight = sngMin
+                pPnt.MaxHeight = sngMax
+                Return pPnt
         End Select
         Return Nothing
     End Function
 
     Private Function LoadProject(ByVal sFile As String) As XmlElement
-        Dim doc As New XmlDocument
-        doc.Load(sFile)
-        If doc.DocumentElement Is Nothing OrElse doc.DocumentElement.Name <> MY_PROJECT Then Return Nothing
-        Return doc.DocumentElement
+        Dim pDoc As New XmlDocument
+        pDoc.Load(sFile)
+        If pDoc.DocumentElement Is Nothing OrElse pDoc.DocumentElement.Name <> MY_PROJECT Then Return Nothing
+        Return pDoc.DocumentElement
     End Function
 
-    Private Function AddEl(ByVal parent As XmlElement, ByVal key As String, Optional ByVal value As String = Nothing) As XmlElement
-        Dim el = parent.OwnerDocument.CreateElement(key)
-        If value IsNot Nothing Then el.InnerText = value
-        Return parent.AppendChild(el)
+    Private Function AddEl(ByVal pParent As XmlElement, ByVal sKey As String, Optional ByVal sValue As String = Nothing) As XmlElement
+        Dim pEl As XmlElement = pParent.OwnerDocument.CreateElement(sKey)
+        If sValue IsNot Nothing Then pEl.InnerText = sValue
+        Return pParent.AppendChild(pEl)
     End Function
 
     ' The symbology group element (the Symbology element itself for ""), made when asked to.
-    Private Function GroupOf(ByVal sy As XmlElement, ByVal group As String, ByVal bMake As Boolean) As XmlElement
-        If group = String.Empty Then Return sy
-        Return If(sy(group), If(bMake, AddEl(sy, group), Nothing))
+    Private Function GroupOf(ByVal pSymbEl As XmlElement, ByVal sGroup As String, ByVal bMake As Boolean) As XmlElement
+        If sGroup = String.Empty Then Return pSymbEl
+        Dim pGroupEl As XmlElement = pSymbEl(sGroup)
+        If pGroupEl Is Nothing AndAlso bMake Then pGroupEl = AddEl(pSymbEl, sGroup)
+        Return pGroupEl
     End Function
 
-    Private Function Txt(ByVal el As XmlElement, ByVal key As String) As String
-        Dim v = el(key)
-        Return If(v Is Nothing, String.Empty, v.InnerText)
+    Private Function Txt(ByVal pEl As XmlElement, ByVal sKey As String) As String
+        Dim pValue As XmlElement = pEl(sKey)
+        If pValue Is Nothing Then Return String.Empty
+        Return pValue.InnerText
     End Function
 
-    Private Function ToText(ByVal v As Object) As String
-        If v Is Nothing Then Return String.Empty
-        Return TypeDescriptor.GetConverter(v).ConvertToInvariantString(v)
+    Private Function ToText(ByVal pValue As Object) As String
+        If pValue Is Nothing Then Return String.Empty
+        Return TypeDescriptor.GetConverter(pValue).ConvertToInvariantString(pValue)
     End Function
 
-    Private Function FromText(ByVal s As String, ByVal t As Type) As Object
-        Return TypeDescriptor.GetConverter(t).ConvertFromInvariantString(s)
+    Private Function FromText(ByVal sText As String, ByVal pType As Type) As Object
+        Return TypeDescriptor.GetConverter(pType).ConvertFromInvariantString(sText)
     End Function
 
-    Private Function GetPath(ByVal o As Object, ByVal path As String) As Object
-        For Each p In path.Split("."c)
-            If o Is Nothing Then Return Nothing
-            o = CallByName(o, p, CallType.Get)
+    Private Function GetPath(ByVal pObj As Object, ByVal sPath As String) As Object
+        For Each sPart As String In sPath.Split("."c)
+            If pObj Is Nothing Then Return Nothing
+            pObj = CallByName(pObj, sPart, CallType.Get)
         Next
-        Return o
+        Return pObj
     End Function
 
-    Private Sub SetPath(ByVal o As Object, ByVal path As String, ByVal text As String)
-        Dim parts = path.Split("."c)
-        For i = 0 To parts.Length - 2
-            o = CallByName(o, parts(i), CallType.Get)
-            If o Is Nothing Then Return
+    Private Sub SetPath(ByVal pObj As Object, ByVal sPath As String, ByVal sText As String)
+        Dim arrParts() As String = sPath.Split("."c)
+        For i As Integer = 0 To arrParts.Length - 2
+            pObj = CallByName(pObj, arrParts(i), CallType.Get)
+            If pObj Is Nothing Then Return
         Next
-        Dim pi = o.GetType().GetProperty(parts.Last(), Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
-        pi.SetValue(o, FromText(text, pi.PropertyType), Nothing)
+        Dim pProp As Reflection.PropertyInfo = pObj.GetType().GetProperty(arrParts(arrParts.Length - 1), Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
+        pProp.SetValue(pObj, FromText(sText, pProp.PropertyType), Nothing)
     End Sub
 
 End Module

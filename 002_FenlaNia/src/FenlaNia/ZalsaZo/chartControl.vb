@@ -38,17 +38,25 @@ Public Class chartControl
         ChartTitle.Fill = New Fill
         ChartTitle.Border = New BaseLine
         Controls.Add(ChartTitle)
-        For Each a As Axis In New Axis() {xAxis, yAxis}
-            a.majorTick = New BaseLine : a.minorTick = New BaseLine : a.majorGrid = New BaseLine : a.minorGrid = New BaseLine
-            a.axizFont = Font : a.tColor = Color.Black : a.majorTickLength = 5 : a.minorTickLength = 3
-            a.minorScale = 5 : a.numLabels = 5
+        For Each pAxis As Axis In New Axis() {xAxis, yAxis}
+            pAxis.majorTick = New BaseLine
+            pAxis.minorTick = New BaseLine
+            pAxis.majorGrid = New BaseLine
+            pAxis.minorGrid = New BaseLine
+            pAxis.axizFont = Font
+            pAxis.tColor = Color.Black
+            pAxis.majorTickLength = 5
+            pAxis.minorTickLength = 3
+            pAxis.minorScale = 5
+            pAxis.numLabels = 5
         Next
         m_pane.zScaleAuto = True
         Try
             configChart()
         Catch ex As Exception
         End Try
-        m_pane.xMax = 1 : m_pane.yMax = 1
+        m_pane.xMax = 1
+        m_pane.yMax = 1
         configExtent()
     End Sub
 
@@ -66,74 +74,93 @@ Public Class chartControl
     ''' Takes title, panes, axes, Z scale and chart base from the settings.
     ''' </summary>
     Public Sub configChart()
-        Dim s = AppSettingsModule.Settings
-        ChartTitle.Visible = s.TitleVisible : ChartTitle.titleText = s.TitleText : ChartTitle.titleFont = s.TitleFont
-        ChartTitle.titleColor = s.TitleColor : ChartTitle.displayBack = s.TitleBackDisplay
-        ChartTitle.Fill.pColor = s.TitleBackColor : ChartTitle.Border.color = s.TitleBackLineColor
-        ChartTitle.Location = New Point(s.TitleLeft, s.TitleTop)
-        SetFill(controlPane.Fill, s.ControlFillType, s.ControlFillColor, s.ControlFillColor2, s.ControlFillHatchStyle, s.ControlFillGradientStyle)
-        SetFill(chartFill, s.ChartFillType, s.ChartFillColor, s.ChartFillColor2, s.ChartFillHatchStyle, s.ChartFillGradientStyle)
-        chartLine = MakeLine(s.ChartLineColor, s.ChartLineWidth, True, s.ChartLineStyle)
-        xAxis.axizFont = s.AxisXFont : xAxis.tColor = s.AxisXFontColor
-        xAxis.majorTick = MakeLine(s.XmajorTickColor, s.XmajorTickWidth, s.XmajorTickVisible)
-        xAxis.minorTick = MakeLine(s.XminorTickColor, s.XminorTickWidth, s.XminorTickVisible)
-        xAxis.majorGrid = MakeLine(s.XmajorGridColor, s.XmajorGridWidth, s.XmajorGridVisible, s.XmajorGridStyle)
-        xAxis.minorGrid = MakeLine(s.XminorGridColor, s.XminorGridWidth, s.XminorGridVisible, s.XminorGridStyle)
-        xAxis.majorTickLength = s.XmajorTickLength : xAxis.minorTickLength = s.XminorTickLength
-        yAxis.axizFont = s.AxisYFont : yAxis.tColor = s.AxisYFontColor
-        yAxis.majorTick = MakeLine(s.YmajorTickColor, s.YmajorTickWidth, s.YmajorTickVisible)
-        yAxis.minorTick = MakeLine(s.YminorTickColor, s.YminorTickWidth, s.YminorTickVisible)
-        yAxis.majorGrid = MakeLine(s.YmajorGridColor, s.YmajorGridWidth, s.YmajorGridVisible, s.YmajorGridStyle)
-        yAxis.minorGrid = MakeLine(s.YminorGridColor, s.YminorGridWidth, s.YminorGridVisible, s.YminorGridStyle)
-        yAxis.majorTickLength = s.YmajorTickLength : yAxis.minorTickLength = s.YminorTickLength
-        m_pane.zScaleAuto = s.ZScaleAuto : m_pane.userZScale = s.UserZScale : m_pane.chartBase = s.ChartBase
+        Dim pSettings As Global.My.MySettings = AppSettingsModule.Settings
+        ChartTitle.Visible = pSettings.TitleVisible
+        ChartTitle.titleText = pSettings.TitleText
+        ChartTitle.titleFont = pSettings.TitleFont
+        ChartTitle.titleColor = pSettings.TitleColor
+        ChartTitle.displayBack = pSettings.TitleBackDisplay
+        ChartTitle.Fill.pColor = pSettings.TitleBackColor
+        ChartTitle.Border.color = pSettings.TitleBackLineColor
+        ChartTitle.Location = New Point(pSettings.TitleLeft, pSettings.TitleTop)
+        SetFill(controlPane.Fill, pSettings.ControlFillType, pSettings.ControlFillColor, pSettings.ControlFillColor2, pSettings.ControlFillHatchStyle, pSettings.ControlFillGradientStyle)
+        SetFill(chartFill, pSettings.ChartFillType, pSettings.ChartFillColor, pSettings.ChartFillColor2, pSettings.ChartFillHatchStyle, pSettings.ChartFillGradientStyle)
+        chartLine = MakeLine(pSettings.ChartLineColor, pSettings.ChartLineWidth, True, pSettings.ChartLineStyle)
+        xAxis.axizFont = pSettings.AxisXFont
+        xAxis.tColor = pSettings.AxisXFontColor
+        xAxis.majorTick = MakeLine(pSettings.XmajorTickColor, pSettings.XmajorTickWidth, pSettings.XmajorTickVisible)
+        xAxis.minorTick = MakeLine(pSettings.XminorTickColor, pSettings.XminorTickWidth, pSettings.XminorTickVisible)
+        xAxis.majorGrid = MakeLine(pSettings.XmajorGridColor, pSettings.XmajorGridWidth, pSettings.XmajorGridVisible, pSettings.XmajorGridStyle)
+        xAxis.minorGrid = MakeLine(pSettings.XminorGridColor, pSettings.XminorGridWidth, pSettings.XminorGridVisible, pSettings.XminorGridStyle)
+        xAxis.majorTickLength = pSettings.XmajorTickLength
+        xAxis.minorTickLength = pSettings.XminorTickLength
+        yAxis.axizFont = pSettings.AxisYFont
+        yAxis.tColor = pSettings.AxisYFontColor
+        yAxis.majorTick = MakeLine(pSettings.YmajorTickColor, pSettings.YmajorTickWidth, pSettings.YmajorTickVisible)
+        yAxis.minorTick = MakeLine(pSettings.YminorTickColor, pSettings.YminorTickWidth, pSettings.YminorTickVisible)
+        yAxis.majorGrid = MakeLine(pSettings.YmajorGridColor, pSettings.YmajorGridWidth, pSettings.YmajorGridVisible, pSettings.YmajorGridStyle)
+        yAxis.minorGrid = MakeLine(pSettings.YminorGridColor, pSettings.YminorGridWidth, pSettings.YminorGridVisible, pSettings.YminorGridStyle)
+        yAxis.majorTickLength = pSettings.YmajorTickLength
+        yAxis.minorTickLength = pSettings.YminorTickLength
+        m_pane.zScaleAuto = pSettings.ZScaleAuto
+        m_pane.userZScale = pSettings.UserZScale
+        m_pane.chartBase = pSettings.ChartBase
     End Sub
 
-    Private Shared Function MakeLine(ByVal c As Color, ByVal width As Single, ByVal visible As Boolean, Optional ByVal style As String = Nothing) As BaseLine
-        Dim l As New BaseLine(c, width, visible)
-        If style IsNot Nothing Then l.style = StyleParser.getDashStyle(style)
-        Return l
+    Private Shared Function MakeLine(ByVal pColor As Color, ByVal sngWidth As Single, ByVal bVisible As Boolean, Optional ByVal sStyle As String = Nothing) As BaseLine
+        Dim pLine As New BaseLine(pColor, sngWidth, bVisible)
+        If sStyle IsNot Nothing Then pLine.style = StyleParser.getDashStyle(sStyle)
+        Return pLine
     End Function
 
-    Private Shared Sub SetFill(ByVal f As Fill, ByVal type As String, ByVal c1 As Color, ByVal c2 As Color, ByVal hatch As String, ByVal gradient As String)
-        f.pType = StyleParser.getFillStyle(type) : f.pColor = c1 : f.pColor2 = c2
-        f.pHatch = StyleParser.getHatchStyle(hatch) : f.pGradientMode = StyleParser.getGradientStyle(gradient)
+    Private Shared Sub SetFill(ByVal pFill As Fill, ByVal sType As String, ByVal pColor1 As Color, ByVal pColor2 As Color, ByVal sHatch As String, ByVal sGradient As String)
+        pFill.pType = StyleParser.getFillStyle(sType)
+        pFill.pColor = pColor1
+        pFill.pColor2 = pColor2
+        pFill.pHatch = StyleParser.getHatchStyle(sHatch)
+        pFill.pGradientMode = StyleParser.getGradientStyle(sGradient)
     End Sub
 
 #Region "profiles"
     ' Legend type of a profile object.
-    Private Shared Function kindOf(ByVal o As Object) As String
-        If TypeOf o Is pInter Then Return "inter"
-        If TypeOf o Is pPoint Then Return "poi"
+    Private Shared Function kindOf(ByVal pObj As Object) As String
+        If TypeOf pObj Is pInter Then Return "inter"
+        If TypeOf pObj Is pPoint Then Return "poi"
         Return profileType.InterProfile
     End Function
 
     ' Gives a profile its symbology and legend entry once.
-    Private Sub register(ByVal name As String, ByVal kind As String)
-        If Not ColSymbology.Contains(name) Then
-            Dim c = StyleParser.GetRandomColor()
-            Dim ps As New profileSymbology(name, New BaseLine(c, 2, True), New Fill(c)) With {.Type = kind, .symbol = New Symbol(symbolType.Circle, c)}
-            ps.fill.pTransparency = 60
-            ps.symbol.visible = kind <> profileType.InterProfile
-            ColSymbology.Add(ps, name)
+    Private Sub register(ByVal sName As String, ByVal sKind As String)
+        If Not ColSymbology.Contains(sName) Then
+            Dim pColor As Color = StyleParser.GetRandomColor()
+            Dim pSymb As New profileSymbology(sName, New BaseLine(pColor, 2, True), New Fill(pColor)) With {.Type = sKind, .symbol = New Symbol(symbolType.Circle, pColor)}
+            pSymb.fill.pTransparency = 60
+            pSymb.symbol.visible = sKind <> profileType.InterProfile
+            ColSymbology.Add(pSymb, sName)
         End If
-        Dim def = colNames.Find(Function(l) l.pName = name)
-        If def Is Nothing Then
-            def = New legendDef(name, kind, Nothing)
-            colNames.Add(def)
+        Dim pDef As layerDef = Nothing
+        For Each pEntry As layerDef In colNames
+            If pEntry.pName = sName Then
+                pDef = pEntry
+                Exit For
+            End If
+        Next
+        If pDef Is Nothing Then
+            pDef = New legendDef(sName, sKind, Nothing)
+            colNames.Add(pDef)
         End If
-        def.pImage = createProfileImage(name)
+        pDef.pImage = createProfileImage(sName)
     End Sub
 
-    Public Sub addProfile(ByVal newProfile As Object)
-        Dim name As String = newProfile.Name
-        If ColProfiles.Contains(name) Then ColProfiles.Remove(name)
-        ColProfiles.Add(newProfile, name)
-        Dim inter = TryCast(newProfile, pInter)
-        If inter IsNot Nothing AndAlso inter.Surface IsNot Nothing AndAlso ColProfiles.Contains(inter.Surface) Then
-            ProfileGenerator.ETSetInterfaceHeights(inter, TryCast(ColProfiles(inter.Surface), Profile))
+    Public Sub addProfile(ByVal pNewProfile As Object)
+        Dim sName As String = pNewProfile.Name
+        If ColProfiles.Contains(sName) Then ColProfiles.Remove(sName)
+        ColProfiles.Add(pNewProfile, sName)
+        Dim pInt As pInter = TryCast(pNewProfile, pInter)
+        If pInt IsNot Nothing AndAlso pInt.Surface IsNot Nothing AndAlso ColProfiles.Contains(pInt.Surface) Then
+            ProfileGenerator.ETSetInterfaceHeights(pInt, TryCast(ColProfiles(pInt.Surface), Profile))
         End If
-        register(name, kindOf(newProfile))
+        register(sName, kindOf(pNewProfile))
         calculateExtent()
         configExtent()
         Invalidate()
@@ -143,33 +170,35 @@ Public Class chartControl
     ''' Registers a surface profile already in ColProfiles, takes its extent and runs the
     ''' visibility analysis on it.
     ''' </summary>
-    Public Sub analyzeProfile(ByVal prof As Profile)
-        register(prof.Name, profileType.InterProfile)
+    Public Sub analyzeProfile(ByVal pProf As Profile)
+        register(pProf.Name, profileType.InterProfile)
         calculateExtent()
-        anz(prof)
+        anz(pProf)
     End Sub
 
-    Public Sub removeProfile(ByVal prName As String)
-        If ColProfiles.Contains(prName) Then ColProfiles.Remove(prName)
-        If ColSymbology.Contains(prName) Then ColSymbology.Remove(prName)
-        colNames.RemoveAll(Function(l) l.pName = prName)
-        If activeProfile = prName Then activeProfile = String.Empty
+    Public Sub removeProfile(ByVal sName As String)
+        If ColProfiles.Contains(sName) Then ColProfiles.Remove(sName)
+        If ColSymbology.Contains(sName) Then ColSymbology.Remove(sName)
+        For i As Integer = colNames.Count - 1 To 0 Step -1
+            If colNames(i).pName = sName Then colNames.RemoveAt(i)
+        Next
+        If activeProfile = sName Then activeProfile = String.Empty
         Invalidate()
     End Sub
 
     ''' <summary>
     ''' An 80 x 20 legend image from the profile's fill, line and (visible) symbol.
     ''' </summary>
-    Public Function createProfileImage(ByVal prName As String) As Bitmap
-        Dim bmp As New Bitmap(80, 20)
-        If Not ColSymbology.Contains(prName) Then Return bmp
-        Dim ps As profileSymbology = ColSymbology(prName)
-        Using g = Graphics.FromImage(bmp)
-            If ps.Type = profileType.InterProfile Then ps.fill.Draw(g, New RectangleF(0, 8, 79, 11))
-            ps.line.Draw(g, New PointF() {New PointF(0, 8), New PointF(79, 8)})
-            If ps.symbol IsNot Nothing AndAlso ps.symbol.visible Then ps.symbol.Draw(g, New Point(40, 10))
+    Public Function createProfileImage(ByVal sName As String) As Bitmap
+        Dim pBitmap As New Bitmap(80, 20)
+        If Not ColSymbology.Contains(sName) Then Return pBitmap
+        Dim pSymb As profileSymbology = ColSymbology(sName)
+        Using g As Graphics = Graphics.FromImage(pBitmap)
+            If pSymb.Type = profileType.InterProfile Then pSymb.fill.Draw(g, New RectangleF(0, 8, 79, 11))
+            pSymb.line.Draw(g, New PointF() {New PointF(0, 8), New PointF(79, 8)})
+            If pSymb.symbol IsNot Nothing AndAlso pSymb.symbol.visible Then pSymb.symbol.Draw(g, New Point(40, 10))
         End Using
-        Return bmp
+        Return pBitmap
     End Function
 
     ''' <summary>
@@ -179,48 +208,71 @@ Public Class chartControl
     ''' points of one state form a Visible, Invisible or NoData segment (valid neighbours share their
     ''' end point); its breakline runs from the observer to the segment's start.
     ''' </summary>
-    Public Sub anz(ByVal prof As Profile)
+    Public Sub anz(ByVal pProf As Profile)
         visCollection.Clear()
-        If prof Is Nothing OrElse prof.pointList Is Nothing Then Return
-        Dim pts = prof.pointList.OrderBy(Function(q) q.Station).ToList()
-        Dim first = pts.FindIndex(Function(q) q.Height <> NODATA)
-        If first < 0 Then Return
-        Dim s = AppSettingsModule.Settings
-        Dim radius As Double = 6371000
-        If s.VisRadio Then
-            radius *= s.VisRadioValue
-        ElseIf s.VisRefraction Then
-            radius /= 1 - s.VisRefractionValue
-        End If
-        Dim eye As New PointF(pts(first).Station, CSng(pts(first).Height + s.VisObserverOffset))
-        Dim maxSlope As Double = Double.NegativeInfinity
-        Dim seg As sVisibility = Nothing
-        Dim prev As PointF? = Nothing
-        For i = first To pts.Count - 1
-            Dim q = pts(i)
-            Dim state As String
-            Dim pt As New PointF(q.Station, If(q.Height = NODATA, m_pane.chartBase, q.Height))
-            Dim d As Double = q.Station - eye.X
-            If q.Height = NODATA Then
-                state = "NoData"
-            ElseIf d <= 0 Then
-                state = "Visible"
-            Else
-                Dim drop = If(s.VisEarthCurv, d * d / (2 * radius), 0)
-                Dim ground = q.Height - drop
-                state = If((ground + s.VisTargetOffset - eye.Y) / d >= maxSlope, "Visible", "Invisible")
-                maxSlope = Math.Max(maxSlope, (ground - eye.Y) / d)
+        If pProf Is Nothing OrElse pProf.pointList Is Nothing Then Return
+        Dim lstPts As List(Of profPoint) = ProfileGenerator.ETS_ProfPointsByStation(pProf.pointList)
+        Dim iFirst As Integer = -1
+        For i As Integer = 0 To lstPts.Count - 1
+            If lstPts(i).Height <> NODATA Then
+                iFirst = i
+                Exit For
             End If
-            If seg.Description <> state Then
-                If seg.pList IsNot Nothing Then visCollection.Add(seg)
-                Dim joined = prev.HasValue AndAlso state <> "NoData" AndAlso seg.Description <> "NoData"
-                seg = New sVisibility With {.Description = state, .pList = New List(Of PointF), .vList = New List(Of PointF) From {eye, If(joined, prev.Value, pt)}}
-                If joined Then seg.pList.Add(prev.Value)
-            End If
-            seg.pList.Add(pt)
-            prev = pt
         Next
-        If seg.pList IsNot Nothing Then visCollection.Add(seg)
+        If iFirst < 0 Then Return
+        Dim pSettings As Global.My.MySettings = AppSettingsModule.Settings
+        Dim dRadius As Double = 6371000
+        If pSettings.VisRadio Then
+            dRadius *= pSettings.VisRadioValue
+        ElseIf pSettings.VisRefraction Then
+            dRadius /= 1 - pSettings.VisRefractionValue
+        End If
+        Dim ptEye As New PointF(lstPts(iFirst).Station, CSng(lstPts(iFirst).Height + pSettings.VisObserverOffset))
+        Dim dMaxSlope As Double = Double.NegativeInfinity
+        Dim obSeg As sVisibility = Nothing
+        Dim ptPrev As PointF? = Nothing
+        For i As Integer = iFirst To lstPts.Count - 1
+            Dim obPt As profPoint = lstPts(i)
+            Dim sState As String
+            Dim sngY As Single
+            If obPt.Height = NODATA Then
+                sngY = m_pane.chartBase
+            Else
+                sngY = obPt.Height
+            End If
+            Dim ptCur As New PointF(obPt.Station, sngY)
+            Dim dDist As Double = obPt.Station - ptEye.X
+            If obPt.Height = NODATA Then
+                sState = "NoData"
+            ElseIf dDist <= 0 Then
+                sState = "Visible"
+            Else
+                Dim dDrop As Double = 0
+                If pSettings.VisEarthCurv Then dDrop = dDist * dDist / (2 * dRadius)
+                Dim dGround As Double = obPt.Height - dDrop
+                If (dGround + pSettings.VisTargetOffset - ptEye.Y) / dDist >= dMaxSlope Then
+                    sState = "Visible"
+                Else
+                    sState = "Invisible"
+                End If
+                dMaxSlope = Math.Max(dMaxSlope, (dGround - ptEye.Y) / dDist)
+            End If
+            If obSeg.Description <> sState Then
+                If obSeg.pList IsNot Nothing Then visCollection.Add(obSeg)
+                Dim bJoined As Boolean = ptPrev.HasValue AndAlso sState <> "NoData" AndAlso obSeg.Description <> "NoData"
+                Dim ptStart As PointF
+                If bJoined Then
+                    ptStart = ptPrev.Value
+                Else
+                    ptStart = ptCur
+                End If
+                obSeg = New sVisibility With {.Description = sState, .pList = New List(Of PointF), .vList = New List(Of PointF) From {ptEye, ptStart}}
+                If bJoined Then obSeg.pList.Add(ptPrev.Value)
+            End If
+            obSeg.pList.Add(ptCur)
+            ptPrev = ptCur
+        Next
+        If obSeg.pList IsNot Nothing Then visCollection.Add(obSeg)
     End Sub
 #End Region
 
@@ -230,35 +282,56 @@ Public Class chartControl
     ''' the pane gets 5% room above and below.
     ''' </summary>
     Public Sub calculateExtent()
-        Dim x0 = Double.MaxValue, x1 = Double.MinValue, y0 = Double.MaxValue, y1 = Double.MinValue
-        For Each o In ColProfiles
-            Dim lo, hi, s0, s1 As Double
-            If TypeOf o Is Profile Then
-                Dim p As Profile = o
-                lo = p.MinHeight : hi = p.MaxHeight : s0 = p.MinStationing : s1 = p.MaxStationing
-            ElseIf TypeOf o Is pPoint Then
-                Dim p As pPoint = o
-                lo = p.MinHeight : hi = p.MaxHeight : s0 = p.MinStationing : s1 = p.MaxStationing
+        Dim dX0 As Double = Double.MaxValue, dX1 As Double = Double.MinValue, dY0 As Double = Double.MaxValue, dY1 As Double = Double.MinValue
+        For Each pObj As Object In ColProfiles
+            Dim dLo, dHi, dS0, dS1 As Double
+            If TypeOf pObj Is Profile Then
+                Dim pProf As Profile = pObj
+                dLo = pProf.MinHeight
+                dHi = pProf.MaxHeight
+                dS0 = pProf.MinStationing
+                dS1 = pProf.MaxStationing
+            ElseIf TypeOf pObj Is pPoint Then
+                Dim pPnt As pPoint = pObj
+                dLo = pPnt.MinHeight
+                dHi = pPnt.MaxHeight
+                dS0 = pPnt.MinStationing
+                dS1 = pPnt.MaxStationing
             Else
                 Continue For
             End If
-            If s1 > s0 Then x0 = Math.Min(x0, s0) : x1 = Math.Max(x1, s1)
-            If hi >= lo AndAlso lo <> NODATA Then y0 = Math.Min(y0, lo) : y1 = Math.Max(y1, hi)
+            If dS1 > dS0 Then
+                dX0 = Math.Min(dX0, dS0)
+                dX1 = Math.Max(dX1, dS1)
+            End If
+            If dHi >= dLo AndAlso dLo <> NODATA Then
+                dY0 = Math.Min(dY0, dLo)
+                dY1 = Math.Max(dY1, dHi)
+            End If
         Next
-        If x0 > x1 Then x0 = 0 : x1 = 1
-        If y0 > y1 Then y0 = 0 : y1 = 1
-        m_pane.xMin = CSng(x0) : m_pane.xMax = CSng(x1)
-        SetHeights(CSng(y0), CSng(y1))
+        If dX0 > dX1 Then
+            dX0 = 0
+            dX1 = 1
+        End If
+        If dY0 > dY1 Then
+            dY0 = 0
+            dY1 = 1
+        End If
+        m_pane.xMin = CSng(dX0)
+        m_pane.xMax = CSng(dX1)
+        SetHeights(CSng(dY0), CSng(dY1))
     End Sub
 
-    Private Sub SetHeights(ByVal y0 As Single, ByVal y1 As Single)
-        minHeight = y0 : maxHeight = y1
-        Dim pad = Math.Max((y1 - y0) * 0.05F, 0.5F)
-        m_pane.yMin = y0 - pad : m_pane.yMax = y1 + pad
+    Private Sub SetHeights(ByVal sngY0 As Single, ByVal sngY1 As Single)
+        minHeight = sngY0
+        maxHeight = sngY1
+        Dim sngPad As Single = Math.Max((sngY1 - sngY0) * 0.05F, 0.5F)
+        m_pane.yMin = sngY0 - sngPad
+        m_pane.yMax = sngY1 + sngPad
     End Sub
 
-    Public Sub configAnimationExtent(ByVal minH As Single, ByVal maxH As Single)
-        SetHeights(minH, maxH)
+    Public Sub configAnimationExtent(ByVal sngMinH As Single, ByVal sngMaxH As Single)
+        SetHeights(sngMinH, sngMaxH)
         configExtent()
         Invalidate()
     End Sub
@@ -268,14 +341,21 @@ Public Class chartControl
     ''' the horizontal scale times the user Z scale.
     ''' </summary>
     Public Sub configExtent()
-        Dim m = controlPane.Margin
+        Dim pMargin As Margin = controlPane.Margin
         controlPane.Rect = New RectangleF(0, 0, Width, Height)
         With m_pane
-            .pxLeft = CInt(m.Left) + 60 : .pxRight = Width - CInt(m.Right) - 10
-            .pxTop = CInt(m.Top) + 20 : .pxBottom = Height - CInt(m.Bottom) - 25
-            .paneWidth = Math.Max(.pxRight - .pxLeft, 1) : .paneHeight = Math.Max(.pxBottom - .pxTop, 1)
+            .pxLeft = CInt(pMargin.Left) + 60
+            .pxRight = Width - CInt(pMargin.Right) - 10
+            .pxTop = CInt(pMargin.Top) + 20
+            .pxBottom = Height - CInt(pMargin.Bottom) - 25
+            .paneWidth = Math.Max(.pxRight - .pxLeft, 1)
+            .paneHeight = Math.Max(.pxBottom - .pxTop, 1)
             .scaleX = .paneWidth / Math.Max(.xMax - .xMin, 0.000001)
-            .scaleY = If(.zScaleAuto OrElse .userZScale <= 0, .paneHeight / Math.Max(.yMax - .yMin, 0.000001), .scaleX * .userZScale)
+            If .zScaleAuto OrElse .userZScale <= 0 Then
+                .scaleY = .paneHeight / Math.Max(.yMax - .yMin, 0.000001)
+            Else
+                .scaleY = .scaleX * .userZScale
+            End If
             .offsetX = CSng(-.xMin * .scaleX)
             .offsetY = CSng(.yMin * .scaleY)
             If AppSettingsModule.Settings.ChartBaseAuto Then .chartBase = .yMin
@@ -301,22 +381,23 @@ Public Class chartControl
     ''' <summary>
     ''' Multiplies the scales by fx and fy and centres the chart point (x, y) in the pane.
     ''' </summary>
-    Public Sub zeichneAchsen2(ByVal x As Double, ByVal y As Double, ByVal fx As Double, ByVal fy As Double)
+    Public Sub zeichneAchsen2(ByVal dX As Double, ByVal dY As Double, ByVal dFactorX As Double, ByVal dFactorY As Double)
         With m_pane
-            .scaleX *= fx : .scaleY *= fy
-            .offsetX = CSng(.paneWidth / 2 - x * .scaleX)
-            .offsetY = CSng(y * .scaleY - .paneHeight / 2)
+            .scaleX *= dFactorX
+            .scaleY *= dFactorY
+            .offsetX = CSng(.paneWidth / 2 - dX * .scaleX)
+            .offsetY = CSng(dY * .scaleY - .paneHeight / 2)
         End With
         UpdateMid()
         Invalidate()
     End Sub
 
-    Public Sub zoomAtPoint(ByVal x As Double, ByVal y As Double, ByVal fx As Double, ByVal fy As Double)
-        zeichneAchsen2(x, y, fx, fy)
+    Public Sub zoomAtPoint(ByVal dX As Double, ByVal dY As Double, ByVal dFactorX As Double, ByVal dFactorY As Double)
+        zeichneAchsen2(dX, dY, dFactorX, dFactorY)
     End Sub
 
-    Public Sub addLabel(ByVal station As Double)
-        ColLabelPoints.Add(station)
+    Public Sub addLabel(ByVal dStation As Double)
+        ColLabelPoints.Add(dStation)
         Invalidate()
     End Sub
 
@@ -336,12 +417,12 @@ Public Class chartControl
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         MyBase.OnMouseDown(e)
         If e.Button <> MouseButtons.Left OrElse String.IsNullOrEmpty(Tool) OrElse m_pane.scaleX = 0 Then Return
-        Dim x = (e.X - m_pane.pxLeft - m_pane.offsetX) / m_pane.scaleX
-        Dim y = (m_pane.pxBottom + m_pane.offsetY - e.Y) / m_pane.scaleY
+        Dim dX As Double = (e.X - m_pane.pxLeft - m_pane.offsetX) / m_pane.scaleX
+        Dim dY As Double = (m_pane.pxBottom + m_pane.offsetY - e.Y) / m_pane.scaleY
         If Tool = My.Resources.strZoomIn Then
-            zoomAtPoint(x, y, 2, 2)
+            zoomAtPoint(dX, dY, 2, 2)
         ElseIf Tool = My.Resources.strZoomOut Then
-            zoomAtPoint(x, y, 0.5, 0.5)
+            zoomAtPoint(dX, dY, 0.5, 0.5)
         ElseIf Tool = My.Resources.strPan Then
             m_drag = e.Location
         End If
@@ -371,97 +452,112 @@ Public Class chartControl
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         MyBase.OnPaint(e)
-        Dim g = e.Graphics
+        Dim g As Graphics = e.Graphics
         controlPane.Draw(g)
         If m_pane.scaleX = 0 OrElse m_pane.scaleY = 0 Then Return
-        Dim plot As New RectangleF(m_pane.pxLeft, m_pane.pxTop, m_pane.paneWidth, m_pane.paneHeight)
-        chartFill.Draw(g, plot)
+        Dim rectPlot As New RectangleF(m_pane.pxLeft, m_pane.pxTop, m_pane.paneWidth, m_pane.paneHeight)
+        chartFill.Draw(g, rectPlot)
         xAxis.Draw(g, m_pane)
         yAxis.Draw(g, m_pane)
-        Dim state = g.Save()
+        Dim pState As GraphicsState = g.Save()
         g.SmoothingMode = SmoothingMode.AntiAlias
-        g.SetClip(plot)
-        Using m = ChartMatrix()
-            For i = colNames.Count - 1 To 0 Step -1
-                DrawProfile(g, colNames(i).pName, m)
+        g.SetClip(rectPlot)
+        Using pMatrix As Matrix = ChartMatrix()
+            For i As Integer = colNames.Count - 1 To 0 Step -1
+                DrawProfile(g, colNames(i).pName, pMatrix)
             Next
-            For Each v As sVisibility In visCollection
-                m_visSymbology.DrawVisibility(g, v, m)
-            Next
-        End Using
-        Dim font = If(xAxis.axizFont, Me.Font)
-        Using pen As New Pen(Color.DimGray) With {.DashStyle = DashStyle.Dash}
-            For Each d In ColLabelPoints
-                Dim x = CSng(m_pane.pxLeft + m_pane.offsetX + d * m_pane.scaleX)
-                g.DrawLine(pen, x, m_pane.pxTop, x, m_pane.pxBottom)
-                g.DrawString(d.ToString("N" & xAxis.decimals.ToString()), font, Brushes.Black, x + 2, m_pane.pxTop)
+            For Each obVis As sVisibility In visCollection
+                m_visSymbology.DrawVisibility(g, obVis, pMatrix)
             Next
         End Using
-        g.Restore(state)
-        chartLine.Draw(g, plot)
+        Dim pFont As Font = xAxis.axizFont
+        If pFont Is Nothing Then pFont = Me.Font
+        Using pPen As New Pen(Color.DimGray) With {.DashStyle = DashStyle.Dash}
+            For Each dStation As Double In ColLabelPoints
+                Dim sngX As Single = CSng(m_pane.pxLeft + m_pane.offsetX + dStation * m_pane.scaleX)
+                g.DrawLine(pPen, sngX, m_pane.pxTop, sngX, m_pane.pxBottom)
+                g.DrawString(dStation.ToString("N" & xAxis.decimals.ToString()), pFont, Brushes.Black, sngX + 2, m_pane.pxTop)
+            Next
+        End Using
+        g.Restore(pState)
+        chartLine.Draw(g, rectPlot)
     End Sub
 
-    Private Sub DrawProfile(ByVal g As Graphics, ByVal name As String, ByVal m As Matrix)
-        If Not ColProfiles.Contains(name) OrElse Not ColSymbology.Contains(name) Then Return
-        Dim ps As profileSymbology = ColSymbology(name)
-        If Not ps.visible Then Return
-        Dim o = ColProfiles(name)
-        Dim base = m_pane.chartBase
-        If TypeOf o Is Profile Then
-            DrawSurface(g, CType(o, Profile), ps, m)
-        ElseIf TypeOf o Is pPoint Then
-            Dim pp As pPoint = o
-            If pp.pointList Is Nothing Then Return
-            Dim pts = pp.pointList, defs = If(pp.definitionList, New List(Of graphDefinition))
+    Private Sub DrawProfile(ByVal g As Graphics, ByVal sName As String, ByVal pMatrix As Matrix)
+        If Not ColProfiles.Contains(sName) OrElse Not ColSymbology.Contains(sName) Then Return
+        Dim pSymb As profileSymbology = ColSymbology(sName)
+        If Not pSymb.visible Then Return
+        Dim pObj As Object = ColProfiles(sName)
+        Dim sngBase As Single = m_pane.chartBase
+        If TypeOf pObj Is Profile Then
+            DrawSurface(g, CType(pObj, Profile), pSymb, pMatrix)
+        ElseIf TypeOf pObj Is pPoint Then
+            Dim pPnt As pPoint = pObj
+            If pPnt.pointList Is Nothing Then Return
+            Dim lstPts As List(Of sPoint) = pPnt.pointList
+            Dim lstDefs As List(Of graphDefinition) = pPnt.definitionList
+            If lstDefs Is Nothing Then lstDefs = New List(Of graphDefinition)
             ' Graph types of the point options: 3 lines, 7 bars, otherwise (5) symbols.
-            Select Case pp.Type
-                Case "3" : ps.DrawLines(g, pts, defs, m, base)
-                Case "7" : ps.DrawBars(g, pts, defs, m, base)
-                Case Else : ps.DrawPoints(g, pts, defs, m, base)
+            Select Case pPnt.Type
+                Case "3"
+                    pSymb.DrawLines(g, lstPts, lstDefs, pMatrix, sngBase)
+                Case "7"
+                    pSymb.DrawBars(g, lstPts, lstDefs, pMatrix, sngBase)
+                Case Else
+                    pSymb.DrawPoints(g, lstPts, lstDefs, pMatrix, sngBase)
             End Select
-        ElseIf TypeOf o Is pInter Then
-            Dim pi As pInter = o
-            If pi.pointList Is Nothing Then Return
-            For Each s In pi.pointList
-                If s.grPath Is Nothing Then Continue For
-                Using path = CType(s.grPath.Clone(), GraphicsPath)
-                    path.Transform(m)
-                    ps.DrawPathInter(g, path, m)
+        ElseIf TypeOf pObj Is pInter Then
+            Dim pInt As pInter = pObj
+            If pInt.pointList Is Nothing Then Return
+            For Each obInter As sInter In pInt.pointList
+                If obInter.grPath Is Nothing Then Continue For
+                Using pPath As GraphicsPath = CType(obInter.grPath.Clone(), GraphicsPath)
+                    pPath.Transform(pMatrix)
+                    pSymb.DrawPathInter(g, pPath, pMatrix)
                 End Using
-                ps.DrawPointInter(g, s, m, base)
+                pSymb.DrawPointInter(g, obInter, pMatrix, sngBase)
             Next
-            Dim lst = pi.pointList.Where(Function(s) s.grPath IsNot Nothing).ToList()
-            ps.DrawLabelInter(g, lst, m, base)
+            Dim lstDrawn As New List(Of sInter)
+            For Each obInter As sInter In pInt.pointList
+                If obInter.grPath IsNot Nothing Then lstDrawn.Add(obInter)
+            Next
+            pSymb.DrawLabelInter(g, lstDrawn, pMatrix, sngBase)
         End If
     End Sub
 
     ' Each run of valid heights is filled down to the chart base and drawn as a line.
-    Private Sub DrawSurface(ByVal g As Graphics, ByVal p As Profile, ByVal ps As profileSymbology, ByVal m As Matrix)
-        If p.pointList Is Nothing Then Return
-        Dim base = m_pane.chartBase
-        Dim runs As New List(Of List(Of PointF)) From {New List(Of PointF)}
-        For Each q In p.pointList
-            If q.Height = NODATA Then
-                If runs.Last().Count > 0 Then runs.Add(New List(Of PointF))
+    Private Sub DrawSurface(ByVal g As Graphics, ByVal pProf As Profile, ByVal pSymb As profileSymbology, ByVal pMatrix As Matrix)
+        If pProf.pointList Is Nothing Then Return
+        Dim sngBase As Single = m_pane.chartBase
+        Dim lstRuns As New List(Of List(Of PointF))
+        lstRuns.Add(New List(Of PointF))
+        For Each obPt As profPoint In pProf.pointList
+            If obPt.Height = NODATA Then
+                If lstRuns(lstRuns.Count - 1).Count > 0 Then lstRuns.Add(New List(Of PointF))
             Else
-                runs.Last().Add(New PointF(q.Station, q.Height))
+                lstRuns(lstRuns.Count - 1).Add(New PointF(obPt.Station, obPt.Height))
             End If
         Next
-        For Each r In runs.Where(Function(x) x.Count > 1)
-            Using band As New GraphicsPath, line As New GraphicsPath
-                band.AddLines(r.ToArray())
-                band.AddLine(r.Last().X, base, r(0).X, base)
-                band.CloseFigure()
-                band.Transform(m)
-                ps.fill.Draw(g, band)
-                line.AddLines(r.ToArray())
-                line.Transform(m)
-                ps.line.Draw(g, line)
-            End Using
+        For Each lstRun As List(Of PointF) In lstRuns
+            If lstRun.Count > 1 Then
+                Using pBand As New GraphicsPath, pLinePath As New GraphicsPath
+                    pBand.AddLines(lstRun.ToArray())
+                    pBand.AddLine(lstRun(lstRun.Count - 1).X, sngBase, lstRun(0).X, sngBase)
+                    pBand.CloseFigure()
+                    pBand.Transform(pMatrix)
+                    pSymb.fill.Draw(g, pBand)
+                    pLinePath.AddLines(lstRun.ToArray())
+                    pLinePath.Transform(pMatrix)
+                    pSymb.line.Draw(g, pLinePath)
+                End Using
+            End If
         Next
-        If ps.symbol IsNot Nothing AndAlso ps.symbol.visible Then
-            Dim sp = p.pointList.Where(Function(q) q.Height <> NODATA).Select(Function(q) New sPoint With {.Station = q.Station, .pHeight = q.Height, .bHeight = q.Height, .pCategory = String.Empty}).ToList()
-            ps.symbol.DrawPoints(g, sp, New List(Of graphDefinition), m, base)
+        If pSymb.symbol IsNot Nothing AndAlso pSymb.symbol.visible Then
+            Dim lstSym As New List(Of sPoint)
+            For Each obPt As profPoint In pProf.pointList
+                If obPt.Height <> NODATA Then lstSym.Add(New sPoint With {.Station = obPt.Station, .pHeight = obPt.Height, .bHeight = obPt.Height, .pCategory = String.Empty})
+            Next
+            pSymb.symbol.DrawPoints(g, lstSym, New List(Of graphDefinition), pMatrix, sngBase)
         End If
     End Sub
 #End Region
