@@ -24,18 +24,38 @@ Namespace ETwizard
 
         Public Sub New()
             Size = New Size(460, 290)
-            For Each c As Control In New Control() {labTitle, labDescription, cmdHelp, cmdBack, cmdNext, cmdFinish, cmdCancel}
-                c.Width = If(TypeOf c Is Button, 72, c.Width)
-                Controls.Add(c)
+            For Each pControl As Control In New Control() {labTitle, labDescription, cmdHelp, cmdBack, cmdNext, cmdFinish, cmdCancel}
+                If TypeOf pControl Is Button Then
+                    pControl.Width = 72
+                End If
+                Controls.Add(pControl)
             Next
-            AddHandler cmdHelp.Click, Sub() RaiseEvent HelpClick()
-            AddHandler cmdCancel.Click, Sub() RaiseEvent CancelClick()
-            AddHandler cmdFinish.Click, Sub() RaiseEvent FinishClick()
-            AddHandler cmdBack.Click, Sub() ShowPage(Pages.IndexOf(m_current) - 1)
-            AddHandler cmdNext.Click, Sub()
-                                          ShowPage(Pages.IndexOf(m_current) + 1)
-                                          RaiseEvent OnMoveNext(m_current)
-                                      End Sub
+            AddHandler cmdHelp.Click, AddressOf cmdHelp_Click
+            AddHandler cmdCancel.Click, AddressOf cmdCancel_Click
+            AddHandler cmdFinish.Click, AddressOf cmdFinish_Click
+            AddHandler cmdBack.Click, AddressOf cmdBack_Click
+            AddHandler cmdNext.Click, AddressOf cmdNext_Click
+        End Sub
+
+        Private Sub cmdHelp_Click(ByVal sender As Object, ByVal e As EventArgs)
+            RaiseEvent HelpClick()
+        End Sub
+
+        Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs)
+            RaiseEvent CancelClick()
+        End Sub
+
+        Private Sub cmdFinish_Click(ByVal sender As Object, ByVal e As EventArgs)
+            RaiseEvent FinishClick()
+        End Sub
+
+        Private Sub cmdBack_Click(ByVal sender As Object, ByVal e As EventArgs)
+            ShowPage(Pages.IndexOf(m_current) - 1)
+        End Sub
+
+        Private Sub cmdNext_Click(ByVal sender As Object, ByVal e As EventArgs)
+            ShowPage(Pages.IndexOf(m_current) + 1)
+            RaiseEvent OnMoveNext(m_current)
         End Sub
 
         Public Property HelpTitle As String
@@ -62,26 +82,26 @@ Namespace ETwizard
             End Get
         End Property
 
-        Private Sub ShowPage(ByVal index As Integer)
-            If index < 0 OrElse index >= Pages.Count Then Return
-            m_current = Pages(index)
-            For Each p In Pages
-                p.Visible = p Is m_current
+        Private Sub ShowPage(ByVal iIndex As Integer)
+            If iIndex < 0 OrElse iIndex >= Pages.Count Then Return
+            m_current = Pages(iIndex)
+            For Each pPage As WizardPage In Pages
+                pPage.Visible = pPage Is m_current
             Next
             labDescription.Text = m_current.HelpText
             RefreshButtons()
         End Sub
 
-        Friend Sub PageChanged(ByVal page As WizardPage, ByVal helpChanged As Boolean)
-            If page IsNot m_current Then Return
-            If helpChanged Then labDescription.Text = page.HelpText
+        Friend Sub PageChanged(ByVal pPage As WizardPage, ByVal bHelpChanged As Boolean)
+            If pPage IsNot m_current Then Return
+            If bHelpChanged Then labDescription.Text = pPage.HelpText
             RefreshButtons()
         End Sub
 
         Private Sub RefreshButtons()
-            Dim i = Pages.IndexOf(m_current)
-            cmdBack.Enabled = m_current.BackEnabled AndAlso i > 0
-            cmdNext.Enabled = m_current.NextEnabled AndAlso i < Pages.Count - 1
+            Dim iIndex As Integer = Pages.IndexOf(m_current)
+            cmdBack.Enabled = m_current.BackEnabled AndAlso iIndex > 0
+            cmdNext.Enabled = m_current.NextEnabled AndAlso iIndex < Pages.Count - 1
             cmdFinish.Enabled = m_current.FinishEnabled
         End Sub
 
@@ -89,14 +109,14 @@ Namespace ETwizard
             Inherits Collection(Of WizardPage)
             Private ReadOnly m_owner As Wizard
 
-            Friend Sub New(ByVal owner As Wizard)
-                m_owner = owner
+            Friend Sub New(ByVal pOwner As Wizard)
+                m_owner = pOwner
             End Sub
 
-            Protected Overrides Sub InsertItem(ByVal index As Integer, ByVal item As WizardPage)
-                MyBase.InsertItem(index, item)
-                item.Owner = m_owner
-                If m_owner.m_current Is Nothing Then m_owner.ShowPage(0) Else item.Visible = False
+            Protected Overrides Sub InsertItem(ByVal iIndex As Integer, ByVal pItem As WizardPage)
+                MyBase.InsertItem(iIndex, pItem)
+                pItem.Owner = m_owner
+                If m_owner.m_current Is Nothing Then m_owner.ShowPage(0) Else pItem.Visible = False
             End Sub
         End Class
     End Class
@@ -114,7 +134,7 @@ Namespace ETwizard
             End Get
             Set(value As String)
                 m_help = value
-                Owner?.PageChanged(Me, True)
+                If Owner IsNot Nothing Then Owner.PageChanged(Me, True)
             End Set
         End Property
 
@@ -124,7 +144,7 @@ Namespace ETwizard
             End Get
             Set(value As Boolean)
                 m_back = value
-                Owner?.PageChanged(Me, False)
+                If Owner IsNot Nothing Then Owner.PageChanged(Me, False)
             End Set
         End Property
 
@@ -134,7 +154,7 @@ Namespace ETwizard
             End Get
             Set(value As Boolean)
                 m_next = value
-                Owner?.PageChanged(Me, False)
+                If Owner IsNot Nothing Then Owner.PageChanged(Me, False)
             End Set
         End Property
 
@@ -144,7 +164,7 @@ Namespace ETwizard
             End Get
             Set(value As Boolean)
                 m_finish = value
-                Owner?.PageChanged(Me, False)
+                If Owner IsNot Nothing Then Owner.PageChanged(Me, False)
             End Set
         End Property
     End Class

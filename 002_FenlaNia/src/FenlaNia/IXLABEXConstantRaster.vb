@@ -201,8 +201,8 @@ Public Class IXLABEXConstantRaster
         End Try
     End Function
 
-    Private Function ParamValue(ByVal idx As Integer) As IGPValue
-        Dim pValue As IGPValue = DirectCast(pGPParameters.Element(idx), IGPParameter).Value
+    Private Function ParamValue(ByVal iIdx As Integer) As IGPValue
+        Dim pValue As IGPValue = DirectCast(pGPParameters.Element(iIdx), IGPParameter).Value
         If TypeOf pValue Is IGPVariable Then pValue = pGPUtils.UnpackGPValue(pValue)
         Return pValue
     End Function
@@ -217,14 +217,14 @@ Public Class IXLABEXConstantRaster
 
             'Output raster
             pGPValues = ParamValue(0)
-            Dim pOutText0 As String = pGPValues.GetAsText
+            Dim sOutText0 As String = pGPValues.GetAsText
             Dim pGPSettings As IGeoProcessorSettings = DirectCast(envMgr, IGeoProcessorSettings)
             If pGPUtils.Exists(pGPValues) Then
                 If pGPSettings.OverwriteOutput = True Then
-                    message.AddWarning(pOutText0 & EmbeddedResources.GetString(50343))
+                    message.AddWarning(sOutText0 & EmbeddedResources.GetString(50343))
                     pGPUtils.Delete(pGPValues)
                 Else
-                    message.AddError(2, pOutText0 & EmbeddedResources.GetString(50406))
+                    message.AddError(2, sOutText0 & EmbeddedResources.GetString(50406))
                 End If
             End If
 
@@ -240,7 +240,7 @@ Public Class IXLABEXConstantRaster
             pGPValues = ParamValue(3)
             If Not pGPValues.IsEmpty Then pOutPutEnvelope = DirectCast(pGPValues, IGPEnvelope).Extent
             Dim dCellSize As Double = CDbl(ParamValue(4).GetAsText)
-            Dim constValue As Single = CSng(ParamValue(5).GetAsText)
+            Dim sngConstValue As Single = CSng(ParamValue(5).GetAsText)
             Dim sDataType As String = ParamValue(6).GetAsText
 
             If Not LookupTables2.CheckOutExtension(LookupTables2.SpatialAnalystExtensionCode()) Then
@@ -250,7 +250,7 @@ Public Class IXLABEXConstantRaster
 
             Dim sTempRaster As String = EmbeddedResources.GetString(50592)
             LogFile.ET_WriteLogEntry(EmbeddedResources.GetString(50647), Me.DisplayName, True)
-            pOutPutRasterDS = ModuleFlags.CreateConstantRaster(pOutText0, LCase(sDataType), dCellSize, constValue, pOutPutEnvelope, pOutPutSref, sTempRaster)
+            pOutPutRasterDS = ModuleFlags.CreateConstantRaster(sOutText0, LCase(sDataType), dCellSize, sngConstValue, pOutPutEnvelope, pOutPutSref, sTempRaster)
             If pOutPutRasterDS Is Nothing Then
                 message.AddError(2, EmbeddedResources.GetString(50660) & DisplayName & sTempRaster)
                 LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & sTempRaster, DisplayName, True)

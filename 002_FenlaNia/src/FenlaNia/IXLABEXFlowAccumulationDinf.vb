@@ -36,8 +36,8 @@ Public Class IXLABEXFlowAccumulationDinf
 
     Private ReadOnly Property FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Dim arg As Integer = 85
-            Return CType(RasterTools.NameFactory.IXLABEX_ToolByID(arg), IName)
+            Dim iArg As Integer = 85
+            Return CType(RasterTools.NameFactory.IXLABEX_ToolByID(iArg), IName)
         End Get
     End Property
 
@@ -118,8 +118,8 @@ Public Class IXLABEXFlowAccumulationDinf
         Return TryCast(pObj, IRasterDataset2)
     End Function
 
-    Private Function ParamValue(ByVal idx As Integer) As IGPValue
-        Dim pValue As IGPValue = CType(pInvarr.Element(idx), IGPParameter).Value
+    Private Function ParamValue(ByVal iIdx As Integer) As IGPValue
+        Dim pValue As IGPValue = CType(pInvarr.Element(iIdx), IGPParameter).Value
         If TypeOf pValue Is IGPVariable Then pValue = m_gpUtilities.UnpackGPValue(pValue)
         Return pValue
     End Function
@@ -129,19 +129,19 @@ Public Class IXLABEXFlowAccumulationDinf
         Dim pGPParamValue As IGPParameter
         Dim pEnvIn As IEnvelope = Nothing
         Dim pSpatRefIn As ISpatialReference = Nothing
-        Dim gpMessages As IGPMessages = New GPMessagesClass()
+        Dim pGPMessages As IGPMessages = New GPMessagesClass()
         Try
             If pInvarr Is Nothing Then pInvarr = ParameterInfo
-            gpMessages = CType(m_gpUtilities, IGPUtilities).InternalValidate(pInvarr, paramvalues, updateValues, True, envMgr)
+            pGPMessages = CType(m_gpUtilities, IGPUtilities).InternalValidate(pInvarr, paramvalues, updateValues, True, envMgr)
 
-            For pParamIdx = 0 To (pInvarr.Count - 1)
-                pGPParameter = CType(pInvarr.Element(pParamIdx), IGPParameter)
-                pGPParamValue = CType(paramvalues.Element(pParamIdx), IGPParameter)
+            For iParamIdx = 0 To (pInvarr.Count - 1)
+                pGPParameter = CType(pInvarr.Element(iParamIdx), IGPParameter)
+                pGPParamValue = CType(paramvalues.Element(iParamIdx), IGPParameter)
                 pInv = m_gpUtilities.UnpackGPValue(pGPParamValue)
                 If pInv.IsEmpty Then Continue For
 
                 Dim strDataElementName As String = pInv.GetAsText
-                If pParamIdx = 0 Then
+                If iParamIdx = 0 Then
                     ' The output takes the extent and spatial reference of the input direction raster.
                     If m_gpUtilities.Exists(pInv) Then
                         If strDataElementName.Contains(RasterTools.EmbeddedResources.GetString(49799)) Then
@@ -155,21 +155,21 @@ Public Class IXLABEXFlowAccumulationDinf
                         pEnvIn = pDEGeoDSIn.Extent
                         pSpatRefIn = pDEGeoDSIn.SpatialReference
                     End If
-                ElseIf pParamIdx = 1 Then
+                ElseIf iParamIdx = 1 Then
                     Dim strType As String = String.Empty, strName As String = String.Empty, strPath As String = String.Empty
-                    Dim isManaged As Boolean = False
+                    Dim bManaged As Boolean = False
                     Dim bIsManaged As Boolean = True
                     If strDataElementName.Contains(RasterTools.EmbeddedResources.GetString(49799)) Then
                         strDataElementName = RasterTools.WorkspaceTypeResolver.ETG_DeleteInMemoryPath(strDataElementName)
                         pInv.SetAsText(strDataElementName)
                     End If
-                    Dim strReason As String = RasterTools.TempRasterManager.ETG_IsValidRasterName(strDataElementName, strType, strName, strPath, isManaged, bIsManaged)
+                    Dim strReason As String = RasterTools.TempRasterManager.ETG_IsValidRasterName(strDataElementName, strType, strName, strPath, bManaged, bIsManaged)
                     If strReason <> RasterTools.g_strSuccess Then
-                        If Not isManaged Then
-                            gpMessages.ReplaceError(pParamIdx, 2, pGPParameter.DisplayName & strReason)
+                        If Not bManaged Then
+                            pGPMessages.ReplaceError(iParamIdx, 2, pGPParameter.DisplayName & strReason)
                             Exit For
                         ElseIf Not bIsManaged Then
-                            gpMessages.ReplaceError(pParamIdx, 2, pGPParameter.DisplayName & RasterTools.EmbeddedResources.GetString(51285))
+                            pGPMessages.ReplaceError(iParamIdx, 2, pGPParameter.DisplayName & RasterTools.EmbeddedResources.GetString(51285))
                             Exit For
                         End If
                     End If
@@ -178,18 +178,18 @@ Public Class IXLABEXFlowAccumulationDinf
                     pDEGeoDSOut.SpatialReference = pSpatRefIn
                     CType(pDEGeoDSOut, IDERasterDataset).BandCount = 1
                     m_gpUtilities.PackGPValue(CType(pDEGeoDSOut, IGPValue), pGPParamValue)
-                ElseIf pParamIdx = 3 Then
+                ElseIf iParamIdx = 3 Then
                     ' The threshold only counts when it is a positive number of cells.
                     If Not IsNumeric(strDataElementName) OrElse CDbl(strDataElementName) <= 0 Then
-                        gpMessages.ReplaceError(pParamIdx, 2, pGPParameter.DisplayName & " must be a positive whole number.")
+                        pGPMessages.ReplaceError(iParamIdx, 2, pGPParameter.DisplayName & " must be a positive whole number.")
                     End If
                 End If
             Next
 
-            Validate = gpMessages
+            Validate = pGPMessages
         Catch ex As Exception
-            gpMessages.AddError(2, "Error in Validate: " & Err.Description & "  ")
-            Validate = gpMessages
+            pGPMessages.AddError(2, "Error in Validate: " & Err.Description & "  ")
+            Validate = pGPMessages
         End Try
     End Function
 

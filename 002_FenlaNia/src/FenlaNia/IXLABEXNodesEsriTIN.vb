@@ -79,10 +79,10 @@ Public Class IXLABEXNodesEsriTIN
     Private ReadOnly Property ParameterInfo() As ESRI.ArcGIS.esriSystem.IArray Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.ParameterInfo
         Get
             Try
-                Dim parameterArray As IArray = New ESRI.ArcGIS.esriSystem.ArrayClass
+                Dim pParameterArray As IArray = New ESRI.ArcGIS.esriSystem.ArrayClass
 
-                Dim in_tin As IGPParameterEdit = New GPParameterClass
-                With in_tin
+                Dim pInTin As IGPParameterEdit = New GPParameterClass
+                With pInTin
                     .DataType = New GPTinLayerType
                     .Value = New DETin
                     .Direction = esriGPParameterDirection.esriGPParameterDirectionInput
@@ -91,10 +91,10 @@ Public Class IXLABEXNodesEsriTIN
                     .Name = "in_tin"
                     .ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 End With
-                parameterArray.Add(in_tin)
+                pParameterArray.Add(pInTin)
 
-                Dim out_nodeFeatureClass As IGPParameterEdit = New GPParameterClass
-                With out_nodeFeatureClass
+                Dim pOutNodeFeatureClass As IGPParameterEdit = New GPParameterClass
+                With pOutNodeFeatureClass
                     .DataType = New DEFeatureClassType
                     .Value = New DEFeatureClass
                     .Direction = esriGPParameterDirection.esriGPParameterDirectionOutput
@@ -103,10 +103,10 @@ Public Class IXLABEXNodesEsriTIN
                     .Name = "out_nodefeatureclass"
                     .ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 End With
-                parameterArray.Add(out_nodeFeatureClass)
+                pParameterArray.Add(pOutNodeFeatureClass)
 
-                Dim in_outputZ As IGPParameterEdit = New GPParameterClass
-                With in_outputZ
+                Dim pInOutputZ As IGPParameterEdit = New GPParameterClass
+                With pInOutputZ
                     .DataType = New GPBooleanType
                     .Value = New GPBoolean
                     .Direction = esriGPParameterDirection.esriGPParameterDirectionInput
@@ -115,9 +115,9 @@ Public Class IXLABEXNodesEsriTIN
                     .Name = "in_outputz"
                     .ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 End With
-                parameterArray.Add(in_outputZ)
+                pParameterArray.Add(pInOutputZ)
 
-                Return parameterArray
+                Return pParameterArray
             Catch
                 Return Nothing
             End Try
@@ -131,8 +131,8 @@ Public Class IXLABEXNodesEsriTIN
         Return TryCast(pObj, ITin)
     End Function
 
-    Private Function ParamValue(ByVal idx As Integer) As IGPValue
-        Dim pValue As IGPValue = CType(pParamInfo.Element(idx), IGPParameter).Value
+    Private Function ParamValue(ByVal iIdx As Integer) As IGPValue
+        Dim pValue As IGPValue = CType(pParamInfo.Element(iIdx), IGPParameter).Value
         If TypeOf pValue Is IGPVariable Then pValue = pGPUtilities.UnpackGPValue(pValue)
         Return pValue
     End Function
@@ -142,14 +142,14 @@ Public Class IXLABEXNodesEsriTIN
     ''' point feature class, with Z when index 2 asks for it.
     ''' </summary>
     Private Function IGPFunction_Validate(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal updateValues As Boolean, ByVal envMgr As IGPEnvironmentManager) As IGPMessages Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Validate
-        Dim msgs As IGPMessages = New GPMessagesClass
+        Dim pMsgs As IGPMessages = New GPMessagesClass
         Try
             If pParamInfo Is Nothing Then pParamInfo = ParameterInfo
-            msgs = pGPUtilities.InternalValidate(pParamInfo, paramvalues, updateValues, True, envMgr)
+            pMsgs = pGPUtilities.InternalValidate(pParamInfo, paramvalues, updateValues, True, envMgr)
 
             For n = 0 To pParamInfo.Count - 1
-                Dim newParamValue As IGPParameter = paramvalues.Element(n)
-                pGPValue = pGPUtilities.UnpackGPValue(newParamValue)
+                Dim pNewParamValue As IGPParameter = paramvalues.Element(n)
+                pGPValue = pGPUtilities.UnpackGPValue(pNewParamValue)
                 If pGPValue.IsEmpty Then Continue For
                 Dim sSaveFullName As String = pGPValue.GetAsText
                 If n = 0 Then
@@ -160,23 +160,23 @@ Public Class IXLABEXNodesEsriTIN
                     If sSaveFullName.Contains("\") Then sSaveFullName = WorkspaceTypeResolver.ET_CheckforNameAddFullPath(sSaveFullName)
                     If WorkspaceTypeResolver.ET_GetPathNameOnly(sSaveFullName) = String.Empty Then Continue For
                     ' TIN nodes are points; the clone is packed back so later tools see the schema.
-                    Dim in_Def As IDEFeatureClass = CType(CType(pGPValue, IClone).Clone, IDEFeatureClass)
-                    in_Def.ShapeType = esriGeometryType.esriGeometryPoint
+                    Dim pInDef As IDEFeatureClass = CType(CType(pGPValue, IClone).Clone, IDEFeatureClass)
+                    pInDef.ShapeType = esriGeometryType.esriGeometryPoint
                     Dim pZValue As IGPValue = pGPUtilities.UnpackGPValue(paramvalues.Element(2))
-                    in_Def.HasZ = Not pZValue.IsEmpty AndAlso CType(pZValue, IGPBoolean).Value
-                    pGPUtilities.PackGPValue(CType(in_Def, IGPValue), newParamValue)
+                    pInDef.HasZ = Not pZValue.IsEmpty AndAlso CType(pZValue, IGPBoolean).Value
+                    pGPUtilities.PackGPValue(CType(pInDef, IGPValue), pNewParamValue)
                 End If
             Next
-            Return msgs
+            Return pMsgs
         Catch
-            msgs.AddError(2, "Validate failed Error: Point..." + Err.Description + vbNewLine)
-            Return msgs
+            pMsgs.AddError(2, "Validate failed Error: Point..." + Err.Description + vbNewLine)
+            Return pMsgs
         End Try
     End Function
 
     Private Sub IGPFunction_Execute(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal trackcancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages) Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Execute
         Dim pTin As ITin = Nothing
-        Dim outFC As IFeatureClass
+        Dim pOutFC As IFeatureClass
         Try
             pParamInfo = paramvalues
             ArcGisHelpers.CheckForAvailableMemory()
@@ -191,14 +191,14 @@ Public Class IXLABEXNodesEsriTIN
 
             '//Name of the output feature class
             pGPValue = ParamValue(1)
-            Dim pToolName As String = pGPValue.GetAsText
+            Dim sToolName As String = pGPValue.GetAsText
             Dim pSettings As IGeoProcessorSettings = envMgr
             If pGPUtilities.Exists(pGPValue) Then
                 If pSettings.OverwriteOutput = True Then
-                    message.AddWarning(pToolName + " shapefile EXISTS \ is being overwritten")
+                    message.AddWarning(sToolName + " shapefile EXISTS \ is being overwritten")
                     pGPUtilities.Delete((pGPValue))
                 Else
-                    message.AddError(2, pToolName + " shapefile EXISTS  \  overwrite existing files must be ""checked ON""  \  under Tools-Options-GeoProcessing-Overwrite must be set to ""Checked""")
+                    message.AddError(2, sToolName + " shapefile EXISTS  \  overwrite existing files must be ""checked ON""  \  under Tools-Options-GeoProcessing-Overwrite must be set to ""Checked""")
                 End If
             End If
 
@@ -218,8 +218,8 @@ Public Class IXLABEXNodesEsriTIN
 
             Dim sErrMsg As String = EmbeddedResources.GetString(50592)
             LogFile.ET_WriteLogEntry(EmbeddedResources.GetString(50647), DisplayName, True)
-            outFC = ConversionFlags.ESRITin2Nodes(pTin, pToolName, bZ, sErrMsg)
-            If outFC Is Nothing Then
+            pOutFC = ConversionFlags.ESRITin2Nodes(pTin, sToolName, bZ, sErrMsg)
+            If pOutFC Is Nothing Then
                 message.AddError(2, "Error occured in running " + DisplayName + sErrMsg)
                 LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "Error occured in running " + sErrMsg, DisplayName, True)
                 LogFile.ET_WriteLogEntry(EmbeddedResources.GetString(50712), EmbeddedResources.GetString(3394), False)

@@ -34,8 +34,8 @@ Public Class IXLABEXStreamRasterToFeatures
         Return TryCast(pObj, IRasterDataset2)
     End Function
 
-    Private Function ParamValue(ByVal idx As Integer) As IGPValue
-        Dim pGPParam As IGPParameter = m_pInputParams.Element(idx)
+    Private Function ParamValue(ByVal iIdx As Integer) As IGPValue
+        Dim pGPParam As IGPParameter = m_pInputParams.Element(iIdx)
         Dim pValue As IGPValue = pGPParam.Value
         If TypeOf pValue Is IGPVariable Then pValue = m_pGPUtilities.UnpackGPValue(pValue)
         Return pValue
@@ -141,7 +141,11 @@ Public Class IXLABEXStreamRasterToFeatures
                     pParam.DisplayName = sDisplay(i)
                     pParam.Enabled = True
                     pParam.Name = sNames(i)
-                    pParam.ParameterType = If(i = 3, esriGPParameterType.esriGPParameterTypeOptional, esriGPParameterType.esriGPParameterTypeRequired)
+                    If i = 3 Then
+                        pParam.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
+                    Else
+                        pParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
+                    End If
                     pParams.Add(pParam)
                 Next
                 Return pParams
@@ -158,9 +162,9 @@ Public Class IXLABEXStreamRasterToFeatures
             If m_pInputParams Is Nothing Then m_pInputParams = IGPFunction_ParameterInfo
             pGPMessages = m_pGPUtilities.InternalValidate(m_pInputParams, paramvalues, updateValues, True, envMgr)
 
-            For idx = 0 To m_pInputParams.Count - 1
-                Dim pGPParam As IGPParameter = m_pInputParams.Element(idx)
-                Dim pValueParam As IGPParameter = paramvalues.Element(idx)
+            For iIdx = 0 To m_pInputParams.Count - 1
+                Dim pGPParam As IGPParameter = m_pInputParams.Element(iIdx)
+                Dim pValueParam As IGPParameter = paramvalues.Element(iIdx)
                 m_pValue = m_pGPUtilities.UnpackGPValue(pValueParam)
                 If m_pValue.IsEmpty Then Continue For
 
@@ -169,22 +173,26 @@ Public Class IXLABEXStreamRasterToFeatures
                     strText = WorkspaceTypeResolver.ETG_RemoveMemTagFromPath(strText)
                     m_pValue.SetAsText(strText)
                 End If
-                If idx < 2 Then
+                If iIdx < 2 Then
                     ' Stream and D8 rasters are integer grids: pixel type codes 4 through 9.
                     If m_pGPUtilities.Exists(m_pValue) Then
                         Dim pInputRasterDataset As IRasterDataset2 = OpenRaster(m_pValue)
                         RasterOperations.ETG_GetPixelType(pInputRasterDataset.CreateFullRaster, nPixelType)
                         If nPixelType <= 3 Or nPixelType >= 10 Then
-                            pGPMessages.ReplaceError(idx, 2, pGPParam.Name + g_msgInvalidInputPixelType)
+                            pGPMessages.ReplaceError(iIdx, 2, pGPParam.Name + g_msgInvalidInputPixelType)
                         End If
                     End If
                 Else
                     ' Streams are polylines and nodes are points; the described schema is packed back.
                     Dim pDEFeatureClass As IDEFeatureClass = CType(m_pValue, IClone).Clone
-                    pDEFeatureClass.ShapeType = If(idx = 2, esriGeometryType.esriGeometryPolyline, esriGeometryType.esriGeometryPoint)
+                    If iIdx = 2 Then
+                        pDEFeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline
+                    Else
+                        pDEFeatureClass.ShapeType = esriGeometryType.esriGeometryPoint
+                    End If
                     m_pGPUtilities.PackGPValue(pDEFeatureClass, pValueParam)
                 End If
-            Next idx
+            Next iIdx
             IGPFunction_Validate = pGPMessages
         Catch
             pGPMessages.AddError(2, g_msgCatchAllError & Err.Description & ")")

@@ -34,8 +34,8 @@ Public Class IXLABEXStreamsAndWatershed
         Return TryCast(pObj, IRasterDataset2)
     End Function
 
-    Private Function ParamValue(ByVal idx As Integer) As IGPValue
-        Dim pGPParam As IGPParameter = m_pInputParams.Element(idx)
+    Private Function ParamValue(ByVal iIdx As Integer) As IGPValue
+        Dim pGPParam As IGPParameter = m_pInputParams.Element(iIdx)
         Dim pValue As IGPValue = pGPParam.Value
         If TypeOf pValue Is IGPVariable Then pValue = m_pGPUtilities.UnpackGPValue(pValue)
         Return pValue
@@ -43,8 +43,8 @@ Public Class IXLABEXStreamsAndWatershed
 
     ' Text of an output (empty when not given); an existing one is deleted when the environment
     ' allows it, else bBlocked is set.
-    Private Function OutputName(ByVal idx As Integer, ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages, ByRef bBlocked As Boolean) As String
-        m_pValue = ParamValue(idx)
+    Private Function OutputName(ByVal iIdx As Integer, ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages, ByRef bBlocked As Boolean) As String
+        m_pValue = ParamValue(iIdx)
         If m_pValue.IsEmpty Then Return String.Empty
         Dim sName As String = m_pValue.GetAsText
         If m_pGPUtilities.Exists(m_pValue) Then
@@ -127,11 +127,19 @@ Public Class IXLABEXStreamsAndWatershed
         Dim pParam As IGPParameterEdit = New GPParameter
         pParam.DataType = pType
         pParam.Value = pValue
-        pParam.Direction = If(bOutput, esriGPParameterDirection.esriGPParameterDirectionOutput, esriGPParameterDirection.esriGPParameterDirectionInput)
+        If bOutput Then
+            pParam.Direction = esriGPParameterDirection.esriGPParameterDirectionOutput
+        Else
+            pParam.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
+        End If
         pParam.DisplayName = sDisplay
         pParam.Enabled = True
         pParam.Name = sName
-        pParam.ParameterType = If(bRequired, esriGPParameterType.esriGPParameterTypeRequired, esriGPParameterType.esriGPParameterTypeOptional)
+        If bRequired Then
+            pParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
+        Else
+            pParam.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
+        End If
         Return pParam
     End Function
 
@@ -167,14 +175,14 @@ Public Class IXLABEXStreamsAndWatershed
             If m_pInputParams Is Nothing Then m_pInputParams = IGPFunction_ParameterInfo
             pGPMessages = m_pGPUtilities.InternalValidate(m_pInputParams, paramvalues, updateValues, True, envMgr)
 
-            For idx = 0 To m_pInputParams.Count - 1
-                Dim pGPParam As IGPParameter = m_pInputParams.Element(idx)
-                Dim pValueParam As IGPParameter = paramvalues.Element(idx)
+            For iIdx = 0 To m_pInputParams.Count - 1
+                Dim pGPParam As IGPParameter = m_pInputParams.Element(iIdx)
+                Dim pValueParam As IGPParameter = paramvalues.Element(iIdx)
                 m_pValue = m_pGPUtilities.UnpackGPValue(pValueParam)
                 If m_pValue.IsEmpty Then Continue For
 
                 Dim strText As String = m_pValue.GetAsText
-                Select Case idx
+                Select Case iIdx
                     Case 0
                         ' The watershed raster takes the extent and spatial reference of the DEM.
                         If strText.Contains(g_strNonMemTag) Then m_pValue.SetAsText(WorkspaceTypeResolver.ETG_RemoveMemTagFromPath(strText))
@@ -189,12 +197,16 @@ Public Class IXLABEXStreamsAndWatershed
                         End If
                     Case 2
                         If Not IsNumeric(strText) OrElse CDbl(strText) <= 0 Then
-                            pGPMessages.ReplaceError(idx, 2, pGPParam.DisplayName & " must be a positive number.")
+                            pGPMessages.ReplaceError(iIdx, 2, pGPParam.DisplayName & " must be a positive number.")
                         End If
                     Case 3, 4
                         ' Streams are polylines and nodes are points; the described schema is packed back.
                         Dim pDEFeatureClass As IDEFeatureClass = CType(m_pValue, IClone).Clone
-                        pDEFeatureClass.ShapeType = If(idx = 3, esriGeometryType.esriGeometryPolyline, esriGeometryType.esriGeometryPoint)
+                        If iIdx = 3 Then
+                            pDEFeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline
+                        Else
+                            pDEFeatureClass.ShapeType = esriGeometryType.esriGeometryPoint
+                        End If
                         m_pGPUtilities.PackGPValue(pDEFeatureClass, pValueParam)
                     Case 5
                         Dim strPath As String = String.Empty, strName As String = String.Empty, strExt As String = String.Empty
@@ -204,10 +216,10 @@ Public Class IXLABEXStreamsAndWatershed
                         Dim strExstRaster As String = TempRasterManager.ETG_IsValidRasterName(strText, strPath, strName, strExt, bException, bAcceptAllFormats)
                         If strExstRaster <> g_strSuccess Then
                             If Not bException Then
-                                pGPMessages.ReplaceError(idx, 2, pGPParam.DisplayName & strExstRaster)
+                                pGPMessages.ReplaceError(iIdx, 2, pGPParam.DisplayName & strExstRaster)
                                 Exit For
                             ElseIf Not bAcceptAllFormats Then
-                                pGPMessages.ReplaceError(idx, 2, pGPParam.DisplayName & g_msgInvalidRasterType)
+                                pGPMessages.ReplaceError(iIdx, 2, pGPParam.DisplayName & g_msgInvalidRasterType)
                                 Exit For
                             End If
                         End If
@@ -219,7 +231,7 @@ Public Class IXLABEXStreamsAndWatershed
                         pDERD.BandCount = 1
                         m_pGPUtilities.PackGPValue(pDERD, pValueParam)
                 End Select
-            Next idx
+            Next iIdx
             IGPFunction_Validate = pGPMessages
         Catch
             pGPMessages.AddError(2, g_msgCatchAllError & Err.Description & ")")

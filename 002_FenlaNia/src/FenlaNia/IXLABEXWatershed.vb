@@ -35,8 +35,8 @@ Public Class IXLABEXWatershed
         Return TryCast(pObj, IRasterDataset2)
     End Function
 
-    Private Function ParamValue(ByVal idx As Integer) As IGPValue
-        Dim pGPParam As IGPParameter = m_pInputParams.Element(idx)
+    Private Function ParamValue(ByVal iIdx As Integer) As IGPValue
+        Dim pGPParam As IGPParameter = m_pInputParams.Element(iIdx)
         Dim pValue As IGPValue = pGPParam.Value
         If TypeOf pValue Is IGPVariable Then pValue = m_pGPUtilities.UnpackGPValue(pValue)
         Return pValue
@@ -60,14 +60,14 @@ Public Class IXLABEXWatershed
 
             ' Output watershed raster
             m_pValue = ParamValue(1)
-            Dim pOutputName As String = m_pValue.GetAsText
+            Dim sOutputName As String = m_pValue.GetAsText
             Dim pGPSetting As IGeoProcessorSettings = envMgr
             If m_pGPUtilities.Exists(m_pValue) Then
                 If pGPSetting.OverwriteOutput Then
-                    message.AddWarning(pOutputName & g_msgSkipOverwrite)
+                    message.AddWarning(sOutputName & g_msgSkipOverwrite)
                     m_pGPUtilities.Delete(m_pValue)
                 Else
-                    message.AddError(2, pOutputName & g_msgOverwriteFail)
+                    message.AddError(2, sOutputName & g_msgOverwriteFail)
                     Exit Sub
                 End If
             End If
@@ -95,7 +95,7 @@ Public Class IXLABEXWatershed
 
             Dim strProgDetail As String = String.Empty
             LogFile.ET_WriteLogEntry("Creating the watershed raster", Me.IGPFunction_DisplayName, True)
-            pOutputRasterDataset = ModuleFlags2.ETG_GP_CreateFlowDirectionLayer(pFlowDirDataset, pOutputName, pPourPoints, strPourField, strProgDetail)
+            pOutputRasterDataset = ModuleFlags2.ETG_GP_CreateFlowDirectionLayer(pFlowDirDataset, sOutputName, pPourPoints, strPourField, strProgDetail)
 
             If pOutputRasterDataset Is Nothing Then
                 message.AddError(2, g_msgErrorOutputNotCreated & Me.IGPFunction_DisplayName & strProgDetail)
@@ -202,24 +202,24 @@ Public Class IXLABEXWatershed
             If m_pInputParams Is Nothing Then m_pInputParams = IGPFunction_ParameterInfo
             pGPMessages = m_pGPUtilities.InternalValidate(m_pInputParams, paramvalues, updateValues, True, envMgr)
 
-            For idx = 0 To m_pInputParams.Count - 1
-                Dim pGPParam As IGPParameter = m_pInputParams.Element(idx)
-                Dim pValueParam As IGPParameter = paramvalues.Element(idx)
+            For iIdx = 0 To m_pInputParams.Count - 1
+                Dim pGPParam As IGPParameter = m_pInputParams.Element(iIdx)
+                Dim pValueParam As IGPParameter = paramvalues.Element(iIdx)
                 m_pValue = m_pGPUtilities.UnpackGPValue(pValueParam)
                 If m_pValue.IsEmpty Then
                     ' Pour points without their identifier field cannot be told apart.
-                    If idx = 3 AndAlso Not m_pGPUtilities.UnpackGPValue(paramvalues.Element(2)).IsEmpty Then
-                        pGPMessages.ReplaceError(idx, 2, pGPParam.DisplayName & " is required with pour point features.")
+                    If iIdx = 3 AndAlso Not m_pGPUtilities.UnpackGPValue(paramvalues.Element(2)).IsEmpty Then
+                        pGPMessages.ReplaceError(iIdx, 2, pGPParam.DisplayName & " is required with pour point features.")
                     End If
                     Continue For
                 End If
 
                 Dim strText As String = m_pValue.GetAsText
-                If idx < 2 AndAlso strText.Contains(g_strNonMemTag) Then
+                If iIdx < 2 AndAlso strText.Contains(g_strNonMemTag) Then
                     strText = WorkspaceTypeResolver.ETG_RemoveMemTagFromPath(strText)
                     m_pValue.SetAsText(strText)
                 End If
-                If idx = 0 Then
+                If iIdx = 0 Then
                     ' The output takes the extent and spatial reference of the flow direction raster.
                     If m_pGPUtilities.Exists(m_pValue) Then
                         Dim pInputRaster As IRaster = OpenRaster(m_pValue).CreateFullRaster
@@ -228,24 +228,24 @@ Public Class IXLABEXWatershed
                         pSR = pOutputGeoDataset.SpatialReference
                         RasterOperations.ETG_GetPixelType(pInputRaster, nPixelType)
                         If nPixelType <= 3 Or nPixelType >= 10 Then
-                            pGPMessages.ReplaceError(idx, 2, pGPParam.Name + g_msgInvalidInputPixelType)
+                            pGPMessages.ReplaceError(iIdx, 2, pGPParam.Name + g_msgInvalidInputPixelType)
                         End If
                     Else
                         pDEDataset = m_pValue
                         pEnv = pDEDataset.Extent
                         pSR = pDEDataset.SpatialReference
                     End If
-                ElseIf idx = 1 Then
+                ElseIf iIdx = 1 Then
                     Dim strPath As String = String.Empty, strName As String = String.Empty, strExt As String = String.Empty
                     Dim bException As Boolean = False
                     Dim bAcceptAllFormats As Boolean = True
                     Dim strExstRaster As String = TempRasterManager.ETG_IsValidRasterName(strText, strPath, strName, strExt, bException, bAcceptAllFormats)
                     If strExstRaster <> g_strSuccess Then
                         If Not bException Then
-                            pGPMessages.ReplaceError(idx, 2, pGPParam.DisplayName & strExstRaster)
+                            pGPMessages.ReplaceError(iIdx, 2, pGPParam.DisplayName & strExstRaster)
                             Exit For
                         ElseIf Not bAcceptAllFormats Then
-                            pGPMessages.ReplaceError(idx, 2, pGPParam.DisplayName & g_msgInvalidRasterType)
+                            pGPMessages.ReplaceError(iIdx, 2, pGPParam.DisplayName & g_msgInvalidRasterType)
                             Exit For
                         End If
                     End If
@@ -257,7 +257,7 @@ Public Class IXLABEXWatershed
                     pDERD.BandCount = 1
                     m_pGPUtilities.PackGPValue(pDERD, pValueParam)
                 End If
-            Next idx
+            Next iIdx
             IGPFunction_Validate = pGPMessages
         Catch
             pGPMessages.AddError(2, g_msgCatchAllError & Err.Description & ")")

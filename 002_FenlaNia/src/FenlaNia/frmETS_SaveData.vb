@@ -188,8 +188,8 @@ Public Class frmETS_SaveData
     End Function
 
     ' Height of the named profile's surface at the point; -1000000000 off the surface.
-    Private Function getAttribValue(ByVal profileName As String, ByVal point As IPoint) As Double
-        Return ProfileGenerator.PRIVALIN_Query_Point_Z(profileName, point)
+    Private Function getAttribValue(ByVal sProfileName As String, ByVal pPoint As IPoint) As Double
+        Return ProfileGenerator.PRIVALIN_Query_Point_Z(sProfileName, pPoint)
     End Function
 End Class
 End Namespace
