@@ -44,39 +44,13 @@ Partial Friend Module ModuleFlags
 
     ' A surface interpolated between the contour lines, heights from sField (giContoursToRaster).
     Friend Function ETS_ContourToRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, sField, False, eType, dNoData, sMsg)
-        If oLayer Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.RasterConversions.ETR_ContoursToRaster(oLayer, oOut, False, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer)
-        End Try
-        Return Nothing
+        Return SourceStep("contours", pFC, sField, False, DataType.GDT_Float32, sOut, dCell, String.Empty, 0, 0, 0, sMsg)
     End Function
 
     ' Density of the values of sField within dRadius, scaled by dCoef (giDensityRaster).
     Friend Function ETG_Densities(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByVal dRadius As Double, _
                                   ByVal dCoef As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, sField, False, eType, dNoData, sMsg)
-        If oLayer Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.RasterConversions.ETR_DensityRaster(oLayer, oOut, dRadius, dCoef, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer)
-        End Try
-        Return Nothing
+        Return SourceStep("density", pFC, sField, False, DataType.GDT_Float32, sOut, dCell, String.Empty, dRadius, dCoef, 0, sMsg)
     End Function
 
     ' The tool gives the radius first; its numeric "area units" value is no cell size, so the cells take the default size
@@ -89,20 +63,7 @@ Partial Friend Module ModuleFlags
     ' Inverse distance weighted surface of sField: power dPower, at most iNumPoints points within dRadius (InverseDistanceWeightedRaster).
     Friend Function CreateIdwRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sField As String, ByVal dCell As Double, ByVal dPower As Double, _
                                     ByVal iNumPoints As Integer, ByVal dRadius As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, sField, False, eType, dNoData, sMsg)
-        If oLayer Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.RasterConversions.ETR_IDW(oLayer, oOut, dPower, iNumPoints, dRadius, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer)
-        End Try
-        Return Nothing
+        Return SourceStep("idw", pFC, sField, False, DataType.GDT_Float32, sOut, dCell, String.Empty, dRadius, dPower, iNumPoints, sMsg)
     End Function
 
     ' The TIN's surface on cells of dCell over its extent, each cell from the triangle under its centre (giTinToRaster).

@@ -31,15 +31,41 @@ Partial Friend Module ModuleFlags
         Return oLayer
     End Function
 
-    ' Straight-line distance to the nearest source (giEucledeanDistance).
-    Friend Function ET_DistanceMapping_EucledeanDistance(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, String.Empty, False, eType, dNoData, sMsg)
+    ' Runs the engine step sStep from the sources of pFC (value field sField, opened by OpenSources with bAllocation and
+    ' eType) into a new raster sOut of cells of dCell over their extent. sWeightField weights the sources of "voronoi"
+    ' and "costallocation"; dRadius is the cut-off of those and of "costdistance", the radius of "density" and "idw";
+    ' dFactor is the coefficient of "density" and the power of "idw"; iNumPoints the points of "idw".
+    Private Function SourceStep(ByVal sStep As String, ByVal pFC As IFeatureClass, ByVal sField As String, ByVal bAllocation As Boolean, _
+                                ByVal eType As DataType, ByVal sOut As String, ByVal dCell As Double, ByVal sWeightField As String, _
+                                ByVal dRadius As Double, ByVal dFactor As Double, ByVal iNumPoints As Integer, ByRef sMsg As String) As IRasterDataset2
+        Dim dNoData As Double
+        Dim oLayer As clsLayer = OpenSources(pFC, sField, bAllocation, eType, dNoData, sMsg)
         If oLayer Is Nothing Then Return Nothing
         Dim oOut As clsRaster = Nothing
+        Dim bOK As Boolean
         Try
             oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.DistanceTools.ETR_EuclideanDistance(oLayer, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            Select Case sStep
+                Case "distance"
+                    bOK = Hydro.DistanceTools.ETR_EuclideanDistance(oLayer, oOut, Nothing)
+                Case "direction"
+                    bOK = Hydro.DistanceTools.ETR_EuclideanDirection(oLayer, oOut, Nothing)
+                Case "allocation"
+                    bOK = Hydro.DistanceTools.ETR_EuclideanAllocation(oLayer, oOut, Nothing)
+                Case "voronoi"
+                    bOK = Hydro.RasterConversions.ETR_WeightedVoronoi(oLayer, oOut, sWeightField, dRadius, Nothing)
+                Case "costallocation"
+                    bOK = Hydro.CostDistanceModule.ETR_CostAllocationSource(oLayer, oOut, sWeightField, dRadius, Nothing)
+                Case "costdistance"
+                    bOK = Hydro.CostDistanceModule.ETR_CostDistanceSource(oLayer, oOut, dRadius, Nothing)
+                Case "contours"
+                    bOK = Hydro.RasterConversions.ETR_ContoursToRaster(oLayer, oOut, False, Nothing)
+                Case "density"
+                    bOK = Hydro.RasterConversions.ETR_DensityRaster(oLayer, oOut, dRadius, dFactor, Nothing)
+                Case "idw"
+                    bOK = Hydro.RasterConversions.ETR_IDW(oLayer, oOut, dFactor, iNumPoints, dRadius, Nothing)
+            End Select
+            If bOK Then Return EngineStepResult(sOut, oOut)
             sMsg = EngineStepFailure(sOut)
         Catch ex As Exception
             sMsg = ex.Message
@@ -47,6 +73,11 @@ Partial Friend Module ModuleFlags
             EngineStepCleanUp(sOut, oOut, oLayer)
         End Try
         Return Nothing
+    End Function
+
+    ' Straight-line distance to the nearest source (giEucledeanDistance).
+    Friend Function ET_DistanceMapping_EucledeanDistance(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
+        Return SourceStep("distance", pFC, String.Empty, False, DataType.GDT_Float32, sOut, dCell, String.Empty, 0, 0, 0, sMsg)
     End Function
 
     Friend Function ETG_CreateTempRaster(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
@@ -55,20 +86,7 @@ Partial Friend Module ModuleFlags
 
     ' Direction in degrees to the nearest source (giEucledeanDirection).
     Friend Function ET_DistanceMapping_EucledeanDirection(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, String.Empty, False, eType, dNoData, sMsg)
-        If oLayer Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.DistanceTools.ETR_EuclideanDirection(oLayer, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer)
-        End Try
-        Return Nothing
+        Return SourceStep("direction", pFC, String.Empty, False, DataType.GDT_Float32, sOut, dCell, String.Empty, 0, 0, 0, sMsg)
     End Function
 
     Friend Function ETG_GPWeight(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByRef sMsg As String) As IRasterDataset2
@@ -77,20 +95,7 @@ Partial Friend Module ModuleFlags
 
     ' The value of sIDField of the nearest source (giEucledeanAllocation).
     Friend Function ET_Allocation_VoronoiAllocation(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByVal sIDField As String, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Unknown, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, sIDField, False, eType, dNoData, sMsg)
-        If oLayer Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.DistanceTools.ETR_EuclideanAllocation(oLayer, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer)
-        End Try
-        Return Nothing
+        Return SourceStep("allocation", pFC, sIDField, False, DataType.GDT_Unknown, sOut, dCell, String.Empty, 0, 0, 0, sMsg)
     End Function
 
     Friend Function ETG_Voronoi(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal dCell As Double, ByVal sIDField As String, ByRef sMsg As String) As IRasterDataset2
@@ -100,20 +105,7 @@ Partial Friend Module ModuleFlags
     ' The value of sIDField of the source nearest by distance weighted with sWeightField (giWeightedVoronoi).
     Friend Function ET_Allocation_WeightedVoronoiAllocation(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sIDField As String, ByVal sWeightField As String, _
                                                             ByVal dCell As Double, ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Unknown, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, sIDField, True, eType, dNoData, sMsg)
-        If oLayer Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.RasterConversions.ETR_WeightedVoronoi(oLayer, oOut, sWeightField, dCutOff, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer)
-        End Try
-        Return Nothing
+        Return SourceStep("voronoi", pFC, sIDField, True, DataType.GDT_Unknown, sOut, dCell, sWeightField, dCutOff, 0, 0, sMsg)
     End Function
 
     ' The tool's cell reference coordinates are no cell size and no cut-off: the cells take the default size for the
@@ -126,20 +118,7 @@ Partial Friend Module ModuleFlags
     ' The source of least accumulated cost, the costs of the sources weighted with sWeightField (giCostAllocSource).
     Friend Function ET_CostAllocationSource(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sIDField As String, ByVal sWeightField As String, _
                                             ByVal dCell As Double, ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Unknown, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, sIDField, True, eType, dNoData, sMsg)
-        If oLayer Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.CostDistanceModule.ETR_CostAllocationSource(oLayer, oOut, sWeightField, dCutOff, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer)
-        End Try
-        Return Nothing
+        Return SourceStep("costallocation", pFC, sIDField, True, DataType.GDT_Unknown, sOut, dCell, sWeightField, dCutOff, 0, 0, sMsg)
     End Function
 
     ' The tool's search radius is the cut-off; its data area is no cell size, so the cells take the default size for the
@@ -152,20 +131,7 @@ Partial Friend Module ModuleFlags
     ' Least accumulated cost to the sources, the costs taken from sWeightField (giCostDistSource).
     Friend Function ET_CostDistanceSource(ByVal pFC As IFeatureClass, ByVal sOut As String, ByVal sWeightField As String, ByVal dCell As Double, _
                                           ByVal dCutOff As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double
-        Dim oLayer As clsLayer = OpenSources(pFC, sWeightField, False, eType, dNoData, sMsg)
-        If oLayer Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterFromLayer(sOut, oLayer, Nothing, dCell, eType, dNoData)
-            If Hydro.CostDistanceModule.ETR_CostDistanceSource(oLayer, oOut, dCutOff, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer)
-        End Try
-        Return Nothing
+        Return SourceStep("costdistance", pFC, sWeightField, False, DataType.GDT_Float32, sOut, dCell, String.Empty, dCutOff, 0, 0, sMsg)
     End Function
 
     ' The tool's optional cell size left empty (0) takes the default size for the sources.

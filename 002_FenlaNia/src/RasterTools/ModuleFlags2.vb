@@ -30,15 +30,49 @@ Partial Friend Module ModuleFlags2
         Return oIn
     End Function
 
-    ' Cells without a downslope neighbour: 1 on flats, 2 in pits (giNoFlowAreas).
-    Friend Function NoFlowAreas(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Int16, dNoData As Double = Int16.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDem)
+    ' Runs the engine step sStep from the rasters pInputs to a new raster sOut on the first one's grid, of type eType
+    ' with nodata dNoData (Unknown: the first raster's). dValue is the step's threshold, pPoint its start cell and
+    ' oOutlets its outlet features. The output opened through ArcObjects, or Nothing with the reason in sMsg.
+    Private Function GridStep(ByVal sStep As String, ByVal sOut As String, ByVal eType As DataType, ByVal dNoData As Double, ByVal dValue As Double, _
+                              ByVal pPoint As ESRI.ArcGIS.Geometry.IPoint, ByVal oOutlets As clsLayer, ByRef sMsg As String, _
+                              ByVal ParamArray pInputs() As IRasterDataset2) As IRasterDataset2
+        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pInputs)
         If oIn Is Nothing Then Return Nothing
         Dim oOut As clsRaster = Nothing
+        Dim bOK As Boolean
         Try
             oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.RasterFlowTools.ETR_NoFlowAreas(oIn(0), oOut, Nothing) >= 0 Then Return ModuleFlags.EngineStepResult(sOut, oOut)
+            Select Case sStep
+                Case "noflow"
+                    bOK = Hydro.RasterFlowTools.ETR_NoFlowAreas(oIn(0), oOut, Nothing) >= 0
+                Case "fill"
+                    bOK = Hydro.RasterFlowTools.ETR_FillDepressions(oIn(0), oOut, Nothing)
+                Case "dird8"
+                    bOK = Hydro.D8FlowTools.ETR_FlowDirD8(oIn(0), oOut, Nothing)
+                Case "dirdinf"
+                    bOK = Hydro.DinfFlow.ETR_FlowDirDinf(oIn(0), oOut, Nothing)
+                Case "accd8"
+                    bOK = Hydro.D8FlowTools.ETR_FlowAccD8(oIn(0), oOut, Nothing)
+                Case "accdinf"
+                    If oIn(1) Is Nothing Then
+                        bOK = Hydro.DinfFlow.ETR_FlowAccDinf(oIn(0), oOut, Nothing)
+                    Else
+                        bOK = Hydro.DinfFlow.ETR_FlowAccDinfM(oIn(0), oOut, CInt(dValue), oIn(1), Nothing)
+                    End If
+                Case "stream"
+                    bOK = Hydro.RasterHydrologyTools.ETR_CreateStreamRaster(oIn(0), oOut, dValue, Nothing)
+                Case "strahler"
+                    bOK = Hydro.RasterHydrologyTools.ETR_StrahlerStreamOrder(oIn(0), oIn(1), oOut, Nothing)
+                Case "link"
+                    bOK = Hydro.RasterHydrologyTools.ETR_StreamLink(oIn(0), oIn(1), oOut, Nothing) > 0
+                Case "watershed"
+                    bOK = Hydro.RasterHydrologyTools.ETR_Watershed(oIn(0), oOut, oOutlets, Nothing)
+                Case "pointshed"
+                    bOK = Hydro.RasterHydrologyTools.ETR_PointWatershed(oIn(0), oOut, pPoint.X, pPoint.Y, Nothing)
+                Case "trace"
+                    bOK = Hydro.RasterHydrologyTools.ETR_FlowTrace(oIn(0), oOut, pPoint.X, pPoint.Y, Nothing)
+            End Select
+            If bOK Then Return ModuleFlags.EngineStepResult(sOut, oOut)
             sMsg = ModuleFlags.EngineStepFailure(sOut)
         Catch ex As Exception
             sMsg = ex.Message
@@ -46,6 +80,11 @@ Partial Friend Module ModuleFlags2
             ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
         End Try
         Return Nothing
+    End Function
+
+    ' Cells without a downslope neighbour: 1 on flats, 2 in pits (giNoFlowAreas).
+    Friend Function NoFlowAreas(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
+        Return GridStep("noflow", sOut, DataType.GDT_Int16, Int16.MinValue, 0, Nothing, Nothing, sMsg, pDem)
     End Function
 
     Friend Function adp(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -54,20 +93,7 @@ Partial Friend Module ModuleFlags2
 
     ' The DEM with its depressions filled up to their spill height (giFillDepressions).
     Friend Function FillDepressions(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double = Single.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDem)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.RasterFlowTools.ETR_FillDepressions(oIn(0), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("fill", sOut, DataType.GDT_Float32, Single.MinValue, 0, Nothing, Nothing, sMsg, pDem)
     End Function
 
     Friend Function ETG_FillRasterSink(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -80,20 +106,7 @@ Partial Friend Module ModuleFlags2
 
     ' D8 flow directions of a DEM (giFlowDirD8).
     Friend Function FlowDirectionD8(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDem)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.D8FlowTools.ETR_FlowDirD8(oIn(0), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("dird8", sOut, DataType.GDT_Int32, Int32.MinValue, 0, Nothing, Nothing, sMsg, pDem)
     End Function
 
     Friend Function adr(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -106,20 +119,7 @@ Partial Friend Module ModuleFlags2
 
     ' D-infinity flow directions of a DEM, on its grid, type and nodata (giFlowDirDinf).
     Friend Function AppFlowDirectionDinf(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Unknown, dNoData As Double = 0
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDem)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.DinfFlow.ETR_FlowDirDinf(oIn(0), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("dirdinf", sOut, DataType.GDT_Unknown, 0, 0, Nothing, Nothing, sMsg, pDem)
     End Function
 
     Friend Function CalculateFlowDirection(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -132,20 +132,7 @@ Partial Friend Module ModuleFlags2
 
     ' D8 flow accumulation from D8 directions (giFlowAccD8).
     Friend Function AppFlowAccumulationD8(ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double = Single.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDir)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.D8FlowTools.ETR_FlowAccD8(oIn(0), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("accd8", sOut, DataType.GDT_Float32, Single.MinValue, 0, Nothing, Nothing, sMsg, pDir)
     End Function
 
     Friend Function adt(ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -159,26 +146,7 @@ Partial Friend Module ModuleFlags2
     ' D-infinity flow accumulation; with D8 directions given, the mixed form with its threshold (giFlowAccDinf).
     Friend Function AppFlowAccumulationDinf(ByVal pDinf As IRasterDataset2, ByVal sOut As String, ByVal iThreshold As Integer, _
                                             ByVal pD8 As IRasterDataset2, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Float32, dNoData As Double = Single.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDinf, pD8)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            Dim bOK As Boolean
-            If oIn(1) Is Nothing Then
-                bOK = Hydro.DinfFlow.ETR_FlowAccDinf(oIn(0), oOut, Nothing)
-            Else
-                bOK = Hydro.DinfFlow.ETR_FlowAccDinfM(oIn(0), oOut, iThreshold, oIn(1), Nothing)
-            End If
-            If bOK Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("accdinf", sOut, DataType.GDT_Float32, Single.MinValue, iThreshold, Nothing, Nothing, sMsg, pDinf, pD8)
     End Function
 
     Friend Function ETG_GetFlowAccDinf(ByVal pDinf As IRasterDataset2, ByVal sOut As String, ByVal iThreshold As Integer, _
@@ -188,20 +156,7 @@ Partial Friend Module ModuleFlags2
 
     ' Stream cells (1) where the accumulation reaches dThreshold (giCreateStreamRaster).
     Friend Function AppCreateStreamRaster(ByVal pAcc As IRasterDataset2, ByVal sOut As String, ByVal dThreshold As Double, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pAcc)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.RasterHydrologyTools.ETR_CreateStreamRaster(oIn(0), oOut, dThreshold, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("stream", sOut, DataType.GDT_Int32, Int32.MinValue, dThreshold, Nothing, Nothing, sMsg, pAcc)
     End Function
 
     Friend Function ETG_CreateStreamRaster(ByVal pAcc As IRasterDataset2, ByVal sOut As String, ByVal dThreshold As Double, ByRef sMsg As String) As IRasterDataset2
@@ -214,20 +169,7 @@ Partial Friend Module ModuleFlags2
 
     ' Strahler order of the stream cells along D8 directions (giStrahlerStreamOrder).
     Friend Function AppStrahlerStreamOrder(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pStream, pDir)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.RasterHydrologyTools.ETR_StrahlerStreamOrder(oIn(0), oIn(1), oOut, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("strahler", sOut, DataType.GDT_Int32, Int32.MinValue, 0, Nothing, Nothing, sMsg, pStream, pDir)
     End Function
 
     Friend Function ETG_CreateStrahlerStreamOrderRaster(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -236,20 +178,7 @@ Partial Friend Module ModuleFlags2
 
     ' One number per stream link between junctions (giStreamLink).
     Friend Function AppStreamLink(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pStream, pDir)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.RasterHydrologyTools.ETR_StreamLink(oIn(0), oIn(1), oOut, Nothing) > 0 Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("link", sOut, DataType.GDT_Int32, Int32.MinValue, 0, Nothing, Nothing, sMsg, pStream, pDir)
     End Function
 
     Friend Function ETG_CreateStreamLinkDataset(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -262,20 +191,7 @@ Partial Friend Module ModuleFlags2
         Dim oOutlets As clsLayer = Nothing
         Try
             If pOutlets IsNot Nothing Then oOutlets = New clsLayer(ModuleFlags.DatasetFile(pOutlets), sField, String.Empty)
-            Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
-            Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDir)
-            If oIn Is Nothing Then Return Nothing
-            Dim oOut As clsRaster = Nothing
-            Try
-                oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-                If Hydro.RasterHydrologyTools.ETR_Watershed(oIn(0), oOut, oOutlets, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-                sMsg = ModuleFlags.EngineStepFailure(sOut)
-            Catch ex As Exception
-                sMsg = ex.Message
-            Finally
-                ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-            End Try
-            Return Nothing
+            Return GridStep("watershed", sOut, DataType.GDT_Int32, Int32.MinValue, 0, Nothing, oOutlets, sMsg, pDir)
         Catch ex As Exception
             sMsg = ex.Message
             Return Nothing
@@ -293,40 +209,14 @@ Partial Friend Module ModuleFlags2
     Friend Function Raster_WatershedByPoint(ByVal pDir As IRasterDataset2, ByVal pPoint As ESRI.ArcGIS.Geometry.IPoint, ByVal sOut As String, ByRef sName As String) As IRasterDataset2
         Dim sMsg As String = String.Empty
         sName = sOut
-        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDir)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.RasterHydrologyTools.ETR_PointWatershed(oIn(0), oOut, pPoint.X, pPoint.Y, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("pointshed", sOut, DataType.GDT_Int32, Int32.MinValue, 0, pPoint, Nothing, sMsg, pDir)
     End Function
 
     ' The D8 path downstream of the cell under pPoint (giFlowTrace); sName gets the output's name.
     Friend Function ETG_Execute_FlowTrace(ByVal pDir As IRasterDataset2, ByVal pPoint As ESRI.ArcGIS.Geometry.IPoint, ByVal sOut As String, ByRef sName As String) As IRasterDataset2
         Dim sMsg As String = String.Empty
         sName = sOut
-        Dim eType As DataType = DataType.GDT_Int32, dNoData As Double = Int32.MinValue
-        Dim oIn() As clsRaster = OpenGridInputs(eType, dNoData, sMsg, pDir)
-        If oIn Is Nothing Then Return Nothing
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = ModuleFlags.NewRasterLike(sOut, oIn(0), eType, dNoData)
-            If Hydro.RasterHydrologyTools.ETR_FlowTrace(oIn(0), oOut, pPoint.X, pPoint.Y, Nothing) Then Return ModuleFlags.EngineStepResult(sOut, oOut)
-            sMsg = ModuleFlags.EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            ModuleFlags.EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
+        Return GridStep("trace", sOut, DataType.GDT_Int32, Int32.MinValue, 0, pPoint, Nothing, sMsg, pDir)
     End Function
 
     ' A point at each outlet cell of D8 directions (giExtractOutlets).
