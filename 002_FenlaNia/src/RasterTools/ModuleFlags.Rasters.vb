@@ -42,30 +42,7 @@ Partial Friend Module ModuleFlags
 
     ' The cells of the raster inside the polygons, over the part of the raster the polygons cover (giRasterClipWithPolygons).
     Friend Function ET_ClipRasterWithPolygons(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim oLayer As clsLayer = Nothing, oIn As clsRaster, oExtent As clsExtent
-        Try
-            oLayer = New clsLayer(DatasetFile(pPolygons), String.Empty, String.Empty)
-            oIn = New clsRaster(DatasetFile(pIn))
-            Dim pEnv As New OSGeo.OGR.Envelope
-            oLayer.hLayer.GetExtent(pEnv, 0)
-            oExtent = oIn.getExtent().intersect(New clsExtent(pEnv.MinX, pEnv.MaxX, pEnv.MinY, pEnv.MaxY))
-            If oExtent Is Nothing Then Throw New ArgumentException("The polygons do not overlap the raster.")
-        Catch ex As Exception
-            Release({oLayer})
-            sMsg = ex.Message
-            Return Nothing
-        End Try
-        Dim oOut As clsRaster = Nothing
-        Try
-            oOut = NewRasterWindow(sOut, oIn, oExtent)
-            If Hydro.RasterConversions.ETR_ClipRasterPg(oLayer, oIn, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oLayer, oIn)
-        End Try
-        Return Nothing
+        Return PolygonMaskStep(pPolygons, pIn, sOut, False, sMsg)
     End Function
 
     Friend Function ETS_ClipRasterDatasetWithPolygons(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -74,19 +51,39 @@ Partial Friend Module ModuleFlags
 
     ' The raster with the cells inside the polygons set to nodata (giRasterErase).
     Friend Function ET_EraseRasterWithPolygons(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Dim oLayer As clsLayer = Nothing, oIn As clsRaster
+        Return PolygonMaskStep(pPolygons, pIn, sOut, True, sMsg)
+    End Function
+
+    ' Runs the engine's erase (bErase: on the raster's whole grid) or clip (on the part the polygons cover) of the
+    ' raster with the polygons.
+    Private Function PolygonMaskStep(ByVal pPolygons As IFeatureClass, ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal bErase As Boolean, _
+                                     ByRef sMsg As String) As IRasterDataset2
+        Dim oLayer As clsLayer = Nothing, oIn As clsRaster, oExtent As clsExtent = Nothing
         Try
             oLayer = New clsLayer(DatasetFile(pPolygons), String.Empty, String.Empty)
             oIn = New clsRaster(DatasetFile(pIn))
+            If Not bErase Then
+                Dim pEnv As New OSGeo.OGR.Envelope
+                oLayer.hLayer.GetExtent(pEnv, 0)
+                oExtent = oIn.getExtent().intersect(New clsExtent(pEnv.MinX, pEnv.MaxX, pEnv.MinY, pEnv.MaxY))
+                If oExtent Is Nothing Then Throw New ArgumentException("The polygons do not overlap the raster.")
+            End If
         Catch ex As Exception
             Release({oLayer})
             sMsg = ex.Message
             Return Nothing
         End Try
         Dim oOut As clsRaster = Nothing
+        Dim bOK As Boolean
         Try
-            oOut = NewRasterCopyGrid(sOut, oIn)
-            If Hydro.RasterConversions.ETR_EraseRasterPg(oLayer, oIn, oOut, Nothing) Then Return EngineStepResult(sOut, oOut)
+            If bErase Then
+                oOut = NewRasterCopyGrid(sOut, oIn)
+                bOK = Hydro.RasterConversions.ETR_EraseRasterPg(oLayer, oIn, oOut, Nothing)
+            Else
+                oOut = NewRasterWindow(sOut, oIn, oExtent)
+                bOK = Hydro.RasterConversions.ETR_ClipRasterPg(oLayer, oIn, oOut, Nothing)
+            End If
+            If bOK Then Return EngineStepResult(sOut, oOut)
             sMsg = EngineStepFailure(sOut)
         Catch ex As Exception
             sMsg = ex.Message
@@ -137,9 +134,12 @@ Partial Friend Module ModuleFlags
         Return ResampleRaster(pIn, sOut, dCell, pExtent, sMsg)
     End Function
 
-    ' Runs the engine step sStep ("invert", "smooth" with a window of iSize, "clean") from the raster to a new raster
-    ' of the same grid, type and nodata.
-    Private Function SameGridStep(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sStep As String, ByVal iSize As Integer, ByRef sMsg As String) As IRasterDataset2
+    ' Runs the engine step sStep from the raster to a new raster on its grid: "invert", "smooth" with a window of iSize
+    ' and "clean" keep its type and nodata; "slope" (in degrees when bDegrees), "aspect", "hillshade" (sun at azimuth
+    ' dAz, altitude dAlt) and "curvature" (of the kind sOption) give 32 bit float.
+    Private Function SameGridStep(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sStep As String, ByVal iSize As Integer, _
+                                  ByVal dAz As Double, ByVal dAlt As Double, ByVal bDegrees As Boolean, ByVal sOption As String, _
+                                  ByRef sMsg As String) As IRasterDataset2
         Dim oIn As clsRaster
         Try
             oIn = New clsRaster(DatasetFile(pIn))
@@ -149,14 +149,26 @@ Partial Friend Module ModuleFlags
         End Try
         Dim oOut As clsRaster = Nothing, bOK As Boolean
         Try
-            oOut = NewRasterCopyGrid(sOut, oIn)
+            If sStep = "invert" Or sStep = "smooth" Or sStep = "clean" Then
+                oOut = NewRasterCopyGrid(sOut, oIn)
+            Else
+                oOut = NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue)
+            End If
             Select Case sStep
                 Case "invert"
                     bOK = Hydro.RasterOperations.ETR_RasterInvert(oIn, oOut, Nothing)
                 Case "smooth"
                     bOK = Hydro.RasterOperations.ETR_RasterSmooth(oIn, oOut, iSize, Nothing)
-                Case Else
+                Case "clean"
                     bOK = Hydro.RasterOperations.ETR_RasterCleanBoundaries(oIn, oOut, Nothing)
+                Case "slope"
+                    bOK = Hydro.RasterOperations.ETR_Slope(oIn, oOut, bDegrees, Nothing)
+                Case "aspect"
+                    bOK = Hydro.RasterOperations.ETR_Aspect(oIn, oOut, Nothing)
+                Case "hillshade"
+                    bOK = Hydro.RasterOperations.ETR_Hillshade(oIn, oOut, dAz, dAlt, Nothing)
+                Case "curvature"
+                    bOK = Hydro.RasterOperations.ETR_RasterCurvature(oIn, oOut, sOption, Nothing)
             End Select
             If bOK Then Return EngineStepResult(sOut, oOut)
             sMsg = EngineStepFailure(sOut)
@@ -170,7 +182,7 @@ Partial Friend Module ModuleFlags
 
     ' The DEM turned upside down (giRasterInvert).
     Friend Function InvertRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return SameGridStep(pIn, sOut, "invert", 0, sMsg)
+        Return SameGridStep(pIn, sOut, "invert", 0, 0, 0, False, String.Empty, sMsg)
     End Function
 
     Friend Function ETG_CreateEmptyRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -179,7 +191,7 @@ Partial Friend Module ModuleFlags
 
     ' Smoothing with a 3 by 3 or 5 by 5 window (giRasterSmooth).
     Friend Function ET_SmoothRaster(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal iSize As Integer, ByRef sMsg As String) As IRasterDataset2
-        Return SameGridStep(pIn, sOut, "smooth", iSize, sMsg)
+        Return SameGridStep(pIn, sOut, "smooth", iSize, 0, 0, False, String.Empty, sMsg)
     End Function
 
     Friend Function ET_GetSeq(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal iSize As Integer, ByRef sMsg As String) As IRasterDataset2
@@ -192,7 +204,7 @@ Partial Friend Module ModuleFlags
 
     ' Zone borders cleaned by the majority of the neighbours (giRasterCleanBoundaries).
     Friend Function CleanBoundaries(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return SameGridStep(pIn, sOut, "clean", 0, sMsg)
+        Return SameGridStep(pIn, sOut, "clean", 0, 0, 0, False, String.Empty, sMsg)
     End Function
 
     Friend Function ETG_CleanBoundaries(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2

@@ -9,44 +9,9 @@ Imports Hydro = Hydrology
 Namespace RasterTools
 Partial Friend Module ModuleFlags
 
-    ' Runs the engine step sStep ("slope" in degrees when bDegrees, "aspect", "hillshade" for a sun at azimuth dAz and
-    ' altitude dAlt, "curvature" of the kind sOption) from the DEM to a new 32 bit float raster on its grid.
-    Private Function SurfaceStep(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sStep As String, ByVal dAz As Double, ByVal dAlt As Double, _
-                                 ByVal bDegrees As Boolean, ByVal sOption As String, ByRef sMsg As String) As IRasterDataset2
-        Dim oIn As clsRaster
-        Try
-            oIn = New clsRaster(DatasetFile(pIn))
-        Catch ex As Exception
-            sMsg = ex.Message
-            Return Nothing
-        End Try
-        Dim oOut As clsRaster = Nothing
-        Dim bOK As Boolean
-        Try
-            oOut = NewRasterLike(sOut, oIn, DataType.GDT_Float32, Single.MinValue)
-            Select Case sStep
-                Case "slope"
-                    bOK = Hydro.RasterOperations.ETR_Slope(oIn, oOut, bDegrees, Nothing)
-                Case "aspect"
-                    bOK = Hydro.RasterOperations.ETR_Aspect(oIn, oOut, Nothing)
-                Case "hillshade"
-                    bOK = Hydro.RasterOperations.ETR_Hillshade(oIn, oOut, dAz, dAlt, Nothing)
-                Case "curvature"
-                    bOK = Hydro.RasterOperations.ETR_RasterCurvature(oIn, oOut, sOption, Nothing)
-            End Select
-            If bOK Then Return EngineStepResult(sOut, oOut)
-            sMsg = EngineStepFailure(sOut)
-        Catch ex As Exception
-            sMsg = ex.Message
-        Finally
-            EngineStepCleanUp(sOut, oOut, oIn)
-        End Try
-        Return Nothing
-    End Function
-
     ' Slope of the DEM in degrees or percent rise, as giSlopeRaster computes it.
     Friend Function RasterSlopeFromRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal bDegrees As Boolean, ByRef sMsg As String) As IRasterDataset2
-        Return SurfaceStep(pIn, sOut, "slope", 0, 0, bDegrees, String.Empty, sMsg)
+        Return SameGridStep(pIn, sOut, "slope", 0, 0, 0, bDegrees, String.Empty, sMsg)
     End Function
 
     Friend Function ETG_Slopes(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal bPercentRise As Boolean, ByRef sMsg As String) As IRasterDataset2
@@ -55,7 +20,7 @@ Partial Friend Module ModuleFlags
 
     ' Aspect of the DEM in degrees (giAspectRaster).
     Friend Function RasterAspectFromRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return SurfaceStep(pIn, sOut, "aspect", 0, 0, False, String.Empty, sMsg)
+        Return SameGridStep(pIn, sOut, "aspect", 0, 0, 0, False, String.Empty, sMsg)
     End Function
 
     Friend Function ETG_Raster_Aspect(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -64,7 +29,7 @@ Partial Friend Module ModuleFlags
 
     ' Hillshade for a sun at azimuth dAz and altitude dAlt (giHillshadeRaster).
     Friend Function RasterHillshadeFromRasterDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, ByRef sMsg As String) As IRasterDataset2
-        Return SurfaceStep(pIn, sOut, "hillshade", dAz, dAlt, False, String.Empty, sMsg)
+        Return SameGridStep(pIn, sOut, "hillshade", 0, dAz, dAlt, False, String.Empty, sMsg)
     End Function
 
     Friend Function ETG_CreateHillshade(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal dAz As Double, ByVal dAlt As Double, ByRef sMsg As String) As IRasterDataset2
@@ -73,7 +38,7 @@ Partial Friend Module ModuleFlags
 
     ' Curvature of the kind sOption names, as giRasterCurvature passes it to the engine ("plan", "profile", "tangential").
     Friend Function ET_GeoSurface_FirstOrder(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOption As String, ByRef sMsg As String) As IRasterDataset2
-        Return SurfaceStep(pIn, sOut, "curvature", 0, 0, False, sOption, sMsg)
+        Return SameGridStep(pIn, sOut, "curvature", 0, 0, 0, False, sOption, sMsg)
     End Function
 
     Friend Function ETG_CreateDataset(ByVal pIn As IRasterDataset2, ByVal sOut As String, ByVal sOption As String, ByRef sMsg As String) As IRasterDataset2
