@@ -102,44 +102,49 @@ Public Class TinWorkerTests
         Assert.AreEqual(500 / 3.0, dVolAbove, 0.001, "volume above")
     End Sub
 
-    ' Two zones, the halves of the pyramid's square on either side of its diagonal from (20, 0) to (0, 20), which runs
-    ' along two ridges. Each holds two faces: plan area 200, 3D area 200 * Sqrt(2), Z from 0 to 10, all at 45 degrees.
+    ' Two zones that cut the faces: zone 1 north of y = 8 (the apex, the whole north face and parts of the others), zone 2
+    ' south of it (the rest of the south, east and west faces). Every face rises at 45 degrees.
     Private Function Zones() As IFeatureClass
         AddTinLayer()
         Return ModuleFlags.OpenShapeFile(WriteShape(Out("zones.shp"), wkbGeometryType.wkbPolygon, _
-            {MakePolygon(0, 0, 20, 0, 0, 20), MakePolygon(20, 0, 20, 20, 0, 20)}, "ZONE", OSGeo.OGR.FieldType.OFTInteger, {1, 2}))
+            {MakePolygon(0, 8, 20, 8, 20, 20, 0, 20), MakePolygon(0, 0, 20, 0, 20, 8, 0, 8)}, "ZONE", OSGeo.OGR.FieldType.OFTInteger, {1, 2}))
     End Function
 
     ' The figures of each zone in the order eslimit (lowest Z), eslimit_1 (highest Z), msarea (steepest slope), Areaparea
-    ' (plan area), mparea (3D area).
-    Private Shared ReadOnly ZoneFigures As Double() = {0, 10, 45, 200, 200 * Math.Sqrt(2)}
+    ' (plan area), mparea (3D area), for the surface cut to the zone: zone 1 rises to the apex, zone 2 to 8 at (10, 8).
+    Private Shared ReadOnly ZoneFigures As Double()() = {New Double() {0, 10, 45, 240, 240 * Math.Sqrt(2)}, New Double() {0, 8, 45, 160, 160 * Math.Sqrt(2)}}
     Private Shared Sub AssertZoneFigures(ByVal sPath As String)
         Dim rows = ReadFields(sPath, "eslimit", "eslimit_1", "msarea", "Areaparea", "mparea")
         Assert.AreEqual(2, rows.Count, "one feature per zone")
-        For Each r As Double() In rows
-            For i As Integer = 0 To ZoneFigures.Length - 1
-                Assert.AreEqual(ZoneFigures(i), r(i), 0.001, "zone figure " & i)
+        For z As Integer = 0 To 1
+            For i As Integer = 0 To ZoneFigures(z).Length - 1
+                Assert.AreEqual(ZoneFigures(z)(i), rows(z)(i), 0.001, "zone " & (z + 1) & " figure " & i)
             Next
         Next
     End Sub
 
-    ' PolygonToMultipatch of the Esri TIN (the tool and ETSCore): a multipatch of its two faces per zone.
+    ' PolygonToMultipatch of the Esri TIN (the tool and ETSCore) and of its Polygon Z TIN: a multipatch of the surface
+    ' cut to each zone.
     <Test>
     Public Sub PolygonToMultipatchOfTin()
         Dim pOut As IFeatureClass = TinVolumeCalculator.ETS_PolygonToMultipatchEsriTIN(Zones(), pTin, Out("mp.shp"), sMsg)
         Assert.AreEqual(2, Count(pOut))
         Assert.AreEqual(ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryMultiPatch, ModuleFlags.OpenShapeFile(Out("mp.shp")).ShapeType)
         AssertZoneFigures(Out("mp.shp"))
-        Assert.AreEqual({2, 2}, ReadFeatures(Out("mp.shp"), "").Select(Function(f) f.Item1.GetGeometryCount()).ToArray(), "triangles per zone")
+        Assert.AreEqual({6, 4}, ReadFeatures(Out("mp.shp"), "").Select(Function(f) f.Item1.GetGeometryCount()).ToArray(), "triangles per zone")
+        Count(TinVolumeCalculator.ETS_PolygonToMultipatchETTIN(Zones(), ConversionFlags.TinTriangleClass(pTin, Out("tri.shp")), Out("mpz.shp"), sMsg))
+        AssertZoneFigures(Out("mpz.shp"))
     End Sub
 
-    ' Polygon3DChars of the Esri TIN: each zone's polygon with the same figures.
+    ' Polygon3DChars of the Esri TIN and of its Polygon Z TIN: each zone's polygon with the same figures.
     <Test>
     Public Sub Polygon3DCharsOfTin()
         Dim pOut As IFeatureClass = TinVolumeCalculator.ETS_Polygon3DCharsEsriTIN(Zones(), pTin, Out("chars.shp"), sMsg)
         Assert.AreEqual(2, Count(pOut))
         Assert.AreEqual(ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon, pOut.ShapeType)
         AssertZoneFigures(Out("chars.shp"))
+        Count(TinVolumeCalculator.ETS_Polygon3DCharsETTin(Zones(), ConversionFlags.TinTriangleClass(pTin, Out("tri.shp")), Out("charsz.shp"), sMsg))
+        AssertZoneFigures(Out("charsz.shp"))
     End Sub
 
     ' MultipatchToPolygon: a multipatch shapefile of the pyramid's four faces, clockwise seen from above as ArcGIS writes

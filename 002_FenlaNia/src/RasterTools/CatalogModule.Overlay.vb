@@ -63,27 +63,36 @@ Namespace RasterTools
             End Try
         End Function
 
-        ' Copies the features of pFC1 that meet (within dTol) a feature of pFC2 to sOutFName.
-        ' sStatus and sLabel only name the result in the log.
+        ' Multipoint class sOutFName with one feature for each point where a line of pFC1 meets
+        ' (within dTol) a feature of pFC2, with the Z of that line there; where a line runs along
+        ' the feature, the ends of the shared part. sStatus and sLabel only name it in the log.
         Public Function ET_SelectByLocationWithinFCs(ByVal pFC1 As IFeatureClass, ByVal pFC2 As IFeatureClass, ByVal sOutFName As String,
                                                      ByVal sStatus As String, ByVal dTol As Double, ByVal sLabel As String) As IFeatureClass
             Dim pCursor As IFeatureCursor = Nothing
             Dim pInsert As IFeatureCursor = Nothing
             Try
                 Dim fieldDic As New Dictionary(Of String, String)
-                Dim pOutFC As IFeatureClass = FieldConverter.ET_CreateFeatureClassByTemplate(pFC1, sOutFName, "", "", fieldDic,
+                Dim pOutFC As IFeatureClass = FieldConverter.ET_CreateFeatureClassByTemplate(pFC1, sOutFName, "Multipoint", "", fieldDic,
                                                   CType(pFC1, IGeoDataset).SpatialReference, ArcGisHelpers.ET_FCHasZ(pFC1), False)
                 If pOutFC Is Nothing Then Return Nothing
                 pInsert = pOutFC.Insert(True)
                 Dim pBuffer As IFeatureBuffer = pOutFC.CreateFeatureBuffer
-                Dim pCopiedOIDs As New HashSet(Of Integer)
+                Dim dAlong As Double, dFrom As Double, bRight As Boolean
                 pCursor = pFC2.Search(Nothing, False)
                 Dim pFeature As IFeature = pCursor.NextFeature
                 Do Until pFeature Is Nothing
                     Dim pMatches As IFeatureCursor = ET_SearchMeeting(pFC1, pFeature.ShapeCopy, dTol)
                     Dim pMatch As IFeature = pMatches.NextFeature
                     Do Until pMatch Is Nothing
-                        If pCopiedOIDs.Add(pMatch.OID) Then FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pMatch, pMatch.ShapeCopy, -1, fieldDic, "", Nothing)
+                        Dim pLine As IPolyline = CType(pMatch.ShapeCopy, IPolyline)
+                        Dim pMeet As IPointCollection = CType(CType(pLine, ITopologicalOperator).Intersect(pFeature.Shape, esriGeometryDimension.esriGeometry0Dimension), IPointCollection)
+                        For i As Integer = 0 To pMeet.PointCount - 1
+                            Dim pOnLine As IPoint = New PointClass
+                            pLine.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pMeet.Point(i), False, pOnLine, dAlong, dFrom, bRight)
+                            Dim pOnePoint As IPointCollection = New Multipoint
+                            pOnePoint.AddPoint(pOnLine)
+                            FieldConverter.ET_InsertAsNewFeature(pInsert, pBuffer, pMatch, CType(pOnePoint, IGeometry), -1, fieldDic, "", Nothing)
+                        Next
                         pMatch = pMatches.NextFeature
                     Loop
                     ArcGisHelpers.ET_ReleaseObject(pMatches)
