@@ -61,6 +61,9 @@ Public Class DataSource
         If l = IntPtr.Zero AndAlso CPLGetLastErrorType() >= GDAL.CPLErr.CE_Failure Then Chk(l)
         Return If(l = IntPtr.Zero, Nothing, New Layer With {.h = l, .ds = Me, .result = True})
     End Function
+    Public Sub ReleaseResultSet(layer As Layer)
+        layer.Dispose()
+    End Sub
     Public Function SyncToDisk() As Integer
         Return OGR_DS_SyncToDisk(h)
     End Function

@@ -31,12 +31,14 @@ Public Class clsLayer
         _hDS = Ogr.Open(sLayerIn, 1)
         If _hDS Is Nothing Then
             MsgBox(clsDormeRia.ETM_LayerOpenError, MsgBoxStyle.OkOnly)
+            Return
         End If
 
         ' Only the first layer of the data source is used. Any further layers are ignored.
         _hLayer = _hDS.GetLayerByIndex(0)
         If _hLayer Is Nothing Then
             MsgBox(clsDormeRia.ETM_FileOpen_NoInterpreteLayer, MsgBoxStyle.OkOnly)
+            Return
         End If
 
         ' The definition, name and geometry type come from the stored layer before the ordered
@@ -49,6 +51,7 @@ Public Class clsLayer
             Dim retval As Integer = _featDef.GetFieldIndex(sPriorityField)
             If retval < 0 Then
                 msgRes = MsgBox(clsDormeRia.ETM_PriorFieldNameInvalid, MsgBoxStyle.OkOnly)
+                Return
             End If
 
             ' Replaces the stored layer with the query result. The query is built from a prefix,
@@ -228,11 +231,13 @@ Public Class clsLayer
 
                     Dim maxVal As Integer
                     ' The largest and smallest values come from two SQL queries on the stored
-                    ' layer name. Each result feature and layer is disposed before the next step.
+                    ' layer name. Each result feature is disposed and each result layer released
+                    ' before the next step.
                     Dim tmpLayer As Layer = _hDS.ExecuteSQL(clsDormeRia.ETM_SQL_getMaxVal & sValueField & clsDormeRia.ETM_SQL_FormExpr_Layername & _layerName, Nothing, "")
                     Dim feat As Feature = tmpLayer.GetNextFeature
                     maxVal = feat.GetFieldAsInteger(0)
                     feat.Dispose()
+                    _hDS.ReleaseResultSet(tmpLayer)
                     tmpLayer.Dispose()
 
                     Dim minVal As Integer
@@ -240,6 +245,7 @@ Public Class clsLayer
                     Dim minFeat As Feature = minLayer.GetNextFeature
                     minVal = minFeat.GetFieldAsInteger(0)
                     minFeat.Dispose()
+                    _hDS.ReleaseResultSet(minLayer)
                     minLayer.Dispose()
 
                     ' Both tests are strict, so Int16 is chosen only for values from -32767 to
