@@ -118,6 +118,43 @@ Public Class SurfaceTests
     End Sub
 
     <Test>
+    Public Sub InvertTakesEachBandsOwnRange()
+        ' Band 1 holds 10 to 45 and band 2 holds 100 to 135; band 2 is flipped within its own
+        ' range, v becoming 235 - v.
+        Dim sIn As String = Path.Combine(sDir, "in2.tif")
+        Dim sOut As String = Path.Combine(sDir, "out2.tif")
+        Dim band1(N * N - 1) As Single
+        Dim band2(N * N - 1) As Single
+        For i As Integer = 0 To band1.Length - 1
+            band1(i) = 10 + i
+            band2(i) = 100 + i
+        Next
+        For Each sFile As String In New String() {sIn, sOut}
+            Using ds As Dataset = Gdal.GetDriverByName("GTiff").Create(sFile, N, N, 2, DataType.GDT_Float32, Nothing)
+                ds.SetGeoTransform(Grid(1000, 2000, 10))
+                ds.GetRasterBand(1).SetNoDataValue(-9999)
+                ds.GetRasterBand(2).SetNoDataValue(-9999)
+                If sFile = sIn Then
+                    ds.GetRasterBand(1).WriteRaster(0, 0, N, N, band1, N, N, 0, 0)
+                    ds.GetRasterBand(2).WriteRaster(0, 0, N, N, band2, N, N, 0, 0)
+                End If
+            End Using
+        Next
+        Dim oIn As New clsRaster(sIn)
+        Dim oOut As clsRaster = OpenForUpdate(sOut)
+        Assert.IsTrue(RasterOperations.ETR_RasterInvert(oIn, oOut, Nothing))
+        oOut.CloseDataset()
+        oIn.CloseDataset()
+        Dim result(N * N - 1) As Single
+        Using ds As Dataset = Gdal.Open(sOut, Access.GA_ReadOnly)
+            ds.GetRasterBand(2).ReadRaster(0, 0, N, N, result, N, N, 0, 0)
+        End Using
+        For k As Integer = 0 To result.Length - 1
+            Assert.AreEqual(235 - band2(k), result(k), 0.0001, "cell " & k)
+        Next
+    End Sub
+
+    <Test>
     Public Sub SmoothSpreadsASpikeByItsWeights()
         ' One cell of 100 in a field of 0. The 3x3 filter weighs the centre 6, side cells 4 and
         ' corner cells 4 / sqrt(2), 33.31 in all; the 5x5 filter weighs the centre 41 of 273.

@@ -563,8 +563,8 @@ Public Class clsRaster
             eErr = _dataset.SetGeoTransform(_geoTransform)
             eErr = _dataset.SetProjection(_dataProj)
 
-            ' Byte gets its largest value, while Int16 and Int32 get their smallest. Every other
-            ' type gets Single.MinValue.
+            ' Byte, UInt16 and UInt32 get their largest value, while Int16 and Int32 get their
+            ' smallest. Every other type gets Single.MinValue.
             Select Case dType
                 Case DataType.GDT_Byte
                     dNoData = Byte.MaxValue
@@ -577,9 +577,9 @@ Public Class clsRaster
                 Case DataType.GDT_Float64
                     dNoData = Single.MinValue
                 Case DataType.GDT_UInt16
-                    dNoData = Single.MinValue
+                    dNoData = UInt16.MaxValue
                 Case DataType.GDT_UInt32
-                    dNoData = Single.MinValue
+                    dNoData = UInt32.MaxValue
                 Case Else
                     dNoData = Single.MinValue
             End Select
@@ -661,6 +661,7 @@ Public Class clsRaster
                 oBand = fromRaster.dataset.GetRasterBand(i + 1)
                 oBand.GetNoDataValue(dNoData, 0)
                 oBandNew = _dataset.GetRasterBand(i + 1)
+                eErr = oBandNew.SetNoDataValue(dNoData)
                 _bandList.Add(New clsBand(oBandNew))
             Next
 
@@ -961,6 +962,7 @@ Public Class clsRaster
         Dim dNodata As Double
         Dim bOK As Boolean
         Dim fArray() As Single
+        Dim dArray() As Double
 
         Try
             sFormat = getFormat(sRaster)
@@ -1004,31 +1006,26 @@ Public Class clsRaster
 
             'read raster into single array 
             ReDim fArray(0)
-            ' Tries to size one Single array for the whole grid and falls back to one row at a
-            ' time if that fails. Cells pass through Single whatever the raster type.
-            bOK = RasterFileTools.ETR_RedimSingle(fArray, _sizeX, _sizeY)
+            ' Tries to size room for the whole grid at Double width and falls back to one row at
+            ' a time if that fails. Cells pass through Double whatever the raster type.
+            bOK = RasterFileTools.ETR_RedimSingle(fArray, _sizeX * 2, _sizeY)
 
             If bOK = True Then
-                ' Only band 1 is read and written. Any further bands get their nodata value set
-                ' but receive no cell data.
-                bOK = fromRaster.readBlock(0, 0, _sizeX, _sizeY, fArray)
-
-                If bOK = True Then
-                    bOK = Me.WriteFloatBlock(fArray)
-                End If
+                ' Every band is read and written in turn.
+                ReDim fArray(0)
+                ReDim dArray(CLng(_sizeX) * _sizeY - 1)
+                bOK = copyBandRows(fromRaster, 0, _sizeY, dArray)
             Else
                 'one row at a time
                 bOK = RasterFileTools.ETR_RedimSingle(fArray, _sizeX, 1)
 
                 If bOK = True Then
+                    ReDim dArray(_sizeX - 1)
                     For j As Integer = 0 To _sizeY - 1
-                        ' A failed read ends the copy at once. A write result is kept only until
-                        ' the next row, so the final row's result is the one returned.
-                        bOK = fromRaster.readBlock(0, j, _sizeX, 1, fArray)
+                        ' A failed read or write in any band ends the copy at once.
+                        bOK = copyBandRows(fromRaster, j, 1, dArray)
 
-                        If bOK = True Then
-                            bOK = Me.writeBlock(0, j, _sizeX, 1, fArray)
-                        Else
+                        If bOK = False Then
                             Return bOK
                         End If
 
@@ -1044,6 +1041,25 @@ Public Class clsRaster
             LogWriter.ETR_WriteLogEntry(ex.Message + LogWriter.NewLineText(), EmbeddedResources.GetText(8310), False)
             Return False
         End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Copies ySize rows from yOffset of every band of fromRaster into the same band here,
+    ''' through dArray.
+    ''' </summary>
+    Private Function copyBandRows(ByRef fromRaster As clsRaster, ByVal yOffset As Integer, ByVal ySize As Integer, ByRef dArray() As Double) As Boolean
+
+        For b As Integer = 0 To _numBands - 1
+            If fromRaster.bandList(b).band.ReadRaster(0, yOffset, _sizeX, ySize, dArray, _sizeX, ySize, 0, 0) <> CPLErr.CE_None Then
+                Return False
+            End If
+            If _bandList(b).band.WriteRaster(0, yOffset, _sizeX, ySize, dArray, _sizeX, ySize, 0, 0) <> CPLErr.CE_None Then
+                Return False
+            End If
+        Next
+
+        Return True
 
     End Function
 
@@ -1135,8 +1151,10 @@ Public Class clsRaster
                 eErr = Band1.ComputeStatistics(False, dMin, dMax, dMean, dStddev, Nothing, String.Empty)
             Catch ex As System.Exception
                 LogWriter.ETR_WriteLogEntry(ex.Message + LogWriter.NewLineText(), EmbeddedResources.GetText(8362), False)
-                ' On a statistics failure this returns False before the flush and dispose, so the
-                ' dataset stays open.
+                ' On a statistics failure the dataset is still flushed and disposed before False
+                ' is returned.
+                _dataset.FlushCache()
+                _dataset.Dispose()
                 Return False
             End Try
 
@@ -1747,7 +1765,7 @@ Public Class clsRaster
                         iCol = deltas(i).x
                         iRow = deltas(i).y
 
-                        ' Points outside the grid are skipped only in this whole-grid path.
+                        ' Points outside the grid are skipped.
                         If iCol >= 0 And iCol < _sizeX And iRow >= 0 And iRow < _sizeY Then
                             '...compute index
                             iPos = iCol + ((iRow) * _sizeX)
@@ -1832,9 +1850,9 @@ Public Class clsRaster
                         iOK = readBlock(0, iPrevblock, _sizeX, iYCount, byteArray)
                         For i As Integer = 0 To deltas.Length - 1
                             iRow = deltas(i).y
-                            ' Only the row is tested here. x must already lie within 0 to sizeX -
-                            ' 1, because the index is not checked against the row width.
-                            If iRow >= iPrevblock And iRow <= iPrevblock + iNumBlocks - 1 Then
+                            ' The row is tested against the block and x against the row width, so
+                            ' points outside the grid columns are skipped.
+                            If iRow >= iPrevblock And iRow <= iPrevblock + iNumBlocks - 1 And deltas(i).x >= 0 And deltas(i).x < _sizeX Then
                                 iCol = deltas(i).x
                                 ' The row is made relative to the block start. Row 1400 in the
                                 ' block starting at 1398, with sizeX 3000, lands at column + 6000.
@@ -1854,7 +1872,7 @@ Public Class clsRaster
                         iOK = readBlock(0, iPrevblock, _sizeX, iYCount, intArray)
                         For i As Integer = 0 To deltas.Length - 1
                             iRow = deltas(i).y
-                            If iRow >= iPrevblock And iRow <= iPrevblock + iNumBlocks - 1 Then
+                            If iRow >= iPrevblock And iRow <= iPrevblock + iNumBlocks - 1 And deltas(i).x >= 0 And deltas(i).x < _sizeX Then
                                 iCol = deltas(i).x
                                 iPos = iCol + ((iRow - iPrevblock) * _sizeX)
                                 If bNoData = True Then
@@ -1872,7 +1890,7 @@ Public Class clsRaster
                         iOK = readBlock(0, iPrevblock, _sizeX, iYCount, singleArray)
                         For i As Integer = 0 To deltas.Length - 1
                             iRow = deltas(i).y
-                            If iRow >= iPrevblock And iRow <= iPrevblock + iNumBlocks - 1 Then
+                            If iRow >= iPrevblock And iRow <= iPrevblock + iNumBlocks - 1 And deltas(i).x >= 0 And deltas(i).x < _sizeX Then
                                 iCol = deltas(i).x
                                 iPos = iCol + ((iRow - iPrevblock) * _sizeX)
                                 If bNoData = True Then
@@ -2133,8 +2151,12 @@ Public Class clsRaster
                 Next iPolyRange
                 '...write array back to dataset
                 For rasX = 0 To _numBands - 1
-                    ' Band 1 is the only band read, so after this loop every band holds band 1's
-                    ' cells with the polygon ranges written over them.
+                    ' Each further band is read in turn and gets the same polygon ranges written
+                    ' over its own cells.
+                    If rasX > 0 Then
+                        iOK = readBlock(0, 0, _sizeX, _sizeY, rasX, singleArray)
+                        applyPolyRanges(polyList, bNoData, preValue, 0, _sizeY, singleArray)
+                    End If
                     iOK = writeBlock(0, 0, _sizeX, _sizeY, rasX, singleArray)
                 Next
             Else
@@ -2179,8 +2201,12 @@ Public Class clsRaster
                         iPolyCount += 1
                     Next
                     For rasX = 0 To _numBands - 1
-                        ' Each block is read from band 1 only and then written unchanged to every
-                        ' band, so all bands end up as copies of band 1 with the polygons added.
+                        ' Each further band's block is read in turn and gets the same polygon
+                        ' ranges written over its own cells.
+                        If rasX > 0 Then
+                            iOK = readBlock(0, iPrevblock, _sizeX, iYCount, rasX, singleArray)
+                            applyPolyRanges(polyList, bNoData, preValue, iPrevblock, iYCount, singleArray)
+                        End If
                         iOK = writeBlock(0, iPrevblock, _sizeX, iYCount, rasX, singleArray)
                     Next
                 Next
@@ -2193,6 +2219,28 @@ Public Class clsRaster
         End Try
 
     End Function
+
+    ''' <summary>
+    ''' Writes each polygon's ranges that fall in rows iFirstRow to iFirstRow + iYCount - 1 into
+    ''' singleArray.
+    ''' </summary>
+    Private Sub applyPolyRanges(ByRef polyList As List(Of clsPolyRange), ByVal bNoData As Boolean, ByVal preValue As Single, _
+        ByVal iFirstRow As Integer, ByVal iYCount As Integer, ByRef singleArray() As Single)
+
+        Dim fValue As Single = preValue
+
+        For Each iPolyRange As clsPolyRange In polyList
+            If bNoData = False Then fValue = iPolyRange.rangeValue
+            For Each lineRange As clsRange In iPolyRange.lineRanges
+                If lineRange.Row >= iFirstRow And lineRange.Row <= iFirstRow + iYCount - 1 Then
+                    For iX As Integer = lineRange.StartX To lineRange.EndX
+                        singleArray(iX + ((lineRange.Row - iFirstRow) * _sizeX)) = fValue
+                    Next
+                End If
+            Next
+        Next
+
+    End Sub
 
     ''' <summary>
     ''' bandIndex is zero-based into _bandList, so band 1 is index 0. readArray must hold xSize *
@@ -2543,7 +2591,7 @@ Public Class clsRaster
         Dim eErr As OSGeo.GDAL.CPLErr
 
         Try
-            Dim Band1 As Band = _dataset.GetRasterBand(1)
+            Dim Band1 As Band = _dataset.GetRasterBand(bandNo + 1)
             eErr = Band1.ComputeStatistics(False, minVal, maxVal, meanVal, stdevVal, Nothing, String.Empty)
             Return True
 
@@ -2628,6 +2676,7 @@ Public Class clsRaster
             End If
 
             iError = oDriver.Delete(sFile)
+            Return iError = 0
 
         Catch ex As System.Exception
             LogWriter.ETR_WriteLogEntry(ex.Message + LogWriter.NewLineText(), EmbeddedResources.GetText(8953), False)
