@@ -873,6 +873,8 @@ AGAIN:
                 ' one block per ring with orientation -1.
                 bnr.Write(nPolys)
 
+                If Not frmProg Is Nothing Then bProg = True
+
                 If bProg Then
                     Dim max As Integer = _pList.Count
                     LogWriter.GetStepLen(max, newPerc, iStep)
