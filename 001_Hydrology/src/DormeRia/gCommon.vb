@@ -125,6 +125,13 @@ Public Module gCommon
             ' either a live progress window or Nothing.
             bRet = RasterConversions.ETR_FeaturesToRaster(oLayerA, oRasterA, bThick, hFileName)
             If bRet = False Then
+                oLayerA.finalise()
+                Call oRasterA.ComputeStatsAndClose()
+                Call oRasterA.deleteRaster()
+                If bP = True Then
+                    hFileName.Close()
+                    hFileName.Dispose()
+                End If
                 giFeaturesToRaster = 1000099
                 Exit Try
             End If
@@ -1150,6 +1157,9 @@ Public Module gCommon
             End If
             ' oRasterB is both the data source and the target of the replacement.
             bRet = RasterCalculator.ETR_ReplaceNoData(oRasterB, oRasterC, dValue, hFileName)
+            If oRasterC Is Nothing = False Then
+                oRasterC.CloseDataset()
+            End If
             If bRet = False Then
                 giChangeNoData = 1000099
                 Exit Try
@@ -2295,7 +2305,7 @@ Public Module gCommon
             ' envelope x 50..150 give x 50..100. The arguments arrive as xMin, yMin, xMax, yMax
             ' but clsExtent takes xMin, xMax, yMin, yMax.
             oExtent = New clsExtent(Math.Max(oRasterA.xMin, envXMin), Math.Min(oRasterA.xMax, envXMax), Math.Max(oRasterA.yMin, envYMin), Math.Min(oRasterA.yMax, envYMax))
-            If oExtent Is Nothing Then
+            If oExtent Is Nothing OrElse Math.Max(oRasterA.xMin, envXMin) >= Math.Min(oRasterA.xMax, envXMax) OrElse Math.Max(oRasterA.yMin, envYMin) >= Math.Min(oRasterA.yMax, envYMax) Then
                 Call LogWriter.ETR_WriteLogEntry(EmbeddedResources.LoadResString(2379), EmbeddedResources.LoadResString(2528), False)
                 giRasterClipWithEnvelope = 1000099
                 Exit Try
@@ -3936,7 +3946,11 @@ Public Module gCommon
             sFileTmpName = sDirTmp & EmbeddedResources.LoadResString(4235) & sFileName
             oRasterB = New clsRaster()
             ' All later steps read oRasterB, the copy, and not oRasterA.
-            Call oRasterB.copyFromRaster(sFileTmpName, oRasterA)
+            bRet = oRasterB.copyFromRaster(sFileTmpName, oRasterA)
+            If bRet = False Then
+                giRasterToContours = 1000099
+                Exit Try
+            End If
 
 
             Dim bTest As Boolean
@@ -4158,9 +4172,12 @@ Public Module gCommon
             '1) Read the input tin
 
             oTinIn = New clsTin
-            ' The bRet from readTin is replaced by the createRaster result below before anything
-            ' checks it.
+            ' The bRet from readTin is checked before the TIN bounds are used.
             bRet = oTinIn.readTin(sInTinName, hFileName)
+            If bRet = False Then
+                giTinToRaster = 1000099
+                Exit Try
+            End If
 
             Dim minX, maxX, minY, maxY As Double
             minX = oTinIn.xMin
