@@ -99,7 +99,16 @@ Public Module gCommon_H
 
             'Is there an early exit?
 
-            If (iErr < 0) Then Return 1000099
+            If (iErr < 0) Then
+                rInP.CloseDataset()
+                rOutP.CloseDataset()
+                rOutP.deleteRaster()
+                If (fRunP IsNot Nothing) Then
+                    fRunP.Close()
+                    fRunP.Dispose()
+                End If
+                Return 1000099
+            End If
 
             'Close the raster layers, ready to display
 
@@ -214,8 +223,17 @@ Public Module gCommon_H
 
             Dim bOK As Boolean = RasterFlowTools.ETR_FillDepressions(rInP, rOutP, fRunP)
 
-            ' A False result returns before the file-list check and before any dataset is closed.
-            If (bOK = False) Then Return 1000099
+            ' A False result returns before the file-list check, after the datasets are closed.
+            If (bOK = False) Then
+                rInP.CloseDataset()
+                rOutP.ComputeStatsAndClose()
+                rOutP.deleteRaster()
+                If (fRunP IsNot Nothing) Then
+                    fRunP.Close()
+                    fRunP.Dispose()
+                End If
+                Return 1000099
+            End If
 
             'Check file list
 
@@ -671,6 +689,7 @@ Public Module gCommon_H
             'Close the raster layers, not required to display
 
             rInP.ComputeStatsAndClose()
+            If (rInD8 IsNot Nothing) Then rInD8.CloseDataset()
 
             If (bOK = True) Then
                 rOutP.ComputeStatsAndClose()
@@ -766,6 +785,7 @@ Public Module gCommon_H
 
                 'Now use temporary raster in place of input raster
 
+                rInP.CloseDataset()
                 rInP = New clsRaster(sTempName)
             End If
 
@@ -790,7 +810,11 @@ Public Module gCommon_H
 
             Dim bOK As Boolean = RasterHydrologyTools.ETR_ExtractOutlets(rInP, vOutP, fRunPsg)
 
-            If (bOK = False) Then Return 1000099
+            If (bOK = False) Then
+                rInP.CloseDataset()
+                vOutP.finalise()
+                Return 1000099
+            End If
 
             ' The input, which may be the temporary copy, is closed here. That happens before the
             ' Finally block deletes the temporary file.
@@ -1123,7 +1147,17 @@ Public Module gCommon_H
 
             ' ETR_StreamLink reports success only with a positive value. Zero or a negative value
             ' returns 1000099.
-            If (iErr <= 0) Then Return 1000099
+            If (iErr <= 0) Then
+                rStreamP.CloseDataset()
+                rDirP.CloseDataset()
+                rOutP.CloseDataset()
+                rOutP.deleteRaster()
+                If (fRunP IsNot Nothing) Then
+                    fRunP.Close()
+                    fRunP.Dispose()
+                End If
+                Return 1000099
+            End If
 
             'Check file list
 
@@ -1352,7 +1386,16 @@ Public Module gCommon_H
 
             Dim bOK As Boolean = RasterHydrologyTools.ETR_SnapPourPoints(rInP, lOutP, sOption, dDistance, fRunP)
 
-            If (bOK = False) Then Return 1000099
+            If (bOK = False) Then
+                rInP.CloseDataset()
+                lInP.finalise()
+                lOutP.finalise()
+                If (fRunP IsNot Nothing) Then
+                    fRunP.Close()
+                    fRunP.Dispose()
+                End If
+                Return 1000099
+            End If
 
             'Close the raster layers, not required to display
 
@@ -1544,6 +1587,7 @@ Public Module gCommon_H
 
             Dim bOK As Boolean
             Dim bWrite As Boolean
+            Dim rTemp As clsRaster = Nothing
 
             'Open input DEM raster layer
 
@@ -1601,7 +1645,7 @@ Public Module gCommon_H
                 Dim sTempRaster As String = RasterFileTools.ETR_GetTempRasterName("tRas", String.Empty)
                 Dim sTempName As String = sTempPath + "\Temp\" + sTempRaster
 
-                Dim rTemp As New clsRaster
+                rTemp = New clsRaster
                 rTemp.copyFromRaster(sTempName, rInP)
                 RasterAlgorithms.ETR_Test(rTemp)
 
@@ -1609,6 +1653,7 @@ Public Module gCommon_H
                 'This has been fixed now. Keep code in case needed again in the future
 
                 rTemp.ComputeStatsAndClose()
+                rInP.CloseDataset()
                 ' From here on, rInP refers to the temporary copy and no longer to sRasterIn.
                 rInP = New clsRaster(sTempName)
 
@@ -1619,11 +1664,18 @@ Public Module gCommon_H
             bOK = RasterHydrologyTools.ETR_StreamsAndWatershed(rInP, vOutStrmP, sOption, dThreshhold, _
                                              vOutNodesP, rCatchmentP, fRunP)
 
-            If (bOK = False) Then Return 1000099
+            If (bOK = False) Then
+                rInP.ComputeStatsAndClose()
+                If (bWrite = False) Then rTemp.deleteRaster()
+                Return 1000099
+            End If
 
             'Close the raster layers, not required to display
 
             rInP.ComputeStatsAndClose()
+            ' rInP was opened by name, which leaves it no file name to delete, so the temporary
+            ' copy is deleted through rTemp, which made it.
+            If (bWrite = False) Then rTemp.deleteRaster()
 
             'Finish off by opening the output layers and setting up the default GIS environment
             'for the output line and node point shapefiles
