@@ -129,6 +129,10 @@ Partial Module ContourGenerator
                 ' get the raster block
                 bRes = ETR_RedimSingle(fSource, iSizeX, iBlockY + 1)
                 bRes = inRaster.readBlock(0, iStartY, iSizeX, iBlockY + 1, fSource)
+                If Not bRes Then
+                    ETR_WriteLogEntry("Unable to read raster block.", "ETR_RasterToContours", False)
+                    Return False
+                End If
 
                 ' get the Y coordinates for the middle of raster cells in the Y direction for the current block
                 ReDim yCoords(iBlockY)
@@ -143,6 +147,10 @@ Partial Module ContourGenerator
 
                 ' write the contour segments to the vector
                 bRes = ETR_WriteSmoothContourSegments(outLayer, ptList, iSmooth, bZ, dCellSize)
+                If Not bRes Then
+                    ETR_WriteLogEntry("Unable to write contour segments.", "ETR_RasterToContours", False)
+                    Return False
+                End If
 
                 ptList.Clear()
 
