@@ -72,9 +72,11 @@ Namespace Hydrology
                     If (bSuccess = True) Then
                         ' soiTemp holds the cost grid and soiBand the distance grid.
                         bSuccess = costRaster.readBlock(0, 0, iWidth, iHeight, soiTemp)
-                        ' The branch below follows only this read's result, which replaces the
-                        ' cost read's result.
-                        bSuccess = outRaster.readBlock(0, 0, iWidth, iHeight, soiBand)
+                        ' The distance grid is read only when the cost read succeeded, so the
+                        ' branch below follows the first read that fails.
+                        If (bSuccess = True) Then
+                            bSuccess = outRaster.readBlock(0, 0, iWidth, iHeight, soiBand)
+                        End If
                     End If
                 End If
 
@@ -927,12 +929,16 @@ Namespace Hydrology
                             bSuccess = costRaster.readBlock(0, 0, iWidth, iHeight, soiBand)
                             ' The allocation grid is read, and the distance grid is then filled
                             ' with dNodata, so no cell has a distance until the seeding helper
-                            ' writes one. The branch follows the result of the last of these
-                            ' calls.
-                            bSuccess = allocRaster.readBlock(0, 0, iWidth, iHeight, iAllocTemp)
+                            ' writes one. The branch follows the first of these calls that
+                            ' fails.
+                            If (bSuccess = True) Then
+                                bSuccess = allocRaster.readBlock(0, 0, iWidth, iHeight, iAllocTemp)
+                            End If
 
                             'Initialize the distance raster
-                            bSuccess = RasterFileTools.ETR_InitSingle(soiWeight, dNodata)
+                            If (bSuccess = True) Then
+                                bSuccess = RasterFileTools.ETR_InitSingle(soiWeight, dNodata)
+                            End If
                         End If
                     End If
                 End If
@@ -2451,7 +2457,9 @@ Namespace Hydrology
                             bSuccess = allocRaster.readBlock(0, 0, iWidth, iHeight, iAllocTemp)
 
                             'Initialize the distance raster
-                            bSuccess = RasterFileTools.ETR_InitSingle(soiWeight, dNodata)
+                            If (bSuccess = True) Then
+                                bSuccess = RasterFileTools.ETR_InitSingle(soiWeight, dNodata)
+                            End If
                         End If
                     End If
                 End If
