@@ -98,6 +98,24 @@ Public Class FlowTests
     End Sub
 
     <Test>
+    Public Sub DinfAccumulationFollowsAPathLongerThanTheNestingCap()
+        ' One column draining north (360 degrees), 100 cells longer than the engine's nesting cap.
+        Dim nRows As Integer = LogWriter.DefaultDelay + 100
+        Dim dirs(nRows - 1) As Single
+        For i As Integer = 0 To nRows - 1
+            dirs(i) = 360
+        Next
+        Dim oDir As clsRaster = FloatRaster(Path.Combine(sDir, "dinf.tif"), 1, nRows, dirs, 10)
+        Dim oOut As clsRaster = OutputLike(Path.Combine(sDir, "acc.tif"), oDir, DataType.GDT_Float32, Single.MinValue)
+        Dim bOK As Boolean = DinfFlow.ETR_FlowAccDinf(oDir, oOut, Nothing)
+        oOut.CloseDataset()
+        Assert.IsTrue(bOK)
+        Dim r() As Single = ReadSingles(Path.Combine(sDir, "acc.tif"))
+        Assert.AreEqual(nRows, r(0), "the top cell drains the whole column")
+        Assert.AreEqual(1, r(nRows - 1))
+    End Sub
+
+    <Test>
     Public Sub NoFlowAreasFlagPitsAndFlats()
         ' A pit at (3,4), two level cells at (1,1) and (2,1) and a low cell at (4,2) beside a nodata cell (5,2) on z = 100 - col.
         Dim n As Integer

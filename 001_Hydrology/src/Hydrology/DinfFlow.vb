@@ -166,7 +166,7 @@ dbExit:
                 Else
                     tmpBlockHOffset = 1
                 End If
-                If (currentY + actualHeight) > blockH Then
+                If (currentY + actualHeight) >= blockH Then
                     actualHeight = blockH - currentY
                     localResize = 0
                 Else
@@ -403,6 +403,7 @@ dbNextBlock:
     ''' </summary>
     Public Function ETR_FlowAccDinf(ByRef inRaster As clsRaster, ByRef outRaster As clsRaster, ByRef frmProg As DormeRia.frmRun) As Boolean
         ETR_FlowAccDinf = False
+        Dim outdirectRaster As clsRaster = Nothing
 
         Try
             Dim i As Integer
@@ -523,6 +524,11 @@ dbNextBlock:
 
             Dim tFlags As Integer
 
+            Do
+                q1 = 0
+                lngPointCount = 0
+                lastReportedProg = 0
+
             For blockRow = 0 To blockH - 1
                 If frmProg IsNot Nothing Then
                     currentCellProgress = lngPointCount * 100 \ blockH
@@ -546,6 +552,7 @@ dbNextBlock:
                 Next
                 lngPointCount = lngPointCount + 1
             Next
+            Loop While q1 > 0
 
             ' Write output raster
             result = outRaster.writeBlock(0, 0, blockW, blockH, resultData)
@@ -558,7 +565,6 @@ dbExit:                ' To calculate Flow accumulation if ETR_RedimSingle faile
             noFlowData = New Integer(0) {}
 
             'we do this last loop in tiles
-            Dim outdirectRaster As clsRaster
 
             ' A temporary Int32 raster keeps donor counts between tiles, with no-data
             ' Integer.MinValue. It is deleted once the sweeps finish.
@@ -608,7 +614,7 @@ dbExit:                ' To calculate Flow accumulation if ETR_RedimSingle faile
                 Else
                     offset1 = 1
                 End If
-                If (curY + actualH) > blockH Then
+                If (curY + actualH) >= blockH Then
                     actualH = blockH - curY
                     resizeH = 0
                 Else
@@ -772,11 +778,12 @@ dbExit:                ' To calculate Flow accumulation if ETR_RedimSingle faile
 
             Loop While q1 > 0
 
-            ' The count raster is closed and deleted only on this path.
+            ' The count raster is closed and deleted here on success, and in Finally otherwise.
             If outdirectRaster IsNot Nothing Then
                 Dim tmpBool As Boolean
                 tmpBool = outdirectRaster.ComputeStatsAndClose()
                 Call outdirectRaster.deleteRaster() 'delete tmp file
+                outdirectRaster = Nothing
             End If
 
 
@@ -786,6 +793,11 @@ dbNextBlock:
         Catch ex As Exception
             Call ETR_WriteLogEntry(ex.Message + ETR_VersionString(), "ETR_FlowAccDinf", False)
             ETR_FlowAccDinf = False
+        Finally
+            If outdirectRaster IsNot Nothing Then
+                Call outdirectRaster.ComputeStatsAndClose()
+                Call outdirectRaster.deleteRaster()
+            End If
         End Try
 
     End Function
@@ -946,6 +958,7 @@ dbNextBlock:
     ''' </summary>
     Public Function ETR_FlowAccDinfM(ByRef dirInfRaster As clsRaster, ByRef outRaster As clsRaster, ByVal threshHold As Double, ByRef dir8Raster As clsRaster, ByRef frmProg As DormeRia.frmRun) As Boolean
         ETR_FlowAccDinfM = False
+        Dim outdirectRaster As clsRaster = Nothing
 
 
         Try
@@ -999,8 +1012,6 @@ dbNextBlock:
             Dim temp As String = LogWriter.GetTempFolder()
             Dim temp2 As String = ETR_GetTempRasterName("chunkySAAcc", "")
             Dim tempRasterPath As String = temp & "\" & temp2
-            Dim outdirectRaster As clsRaster
-
             outdirectRaster = New clsRaster()
             Dim outdirectDataType As DataType = DataType.GDT_Int32
             Dim outdirectNoDataValue As Single = Integer.MinValue
@@ -1039,7 +1050,7 @@ dbNextBlock:
                 Else
                     offset1 = 1
                 End If
-                If (k + lastNumberOfBlocks) > blockH Then
+                If (k + lastNumberOfBlocks) >= blockH Then
                     lastNumberOfBlocks = blockH - k
                     offset2 = 0
                 Else
@@ -1216,12 +1227,18 @@ dbNextBlock:
                 Dim tmpBool As Boolean
                 tmpBool = outdirectRaster.ComputeStatsAndClose()
                 tmpBool = outdirectRaster.deleteRaster() 'delete tmp file
+                outdirectRaster = Nothing
             End If
 
             Return result
         Catch ex As Exception
             Call ETR_WriteLogEntry(ex.Message + ETR_VersionString(), "ETR_FlowAccDinfM", False)
             ETR_FlowAccDinfM = False
+        Finally
+            If outdirectRaster IsNot Nothing Then
+                Call outdirectRaster.ComputeStatsAndClose()
+                Call outdirectRaster.deleteRaster()
+            End If
         End Try
     End Function
 
@@ -1432,12 +1449,13 @@ dbNextBlock:
                     ' Above the threshold these Dinf receivers get no flow but are still
                     ' decremented, because their donor counts were built from Dinf directions and
                     ' include this cell. Without the decrement they would never reach 0. These
-                    ' decrements do not add to updateCount.
+                    ' decrements also add to updateCount.
                     If fac > 0 Then
                         If (ia >= 0 And ia <= blockW - 1) And (ib >= 0 And ib <= blockH - 1) Then
                             Dim curPos As Integer
                             curPos = ia + ib * blockW
                             tempGrid(curPos) = tempGrid(curPos) - 1
+                            updateCount = updateCount + 1
                             If tempGrid(curPos) = 0 Then
                                 If ib >= iTop And ib <= blockH - 1 - iBottom Then
                                     result = ETR_CellDinfAccM(ia, ib, dirInfGrid, dir8Grid, tempGrid, resultGrid, threshHold, blockW, blockH, iTop, iBottom, updateCount)
@@ -1451,6 +1469,7 @@ dbNextBlock:
                             Dim curPos As Integer
                             curPos = ic + id * blockW
                             tempGrid(curPos) = tempGrid(curPos) - 1
+                            updateCount = updateCount + 1
                             If tempGrid(curPos) = 0 Then
                                 If id >= iTop And id <= blockH - 1 - iBottom Then
                                     result = ETR_CellDinfAccM(ic, id, dirInfGrid, dir8Grid, tempGrid, resultGrid, threshHold, blockW, blockH, iTop, iBottom, updateCount)
