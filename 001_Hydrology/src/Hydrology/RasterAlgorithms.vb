@@ -885,7 +885,7 @@ Partial Friend Module RasterAlgorithms
                                     iY = i + jMove(i1)
                                     If iX >= 0 And iX <= columns - 1 Then
                                         'proceed
-                                        If iY >= 0 And iY + j1 <= nRead - 1 Then
+                                        If iY + j1 >= 0 And iY + j1 <= nRead - 1 Then
                                             'proceed
                                             inX = iX + ((iY + j1) * columns)
                                             thisVal = AttrTable(inX)
