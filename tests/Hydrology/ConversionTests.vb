@@ -160,6 +160,26 @@ Public Class ConversionTests
     End Sub
 
     <Test>
+    Public Sub ChangeNoDataWhenNoDataIsNoExactSingle()
+        ' Float64 rasters whose nodata values, -9999.9 and 0.1, have no exact Single.
+        Dim a() As Double = {1, -9999.9, 3, -9999.9}
+        Dim sOut As String = WriteTif(Path.Combine(sDir, "copy.tif"), 2, 2, a, DataType.GDT_Float64, Grid(1000, 2000, 10), -9999.9)
+        Dim oCopy As clsRaster = OpenForUpdate(sOut)
+        Assert.IsTrue(RasterCalculator.ETR_ReplaceNoData(oCopy, Nothing, 7, Nothing))
+        oCopy.CloseDataset()
+        Assert.AreEqual(New Single() {1, 7, 3, 7}, ReadSingles(sOut))
+
+        WriteTif(sOut, 2, 2, a, DataType.GDT_Float64, Grid(1000, 2000, 10), -9999.9)
+        Dim sB As String = WriteTif(Path.Combine(sDir, "b.tif"), 2, 2, New Double() {10, 20, 30, 0.1}, DataType.GDT_Float64, Grid(1000, 2000, 10), 0.1)
+        Dim oB As New clsRaster(sB)
+        oCopy = OpenForUpdate(sOut)
+        Assert.IsTrue(RasterCalculator.ETR_ReplaceNoData(oCopy, oB, 0, Nothing))
+        oCopy.CloseDataset()
+        oB.CloseDataset()
+        Assert.AreEqual(New Single() {1, 20, 3, -9999.9F}, ReadSingles(sOut), "B's nodata cell is not copied")
+    End Sub
+
+    <Test>
     Public Sub FeaturesTo3DTakesHeightsFromTheRaster()
         ' DEM z = 2 * column + 100 * row. A point gets the height of its cell; a line sampled
         ' every 5 m gets a vertex every 5 m, each with the height of the cell it lies on.

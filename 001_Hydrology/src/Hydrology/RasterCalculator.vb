@@ -178,7 +178,7 @@ Module RasterCalculator
                 'Define the parser variable B
                 Call pMuParser.DefineVar(EmbeddedResources.GetString(7229), pMuParserVariableB)
                 pMuParserVariableB.Value = 1
-                dNoDataB = pRB.bandList.Item(0).noDataValue
+                dNoDataB = CSng(pRB.bandList.Item(0).noDataValue)
                 dCellB = pRB.cellSize
                 iDataTypeB = pRB.bandList.Item(0).dataType
                 'get extent of raster
@@ -204,7 +204,7 @@ Module RasterCalculator
                 'Define the parser variable C
                 Call pMuParser.DefineVar(EmbeddedResources.GetString(7334), pMuParserVariableC)
                 pMuParserVariableC.Value = 1
-                dNoDataC = pRC.bandList.Item(0).noDataValue
+                dNoDataC = CSng(pRC.bandList.Item(0).noDataValue)
                 dCellC = pRC.cellSize
                 iDataTypeC = pRC.bandList.Item(0).dataType
                 'get extent of raster
@@ -228,7 +228,7 @@ Module RasterCalculator
                 'Define the parser variable D
                 Call pMuParser.DefineVar(EmbeddedResources.GetString(7337), pMuParserVariableD)
                 pMuParserVariableD.Value = 1
-                dNoDataD = pRD.bandList.Item(0).noDataValue
+                dNoDataD = CSng(pRD.bandList.Item(0).noDataValue)
                 dCellD = pRD.cellSize
                 iDataTypeD = pRD.bandList.Item(0).dataType
                 'get extent of raster
@@ -539,6 +539,9 @@ loop_Next_pixel:
                 ' and the dataset closed only when that write succeeded; otherwise False is
                 ' returned.
                 bResult = pRout.ComputeStatsAndClose()
+            Else
+                Call pRout.CloseDataset()
+                Call pRout.deleteRaster()
             End If
 
             ETR_CalcRasters = bResult
@@ -625,7 +628,7 @@ exitProc:
             'get raster specifications
             lCols = pRaster.sizeX
             lRows = pRaster.sizeY
-            dNodataA = pRaster.bandList.Item(0).noDataValue
+            dNodataA = CSng(pRaster.bandList.Item(0).noDataValue)
             dCellSize = pRaster.cellSize
 
             If pRasterB Is Nothing Then
@@ -651,6 +654,9 @@ exitProc:
                             lProgress += 1
                         Next
                         bResult = pRaster.writeBlock(0, 0, lCols, lRows, fScanlineIn)
+                    Else
+                        ETR_ReplaceNoData = False
+                        Exit Function
                     End If
                 Else
                     'not enough memory, process line by line
@@ -680,6 +686,9 @@ exitProc:
                             bResult = pRaster.writeBlock(0, lY, lCols, 1, fScanlineIn)
                             lProgress += 1
                         Next
+                    Else
+                        ETR_ReplaceNoData = False
+                        Exit Function
                     End If
                 End If
             Else
@@ -702,6 +711,8 @@ exitProc:
                     bResult = RasterResampler.ETR_ResampleRaster(pRasterB, pRasterBres, "Nearest Neighbour", frmProg)
                     If Not bResult Then
                         Call ETR_WriteLogEntry(EmbeddedResources.GetString(7450), EmbeddedResources.GetString(7489), False)
+                        ETR_ReplaceNoData = False
+                        Exit Function
                     End If
                 Else
                     pRasterBres = pRasterB
@@ -731,9 +742,8 @@ exitProc:
                         End If
                     End If
                     bResult = pRaster.readBlock(lOffsetXinB, lY + lOffsetYinB, lColsB, 1, fScanlineIn)
-                    bResult = pRasterBres.readBlock(0, lY, lColsB, 1, fScanlineInB)
-                    ' Only B's read result decides the early exit, because A's read result is
-                    ' overwritten before the test.
+                    If bResult Then bResult = pRasterBres.readBlock(0, lY, lColsB, 1, fScanlineInB)
+                    ' The early exit is taken when either A's or B's read fails.
                     If Not bResult Then
                         ETR_ReplaceNoData = bResult
                         Exit Function
@@ -742,7 +752,7 @@ exitProc:
                         If fScanlineIn(lX) = dNodataA Then
                             ' A cell is filled only where A has no data and B has data. Where both
                             ' lack data, the cell keeps A's no-data value.
-                            If fScanlineInB(lX) <> dNodataB Then
+                            If fScanlineInB(lX) <> CSng(dNodataB) Then
                                 fScanlineIn(lX) = fScanlineInB(lX)
                             End If
                         End If
@@ -756,6 +766,12 @@ exitProc:
         Catch ex As Exception
             Call ETR_WriteLogEntry(ex.Message & GetErrorLocation(), EmbeddedResources.GetString(7489), False)
             ETR_ReplaceNoData = False
+        Finally
+            'release the resampled copy of raster B
+            If Not (pRasterBres Is Nothing) AndAlso Not (pRasterBres Is pRasterB) Then
+                Call pRasterBres.CloseDataset()
+                Call pRasterBres.deleteRaster()
+            End If
         End Try
 
     End Function
