@@ -84,6 +84,15 @@ Public Class SurfaceTests
     End Sub
 
     <Test>
+    Public Sub HillshadeOfASlopeRisingOneCellPerCell()
+        ' Rising south by the cell size per row, the slope is 45 degrees and faces north like a
+        ' gentler one: a sun in the north at 45 degrees lights it fully, one in the south not at all.
+        Dim dem() As Single = Surface(Function(c, r) 10 * r)
+        AssertInner(1, Run(dem, Function(i, o) RasterOperations.ETR_Hillshade(i, o, 0, 45, Nothing)), "sun in the north")
+        AssertInner(0, Run(dem, Function(i, o) RasterOperations.ETR_Hillshade(i, o, 180, 45, Nothing)), "sun in the south")
+    End Sub
+
+    <Test>
     Public Sub CurvatureOfTroughAndBowl()
         ' A trough z = column^2 (10 m cells): second difference 2, so d2z/dx2 = 2 / 100 and the
         ' across-slope direction is straight: plan -200 * 0.01 = -2, tangential +2, profile 0.

@@ -302,11 +302,11 @@ Module RasterFileTools
             ' is defined by the other divisior sign (+ or -)
 
             If ((dTop = 0) And (dBot = 1)) Then
-                dAngle = 0
+                dAngle = 180.0
             ElseIf ((dTop = 1) And (dBot = 0)) Then
                 dAngle = 90.0
             ElseIf ((dTop = 0) And (dBot = -1)) Then
-                dAngle = 180.0
+                dAngle = 0
             ElseIf ((dTop = -1) And (dBot = 0)) Then
                 dAngle = 270.0
             ElseIf ((dTop = 0) And (dBot = 0)) Then
