@@ -163,7 +163,7 @@ Err_RedimNoFlowAreas:
                     lOffsetForDEMWrite = 0
                 End If
 
-                If lBlockFirstLine + lBlockNumberLines > lSizeY Then
+                If lBlockFirstLine + lBlockNumberLines >= lSizeY Then
                     lBlockNumberLines = lSizeY - lBlockFirstLine
                     lEnd = 0
                 Else
@@ -396,7 +396,7 @@ Err_RedimInitElevation:
                     lOffsetForDEMWrite = 0
                 End If
 
-                If lBlockFirstLine + lBlockNumberLines > lSizeY Then
+                If lBlockFirstLine + lBlockNumberLines >= lSizeY Then
                     lBlockNumberLines = lSizeY - lBlockFirstLine
                     lEnd = 0
                 Else
@@ -558,6 +558,10 @@ Err_RedimInitElevation:
             ' cells next to nodata keep their elevation, other cells start at Single.MaxValue. The
             ' passes below read it back from outRaster and lower it.
             bSuccess = ETR_InitElevation(inRaster, outRaster, frmProg)
+            If Not bSuccess Then
+                ETR_FillDepressions = False
+                Exit Function
+            End If
 
             'store DEM information
             lSizeX = inRaster.sizeX
@@ -1263,7 +1267,7 @@ Err_RedimInitElevation:
                         lOffsetForColumnWrite = 0
                     End If
 
-                    If lBlockFirstColumn + lBlockNumberColumns > lSizeX Then
+                    If lBlockFirstColumn + lBlockNumberColumns >= lSizeX Then
                         lBlockNumberColumns = lSizeX - lBlockFirstColumn
                         lColumnEnd = 0
                     Else
@@ -1473,7 +1477,7 @@ Err_RedimInitElevation:
                         lOffsetForColumnWrite = 0
                     End If
 
-                    If lBlockFirstColumn + lBlockNumberColumns > lSizeX Then
+                    If lBlockFirstColumn + lBlockNumberColumns >= lSizeX Then
                         lBlockNumberColumns = lSizeX - lBlockFirstColumn
                         lColumnEnd = 0
                     Else
@@ -1674,7 +1678,7 @@ Err_RedimInitElevation:
                         lOffsetForColumnWrite = 0
                     End If
 
-                    If lBlockFirstColumn + lBlockNumberColumns > lSizeX Then
+                    If lBlockFirstColumn + lBlockNumberColumns >= lSizeX Then
                         lBlockNumberColumns = lSizeX - lBlockFirstColumn
                         lColumnEnd = 0
                     Else
@@ -1873,7 +1877,7 @@ Err_RedimInitElevation:
                         lOffsetForColumnWrite = 0
                     End If
 
-                    If lBlockFirstColumn + lBlockNumberColumns > lSizeX Then
+                    If lBlockFirstColumn + lBlockNumberColumns >= lSizeX Then
                         lBlockNumberColumns = lSizeX - lBlockFirstColumn
                         lColumnEnd = 0
                     Else
