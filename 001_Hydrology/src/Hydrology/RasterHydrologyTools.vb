@@ -105,9 +105,9 @@ Namespace Hydrology
                             oPoint.AddPoint(dX, dY, iFeatureID)
                             oFeature = New OGR.Feature(oFeatDef)
                             iResult = oFeature.SetGeometry(oPoint)
-                            ' Only field indexes above 0 are set; GetFieldIndex gives -1 for a
+                            ' Only field indexes of 0 and above are set; GetFieldIndex gives -1 for a
                             ' missing field.
-                            If iFieldID > 0 Then
+                            If iFieldID >= 0 Then
                                 oFeature.SetField(iFieldID, iFeatureID)
                             End If
                             iResult = outLayer.hLayer.CreateFeature(oFeature)
@@ -162,7 +162,7 @@ LargeRaster:
                                 oPoint.AddPoint(dX, dY, iFeatureID)
                                 oFeature = New OGR.Feature(oFeatDef)
                                 iResult = oFeature.SetGeometry(oPoint)
-                                If iFieldID > 0 Then
+                                If iFieldID >= 0 Then
                                     oFeature.SetField(iFieldID, iFeatureID)
                                 End If
                                 iResult = outLayer.hLayer.CreateFeature(oFeature)
@@ -1447,7 +1447,7 @@ Finish:
                     frmProg.Show()
                     Application.DoEvents()
                 End If
-                ' Only indexes above 0 are set below; GetFieldIndex gives -1 for a missing field.
+                ' Only indexes of 0 and above are set below; GetFieldIndex gives -1 for a missing field.
                 iLinkFieldID = oFeatureDef.GetFieldIndex(EmbeddedResources.GetString(14079))
                 iLinkStartID = oFeatureDef.GetFieldIndex(EmbeddedResources.GetString(14098))
                 iLinkEndID = oFeatureDef.GetFieldIndex(EmbeddedResources.GetString(14117))
@@ -1476,13 +1476,13 @@ Finish:
                                 oFeature = New OGR.Feature(oFeatureDef)
                                 datalen = oGeom.Length()
                                 iResult = oFeature.SetGeometry(oGeom)
-                                If iLinkFieldID > 0 Then
+                                If iLinkFieldID >= 0 Then
                                     oFeature.SetField(iLinkFieldID, tStream.id)
                                 End If
-                                If iLinkStartID > 0 Then
+                                If iLinkStartID >= 0 Then
                                     oFeature.SetField(iLinkStartID, tStream.fromNode)
                                 End If
-                                If iLinkEndID > 0 Then
+                                If iLinkEndID >= 0 Then
                                     oFeature.SetField(iLinkEndID, tStream.toNode)
                                 End If
                                 iResult = outLayer.hLayer.CreateFeature(oFeature)
@@ -1537,13 +1537,13 @@ Finish:
                         oFeature = New OGR.Feature(oFeatureDef)
                         datalen = oGeom.Length()
                         iResult = oFeature.SetGeometry(oGeom)
-                        If iLinkFieldID > 0 Then
+                        If iLinkFieldID >= 0 Then
                             oFeature.SetField(iLinkFieldID, tStream.id)
                         End If
-                        If iLinkStartID > 0 Then
+                        If iLinkStartID >= 0 Then
                             oFeature.SetField(iLinkStartID, tStream.fromNode)
                         End If
-                        If iLinkEndID > 0 Then
+                        If iLinkEndID >= 0 Then
                             oFeature.SetField(iLinkEndID, tStream.toNode)
                         End If
                         iResult = outLayer.hLayer.CreateFeature(oFeature)
@@ -1646,8 +1646,8 @@ Finish:
                                 oGeom.AddPoint(dX, dY, iX)
                                 oFeature = New OGR.Feature(oFeatureDef)
                                 oFeature.SetGeometry(oGeom)
-                                ' Only field indexes above 0 are set.
-                                If iFieldID > 0 Then
+                                ' Only field indexes of 0 and above are set.
+                                If iFieldID >= 0 Then
                                     oFeature.SetField(iFieldID, iX)
                                 End If
                                 iResult = outLayer.hLayer.CreateFeature(oFeature)
@@ -1701,7 +1701,7 @@ LargeRaster:
                                     oGeom.AddPoint(dX, dY, iX)
                                     oFeature = New OGR.Feature(oFeatureDef)
                                     iResult = oFeature.SetGeometry(oGeom)
-                                    If iFieldID > 0 Then
+                                    If iFieldID >= 0 Then
                                         oFeature.SetField(iFieldID, iX)
                                     End If
                                     iResult = outLayer.hLayer.CreateFeature(oFeature)
@@ -1974,7 +1974,7 @@ Finish:
                         End If
                         If oNewGeom IsNot Nothing Then
                             Dim iResult As Integer = oFeature.SetGeometry(oNewGeom)
-                            If iDistField > 0 Then
+                            If iDistField >= 0 Then
                                 oFeature.SetField(iDistField, dSnapDist)
                             End If
                             ' The feature is rewritten in place in the input layer.
@@ -2109,6 +2109,9 @@ Finish:
                 ' D8 directions are needed in both branches: for links and nodes, and as an input
                 ' to the D-infinity accumulation.
                 bSuccess = D8FlowTools.ETR_FlowDirD8(demRaster, dirRaster, frmProg)
+                If Not bSuccess Then
+                    Return False
+                End If
 
                 accName = RasterFileTools.ETR_GetTempRasterName(EmbeddedResources.GetString(4208), "")
                 accPath = sGridPath & EmbeddedResources.GetString(4235) & accName
@@ -2131,6 +2134,9 @@ Finish:
                     dinfNodata = Int32.MinValue
                     bSuccess = dinfDirRaster.createFromRaster(dinfPath, demRaster, 1, dinfNodata, dinfDataType)
                     bSuccess = DinfFlow.ETR_FlowDirDinf(demRaster, dinfDirRaster, frmProg)
+                    If Not bSuccess Then
+                        Return False
+                    End If
                     bSuccess = DinfFlow.ETR_FlowAccDinfM(dinfDirRaster, accRaster, dThreshold, dirRaster, frmProg)
                 Else
                     bSuccess = D8FlowTools.ETR_FlowAccD8(dirRaster, accRaster, frmProg)
@@ -2445,7 +2451,7 @@ Finish:
                             Else
                                 iLeftCols = 1
                             End If
-                            If (nStart + nCount) > nCol Then
+                            If (nStart + nCount) >= nCol Then
                                 nCount = nCol - nStart
                                 iRightCols = 0
                             Else
@@ -2749,7 +2755,7 @@ Finish:
                             Else
                                 iLeftCols = 1
                             End If
-                            If (nStart + nCount) > nCol Then
+                            If (nStart + nCount) >= nCol Then
                                 nCount = nCol - nStart
                                 iRightCols = 0
                             Else
