@@ -147,7 +147,7 @@ UseSlow:
                 End If
                 ' The last block is trimmed to the rows that remain and has no row below it. Every
                 ' other block reads one extra row below for the neighbourhood of its bottom row.
-                If minJ + blockSize > numY Then
+                If minJ + blockSize >= numY Then
                     blockSize = numY - minJ
                     rest = 0
                 Else
@@ -301,7 +301,7 @@ UseSlow:
                 Else
                     offSet = 1
                 End If
-                If minJ + blockSize > numY Then
+                If minJ + blockSize >= numY Then
                     blockSize = numY - minJ
                     rest = 0
                 Else
@@ -447,7 +447,7 @@ UseSlow:
                 Else
                     offSet = 1
                 End If
-                If minJ + blockSize > numY Then
+                If minJ + blockSize >= numY Then
                     blockSize = numY - minJ
                     rest = 0
                 Else
@@ -590,7 +590,7 @@ UseSlow:
                 Else
                     offSet = 1
                 End If
-                If minJ + blockSize > numY Then
+                If minJ + blockSize >= numY Then
                     blockSize = numY - minJ
                     rest = 0
                 Else
@@ -621,7 +621,7 @@ UseSlow:
                 lastVal = lastVal + 1
             Next
 FinishUp:
-            ETR_RasterCurvature = True
+            ETR_RasterCurvature = bRes
 
         Catch ex As Exception
             ETR_WriteLogEntry(ex.Message & GetStackTrace(), "ETR_RasterCurvature", False)
@@ -835,7 +835,7 @@ UseSlow:
                 Else
                     offSet = 1
                 End If
-                If minJ + blockSize > numY Then
+                If minJ + blockSize >= numY Then
                     blockSize = numY - minJ
                     rest = 0
                 Else
@@ -1005,6 +1005,9 @@ UseSlow:
                 End If
                 readBegin = minJ - offSet
                 countRows = blockSize + offSet + rest
+                If readBegin + countRows > numY Then
+                    countRows = numY - readBegin
+                End If
                 ReDim inData(numX * countRows - 1)
                 ReDim outData(numX * blockSize - 1)
                 bRes = inRaster.readBlock(0, readBegin, numX, countRows, inData)
@@ -1430,7 +1433,7 @@ UseSlow:
             Dim countX As Integer = endX - startX
             Dim countY As Integer = endY - startY
 
-            bRes = RasterFileTools.ETR_RedimSingle(inData, numX, numY)
+            bRes = RasterFileTools.ETR_RedimSingle(inData, countX, countY)
             If bRes Then
                 bRes = inRaster.readBlock(startX, startY, countX, countY, inData)
                 ' inExt2 is the map extent of the cells actually read. Points are located relative
@@ -1465,7 +1468,7 @@ UseSlow:
 
                         If pointFX >= inExt2.xMin And pointFX <= inExt2.xMax And pointFY >= inExt2.yMin And pointFY <= inExt2.yMax Then
                             x = CInt(Math.Floor((pointFX - inExt2.xMin) / cellSize))
-                            y = CInt(numY - Math.Floor(((pointFY - inExt2.yMin) / cellSize))) - 1
+                            y = CInt(countY - Math.Floor(((pointFY - inExt2.yMin) / cellSize))) - 1
                             dResults = RasterCellOps.ETR_PointStats(x, y, inData, countX, countY, cellSize,
                                            aXY, noData, onVals)
                             If dResults IsNot Nothing Then
@@ -1940,6 +1943,9 @@ FinishUp:
                     Next
                     If bRes Then
                         Call outRaster.writeBlock(0, 0, numX, numY, j, inData)
+                    Else
+                        ETR_RasterChangeDataType = False
+                        Exit Function
                     End If
                 Next
                 GoTo doneSlow
@@ -2018,6 +2024,7 @@ doneSlow:
             ' get the difference between the two
             Dim tempPath As String = GetTempDirectory()
 
+            Dim bOk As Boolean = False
             ' check on the size
             If Not afterRaster Is Nothing Then
                 Dim rastExt1 As clsExtent = inRaster.getExtent
@@ -2048,9 +2055,9 @@ doneSlow:
                     ' The shared grid uses inRaster's cell size. Each temporary raster keeps its
                     ' source's data type and noData.
                     bRes = tempRaster4.createRaster(sTempPath, 1, rastExt3, cellSize, dt1, prjStr1, dNull1)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
                     bRes = RasterResampler.ETR_ResampleRaster(inRaster, tempRaster4, CONST_DEFSAMP, frmProg)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
                     ' inRaster is ByRef, so from here the caller's variable also refers to the
                     ' resampled temporary raster. The same holds for afterRaster below.
                     inRaster = tempRaster4
@@ -2059,9 +2066,9 @@ doneSlow:
                     tempRaster5 = New clsRaster
                     ' Both resampled rasters take inRaster's projection.
                     bRes = tempRaster5.createRaster(sTempPath, 1, rastExt3, cellSize, dt2, prjStr1, dNull2)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
                     bRes = RasterResampler.ETR_ResampleRaster(afterRaster, tempRaster5, CONST_DEFSAMP, frmProg)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
 
                     ' get again
                     afterRaster = tempRaster5
@@ -2099,46 +2106,47 @@ doneSlow:
             Select Case sOption
                 Case "CUTFILL"
                     bRes = ETR_DefineRegions(tempRaster2, outRaster, sRasterOut, "CUTFILL", iZone, frmProg)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
 
                 Case "FILLCUT"
                     bRes = ETR_DefineRegions(tempRaster2, outRaster, sRasterOut, "FILLCUT", iZone, frmProg)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
 
                 Case "BOTH"
                     sTempFile = RasterFileTools.ETR_GetTempRasterName("va", "")
                     sTempPath = tempPath & "\" & sTempFile
                     tempRaster1 = New clsRaster
                     bRes = ETR_DefineRegions(tempRaster2, tempRaster1, sTempPath, "CUTFILL", iZone, frmProg)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
                     sTempFile = RasterFileTools.ETR_GetTempRasterName("va", "")
                     sTempPath = tempPath & "\" & sTempFile
                     tempRaster3 = New clsRaster
                     bRes = ETR_DefineRegions(tempRaster2, tempRaster3, sTempPath, "FILLCUT", iZone, frmProg)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
 
                     ' Under BOTH the final output is created here and receives the merged zones.
                     ' For CUTFILL or FILLCUT alone, ETR_DefineRegions writes it directly.
                     bRes = outRaster.createFromRaster(sRasterOut, inRaster, 1, vMin, bType)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
 
                     bRes = ETR_MergeRasters(tempRaster1, tempRaster3, outRaster, frmProg)
-                    If Not bRes Then Return False
+                    If Not bRes Then GoTo CleanUp
             End Select
 
             If frmProg IsNot Nothing Then
                 frmProg.initOne("Creating Statistics...", "Deriving DEM Difference", 0, 4, 1, 4)
             End If
             ' create statistic table and symbology
-            bRes = ETR_CreateCutFillVat(outRaster, tempRaster2, frmProg)
+            bOk = ETR_CreateCutFillVat(outRaster, tempRaster2, frmProg)
 
+CleanUp:
             ' Each dataset is disposed before its file is deleted, so the GDAL handle on the file
             ' is closed first.
-            If tempRaster4 IsNot Nothing Then
+            If tempRaster4 IsNot Nothing AndAlso tempRaster4.dataset IsNot Nothing Then
                 tempRaster4.dataset.Dispose()
                 bRes = tempRaster4.deleteRaster()
             End If
-            If Not tempRaster5 Is Nothing Then
+            If tempRaster5 IsNot Nothing AndAlso tempRaster5.dataset IsNot Nothing Then
                 tempRaster5.dataset.Dispose()
                 tempRaster5.deleteRaster()
             End If
@@ -2146,15 +2154,15 @@ doneSlow:
                 tempRaster2.dataset.Dispose()
                 bRes = tempRaster2.deleteRaster()
             End If
-            If tempRaster1 IsNot Nothing Then
+            If tempRaster1 IsNot Nothing AndAlso tempRaster1.dataset IsNot Nothing Then
                 tempRaster1.dataset.Dispose()
                 bRes = tempRaster1.deleteRaster()
             End If
-            If tempRaster3 IsNot Nothing Then
+            If tempRaster3 IsNot Nothing AndAlso tempRaster3.dataset IsNot Nothing Then
                 tempRaster3.dataset.Dispose()
                 bRes = tempRaster3.deleteRaster()
             End If
-            Return True
+            Return bOk
 
         Catch ex As Exception
             ETR_WriteLogEntry(ex.Message & GetStackTrace(), "ETR_RasterVolume", False)
@@ -2195,6 +2203,7 @@ doneSlow:
         Dim sTempPath As String
         Dim binit(0) As Boolean
         Dim noData As Double
+        Dim bOk As Boolean = False
 
         Try
 
@@ -2236,6 +2245,7 @@ doneSlow:
             If Not bRes Then Return False
 
             bRes = RasterConversions.ETR_FeaturesToRaster(inLayer, tempRaster1, False, frmProg)
+            If Not bRes Then GoTo CleanUp
 
             If Not frmProg Is Nothing Then
                 frmProg.initOne("Determine elevation difference...", "Deriving Elevation Raster", 0, 5, 1, 2)
@@ -2256,6 +2266,7 @@ doneSlow:
             ' iZone carries on from here into the FILLCUT call below, so the two zone sets never
             ' share a number.
             bRes = ETR_DefineRegions(tempRaster2, tempRaster3, sPath, "CUTFILL", iZone, frmProg)
+            If Not bRes Then GoTo CleanUp
             ' ETR_MergeRasters reads both region rasters after this point.
             tempRaster3.ComputeStats()
 
@@ -2263,6 +2274,7 @@ doneSlow:
             sPath = tempPath & "\" & sTempFile
             tempRaster4 = New clsRaster
             bRes = ETR_DefineRegions(tempRaster2, tempRaster4, sPath, "FILLCUT", iZone, frmProg)
+            If Not bRes Then GoTo CleanUp
             tempRaster4.ComputeStats()
 
             If Not frmProg Is Nothing Then
@@ -2272,13 +2284,17 @@ doneSlow:
             ' The final output starts as an Int16 copy of inRaster's grid with noData -32768. The
             ' merge fills in the zones.
             bRes = outRaster.createFromRaster(sRasterOut, inRaster, 1, vMin, bType)
+            If Not bRes Then GoTo CleanUp
             bRes = ETR_MergeRasters(tempRaster3, tempRaster4, outRaster, frmProg)
+            If Not bRes Then GoTo CleanUp
 
             If Not frmProg Is Nothing Then
                 frmProg.initOne("Creating Statistics...", "Deriving Elevation Raster", 0, 5, 1, 5)
             End If
             ' create statistic table and symbology
             bRes = ETR_CreateCutFillVat(outRaster, tempRaster2, frmProg)
+            bOk = True
+CleanUp:
 
             If tempRaster1 IsNot Nothing Then
                 tempRaster1.dataset.Dispose()
@@ -2288,15 +2304,15 @@ doneSlow:
                 tempRaster2.dataset.Dispose()
                 tempRaster2.deleteRaster()
             End If
-            If tempRaster3 IsNot Nothing Then
+            If tempRaster3 IsNot Nothing AndAlso tempRaster3.dataset IsNot Nothing Then
                 tempRaster3.dataset.Dispose()
                 bRes = tempRaster3.deleteRaster()
             End If
-            If tempRaster4 IsNot Nothing Then
+            If tempRaster4 IsNot Nothing AndAlso tempRaster4.dataset IsNot Nothing Then
                 tempRaster4.dataset.Dispose()
                 bRes = tempRaster4.deleteRaster()
             End If
-            Return True
+            Return bOk
 
         Catch ex As Exception
             ETR_WriteLogEntry(ex.Message & GetStackTrace(), "ETR_CutFillRasterPg", False)
@@ -2539,6 +2555,7 @@ doneSlow:
                     Next
                 Next
                 bRes = finalRaster.writeBlock(0, minJ, numX, rowCount, newVals)
+                If Not bRes Then Return False
                 lastVal = lastVal + 1
             Next
 
@@ -2591,6 +2608,7 @@ doneSlow:
 
             ' create the mask grid
             bRes = ETR_CreateMask(inRaster, maskGrid, sOption, frmProg)
+            If Not bRes Then Return False
             ' The output type is Int16 with noData -32768. Zone numbers are therefore limited to
             ' 1..32767.
             Dim bType As DataType = DataType.GDT_Int16
@@ -2599,6 +2617,7 @@ doneSlow:
 
             ' create output raster
             bRes = outRaster.createFromRaster(sRasterOut, inRaster, 1, vMin, bType)
+            If Not bRes Then Return False
 
             ' flood the grid and assign zone numbers to all regions of contiguous cells
             For i = 0 To numY - 1
