@@ -76,6 +76,17 @@ Public Class ClipTests
     End Sub
 
     <Test>
+    Public Sub ResampleKeepsTheLastColumnAndRowInsideTheOverlap()
+        ' 10 m cells shifted by 3 m (top left 1003, 1997): the overlap ends at x 1060 and y 1940,
+        ' past the centres 1058 and 1942 of the last column and row, so every cell takes the
+        ' input cell under its centre, the same column and row.
+        Dim shifted() As Single = Resample(1003, 1997, 10, N, N)
+        For k As Integer = 0 To shifted.Length - 1
+            Assert.AreEqual(k, shifted(k), "shifted cell " & k)
+        Next
+    End Sub
+
+    <Test>
     Public Sub ResampleRefusesGridsThatDoNotOverlap()
         Dim oIn As clsRaster = Input()
         Dim oOut As clsRaster = OutputGrid(Path.Combine(sDir, "away.tif"), 5000, 5000, 10, 2, 2, DataType.GDT_Float32, -9999)

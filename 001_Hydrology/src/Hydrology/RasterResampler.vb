@@ -58,9 +58,9 @@ Module RasterResampler
                 xOffset = xOffset + 1
             End If
             Dim xMin As Double
-            Dim endx As Integer = CInt(Math.Floor((intersection.xMax - outRaster.xMin) / outRaster.cellSize)) - 1
+            Dim endx As Integer = CInt(Math.Floor((intersection.xMax - outRaster.xMin) / outRaster.cellSize))
             xMin = outRaster.xMin + endx * outRaster.cellSize + (0.5 * outRaster.cellSize)
-            If xStart > intersection.xMax Then
+            If xMin > intersection.xMax Then
                 endx = endx - 1
             End If
             Dim yStart As Double
@@ -72,8 +72,8 @@ Module RasterResampler
                 starty = starty + 1
             End If
             Dim yMin As Double
-            Dim endy As Integer = CInt(Math.Floor((outRaster.yMax - intersection.yMin) / outRaster.cellSize)) - 1
-            yMin = outRaster.yMax - endy * outRaster.cellSize + (0.5 * outRaster.cellSize)
+            Dim endy As Integer = CInt(Math.Floor((outRaster.yMax - intersection.yMin) / outRaster.cellSize))
+            yMin = outRaster.yMax - endy * outRaster.cellSize - (0.5 * outRaster.cellSize)
             If yMin < intersection.yMin Then
                 endy = endy - 1
             End If
@@ -89,10 +89,10 @@ Module RasterResampler
             Dim stripHeight As Integer = 4194304 \ numCols
             ' Each strip holds about 4194304 output cells; for 2000 columns, stripHeight is 2097
             ' rows.
-            Dim numStrips As Integer = numRows \ stripHeight
+            Dim numStrips As Integer = (numRows - 1) \ stripHeight
             Dim stripCtr As Long = 0
-            ' numStrips counts only full strips, so the loop makes one more pass for the remaining
-            ' rows.
+            ' numStrips counts the strips before the last one, so the loop makes one more pass for
+            ' the remaining rows.
             For z = 0 To numStrips
 
                 If Not (IsNothing(frmProg)) Then
@@ -139,6 +139,7 @@ Module RasterResampler
 
                 bOK = outRaster.readBlock(cVal, rVal, cNum, rNum, outGridArray)
                 bOK = inRaster.readBlock(iColStart, iRowStart, iCols, iRows, inGridArray)
+                If Not (bOK) Then Exit For
 
                 'set the values of the output grid from the input grid
                 Dim kernelRows As Double = outRaster.cellSize / inRaster.cellSize
