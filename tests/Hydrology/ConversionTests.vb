@@ -182,14 +182,19 @@ Public Class ConversionTests
     <Test>
     Public Sub FeaturesTo3DTakesHeightsFromTheRaster()
         ' DEM z = 2 * column + 100 * row. A point gets the height of its cell; a line sampled
-        ' every 5 m gets a vertex every 5 m, each with the height of the cell it lies on.
+        ' every 5 m gets a vertex every 5 m, each with the height of the cell it lies on, and so
+        ' do the rings of each polygon of a 25D multipolygon.
         Dim dem(N * N - 1) As Single
         For i As Integer = 0 To dem.Length - 1
             dem(i) = 2 * (i Mod N) + 100 * (i \ N)
         Next
         Dim oDem As clsRaster = FloatRaster(Path.Combine(sDir, "dem.tif"), N, N, dem, 10)
+        Dim pMulti As New Geometry(wkbGeometryType.wkbMultiPolygon25D)
+        pMulti.AddGeometry(MakePolygonZ(Cx(0), Cy(0), 0, Cx(1), Cy(0), 0, Cx(1), Cy(1), 0, Cx(0), Cy(1), 0))
+        pMulti.AddGeometry(MakePolygonZ(Cx(3), Cy(3), 0, Cx(4), Cy(3), 0, Cx(4), Cy(4), 0, Cx(3), Cy(4), 0))
         For Each t In {Tuple.Create("pts", wkbGeometryType.wkbPoint, MakePoint(Cx(3), Cy(2))), _
-                       Tuple.Create("line", wkbGeometryType.wkbLineString, MakeLine(Cx(0), Cy(1), Cx(4), Cy(1)))}
+                       Tuple.Create("line", wkbGeometryType.wkbLineString, MakeLine(Cx(0), Cy(1), Cx(4), Cy(1))), _
+                       Tuple.Create("multi", wkbGeometryType.wkbMultiPolygon25D, pMulti)}
             Dim sIn As String = WriteShape(Path.Combine(sDir, t.Item1 & ".shp"), t.Item2, {t.Item3}, "H", FieldType.OFTReal, {1})
             Dim oLayerA As clsLayer = OpenLayer(sIn)
             Dim oLayerB As New clsLayer()
@@ -201,6 +206,10 @@ Public Class ConversionTests
             Dim g As Geometry = ReadFeatures(sOut, "H")(0).Item1
             If t.Item1 = "pts" Then
                 Assert.AreEqual(206, g.GetZ(0))
+            ElseIf t.Item1 = "multi" Then
+                Dim pRing As Geometry = g.GetGeometryRef(0).GetGeometryRef(0)
+                Assert.AreEqual(9, pRing.GetPointCount())
+                Assert.AreEqual(2, pRing.GetZ(2), 0.000001)
             Else
                 Assert.AreEqual(9, g.GetPointCount())
                 For k As Integer = 0 To 8

@@ -23,7 +23,7 @@ Partial Module RasterConversions
             pPts.Add(New clsTPoint(pGeom.GetX(i), pGeom.GetY(i), pGeom.GetZ(i)))
         Next
         Dim bRing As Boolean = nParts = 0 And iGeomType = wkbGeometryType.wkbLineString AndAlso pPts.Count >= 4 AndAlso _
-                               pPts(0).x = pPts(pPts.Count - 1).x And pPts(0).y = pPts(pPts.Count - 1).y
+                               pPts(0).x = pPts(pPts.Count - 1).x AndAlso pPts(0).y = pPts(pPts.Count - 1).y
         Dim pOutGeom As Geometry
         If bRing Then
             pOutGeom = New Geometry(wkbGeometryType.wkbLinearRing)

@@ -314,7 +314,7 @@ Partial Module RasterConversions
                                 For lCellID = 0 To lPolysAdded - 1
                                     pInRing = pInPart.GetGeometryRef(lCellID)
                                     ringType = pInRing.GetGeometryType()
-                                    If ringType = wkbGeometryType.wkbLineString Or partType = wkbGeometryType.wkbLineString25D Then
+                                    If ringType = wkbGeometryType.wkbLineString Or ringType = wkbGeometryType.wkbLineString25D Then
                                         '*** Define segment length
                                         If dSample > 0 Then
                                             pInRing.Segmentize(dSample)
@@ -515,7 +515,7 @@ Partial Module RasterConversions
                                 For lCellID = 0 To lPolysAdded - 1
                                     pInRing = pInPart.GetGeometryRef(lCellID)
                                     ringType = pInRing.GetGeometryType()
-                                    If ringType = wkbGeometryType.wkbLineString Or partType = wkbGeometryType.wkbLineString25D Then
+                                    If ringType = wkbGeometryType.wkbLineString Or ringType = wkbGeometryType.wkbLineString25D Then
                                         '*** Define segment length
                                         If dSample > 0 Then
                                             pInRing.Segmentize(dSample)
@@ -633,6 +633,7 @@ Partial Module RasterConversions
             ByRef frmProg As frmRun) As Boolean
 
         Dim bSuccess As Boolean = False
+        Dim pNumRas As clsRaster = Nothing
 
         Try
 
@@ -673,6 +674,8 @@ Partial Module RasterConversions
             bSuccess = ETR_IDWCore(pCell, outRaster, dPower, iNumPoints, False, dCutoff, frmProg)
             If bSuccess = True Then
                 bSuccess = outRaster.ComputeStats()
+            Else
+                Return False
             End If
 
             '   Retrieve raster directory
@@ -680,7 +683,7 @@ Partial Module RasterConversions
             '   Define temp rasters for density calculation
             Dim sRasterName As String = ETR_GetTempRasterName(ETR_Construct(4208), String.Empty)
             Dim spRasterLoc As String = spWorkDir & ETR_Construct(4235) & sRasterName
-            Dim pNumRas As clsRaster = New clsRaster
+            pNumRas = New clsRaster
             Dim iDataType As DataType = DataType.GDT_Float32
             Dim dNoData As Single = Single.MinValue
             ' The weight raster copies outRaster's grid, so both rasters index cells identically
@@ -724,6 +727,10 @@ Partial Module RasterConversions
             ' values in outRaster.
             bSuccess = ETR_RasterDiv(outRaster, pNumRas, ETR_Construct(11415), frmProg)
             If bSuccess = False Then
+                If Not pNumRas Is Nothing Then
+                    pNumRas.CloseDataset()
+                    pNumRas.deleteRaster()
+                End If
                 Return False
             End If
 
@@ -737,6 +744,10 @@ Partial Module RasterConversions
         Catch ex As Exception
             ETR_WriteLogEntry(ex.Message & ETR_GetProcedureName(), _
                          ETR_Construct(11284), False)
+            If Not pNumRas Is Nothing Then
+                pNumRas.CloseDataset()
+                pNumRas.deleteRaster()
+            End If
             Return False
         End Try
     End Function
@@ -1259,7 +1270,7 @@ Partial Module RasterConversions
 
             bSuccess = allocRaster.WriteFloatBlock(rasterValue)
 
-            Return True
+            Return bSuccess
 
         Catch ex As Exception
             ETR_WriteLogEntry(ex.Message & ETR_GetProcedureName(), _
@@ -1290,7 +1301,7 @@ Partial Module RasterConversions
         Dim iProgCounter As Integer = 0
 
         '***** Define variables used in views
-        Dim outRaster1 As clsRaster
+        Dim outRaster1 As clsRaster = Nothing
         Dim pMaskTemp As String
         Dim pMaskTempName As String
         Dim pPolyRange As List(Of clsPolyRange)
@@ -1470,6 +1481,11 @@ Partial Module RasterConversions
             ETR_WriteLogEntry(ex.Message & ETR_GetProcedureName(), _
                 ETR_Construct(11728), False)
             Return False
+        Finally
+            If Not outRaster1 Is Nothing Then
+                outRaster1.CloseDataset()
+                outRaster1.deleteRaster()
+            End If
         End Try
     End Function
     ''' <summary>
