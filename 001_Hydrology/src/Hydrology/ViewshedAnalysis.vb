@@ -295,10 +295,10 @@ Module ViewshedAnalysis
 
                     ' set no data
                     Dim i As Integer
-                    ' The no-data value is truncated to a Short before being stored.
+                    ' The no-data value is stored as a Single.
                     For i = 0 To inData.Length - 1
                         If inData(i) = dNoDataIn Then
-                            outData(i) = CShort(dNoDataOut)
+                            outData(i) = CSng(dNoDataOut)
                         Else
                             outData(i) = 0
                         End If
