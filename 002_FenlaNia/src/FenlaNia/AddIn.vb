@@ -100,6 +100,7 @@ lEnabled:
                 ' Modal: this blocks until the settings dialog closes.
                 Dim res As DialogResult = pFrmSettings.ShowDialog
             End If
+            pFrmSettings.Dispose()
 
         End Sub
 
