@@ -94,8 +94,9 @@ Partial Public Class ETSCore
             Return AnalyzePolygonZTIN
 
         Catch ex As Exception
-            ' Callers see only Nothing. The exception is neither logged nor rethrown, and the
+            ' Callers see only Nothing. The exception is logged but not rethrown, and the
             ' "Exit Function" entry is skipped.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + vbTab + ex.Message, sDateTime, True)
             Return Nothing
         End Try
     End Function
@@ -161,6 +162,7 @@ Partial Public Class ETSCore
             Return CleanContourGaps
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + vbTab + ex.Message, sDateTime, True)
             Return Nothing
         End Try
     End Function
@@ -226,6 +228,7 @@ Partial Public Class ETSCore
             Return CleanSpikes
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + vbTab + ex.Message, sDateTime, True)
             Return Nothing
         End Try
     End Function
@@ -288,6 +291,7 @@ Partial Public Class ETSCore
             Return MultiplyZs
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + vbTab + ex.Message, sDateTime, True)
             Return Nothing
         End Try
     End Function
@@ -348,6 +352,7 @@ Partial Public Class ETSCore
             Return OffsetZs
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + vbTab + ex.Message, sDateTime, True)
             Return Nothing
         End Try
     End Function
@@ -418,6 +423,7 @@ Partial Public Class ETSCore
             Return pOutFeatureClass
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + vbTab + ex.Message, sDateTime, True)
             Return Nothing
         End Try
     End Function
@@ -498,6 +504,7 @@ Partial Public Class ETSCore
             Return SplitPolylinesZBySlope
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + vbTab + ex.Message, sDateTime, True)
             Return Nothing
         End Try
     End Function
@@ -552,7 +559,8 @@ Partial Public Class ETSCore
             Return bReleased
 
         Catch ex As Exception
-            ' Any exception becomes False, with no log entry and no rethrow.
+            ' Any exception is logged and becomes False, with no rethrow.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + vbTab + ex.Message, sDateTime, True)
             Return False
         End Try
     End Function
