@@ -156,6 +156,7 @@ Public NotInheritable Class ETSAbout
 
         ' Shown modally. The dialog result is not used.
         Dim ck1 As DialogResult = frmETS_About.ShowDialog()
+        frmETS_About.Dispose()
 
     End Sub
 #End Region
