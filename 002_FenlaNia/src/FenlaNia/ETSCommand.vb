@@ -260,6 +260,7 @@ Public NotInheritable Class ETSCommandAlternative
             If Not (dlg Is Nothing) And Not dlg.Disposing Then
                 Dim m_dr As DialogResult
                 m_dr = dlg.ShowDialog()
+                dlg.Dispose()
 
             End If
         End With
