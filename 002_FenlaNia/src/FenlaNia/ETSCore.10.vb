@@ -97,7 +97,8 @@ NextRaster:
 
         Catch ex As Exception
 
-            ' Exceptions end here without a log entry. Nothing is the only sign of failure.
+            ' Exceptions are logged here and the call returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "ETSCore.WatershedGRID", True)
             Return Nothing
         End Try
     End Function
@@ -181,6 +182,7 @@ NextFeatureClassEx:
 
         Catch ex As Exception
 
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "ETSCore.StreamsAndWatershed", True)
             Return Nothing
         End Try
     End Function
@@ -255,6 +257,7 @@ NextRaster:
 
         Catch ex As Exception
 
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "ETSCore.RasterCalculator", True)
             Return Nothing
         End Try
     End Function
@@ -322,6 +325,7 @@ NextRaster:
 
         Catch ex As Exception
 
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "ETSCore.ReplaceNoData", True)
             Return Nothing
         End Try
     End Function
@@ -410,6 +414,7 @@ NextFeatureClassEx:
 
         Catch ex As Exception
 
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "ETSCore.PointStatistics", True)
             PointStatistics = Nothing
         End Try
     End Function
@@ -491,6 +496,7 @@ NextFeatureClassEx:
 
         Catch ex As Exception
 
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "ETSCore.ZonalStatistics", True)
             Return Nothing
         End Try
     End Function
@@ -561,6 +567,7 @@ NextRaster:
 
         Catch ex As Exception
 
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "ETSCore.FocalStatistics", True)
             FocalStatistics = Nothing
         End Try
     End Function
@@ -647,6 +654,7 @@ NextTin:
 
         Catch ex As Exception
 
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "FenlaNia.ETSCore.Polygon3DCharsEsriTIN", True)
             Return Nothing
         End Try
     End Function
@@ -727,6 +735,7 @@ NextFC:
 
         Catch ex As Exception
 
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "  " & ex.Message, "FenlaNia.ETSCore.Polygon3DCharsPolygonZTIN", True)
             Return Nothing
         End Try
     End Function
