@@ -30,8 +30,8 @@ ByVal dCellSize As Double) As IRasterDataset2
         Dim sFunctionName As String
         Dim bLicense3D As Boolean
         Dim bLicenseSpatial As Boolean
-        ' The whole body sits in one Try. The Catch returns Nothing without writing to the log, so
-        ' an exception leaves no failure entry and no exit entry.
+        ' The whole body sits in one Try. The Catch logs the exception message as a failure entry
+        ' and returns Nothing; no exit entry is written for it.
         Try
             ArcGisHelpers.LogFuncEntry()
             sFunctionName = SF_FI_TIN_TO_RASTER
@@ -100,6 +100,7 @@ ByVal dCellSize As Double) As IRasterDataset2
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_TIN_TO_RASTER, True)
             EsriTinToRaster = Nothing
         End Try
 
@@ -203,6 +204,7 @@ ByVal dCellSize As Double) As IRasterDataset2
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_ADD_3D_RASTER, True)
             FeaturesTo3DRaster = Nothing
         End Try
 
@@ -286,6 +288,7 @@ ByVal dCellSize As Double) As IRasterDataset2
                 FeaturesTo3DESRITin = fcOut
             End If
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_ADD_3D_ESRI_TIN, True)
             FeaturesTo3DESRITin = Nothing
         End Try
 
@@ -355,7 +358,7 @@ ByVal sOutFeature As String, Optional ByVal bVertex As Boolean = False) As IFeat
 
                 LogFile.ET_WriteLogEntry( _
                                       SF_FE_ERROR_EXIT, _
-                                            SF_FI_ADD_3D_ESRI_TIN, False)
+                                            SF_FI_ADD_3D_POLYGONZ, False)
                 FeaturesTo3DPolygonZTin = Nothing
                 Exit Function
 
@@ -366,12 +369,13 @@ ByVal sOutFeature As String, Optional ByVal bVertex As Boolean = False) As IFeat
 
                 LogFile.ET_WriteLogEntry( _
                                           SF_FE_ERROR_EXIT, _
-                                            SF_FI_ADD_3D_ESRI_TIN, False)
+                                            SF_FI_ADD_3D_POLYGONZ, False)
                 FeaturesTo3DPolygonZTin = fcOut
             End If
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_ADD_3D_POLYGONZ, True)
             FeaturesTo3DPolygonZTin = Nothing
         End Try
 
@@ -486,6 +490,7 @@ ByVal sOutFeature As String, Optional ByVal bVertex As Boolean = False) As IFeat
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_SLOPE_ESRI_TIN, True)
             SlopeFromEsriTin = Nothing
         End Try
 
@@ -593,6 +598,7 @@ ByVal sOutFeature As String, Optional ByVal bVertex As Boolean = False) As IFeat
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_SLOPE_POLYGONZ_TIN, True)
             SlopeFromPolygonZTin = Nothing
         End Try
 
@@ -673,6 +679,7 @@ ByVal sOutFeature As String, Optional ByVal bVertex As Boolean = False) As IFeat
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_ASPECT_ESRI_TIN, True)
             AspectFromEsriTin = Nothing
         End Try
 
@@ -752,6 +759,7 @@ ByVal sOutFeature As String, Optional ByVal bVertex As Boolean = False) As IFeat
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_ASPECT_POLYGONZ_TIN, True)
             AspectFromPolygonZTin = Nothing
         End Try
 
@@ -843,6 +851,7 @@ ByVal sOutFeature As String, Optional ByVal bVertex As Boolean = False) As IFeat
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_CONTOUR_FOR_ESRI_TIN, True)
             InterpolateContoursEsriTin = Nothing
         End Try
 
@@ -931,6 +940,7 @@ ByVal sOutFeature As String, Optional ByVal bVertex As Boolean = False) As IFeat
 
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, SF_FI_CONTOUR_FOR_POLYGONZ_TIN, True)
             InterpolateContoursPolygonZTin = Nothing
         End Try
 
