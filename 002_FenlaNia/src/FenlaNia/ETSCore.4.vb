@@ -715,8 +715,8 @@ Partial Public Class ETSCore
                 Return Nothing
             End If
 
-            If (ArcGisHelpers.ET_GetShapeType(observerFeatures) <> EmbeddedResources.GetString(3047)) And _
-            (ArcGisHelpers.ET_GetShapeType(observerFeatures) <> EmbeddedResources.GetString(3030)) Then
+            If (ArcGisHelpers.ET_GetShapeType(targetFeatures) <> EmbeddedResources.GetString(3047)) And _
+            (ArcGisHelpers.ET_GetShapeType(targetFeatures) <> EmbeddedResources.GetString(3030)) Then
                 Call LogFile.ET_WriteLogEntry(EmbeddedResources.GetString(149745), sFuncName, True)
                 Return Nothing
             End If
