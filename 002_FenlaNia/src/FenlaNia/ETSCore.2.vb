@@ -90,9 +90,9 @@ Partial Public Class ETSCore
             Return outTin
 
         Catch ex As Exception
-            ' Any exception lands here, including one from InitializeFunction or the worker. It
-            ' yields Nothing with no log entry, which looks the same to the caller as a rejected
-            ' input.
+            ' Any exception lands here, including one from InitializeFunction or the worker. It is
+            ' logged and yields Nothing, which looks the same to the caller as a rejected input.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function
@@ -176,7 +176,8 @@ Partial Public Class ETSCore
             Return outFeatureClass
 
         Catch ex As Exception
-            ' Every exception becomes Nothing without a log entry, the same as the early returns.
+            ' Every exception is logged and becomes Nothing, the same as the early returns.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function
@@ -246,6 +247,7 @@ Partial Public Class ETSCore
             Return outFeatureClass
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function
@@ -309,6 +311,7 @@ Partial Public Class ETSCore
             Return pOutFeatureClass
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function
@@ -376,6 +379,7 @@ Partial Public Class ETSCore
             Return pOutFeatureClass
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function
@@ -455,6 +459,7 @@ Partial Public Class ETSCore
             ' 13. Create Return
             Return pOutFeatureClass
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function
@@ -536,6 +541,7 @@ Partial Public Class ETSCore
             Return pOutFeatureClass
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function
@@ -599,6 +605,7 @@ Partial Public Class ETSCore
             Return outFeatureClass
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function
@@ -681,8 +688,9 @@ Partial Public Class ETSCore
             ' 13. Create Return
             Return outputRaster
         Catch ex As Exception
-            ' An exception from the name check or the worker ends here. The caller gets Nothing
-            ' and no log entry is written.
+            ' An exception from the name check or the worker ends here. It is logged and the
+            ' caller gets Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
     End Function

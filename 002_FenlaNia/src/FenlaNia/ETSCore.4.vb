@@ -131,8 +131,9 @@ Partial Public Class ETSCore
             Return bProcessSuccessful
 
         Catch ex As Exception
-            ' Any exception, whether from the calculator, the file write or logging, becomes a
-            ' plain False with no log entry. A False result alone does not tell the cause.
+            ' Any exception, whether from the calculator, the file write or logging, is logged and
+            ' becomes a plain False.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return False
         End Try
 
@@ -245,7 +246,8 @@ Partial Public Class ETSCore
             Return bProcessSuccessful
 
         Catch ex As Exception
-            ' Any exception becomes a plain False with no log entry.
+            ' Any exception is logged and becomes a plain False.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return False
         End Try
 
@@ -350,8 +352,8 @@ Partial Public Class ETSCore
             Return outFeatClass
 
         Catch ex As Exception
-            ' Any exception becomes Nothing with no log entry, so callers must treat Nothing as a
-            ' failure of unknown cause.
+            ' Any exception is logged and becomes Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
 
@@ -450,7 +452,8 @@ Partial Public Class ETSCore
             Return outFeatClass
 
         Catch ex As Exception
-            ' Any exception becomes Nothing with no log entry.
+            ' Any exception is logged and becomes Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
 
@@ -549,7 +552,8 @@ Partial Public Class ETSCore
             Return outFeatClass
 
         Catch ex As Exception
-            ' Any exception becomes Nothing with no log entry.
+            ' Any exception is logged and becomes Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
 
@@ -643,7 +647,8 @@ Partial Public Class ETSCore
             Return outFeatClass
 
         Catch ex As Exception
-            ' Any exception becomes Nothing with no log entry.
+            ' Any exception is logged and becomes Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
 
@@ -769,8 +774,8 @@ Partial Public Class ETSCore
             Return outFeatClass
 
         Catch ex As Exception
-            ' Any exception becomes Nothing with no log entry, so the caller cannot tell it from
-            ' any other failure.
+            ' Any exception is logged and becomes Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, sFuncName, True)
             Return Nothing
         End Try
 

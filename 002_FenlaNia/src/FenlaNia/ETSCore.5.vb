@@ -104,8 +104,8 @@ Line0:
                 Return functionReturnValue
             End If
         Catch e As Exception
-            ' Callers only see Nothing. Unlike a rejected input, an exception leaves no log entry
-            ' at all.
+            ' Callers only see Nothing. The exception is logged like a failed run.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(149443), True)
             Return Nothing
         End Try
 
@@ -183,7 +183,8 @@ Line0:
                 Return pOutFclass
             End If
         Catch e As Exception
-            ' An exception returns Nothing without any log entry.
+            ' An exception is logged and returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(21706), True)
             Return Nothing
         End Try
 
@@ -256,7 +257,8 @@ Line0:
                 Return pOutFClass
             End If
         Catch e As Exception
-            ' An exception returns Nothing without any log entry.
+            ' An exception is logged and returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(22739), True)
             Return Nothing
         End Try
 
@@ -346,7 +348,8 @@ Line0:
                 Return pOutRasterDataset
             End If
         Catch e As Exception
-            ' An exception returns Nothing without any log entry.
+            ' An exception is logged and returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(30837), True)
             Return Nothing
         End Try
 
@@ -434,7 +437,8 @@ Line0:
                 Return pOutRasterDataset
             End If
         Catch e As Exception
-            ' An exception returns Nothing without any log entry.
+            ' An exception is logged and returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(30701), True)
             Return Nothing
         End Try
 
@@ -525,7 +529,8 @@ Line0:
                 Return pOutRasterDataset
             End If
         Catch e As Exception
-            ' An exception returns Nothing without any log entry.
+            ' An exception is logged and returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(31078), True)
             Return Nothing
         End Try
 
@@ -611,7 +616,8 @@ Line0:
                 Return pOutFClass
             End If
         Catch e As Exception
-            ' An exception returns Nothing without any log entry.
+            ' An exception is logged and returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(149852), True)
             Return Nothing
         End Try
 
@@ -725,7 +731,8 @@ Line0:
                 Return pOutRasterDataset
             End If
         Catch e As Exception
-            ' An exception returns Nothing without any log entry.
+            ' An exception is logged and returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(149889), True)
             Return Nothing
         End Try
 
@@ -827,7 +834,8 @@ Line0:
                 Return pOutRasterDataset
             End If
         Catch e As Exception
-            ' An exception returns Nothing without any log entry.
+            ' An exception is logged and returns Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & e.Message, EmbeddedResources.GetString(150064), True)
             Return Nothing
         End Try
 

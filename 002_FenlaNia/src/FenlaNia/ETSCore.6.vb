@@ -98,7 +98,8 @@ Partial Public Class ETSCore
             End If
 
         Catch ex As Exception
-            ' Any exception ends here with no log entry, the same as a failed check.
+            ' Any exception is logged here and then ends in Nothing, the same as a failed check.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(31483), True)
             Return Nothing
         End Try
 
@@ -188,7 +189,8 @@ Partial Public Class ETSCore
         End If
 
         Catch ex As Exception
-            ' Exceptions end in Nothing without a log entry.
+            ' Exceptions are logged and end in Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(31483), True)
             Return Nothing
         End Try
 
@@ -264,6 +266,7 @@ Partial Public Class ETSCore
             End If
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(39097), True)
             Return Nothing
         End Try
 
@@ -328,6 +331,7 @@ Partial Public Class ETSCore
             End If
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(39352), True)
             Return Nothing
         End Try
     End Function
@@ -392,6 +396,7 @@ Partial Public Class ETSCore
             End If
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(38894), True)
             Return Nothing
         End Try
 
@@ -462,6 +467,7 @@ Partial Public Class ETSCore
             End If
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(150217), True)
             Return Nothing
         End Try
 
@@ -527,6 +533,7 @@ Partial Public Class ETSCore
             End If
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(150254), True)
             Return Nothing
         End Try
 
@@ -596,6 +603,7 @@ Partial Public Class ETSCore
             End If
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(150293), True)
             Return Nothing
         End Try
 
@@ -673,8 +681,9 @@ Partial Public Class ETSCore
             End If
 
         Catch ex As Exception
-            ' Exceptions, including any raised by the shape type check, end in Nothing without a
-            ' log entry.
+            ' Exceptions, including any raised by the shape type check, are logged and end in
+            ' Nothing.
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & ex.Message, EmbeddedResources.GetString(35792), True)
             Return Nothing
         End Try
 
