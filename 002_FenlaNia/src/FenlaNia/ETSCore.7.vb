@@ -88,6 +88,7 @@ Partial Public Class ETSCore
                                                    False)
             Return pNewRaster
         Catch ex As Exception
+            Dim bRetEx As Boolean = LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "ET_RunCommandErrorWriteLog" & ex.Message, "DistanceCostAllocation_Source", True)
             Return Nothing
         End Try
     End Function
@@ -150,6 +151,7 @@ Partial Public Class ETSCore
             Dim bRet21 As Boolean = LogFile.ET_WriteLogEntry("ET_RunCommandError", "None", False)
             Return pNewRaster
         Catch ex As Exception
+            Dim bRetEx As Boolean = LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "ET_RunCommandErrorWriteLog" & ex.Message, "DistanceCostAllocation_Source", True)
             Return Nothing
         End Try
     End Function
@@ -218,6 +220,7 @@ Partial Public Class ETSCore
             Dim bRet21 As Boolean = LogFile.ET_WriteLogEntry("ET_RunCommandError", "None", False)
             Return pNewRaster
         Catch ex As Exception
+            Dim bRetEx As Boolean = LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "ET_RunCommandErrorWriteLog" & ex.Message, "DistanceCostAllocation_Raster", True)
             Return Nothing
         End Try
     End Function
@@ -284,6 +287,7 @@ Partial Public Class ETSCore
             Dim bRet21 As Boolean = LogFile.ET_WriteLogEntry("ET_RunCommandError", "None", False)
             Return pNewRaster
         Catch ex As Exception
+            Dim bRetEx As Boolean = LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "ET_RunCommandErrorWriteLog" & ex.Message, "DistanceCostAllocation_Raster", True)
             Return Nothing
         End Try
     End Function
@@ -343,6 +347,7 @@ Partial Public Class ETSCore
 
             Return pNewRaster
         Catch ex As Exception
+            Dim bRetEx As Boolean = LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "ET_RunCommandErrorWriteLog" & ex.Message, "Spatial_Analysis_Clip_Envelope", True)
             Return Nothing
         End Try
     End Function
@@ -411,6 +416,7 @@ Partial Public Class ETSCore
             Dim bRet21 As Boolean = LogFile.ET_WriteLogEntry("ET_RunCommandError", "None", False)
             Return pNewRaster
         Catch ex As Exception
+            Dim bRetEx As Boolean = LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "ET_RunCommandErrorWriteLog" & ex.Message, "Spatial_Analysis_Clip_Polygon", True)
             Return Nothing
         End Try
     End Function
@@ -476,6 +482,7 @@ Partial Public Class ETSCore
             Dim bRet21 As Boolean = LogFile.ET_WriteLogEntry("ET_RunCommandError", "None", False)
             Return pNewRaster
         Catch ex As Exception
+            Dim bRetEx As Boolean = LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "ET_RunCommandErrorWriteLog" & ex.Message, "Clip_Polygon", True)
             Return Nothing
         End Try
     End Function
@@ -547,6 +554,7 @@ Partial Public Class ETSCore
             Dim bRet21 As Boolean = LogFile.ET_WriteLogEntry("ET_RunCommandError", "None", False)
             Return pNewRaster
         Catch ex As Exception
+            Dim bRetEx As Boolean = LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "ET_RunCommandErrorWriteLog" & ex.Message, "Spatial_Analysis_Smooth_Raster", True)
             Return Nothing
         End Try
     End Function
