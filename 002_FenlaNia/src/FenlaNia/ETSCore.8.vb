@@ -104,7 +104,8 @@ Partial Public Class ETSCore
 			Return CleanBoundaries
 
 		Catch ex As Exception
-			' An exception returns Nothing without writing any log entry.
+			' An exception is written to the log and returns Nothing.
+			LogSurfaceTaskException(ex, pParent)
 			Return Nothing
 		End Try
 	End Function
@@ -189,6 +190,7 @@ Partial Public Class ETSCore
 			Return ChangeRasterType
 
 		Catch ex As Exception
+			LogSurfaceTaskException(ex, pParent)
 			Return Nothing
 		End Try
 	End Function
@@ -271,6 +273,7 @@ Partial Public Class ETSCore
 			Exit Function
 
 		Catch ex As Exception
+			LogSurfaceTaskException(ex, pParent)
 			CreateConstantRaster = Nothing
 		End Try
 	End Function
@@ -345,6 +348,7 @@ Partial Public Class ETSCore
 			Exit Function
 
 		Catch ex As Exception
+			LogSurfaceTaskException(ex, pParent)
 			CreateRandomRaster = Nothing
 		End Try
 	End Function
@@ -405,6 +409,7 @@ Partial Public Class ETSCore
 			Return InvertRaster
 
 		Catch ex As Exception
+			LogSurfaceTaskException(ex, pParent)
 			InvertRaster = Nothing
 		End Try
 	End Function
@@ -483,6 +488,7 @@ Partial Public Class ETSCore
 			Return pRasterDataset
 
 		Catch ex As Exception
+			LogSurfaceTaskException(ex, pParent)
 			Return Nothing
 		End Try
 	End Function
@@ -542,6 +548,7 @@ Partial Public Class ETSCore
 			Return NoFlowAreas
 
 		Catch ex As Exception
+			LogSurfaceTaskException(ex, pParent)
 			NoFlowAreas = Nothing
 		End Try
 	End Function
@@ -604,6 +611,7 @@ Partial Public Class ETSCore
 			Return FillDepressions
 
 		Catch ex As Exception
+			LogSurfaceTaskException(ex, pParent)
 			Return Nothing
 		End Try
 	End Function
@@ -665,9 +673,18 @@ Partial Public Class ETSCore
 			Return FlowDirectionD8
 
 		Catch ex As Exception
+			LogSurfaceTaskException(ex, pParent)
 			Return Nothing
 		End Try
 	End Function
+
+	Private Sub LogSurfaceTaskException(ex As Exception, pParent As String)
+		' Writes the exception text to the log; a failing log write must not escape to the caller.
+		Try
+			LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & ex.Message, pParent, True)
+		Catch
+		End Try
+	End Sub
 
 
 #End Region
