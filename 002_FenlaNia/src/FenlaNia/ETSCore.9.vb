@@ -82,7 +82,9 @@ FlowDirectionDinf_Function_Exit:
 
         Catch ex As Exception
             ' Any exception ends the call with Nothing, the same result as a refused or failed
-            ' run, and no log entry is written for it.
+            ' run, and its message is written to the log.
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
@@ -149,6 +151,8 @@ FlowAccumulation_Function_Exit:
             End If
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
@@ -217,6 +221,8 @@ FlowAccumulation_Function_Exit:
             End If
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
@@ -276,6 +282,8 @@ ExtractOutlets_Function_Exit:
             End If
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
@@ -343,6 +351,8 @@ CreateStreamRaster_Function_Exit:
             End If
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
@@ -413,6 +423,8 @@ StrahlerStreamOrder_Function_Exit:
             End If
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
@@ -481,6 +493,8 @@ StreamLink_Function_Exit:
             End If
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
@@ -547,6 +561,8 @@ StreamLinkRasterToFeatures_Function_Exit:
             End If
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
@@ -643,6 +659,8 @@ SnapPourPoints_Function_Exit:
             End If
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
     End Function
