@@ -17,8 +17,7 @@ Partial Public Class ETSCore
         Dim sErrorMsg As String = String.Empty
         Dim sFxnName As String
 
-        ' Any exception thrown below is caught and discarded, so the caller gets only Nothing,
-        ' with no log entry for it.
+        ' Any exception thrown below is caught and logged, and the caller gets only Nothing.
         Try
             ' Runs before every check, including the null test.
             Call ETTerminateApp()
@@ -87,7 +86,7 @@ Partial Public Class ETSCore
 
             Return pOutTin
         Catch ex As Exception
-
+            Call ET_WriteLogEntry(ex.Message, "ETSCore.BuildEsriTin", True)
         End Try
         Return Nothing
     End Function
@@ -104,7 +103,7 @@ Partial Public Class ETSCore
         Dim pOutFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = Nothing
         Dim sErrorMsg As String = String.Empty
 
-        ' Any exception is caught and discarded, so the caller gets only Nothing.
+        ' Any exception is caught and logged, and the caller gets only Nothing.
         Try
             Call ETTerminateApp()
             Dim sFxnName As String
@@ -147,7 +146,7 @@ Partial Public Class ETSCore
 
             Return pOutFc
         Catch ex As Exception
-
+            Call ET_WriteLogEntry(ex.Message, "ETSCore.BuildPolygonZTin", True)
         End Try
         Return Nothing
     End Function
@@ -162,7 +161,7 @@ Partial Public Class ETSCore
         Dim pOutTin As ESRI.ArcGIS.Geodatabase.ITin = Nothing
         Dim sErrorMsg As String = String.Empty
 
-        ' Any exception is caught and discarded, so the caller gets only Nothing.
+        ' Any exception is caught and logged, and the caller gets only Nothing.
         Try
             Call ETTerminateApp()
             Dim sFxnName As String
@@ -229,7 +228,7 @@ Partial Public Class ETSCore
 
             Return pOutTin
         Catch ex As Exception
-
+            Call ET_WriteLogEntry(ex.Message, "ETSCore.ModifyEsriTin", True)
         End Try
         Return Nothing
     End Function
@@ -246,7 +245,7 @@ Partial Public Class ETSCore
         Dim pOutFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = Nothing
         Dim sErrorMsg As String = String.Empty
 
-        ' Any exception is caught and discarded, so the caller gets only Nothing.
+        ' Any exception is caught and logged, and the caller gets only Nothing.
         Try
             Call ETTerminateApp()
             Dim sFxnName As String
@@ -294,7 +293,7 @@ Partial Public Class ETSCore
 
             Return pOutFc
         Catch ex As Exception
-
+            Call ET_WriteLogEntry(ex.Message, "ETSCore.ModifyPolygonZTin", True)
         End Try
         Return Nothing
     End Function
@@ -309,7 +308,7 @@ Partial Public Class ETSCore
         Dim pOutRaster As ESRI.ArcGIS.Geodatabase.IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
-        ' Any exception is caught and discarded, so the caller gets only Nothing.
+        ' Any exception is caught and logged, and the caller gets only Nothing.
         Try
             Call ETTerminateApp()
             Dim sFxnName As String
@@ -365,7 +364,7 @@ Partial Public Class ETSCore
             Return pOutRaster
 
         Catch ex As Exception
-
+            Call ET_WriteLogEntry(ex.Message, "ETSCore.ContoursToRaster", True)
         End Try
         Return Nothing
     End Function
@@ -380,7 +379,7 @@ Partial Public Class ETSCore
         Dim pOutRaster As ESRI.ArcGIS.Geodatabase.IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
-        ' Any exception is caught and discarded, so the caller gets only Nothing.
+        ' Any exception is caught and logged, and the caller gets only Nothing.
         Try
             Call ETTerminateApp()
             Dim sFxnName As String : sFxnName = "ETSCore.ContoursToRaster"
@@ -434,7 +433,7 @@ Partial Public Class ETSCore
             End If
             Return pOutRaster
         Catch ex As Exception
-
+            Call ET_WriteLogEntry(ex.Message, "ETSCore.IDW", True)
         End Try
 
         Return Nothing
@@ -451,7 +450,7 @@ Partial Public Class ETSCore
         Dim pOutRaster As ESRI.ArcGIS.Geodatabase.IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
-        ' Any exception is caught and discarded, so the caller gets only Nothing.
+        ' Any exception is caught and logged, and the caller gets only Nothing.
         Try
             Call ETTerminateApp()
             Dim sFxnName As String : sFxnName = "ETSCore.ContoursToRaster"
@@ -525,7 +524,7 @@ Partial Public Class ETSCore
             End If
             Return pOutRaster
         Catch ex As Exception
-
+            Call ET_WriteLogEntry(ex.Message, "ETSCore.Density", True)
         End Try
         Return Nothing
 
@@ -543,7 +542,7 @@ Partial Public Class ETSCore
         Dim pOutFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = Nothing
         Dim sErrorMsg As String = String.Empty
 
-        ' Any exception is caught and discarded, so the caller gets only Nothing.
+        ' Any exception is caught and logged, and the caller gets only Nothing.
         Try
             Call ETTerminateApp()
             Dim sFxnName As String
@@ -595,7 +594,7 @@ Partial Public Class ETSCore
 
             Return pOutFc
         Catch ex As Exception
-
+            Call ET_WriteLogEntry(ex.Message, "ETSCore.ESRITin2PolygonZTin", True)
         End Try
         Return Nothing
     End Function
