@@ -85,7 +85,7 @@ Public Class ETSInstaller
         End If
         Dim assemblyLocation As String = Me.GetType.Assembly.Location
         ' Space-separated arguments: "-c", the shortened location, the assembly path and 4.
-        sArguments = "-c" & " " & shortInstallDir & " " & assemblyLocation & " " & "4"
+        sArguments = "-c" & " " & shortInstallDir & " " & """" & assemblyLocation & """" & " " & "4"
         ' Process.Start does not wait, so Install can return before the helper has finished.
         Dim proc As Process = Process.Start(installDir, sArguments)
     End Sub
@@ -113,7 +113,7 @@ Public Class ETSInstaller
             installDir = commMgr & "\registration\regforinstall.exe"
         End If
         Dim assemblyLocation As String = Me.GetType.Assembly.Location
-        sArguments = "-c" & " " & shortInstallDir & " " & assemblyLocation & " " & "4"
+        sArguments = "-c" & " " & shortInstallDir & " " & """" & assemblyLocation & """" & " " & "4"
         Dim proc As Process = Process.Start(installDir, sArguments)
     End Sub
 End Class
