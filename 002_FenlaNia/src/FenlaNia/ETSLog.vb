@@ -89,6 +89,7 @@ Public NotInheritable Class ETSLog
         If Not g_frmLog Is Nothing And Not g_frmLog.Disposing Then
             Dim dr As DialogResult
             dr = g_frmLog.ShowDialog()
+            g_frmLog.Dispose()
         End If
     End Sub
 
