@@ -97,6 +97,7 @@ Public NotInheritable Class ETSRasterCalc
 
 		Dim dr As DialogResult
 		dr = frmRasterCalc.ShowDialog()
+		frmRasterCalc.Dispose()
 	End Sub
 End Class
 End Namespace

@@ -27,7 +27,9 @@ Public MustInherit Class ETSWizardCommand
 
 	Public Overrides Sub OnClick()
 		' A fresh wizard on each click; it runs the step itself.
-		Dim dr As DialogResult = CreateWizard().ShowDialog()
+		Dim pWizard As Form = CreateWizard()
+		Dim dr As DialogResult = pWizard.ShowDialog()
+		pWizard.Dispose()
 	End Sub
 End Class
 End Namespace
