@@ -97,10 +97,12 @@ Public NotInheritable Class ETSRequest
             ' Manual makes the form open at its own Location instead of being centred by Windows.
             g_frmSupport.StartPosition = FormStartPosition.Manual
             g_frmSupport.ShowDialog()
+            g_frmSupport.Dispose()
         Else
             Dim g_frmRequest As New SaveExportForm
             Dim dr As DialogResult
             dr = g_frmRequest.ShowDialog()
+            g_frmRequest.Dispose()
         End If
     End Sub
 
