@@ -255,6 +255,30 @@ Public Class MapToolTests : Inherits MapFixture
     End Sub
 
     <Test>
+    Public Sub VisibilityLineFollowsItsDeletedMarker()
+        ' ETS_DrawVisLine, polled by ArcMap (Enabled) and so bound to the focus map's graphics: a start marker the user
+        ' deletes clears the start point, and the marker put back (an undo) sets it again.
+        DemLayer()
+        Dim pTool As New FenlaNia.ETS_DrawVisLine
+        Dim bEnabled As Boolean = pTool.Enabled
+        pTool.OnClick()
+        Press(pTool, 1015, 1985)
+        MoveTo(pTool, 1045, 1955)
+        Release(pTool, 1045, 1955)
+        Dim pStart As IElement = Nothing
+        For Each pElement As IElement In Graphics()
+            If CStr(CType(pElement, IElementProperties2).CustomProperty) = c_sLSTmColl Then
+                pStart = pElement
+            End If
+        Next
+        CType(pMap, IGraphicsContainer).DeleteElement(pStart)
+        Assert.IsNull(AppGlobals.StartPoint, "the deleted observer")
+        CType(pMap, IGraphicsContainer).AddElement(pStart, 0)
+        Assert.AreEqual({1015.0, 1985.0}, {AppGlobals.StartPoint.X, AppGlobals.StartPoint.Y})
+        Assert.AreEqual(0, boxes.Count, String.Join("|", boxes))
+    End Sub
+
+    <Test>
     Public Sub ObserverMovesAgainstAFixedTarget()
         ' ETS_DrawVisObserver: a click on the surface chosen in the surface combo moves the observer marker; the target
         ' stays, and the line from observer to target goes to the profile window.

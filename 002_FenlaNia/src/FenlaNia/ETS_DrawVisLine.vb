@@ -295,7 +295,7 @@ Public NotInheritable Class ETS_DrawVisLine
     ''' The element's custom property tells whether the start or the end marker was removed;
     ''' elements without it are ignored.
     ''' </summary>
-    Private Sub LineDeleted(ByVal element As IElement)
+    Private Sub LineDeleted(ByVal element As IElement) Handles m_pGraphicsContainerEvents.ElementDeleted
         Try
             Dim pElementProp As IElementProperties2
             Dim sCustProp As String
@@ -319,7 +319,7 @@ Public NotInheritable Class ETS_DrawVisLine
     ''' A re-created start or end marker updates the shared point and rebuilds the profile from the
     ''' marker's geometry.
     ''' </summary>
-    Private Sub LineCreated(ByVal element As IElement)
+    Private Sub LineCreated(ByVal element As IElement) Handles m_pGraphicsContainerEvents.ElementAdded
         Try
             Dim pElementProp As IElementProperties2
             Dim sCustProp As String
@@ -352,7 +352,7 @@ Public NotInheritable Class ETS_DrawVisLine
                 If p3DpTargetLine IsNot Nothing Then
                     If p3DpTargetLine.Length > 0 Then
                         ' The profile is sent only to a window that still exists.
-                        If Not AppGlobals.ProfileForm.IsDisposed Then
+                        If AppGlobals.ProfileForm IsNot Nothing AndAlso Not AppGlobals.ProfileForm.IsDisposed Then
                             AppGlobals.ProfileForm.newVisibilityProfile(p3DpTargetLine)
                         End If
                     End If

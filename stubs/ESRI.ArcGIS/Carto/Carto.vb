@@ -42,7 +42,10 @@ Namespace ESRI.ArcGIS.Carto
         Sub SelectElement(Element As IElement)
         Sub UnselectAllElements()
     End Interface
-    Public Interface IGraphicsContainerEvents_Event : End Interface
+    Public Interface IGraphicsContainerEvents_Event
+        Event ElementAdded(Element As IElement)
+        Event ElementDeleted(Element As IElement)
+    End Interface
     Public Interface ILayer
         Property Name As String
         ReadOnly Property Valid As Boolean
@@ -142,6 +145,8 @@ Namespace ESRI.ArcGIS.Carto
         Public Event ItemDeleted(Item As Object) Implements IActiveViewEvents_Event.ItemDeleted
         Public Event ContentsChanged() Implements IActiveViewEvents_Event.ContentsChanged
         Public Event FocusMapChanged() Implements IActiveViewEvents_Event.FocusMapChanged
+        Public Event ElementAdded(Element As IElement) Implements IGraphicsContainerEvents_Event.ElementAdded
+        Public Event ElementDeleted(Element As IElement) Implements IGraphicsContainerEvents_Event.ElementDeleted
         Public Property Name As String = "Layers" Implements IMap.Name
         Public Property SpatialReference As ISpatialReference Implements IMap.SpatialReference
         Public ReadOnly Property ScreenDisplay As IScreenDisplay = New ScreenDisplayClass Implements IActiveView.ScreenDisplay
@@ -186,9 +191,11 @@ Namespace ESRI.ArcGIS.Carto
         End Sub
         Public Sub AddElement(Element As IElement, zorder As Integer) Implements IGraphicsContainer.AddElement
             m_elements.Add(Element)
+            RaiseEvent ElementAdded(Element)
         End Sub
         Public Sub DeleteElement(Element As IElement) Implements IGraphicsContainer.DeleteElement
             m_elements.Remove(Element) : m_selected.Remove(Element)
+            RaiseEvent ElementDeleted(Element)
         End Sub
         Public Sub Reset() Implements IGraphicsContainer.Reset
             m_cursor = 0
