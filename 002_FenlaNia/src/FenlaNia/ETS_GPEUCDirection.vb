@@ -299,6 +299,7 @@ Public Class ETS_GPEUCDirection
                     pCGPUtil.Delete(pPortalLayer)
                 Else
                     message.AddError(2, OutRasterName & " already exits. Set or enable OverWrite in Geoprocessing Options.")
+                    Exit Sub
                 End If
             End If
 
