@@ -315,6 +315,7 @@ End Property
                     m_GPUtilities.Delete(m_InVar)
                 Else
                     message.AddError(2, sname & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
             pParam = m_paramvarray.Element(2)
