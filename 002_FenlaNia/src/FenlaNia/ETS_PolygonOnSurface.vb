@@ -463,12 +463,21 @@ Public NotInheritable Class ETS_PolygonOnSurface
                 ' The insert is wrapped in one edit operation so that it can be undone as a single
                 ' step. The text passed to StopOperation names that step.
                 m_pEditor.StartOperation()
-                Dim pFeatureCursor As IFeatureCursor = pFeatureClass.Insert(True)
-                Dim pFeatureBuffer As IFeatureBuffer = pFeatureClass.CreateFeatureBuffer()
-                pFeatureBuffer.Shape = pPolygonContour
-                ' The new object ID is kept in this variable.
-                Dim meFeatureOID As Object = pFeatureCursor.InsertFeature(pFeatureBuffer)
-                m_pEditor.StopOperation(EmbeddedResources.aex(73967))
+                Dim pFeatureCursor As IFeatureCursor = Nothing
+                Try
+                    pFeatureCursor = pFeatureClass.Insert(True)
+                    Dim pFeatureBuffer As IFeatureBuffer = pFeatureClass.CreateFeatureBuffer()
+                    pFeatureBuffer.Shape = pPolygonContour
+                    ' The new object ID is kept in this variable.
+                    Dim meFeatureOID As Object = pFeatureCursor.InsertFeature(pFeatureBuffer)
+                    pFeatureCursor.Flush()
+                    m_pEditor.StopOperation(EmbeddedResources.aex(73967))
+                Catch
+                    m_pEditor.AbortOperation()
+                    Throw
+                Finally
+                    ArcGisHelpers.ET_ReleaseObject(CObj(pFeatureCursor))
+                End Try
                 pInvalidAreaColor.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 
                 Exit Sub
@@ -498,11 +507,13 @@ Public NotInheritable Class ETS_PolygonOnSurface
 #Region "Deactivate Event"
     Public Overrides Function Deactivate() As Boolean
         Try
-            m_pEditor.InvertAgent(m_PtMouseActual, 0)
+            If m_pEditor.EditState = esriEditState.esriStateEditing Then
+                m_pEditor.InvertAgent(m_PtMouseActual, 0)
+            End If
             m_PtMouseActual = Nothing
-            Return MyBase.Deactivate()                                          ' virtual method
         Catch ex As Exception
         End Try
+        Return MyBase.Deactivate()                                          ' virtual method
     End Function
 #End Region
 

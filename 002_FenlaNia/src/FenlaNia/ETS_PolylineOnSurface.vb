@@ -403,7 +403,9 @@ Public NotInheritable Class ETS_PolylineOnSurface
 	''' </summary>
 	Public Overrides Function Deactivate() As Boolean
 		Try
-			m_Editor.InvertAgent(m_pCurPoint, 0)
+			If m_Editor.EditState = esriEditState.esriStateEditing Then
+				m_Editor.InvertAgent(m_pCurPoint, 0)
+			End If
 			m_pCurPoint = Nothing
 			Return MyBase.Deactivate()
 		Catch exc As Exception

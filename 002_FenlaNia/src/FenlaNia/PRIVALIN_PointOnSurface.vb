@@ -261,12 +261,21 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
                 ' Wrapping the insert in an edit operation makes it a single undoable step named
                 ' Point On Surface.
                 m_pEditor.StartOperation()
-                pFeatureCursor = pfeaturClass.Insert(True)
-                pFeatureBuff = pfeaturClass.CreateFeatureBuffer
-                pFeatureBuff.Shape = p_Point
-                Dim vInserted As Object = pFeatureCursor.InsertFeature(pFeatureBuff)
-                '' Stop Editing
-                m_pEditor.StopOperation("Point On Surface")
+                pFeatureCursor = Nothing
+                Try
+                    pFeatureCursor = pfeaturClass.Insert(True)
+                    pFeatureBuff = pfeaturClass.CreateFeatureBuffer
+                    pFeatureBuff.Shape = p_Point
+                    Dim vInserted As Object = pFeatureCursor.InsertFeature(pFeatureBuff)
+                    pFeatureCursor.Flush()
+                    '' Stop Editing
+                    m_pEditor.StopOperation("Point On Surface")
+                Catch
+                    m_pEditor.AbortOperation()
+                    Throw
+                Finally
+                    ArcGisHelpers.ET_ReleaseObject(CObj(pFeatureCursor))
+                End Try
 
 
                 'sketch draw

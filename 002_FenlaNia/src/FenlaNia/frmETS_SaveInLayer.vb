@@ -96,6 +96,7 @@ Public Class frmETS_SaveInLayer
         Dim pMap As IMap = pDoc.FocusMap
         Dim ipSpatial As ISpatialReference
         Dim pPointCollection As IPointCollection = Nothing
+        Dim pEdOpen As IEditor = Nothing
         Try
             Dim pID As UID = New UID
             pID.Value = "esriEditor.Editor"
@@ -125,6 +126,7 @@ Public Class frmETS_SaveInLayer
                 ' All inserts fall between StartOperation and StopOperation, so they form one undo
                 ' step named "Add profile".
                 pEd.StartOperation()
+                pEdOpen = pEd
 
                 'create polyline if necessary
                 If sGeom = sPOLYLINE Then
@@ -174,7 +176,10 @@ Public Class frmETS_SaveInLayer
                     pFeatBuf.Shape = pNewPolyline
                     Dim pFeatId As Object = pFeatCur.InsertFeature(pFeatBuf)
                 End If
+                pFeatCur.Flush()
+                ArcGisHelpers.ET_ReleaseObject(CObj(pFeatCur))
                 pEd.StopOperation("Add profile")
+                pEdOpen = Nothing
 
                 ' The redraw runs only after the edit operation is closed.
                 pInvalidArea.Invalidate(ESRI.ArcGIS.Carto.esriScreenCache.esriAllScreenCaches)
@@ -194,6 +199,9 @@ Public Class frmETS_SaveInLayer
             Dim sMsg As String = sERROR + ex.Message + ArcGisHelpers.ET_GetVerString()
             Dim sSource As String = Me.Name + ".AddPoints"
             LogFile.ET_WriteLogEntry(sMsg, sSource, False)
+            If pEdOpen IsNot Nothing Then
+                pEdOpen.AbortOperation()
+            End If
         Finally
             pDoc = Nothing
             pMap = Nothing

@@ -8,6 +8,7 @@ Namespace ESRI.ArcGIS.Editor
         ReadOnly Property Display As IScreenDisplay
         Sub StartOperation()
         Sub StopOperation(menuText As String)
+        Sub AbortOperation()
         Sub InvertAgent(loc As IPoint, hDC As Integer)
     End Interface
     Public Interface IEditLayers
@@ -39,6 +40,10 @@ Namespace ESRI.ArcGIS.Editor
         End Sub
         Public Sub StopOperation(menuText As String) Implements IEditor.StopOperation
             m_open = False : Operations.Add(menuText)
+        End Sub
+        ' An aborted operation is closed and not recorded.
+        Public Sub AbortOperation() Implements IEditor.AbortOperation
+            m_open = False
         End Sub
         ' The snap agent is drawn on ArcMap's screen; the stand-in has no screen to draw on.
         Public Sub InvertAgent(loc As IPoint, hDC As Integer) Implements IEditor.InvertAgent
