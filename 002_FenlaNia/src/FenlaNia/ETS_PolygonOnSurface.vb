@@ -450,15 +450,14 @@ Public NotInheritable Class ETS_PolygonOnSurface
                 Dim pFeatureClass As IFeatureClass = pLayer.FeatureClass
                 pGeoDataset = CType(pFeatureClass, IGeoDataset)
                 m_pSpatialReference = pGeoDataset.SpatialReference
-                ' Stored features get the current edit layer's spatial reference, which may differ
-                ' from the map's. This is the second projection of the same polygon.
-                pPolygonContour.Project(m_pSpatialReference)
-
                 ' The invalid area is filled before the insert and invalidated after it, so every
                 ' screen cache redraws the region of the new shape.
                 pInvalidAreaColor = New InvalidAreaClass
                 pInvalidAreaColor.Display = m_pEditor.Display
                 pInvalidAreaColor.Add(pPolygonContour)
+                ' Stored features get the current edit layer's spatial reference, which may differ
+                ' from the map's. This is the second projection of the same polygon.
+                pPolygonContour.Project(m_pSpatialReference)
 
                 ' The insert is wrapped in one edit operation so that it can be undone as a single
                 ' step. The text passed to StopOperation names that step.

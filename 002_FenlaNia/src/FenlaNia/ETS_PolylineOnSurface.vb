@@ -224,6 +224,10 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			End Select
 		Catch exc As Exception
 			LogFile.ET_WriteLogEntry(exc.Message + ArcGisHelpers.ET_GetVerString(), ETString.ET_SamplePolyline_onKeyDown, False)
+		Finally
+			If frmSample IsNot Nothing Then
+				frmSample.Dispose()
+			End If
 		End Try
 	End Sub
 
@@ -296,6 +300,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 		Dim pGeoDataset As IGeoDataset
 		Dim pUid As UID
 		pUid = New UIDClass
+		Dim bOperationStarted As Boolean = False
 		Try
 			' An Exit Sub inside Try still runs Finally, so the rubber band is cleared even when
 			' no surface is chosen.
@@ -358,24 +363,28 @@ Public NotInheritable Class ETS_PolylineOnSurface
 					Dim pfeatureClass As IFeatureClass = CType(pSurfaceLayer.FeatureClass, IFeatureClass)
 					pGeoDataset = CType(pfeatureClass, IGeoDataset)
 					SpatRef = pGeoDataset.SpatialReference
-					' Projected once more into the spatial reference of the edit layer's feature
-					' class before insertion.
-					pPolyline3D.Project(SpatRef)
 					' The invalid area holds only the new line, so only that part of the display
 					' is redrawn.
 					Dim pInvalidArea As IInvalidArea = New InvalidAreaClass
 					pInvalidArea.Display = m_Editor.Display
 					pInvalidArea.Add(pPolyline3D)
+					' Projected once more into the spatial reference of the edit layer's feature
+					' class before insertion.
+					pPolyline3D.Project(SpatRef)
 					' The insert runs inside one edit operation, so it can be undone as a single
 					' step under the given label.
 					m_Editor.StartOperation()
+					bOperationStarted = True
 					Dim pFeatureCursor As IFeatureCursor
 					pFeatureCursor = pfeatureClass.Insert(True)
 					Dim pFeatureBufferShapeFile As IFeatureBuffer
 					pFeatureBufferShapeFile = pfeatureClass.CreateFeatureBuffer
 					pFeatureBufferShapeFile.Shape = CType(pPolyline3D, IGeometry)
 					pFeatureCursor.InsertFeature(pFeatureBufferShapeFile)
+					pFeatureCursor.Flush()
+					ArcGisHelpers.ET_ReleaseObject(CObj(pFeatureCursor))
 					m_Editor.StopOperation(EtsStrings.LabelPolylineCreateOnSurface)
+					bOperationStarted = False
 					pInvalidArea.Invalidate(CShort(esriScreenCache.esriAllScreenCaches))
 				Else
 					Dim pInvalidArea As IInvalidArea = New InvalidAreaClass
@@ -388,6 +397,9 @@ Public NotInheritable Class ETS_PolylineOnSurface
 		Catch exc As Exception
 			MsgBox(ETString.ET_PolylineOnSurface_msgBox + exc.Message)
 			LogFile.ET_WriteLogEntry(exc.Message + ArcGisHelpers.ET_GetVerString(), ETString.ET_PolylineOnSurface_OnDblClick, False)
+			If bOperationStarted Then
+				m_Editor.AbortOperation()
+			End If
 
 		Finally
 			' Clearing the feedback makes the next click start a new line, whether or not this one
@@ -409,7 +421,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			m_pCurPoint = Nothing
 			Return MyBase.Deactivate()
 		Catch exc As Exception
-
+			Return MyBase.Deactivate()
 		End Try
 	End Function
 

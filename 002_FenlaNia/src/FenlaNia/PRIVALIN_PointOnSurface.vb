@@ -257,7 +257,7 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
                 ' screen cache.
                 pInvalidArea = New InvalidAreaClass
                 pInvalidArea.Display = m_pEditor.Display
-                pInvalidArea.Add(p_Point.Envelope)
+                pInvalidArea.Add(pEnvlop)
                 ' Wrapping the insert in an edit operation makes it a single undoable step named
                 ' Point On Surface.
                 m_pEditor.StartOperation()
