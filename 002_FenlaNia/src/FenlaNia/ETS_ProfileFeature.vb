@@ -382,6 +382,8 @@ Public NotInheritable Class ETS_ProfileFeature
                                     ' work on a copy, not the stored feature geometry.
                                     pShape = pFeature.ShapeCopy
 
+                                    ArcGisHelpers.ET_ReleaseObject(pFeatCursor)
+
                                     Select Case pShape.GeometryType
 
                                         Case esriGeometryType.esriGeometryPolygon
