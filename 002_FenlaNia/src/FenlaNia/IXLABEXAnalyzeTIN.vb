@@ -395,6 +395,7 @@ Public Class IXLABEXAnalyzeTIN
                     _gpUtils.Delete(_arg)
                 Else
                     message.AddError(2, sFCpath & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
             'Light source azimuth
