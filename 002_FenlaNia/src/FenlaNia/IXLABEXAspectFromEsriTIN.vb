@@ -283,7 +283,7 @@ Public Class IXLABEXAspectFromEsriTIN : Implements IGPFunction, IGPToolBackgroun
         m_pInValue = m_gpUtilities.UnpackGPValue(m_pInValue)
       End If
       ' A TIN layer type is opened as a dataset only if it exists, and the other type is decoded
-      ' as a layer. In any other case pTin stays Nothing.
+      ' as a layer. Any other type stops the run.
       If m_pInValue.DataType.Name = "GPTinLayerType" Then
         If (m_gpUtilities.Exists(m_pInValue)) Then
           Dim pDset As IDataset = m_gpUtilities.OpenDataset(m_pInValue)
@@ -294,6 +294,7 @@ Public Class IXLABEXAspectFromEsriTIN : Implements IGPFunction, IGPToolBackgroun
         pTin = pTinLayer.Dataset
       Else
         message.AddError(2, pGPParam.Name & " Is Not A TIN: Please Try Again")
+        Exit Sub
       End If
 
       pGPParam = m_pInParams.Element(1)
@@ -314,6 +315,7 @@ Public Class IXLABEXAspectFromEsriTIN : Implements IGPFunction, IGPToolBackgroun
           m_gpUtilities.Delete(m_pInValue)
         Else
           message.AddError(2, strOutputFeatureClass & " Already Exists: Try Another OutPut Name or Set Overwrite Output to True")
+          Exit Sub
         End If
       End If
 
