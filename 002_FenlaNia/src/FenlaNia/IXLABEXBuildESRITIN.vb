@@ -258,6 +258,7 @@ Public Class IXLABEXBuildESRITIN
                         Dim strConvTinFile As String = pInputVariableValue.GetAsText
                         If strConvTinFile.Contains(EmbeddedResources.GetString(49799)) Then
                             strConvTinFile = WorkspaceTypeResolver.ResolveLayerPath(strConvTinFile)
+                            pMessage = pInputVariableValue.SetAsText(strConvTinFile)
                         End If
 
                         ' create a dataset name from something??? 
