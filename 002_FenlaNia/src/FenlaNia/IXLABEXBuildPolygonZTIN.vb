@@ -53,7 +53,7 @@ Public Class IXLABEXBuildPolygonZTIN
 
     Private ReadOnly Property HelpFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpFile
         Get
-            Return My.Application.Info.DirectoryPath & "ralbeNixTools.chm"
+            Return System.IO.Path.Combine(My.Application.Info.DirectoryPath, "ralbeNixTools.chm")
         End Get
     End Property
 
@@ -421,6 +421,7 @@ Public Class IXLABEXBuildPolygonZTIN
                     pUtil.Delete(inputValue)
                 Else
                     message.AddError(2, outFeatureclassName & ETSfenlaNiaExtension.ETConstants.FCNoOverwrite)
+                    Exit Sub
                 End If
             End If
 
@@ -440,6 +441,7 @@ Public Class IXLABEXBuildPolygonZTIN
                     strHeightField = ETSfenlaNiaExtension.ETConstants.IntinSetZ
                 Else
                     message.AddError(2, ETSfenlaNiaExtension.ETConstants.IntOverwriteZerror)
+                    Exit Sub
                 End If
             End If
 
