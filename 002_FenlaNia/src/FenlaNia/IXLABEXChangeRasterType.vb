@@ -348,6 +348,7 @@ Public Class IXLABEXChangeRasterType
                     gp.Delete(pGPValue)
                 Else
                     message.AddError(2, sOutRasterDS & " - This Output Dataset Already Exists. Use overwrite to replace it.")
+                    Exit Sub
                 End If
             End If
 

@@ -147,9 +147,9 @@ Public Class IXLABEXCleanBoundaries
         Try
 
 
-            ' The definitions are built only once. Execute later replaces arz with the parameter
-            ' values, and after that this line no longer rebuilds it.
-            If arz Is Nothing Then arz = ParameterInfo
+            ' The definitions are rebuilt on every call, because Execute replaces arz with the
+            ' parameter values.
+            arz = ParameterInfo
 
             valReturn = DirectCast(asa, Geoprocessing.IGPUtilities).InternalValidate(arz, paramvalues, updateValues, True, envMgr)
 
@@ -332,6 +332,7 @@ Public Class IXLABEXCleanBoundaries
                     pRaster = pRasterDataset.CreateFullRaster
                 Case Else
                     message.AddError(2, pParam.Name & cNotsupportedRTypeErr)
+                    Exit Sub
             End Select
 
             Dim strOutputDataset As String
@@ -355,6 +356,7 @@ Public Class IXLABEXCleanBoundaries
                     Call DirectCast(asa, Geoprocessing.IGPUtilities).Delete(ary)
                 Else
                     message.AddError(2, strOutputDataset & cExistErr) ' Dataset already exists 
+                    Exit Sub
                 End If
             End If
 

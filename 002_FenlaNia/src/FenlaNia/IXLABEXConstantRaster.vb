@@ -225,6 +225,7 @@ Public Class IXLABEXConstantRaster
                     pGPUtils.Delete(pGPValues)
                 Else
                     message.AddError(2, sOutText0 & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 

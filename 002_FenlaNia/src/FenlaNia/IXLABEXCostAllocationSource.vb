@@ -433,6 +433,7 @@ Public Class IXLABEXCostAllocationSource
                     m_gpUtilities.Delete(m_gpValue)
                 Else
                     message.AddError(2, (newAllocationGrid & sCannotDeleteData))
+                    Exit Sub
                 End If
 
             End If

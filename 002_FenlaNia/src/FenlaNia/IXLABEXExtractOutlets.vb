@@ -322,6 +322,7 @@ Public Class IXLABEXExtractOutlets
                     gpUtils.Delete(m_inputValue)
                 Else
                     message.AddError(2, layerPath & " already exists.")
+                    Exit Sub
                 End If
             End If
 

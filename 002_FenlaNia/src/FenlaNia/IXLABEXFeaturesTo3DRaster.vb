@@ -448,6 +448,7 @@ Public Class IXLABEXFeaturesTo3DRaster
                     CType(m_GPUtilities, IGPUtilities).Delete(m_gpParam)
                 Else
                     message.AddError(2, outputFName + ET_Messages.Dataset_Already_Exists)
+                    Exit Sub
                 End If
             End If
             pGPParam = m_paramvalues.Element(3) '

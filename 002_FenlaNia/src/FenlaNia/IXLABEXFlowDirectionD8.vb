@@ -438,6 +438,7 @@ Public Class IXLABEXFlowDirectionD8
 
                 Else
                     message.AddError(2, LAV_Design_Surface & EmbeddedResources.GetString(50406))
+                    Exit Sub
 
                 End If
             End If

@@ -199,6 +199,7 @@ Public Class IXLABEXNodesEsriTIN
                     pGPUtilities.Delete((pGPValue))
                 Else
                     message.AddError(2, sToolName + " shapefile EXISTS  \  overwrite existing files must be ""checked ON""  \  under Tools-Options-GeoProcessing-Overwrite must be set to ""Checked""")
+                    Exit Sub
                 End If
             End If
 

@@ -325,13 +325,14 @@ Public Class IXLABEXPeaksAndSinksEsriTIN
             strOutputFeature = m_pValue.GetAsText
             pEnvMgrGP = CType(envMgr, IGeoProcessorSettings)
             ' An existing output is deleted only when the overwrite setting is on. Otherwise an
-            ' error is added, but execution carries on.
+            ' error is added and the run ends.
             If m_pUtils.Exists(m_pValue) Then
                 If pEnvMgrGP.OverwriteOutput Then
                     message.AddWarning(strOutputFeature & EmbeddedResources.GetString(50343))
                     m_pUtils.Delete(m_pValue)
                 Else
                     message.AddError(2, strOutputFeature & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 

@@ -307,13 +307,14 @@ CreateOutput:
             ' Check for overwriting the output data (as defined by user in options)
             Dim pGPEnviroment As ESRI.ArcGIS.Geoprocessing.IGeoProcessorSettings = envMgr
             ' With OverwriteOutput set, the existing output is deleted before creation and a
-            ' warning is added. Otherwise an error is added and execution continues.
+            ' warning is added. Otherwise an error is added and the run ends.
             If m_gp.Exists(m_GPValue) Then
                 If pGPEnviroment.OverwriteOutput Then
                     message.AddWarning(pOutFileName & EmbeddedResources.GetSTR(50343))
                     m_gp.Delete(m_GPValue)
                 Else
                     message.AddError(2, pOutFileName & EmbeddedResources.GetSTR(50406)) ' "Output file already exists! Use 'Overwrite' option to overwrite output file" )
+                    Exit Sub
                 End If
             End If
 

@@ -578,6 +578,7 @@ Public Class IXLABEXPointStatistics
                     m_gpUtilities.Delete(m_TmpParameterVals)
                 Else
                     message.AddError(2, strOutPnts + " exists, choose to overwrite output or enter a different file name.")
+                    Exit Sub
                 End If
             End If
 

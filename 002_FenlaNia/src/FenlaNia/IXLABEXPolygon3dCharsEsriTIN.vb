@@ -381,13 +381,14 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
             Dim sText As String = gva.GetAsText()
             Dim geo As IGeoProcessorSettings = CType(envMgr, IGeoProcessorSettings)
             ' An existing output is deleted only when overwrite is enabled in the environment.
-            ' Otherwise an error is added and the run still continues.
+            ' Otherwise an error is added and the run ends.
             If (g_pGPUtils.Exists(gva)) Then
                 If geo.OverwriteOutput Then
                     message.AddWarning(sText & EmbeddedResources.GetString(50343))
                     g_pGPUtils.Delete(gva)
                 Else
                     message.AddError(2, sText & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
             'End Check the Layers.---------------------

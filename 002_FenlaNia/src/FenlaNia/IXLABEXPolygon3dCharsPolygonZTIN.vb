@@ -323,6 +323,7 @@ Public Class IXLABEXPolygon3dCharsPolygonZTIN
                     Call m_gpUtilities.Delete(pGPValue)
                 Else
                     message.AddError(2, pTextOut & pResourceManager.GetString("GPTools_IXLABEXToolConstants_outdatasetDBErr"))
+                    Exit Sub
                 End If
             End If
 

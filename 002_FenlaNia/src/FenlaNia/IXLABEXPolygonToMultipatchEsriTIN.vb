@@ -448,6 +448,7 @@ Namespace FenlaNia
                         _gpUtilities.Delete(gpValue)
                     Else
                         message.AddError(2, outputPath & ETS_Res_Strings.tcErrRExistOveriteIsOff)
+                        Return
                     End If
                 End If
 

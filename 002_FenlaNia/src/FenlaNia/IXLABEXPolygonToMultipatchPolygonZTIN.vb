@@ -453,6 +453,7 @@ Public Class IXLABEXPolygonToMultipatchPolygonZTIN
                     m_pGPUtilities.Delete(m_pInValue3D_Poly)
                 Else
                     message.AddError(2, pOutCad & RasterTools.EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 

@@ -474,6 +474,7 @@ Public Class IXLABEXPolylineZChars
                     m_gpUtilities.Delete(enValue1)
                 Else
                     message.AddError(2, asString & My.Resources.ErrorExists)
+                    Exit Sub
                 End If
             End If
 

@@ -380,6 +380,7 @@ Public Class IXLABEXProfileCurvature
                     m_GPUtilities.Delete(m_inputGPValue)
                 Else
                     message.AddError(2, sOutputPCgrid & EmbeddedResources.GetText(50406))
+                    Exit Sub
                 End If
             End If
 

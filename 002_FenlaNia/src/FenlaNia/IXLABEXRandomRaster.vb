@@ -535,6 +535,7 @@ Public Class IXLABEXRandomRaster
                     pGPUtils.Delete(pGPValues)
                 Else
                     message.AddError(2, pOutText0 & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 

@@ -322,6 +322,7 @@ Public Class IXLABEXRasterAspect
                     z_GPUtilities.Delete(z_ValuePackaged)
                 Else
                     message.AddError(2, pOutRaster & " exists.")
+                    Exit Sub
                 End If
             End If
 

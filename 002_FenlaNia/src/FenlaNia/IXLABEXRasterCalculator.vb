@@ -667,6 +667,7 @@ Public Class IXLABEXRasterCalculator
                     gpUtilities.Delete(gpValue)
                 Else
                     message.AddError(2, rasterDataset & My.Resources.GPMsg_OutputExists)
+                    Exit Sub
                 End If
             End If
 

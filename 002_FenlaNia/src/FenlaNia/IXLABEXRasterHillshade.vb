@@ -373,6 +373,7 @@ Public Class IXLABEXRasterHillshade
                     m_gpUtilities.Delete(pHillshadeVar)
                 Else
                     message.AddError(2, sOutput + " Already Exists and can not be overwritten because overwrite output enviroment is set to false")
+                    Exit Sub
                 End If
             End If
 

@@ -352,6 +352,7 @@ Public Class IXLABEXRasterSlope
                     pGPUtils.Delete(pInGPValue)
                 Else
                     message.AddError(2, output & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
             param = CType(pInParamArray.Element(2), IGPParameter)

@@ -358,6 +358,7 @@ Public Class IXLABEXRasterVolume
           pGPUtilities.Delete(pOutputWSpace)
         Else
           message.AddError(2, outStr + pcnAlreadyEx)
+          Exit Sub
         End If
       End If
 

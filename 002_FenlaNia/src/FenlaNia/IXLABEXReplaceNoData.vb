@@ -441,6 +441,7 @@ Implements IGPToolBackground
                 Else
                     'Dataset exists and overwrite is false, so write error message
                     message.AddError(2, sOutputFile & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 

@@ -519,6 +519,7 @@ Public Class IXLABEXResampleRaster
                     pGPUtilities.Delete(pGPValue)
                 Else
                     message.AddError(2, sOutputDataset + ET_Resources.BASE_FILE_ALREADY_EXISTS)
+                    Exit Sub
                 End If
             End If
 

@@ -281,6 +281,7 @@ Public Class IXLABEXSlopeFromEsriTIN : Implements IGPFunction, IGPToolBackground
 
                 Else
                     message.AddError(2, sOutputFeatureClass & ET.ResourceManager.GetString("GPFunction_Execute_existing_output_error"))
+                    Exit Sub
                 End If
             End If
 

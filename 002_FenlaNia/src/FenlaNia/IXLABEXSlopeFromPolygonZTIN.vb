@@ -300,6 +300,7 @@ Public Class IXLABEXSlopeFromPolygonZTIN
                     myGPUtilities.Delete(myGPValue)
                 Else
                     message.AddError(2, slopeFile & " already exists. Use a different output name or enable overwrite output")
+                    Exit Sub
                 End If
             End If
 

@@ -458,6 +458,7 @@ Public Class IXLABEXSmoothRaster
                     pGPUtilities.Delete(pInArrayRaster)
                 Else
                     message.AddError(2, outRasterFilename & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 

@@ -467,6 +467,7 @@ Public Class IXLABEXSnapPourPoints
           m_pGPUtilities.Delete(m_pInputFeatureLayer)
         Else
           message.AddError(2, strOutput & " Output feature class already exists and overwrite output is FALSE...Exiting")
+          Exit Sub
         End If
       End If
 

@@ -115,6 +115,7 @@ Public Class IXLABEXStrahlerStreamOrder
             If m_gpUtilities.Exists(m_pValueTable) Then
                 If Not pEnvMgr.OverwriteOutput Then
                     message.AddError(2, sLoc + " already exists.")
+                    Exit Sub
                 Else
                     message.AddWarning(sLoc + " will be overwritten.")
                     ' The old output is deleted only when OverwriteOutput is on.

@@ -134,6 +134,7 @@ CALCULATE:
                     m_pGPUtilities.Delete(m_pInputRasterDatasetVariable)
                 Else
                     message.AddError(2, pOutputName & g_msgOverwriteFail)
+                    Exit Sub
                 End If
             End If
 

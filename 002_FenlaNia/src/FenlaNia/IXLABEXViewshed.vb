@@ -457,6 +457,7 @@ Public Class IXLABEXViewshed
           pGPUtilities.Delete(pGPValue)
         Else
           message.AddError(2, outRasterPath & EmbeddedResources.GetString(50406))
+          Exit Sub
         End If
       End If
 

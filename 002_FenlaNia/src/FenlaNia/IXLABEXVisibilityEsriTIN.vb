@@ -517,13 +517,14 @@ Public Class IXLABEXVisibilityEsriTIN
             ' envMgr is read through IGeoProcessorSettings to get the overwrite setting.
             theEnv = envMgr
             ' An existing output is deleted with a warning only when overwrite is enabled.
-            ' Otherwise an error is added, but execution does not stop here.
+            ' Otherwise an error is added and the run ends.
             If (pGPUtils.Exists(pInVal)) Then
                 If (theEnv.OverwriteOutput = True) Then
                     message.AddWarning(strOutput + EmbeddedResources.GetResourceString(50343))
                     pGPUtils.Delete(pInVal)
                 Else
                     message.AddError(2, strOutput + EmbeddedResources.GetResourceString(50406))
+                    Exit Sub
                 End If
             End If
 

@@ -511,6 +511,7 @@ Public Class IXLABEXVisibilityPolygonZTIN
                     pGPUtilities.Delete(pParameterName)
                 Else
                     message.AddError(2, pParameterNameAsText & ": already exists and can not be overwritten.")
+                    Return
                 End If
             End If
 

@@ -482,9 +482,9 @@ Public Class IXLABEXVolumeBetweenRasters
                     message.AddWarning(sOutputRasterName & EmbeddedResources.GetString(50343))
                     pGPUtilities.Delete(m_pGPParam)
                 Else
-                    ' Without overwrite, an error is recorded here, but execution does not stop at
-                    ' this point.
+                    ' Without overwrite, an error is recorded and the run ends.
                     message.AddError(2, sOutputRasterName & EmbeddedResources.GetString(50406))
+                    Return
                 End If
             End If
 

@@ -431,6 +431,7 @@ Public Class IXLABEXVolumeOfPolygonsEsriTIN
                     m_pGPUtilities.Delete(m_value)
                 Else
                     message.AddError(2, strErrorMess & " already exist!")
+                    Exit Sub
                 End If
             End If
 

@@ -436,6 +436,7 @@ Public Class IXLABEXVolumeOfPolygonsPolygonZTIN
                     m_gpUtil.Delete(m_student)
                 Else
                     message.AddError(2, sOutFileClass & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 

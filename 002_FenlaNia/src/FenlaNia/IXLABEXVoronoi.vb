@@ -326,6 +326,7 @@ Public Class IXLABEXVoronoi
           gpUtils.Delete(iValue)
         Else
           message.AddError(2, outName & EmbeddedResources.GetString(50406))
+          Exit Sub
         End If
       End If
       gpParam = DirectCast(pArr.Element(2), IGPParameter)

@@ -385,6 +385,7 @@ SkipAll:
                     bck.Delete(bci)
                 Else
                     message.AddError(2, strOutput_Surface_Raster + " exists and overwrite is not enabled.")
+                    Return
                 End If
             End If
 

@@ -490,6 +490,7 @@ Public Class IXLABEXZonalStatistics
                     gp.Delete(paraValue)
                 Else
                     message.AddError(2, outname & " : This output already exists.")
+                    Exit Sub
                 End If
             End If
             param = paramvalues.Element(3)
