@@ -338,6 +338,7 @@ Public Class IXLABEXCleanContourGaps
                     m_gpUtilities.Delete(pValue)
                 Else
                     message.AddError(2, sOutFCName + EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 
