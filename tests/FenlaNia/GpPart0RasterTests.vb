@@ -11,7 +11,7 @@ Public Class GpPart0RasterTests
     <TestCase("CleanBoundaries", -1, 0, "{dbldem}", "{intdem}")>
     <TestCase("ChangeRasterType", -1, 1, "out.tif", "{dem}", "", "8_Bit_Unsigned")>
     <TestCase("ClipRasterWithPolygons", -1, 2, "out.tif", "{dem}", "{poly}")>
-    <TestCase("ClipRasterWithEnvelope", -1, 1, "out.tif", "{dem}", "", "{dem}")>
+    <TestCase("ClipRasterWithEnvelope", 0, 1, "out.tif", "{dem}", "", "{dem}")>
     <TestCase("ConstantRaster", -1, 4, "0", "", "", "{dem}", "", "10", "5", "Single")>
     <TestCase("RandomRaster", -1, 6, "-1", "", "", "{dem}", "", "10", "1", "2")>
     <TestCase("ContourToRaster", -1, 3, "ten", "{lines}", "", "V", "10")>

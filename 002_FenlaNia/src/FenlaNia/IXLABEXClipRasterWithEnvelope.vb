@@ -231,6 +231,8 @@ Public Class IXLABEXClipRasterWithEnvelope
                                 End Select
 
                                 sPixType = RasterOperations.ETG_GetPixelType(pInRaster, pixelType)
+                                Dim pInProps As IRasterProps = TryCast(pInRaster, IRasterProps)
+                                If pInProps IsNot Nothing Then pInSpatialReference = pInProps.SpatialReference
                                 If pixelType = 99 Then
                                     validateMsgs.ReplaceError(i, 2, param.Name & EmbeddedResources.GetString(52033))
                                 End If
@@ -306,10 +308,14 @@ Public Class IXLABEXClipRasterWithEnvelope
                                         gp.PackGPValue(pValue, pParam2)
                                         ' Validation runs again after the envelope is packed, so
                                         ' the messages reflect the new extent. This replaces
-                                        ' validateMsgs, so any ReplaceError results set earlier in
-                                        ' this loop are not carried into the new object.
+                                        ' validateMsgs, and errors set earlier in this loop are
+                                        ' copied into the new object.
+                                        Dim pPrevMsgs As IGPMessages = validateMsgs
                                         validateMsgs = gp.InternalValidate(parameters, paramvalues, updateValues, True, envMgr)
-                                        If Not ArcGisHelpers.ET_CompareSrefs(pSpatialReference, pGeoData.SpatialReference) Then
+                                        For j As Integer = 0 To i - 1
+                                            If pPrevMsgs.GetMessage(j).IsError() Then validateMsgs.ReplaceError(j, pPrevMsgs.GetMessage(j).ErrorCode, pPrevMsgs.GetMessage(j).Description)
+                                        Next
+                                        If Not ArcGisHelpers.ET_CompareSrefs(pInSpatialReference, pGeoData.SpatialReference) Then
                                             ' A spatial reference mismatch is only a warning, so
                                             ' the tool can still run with the layer's extent.
                                             validateMsgs.ReplaceWarning(i, EmbeddedResources.GetString(61441))
@@ -333,8 +339,12 @@ Public Class IXLABEXClipRasterWithEnvelope
                                         pValue = pGPEnvelope
                                         gp.PackGPValue(pValue, pParam2)
 
+                                        Dim pPrevMsgs As IGPMessages = validateMsgs
                                         validateMsgs = gp.InternalValidate(parameters, paramvalues, updateValues, True, envMgr)
-                                        If Not ArcGisHelpers.ET_CompareSrefs(pSpatialReference, pIEnv.SpatialReference) Then
+                                        For j As Integer = 0 To i - 1
+                                            If pPrevMsgs.GetMessage(j).IsError() Then validateMsgs.ReplaceError(j, pPrevMsgs.GetMessage(j).ErrorCode, pPrevMsgs.GetMessage(j).Description)
+                                        Next
+                                        If Not ArcGisHelpers.ET_CompareSrefs(pInSpatialReference, pIEnv.SpatialReference) Then
                                             validateMsgs.ReplaceWarning(i, EmbeddedResources.GetString(61441))
                                         End If
                                     End If
@@ -344,7 +354,7 @@ Public Class IXLABEXClipRasterWithEnvelope
                         ' same pass, so Case 3 must stay after Cases 0 to 2.
                         Case 3
                             ' If not empty.
-                            If pData IsNot Nothing Then
+                            If pData IsNot Nothing AndAlso pOutParam IsNot Nothing Then
                                 pGPEnvelope = DirectCast(value, IGPEnvelope)
                                 If Not pGPEnvelope Is Nothing Then
                                     If Not pGPEnvelope.Extent.IsEmpty Then
@@ -411,6 +421,7 @@ Public Class IXLABEXClipRasterWithEnvelope
                     pInRasterDS = DirectCast(gp.OpenDataset(value), IRasterDataset2)
                 Case Else
                     message.AddError(2, param.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
             End Select
 
             param = parameters.Element(1)                         '' Dimension a parameter variable.
@@ -429,6 +440,7 @@ Public Class IXLABEXClipRasterWithEnvelope
                     gp.Delete(value)
                 Else
                     message.AddError(2, sOutput & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 
