@@ -168,8 +168,8 @@ Public Class IXLABEXClipRasterWithPolygons
         Dim pExt As IEnvelope = Nothing
         Dim pProjCoord As ISpatialReference = Nothing
         Try
-            ' The definitions are cached on first use. Execute later assigns the run's values to
-            ' this same field.
+            ' The definitions are cached on first use. Execute keeps the run's values in a local
+            ' variable.
             If (pParams Is Nothing) Then
                 pParams = ParameterInfo
             End If
@@ -317,7 +317,7 @@ Public Class IXLABEXClipRasterWithPolygons
         Dim pInputRasterLayer As IRasterLayer = Nothing
         pInpRasDtset2 = Nothing
         Try
-            pParams = paramvalues
+            Dim pParams As IArray = paramvalues
             Call ArcGisHelpers.IXLABEXInitialize()
             '***********************************************************************
             ' Part one, to get the raster dataset to be clipped
@@ -336,6 +336,7 @@ Public Class IXLABEXClipRasterWithPolygons
                 pInpRasDtset2 = pGP.OpenDataset(pRasterInput)
             Else
                 message.AddError(2, pGPParam.Name & " input have correct data type, must be Raster Layer or Dataset.")
+                Exit Sub
             End If
             'set the second parameter on the tool
             pGPParam = pParams.Element(1)
@@ -367,6 +368,7 @@ Public Class IXLABEXClipRasterWithPolygons
                     pGP.Delete(pRasterInput)
                 Else
                     message.AddError(2, sOutRasDsName & " exists!")
+                    Exit Sub
                 End If
             End If
             pGPParam = pParams.Element(2)
