@@ -352,6 +352,7 @@ Shutdown:
                     m_gpUtilities.Delete(m_pGPRasterValue)
                 Else
                     message.AddError(2, pOutRefe & EmbeddedResources.GetString(50406))
+                    Return
                 End If
             End If
 
