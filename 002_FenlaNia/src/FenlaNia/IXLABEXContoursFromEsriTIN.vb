@@ -240,7 +240,7 @@ Public Class IXLABEXContoursFromEsriTIN
                     Dim oclone As ESRI.ArcGIS.esriSystem.IClone = pValue
                     Dim newvalue As IGPValue = oclone.Clone
                     Dim pOutFeatClass As IDEFeatureClass = newvalue
-                    pOutFeatClass.ShapeType = esriGeometryType.esriGeometryPoint
+                    pOutFeatClass.ShapeType = esriGeometryType.esriGeometryPolyline
                     Dim pOutTable As IDETable
                     pOutTable = pOutFeatClass
                     pOutTable.Fields = pFields
@@ -304,6 +304,7 @@ Public Class IXLABEXContoursFromEsriTIN
                 inTin = pTinLayer.Dataset
             Else
                 message.AddError(2, pGPParam.Name & EmbeddedResources.GetDescription(50284))
+                Return
             End If
 
             'Get the output features
@@ -321,6 +322,7 @@ Public Class IXLABEXContoursFromEsriTIN
                     pGP.Delete(pValue)
                 Else
                     message.AddError(2, pOutPath & EmbeddedResources.GetDescription(50406))
+                    Return
                 End If
             End If
 
