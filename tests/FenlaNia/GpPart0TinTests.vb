@@ -106,6 +106,7 @@ Public Class GpPart0TinTests
     <TestCase("BuildESRITINFromPolyZ", -1, 1, "{wide}", "{poly}", "{dir}/ztin.shp", "H")>
     <TestCase("AnalyzeTIN", -1, 0, "{poly}", "{polyz}", "{dir}/an.shp")>
     <TestCase("ContourFromPolyzTIN", -1, 3, "0", "{polyz}", "{dir}/c.shp", "2", "4")>
+    <TestCase("ContourFromPolyzTIN", -1, 2, "0", "{polyz}", "{dir}/c.shp", "2", "4")>
     <TestCase("ContourFromEsriTIN", 0, 3, "-1", "{tin}", "{dir}/c.shp", "2", "4")>
     <TestCase("EdgesPolygonZTIN", -1, 0, "{poly}", "{polyz}", "{dir}/e.shp")>
     <TestCase("PeaksAndSinksPolygonZTIN", -1, 0, "{poly}", "{polyz}", "{dir}/ps.shp")>
@@ -128,6 +129,7 @@ Public Class GpPart0TinTests
     <TestCase("NodesEsriTIN", -1, 1, esriGeometryType.esriGeometryPoint, "z", "{tin}", "{dir}/n.shp", "true")>
     <TestCase("NodesEsriTIN", -1, 1, esriGeometryType.esriGeometryPoint, "2d", "{tin}", "{dir}/n.shp", "false")>
     <TestCase("EdgesPolygonZTIN", -1, 1, esriGeometryType.esriGeometryPolyline, "", "{polyz}", "{dir}/e.shp")>
+    <TestCase("ContourFromPolyzTIN", -1, 1, esriGeometryType.esriGeometryPolyline, "", "{polyz}", "{dir}/c.shp", "2", "4")>
     <TestCase("PeaksAndSinksPolygonZTIN", -1, 1, esriGeometryType.esriGeometryPoint, "", "{polyz}", "{dir}/ps.shp")>
     <TestCase("NodesPolygonZTIN", -1, 1, esriGeometryType.esriGeometryPolyline, "", "{polyz}", "{dir}/n.shp")>
     <TestCase("MultipatchToPolygon", -1, 1, esriGeometryType.esriGeometryPolygon, "", "{mp}", "{dir}/x.gdb/PointsOfInterest")>

@@ -306,15 +306,14 @@ Public Class IXLABEXContoursFromPolygonZTIN
                                 Dim pClone As IClone = CType(m_pInValue, IClone)
                                 Dim pOutValue As IGPValue = CType(pClone.Clone, IGPValue)
                                 Dim pDEFeatureClass As IDEFeatureClass = CType(pOutValue, IDEFeatureClass)
-                                pDEFeatureClass.ShapeType = esriGeometryType.esriGeometryPoint
+                                pDEFeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline
                                 Dim pDETable As IDETable = CType(pDEFeatureClass, IDETable)
                                 pDETable.Fields = CType(pFieldsEdit, IFields)
                                 pOutValue = CType(pDETable, IGPValue)
                                 m_gpUtilities.PackGPValue(pOutValue, pInParam)
                             End If
 
-                        Case 2 'Contour Interval
-                        Case 3 'Skip Contour Interval
+                        Case 2, 3 'Contour Interval, Skip Contour Interval
                             ' CDbl throws on text that is not a number, and the outer Catch turns
                             ' that into the generic validation error; zero and negatives are
                             ' rejected here.
@@ -383,8 +382,9 @@ Public Class IXLABEXContoursFromPolygonZTIN
             ' before the new one is written under the same name.
             If m_gpUtilities.Exists(m_pInValue) Then
                 If pGPSettings.OverwriteOutput = False Then
-                    ' This adds the error but does not return, so the steps below still run.
+                    ' This adds the error and returns, so the steps below do not run.
                     message.AddError(2, sOutFC & EmbeddedResources.LocalizeString(50406))
+                    Exit Sub
                 Else
                     message.AddWarning(sOutFC & EmbeddedResources.LocalizeString(50343))
                     m_gpUtilities.Delete(m_pInValue)
