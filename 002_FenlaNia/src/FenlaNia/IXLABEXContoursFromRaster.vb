@@ -212,6 +212,7 @@ Public Class IXLABEXContoursFromRaster
                     pRasterDataIn = pGPUtilities.OpenDataset(pBackParamvalues)
                 Case Else
                     message.AddError(2, pGPParameter.Name & " is not a valid raster!")
+                    Return
             End Select
             ' Get and check the output feature class
             pGPParameter = pArray.Element(1)
@@ -229,6 +230,7 @@ Public Class IXLABEXContoursFromRaster
                     pGPUtilities.Delete(pBackParamvalues)
                 Else
                     message.AddError(2, strOutput & " already exists, unable to overwrite existing file.")
+                    Return
                 End If
             End If
 
@@ -324,7 +326,7 @@ Public Class IXLABEXContoursFromRaster
 
     Public ReadOnly Property HelpFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpFile
         Get
-            Return My.Application.Info.DirectoryPath & "Help\ETS.chm"
+            Return My.Application.Info.DirectoryPath & "\Help\ETS.chm"
         End Get
     End Property
 
