@@ -352,7 +352,7 @@ Public Class IXLABEXCostAllocationRaster
                                     Return GPMessages
                                 End If
                                 If Not bValidRaster Then
-                                    GPMessages.ReplaceError(i, 2, pInParam.DisplayName & MyConst.ERR_RASTER_FOLDER_NOEXIST)
+                                    GPMessages.ReplaceError(i, 2, pInParam.DisplayName & sValidRaster)
                                     Return GPMessages
                                 End If
                             End If
@@ -446,6 +446,7 @@ Public Class IXLABEXCostAllocationRaster
                 pRasterDataset2 = pGPUtil.OpenDataset(pInValue)
             Else
                 message.AddError(2, pGPParam.Name & MyConst.ERR_INVALID_DATASET_OBJECT)
+                Exit Sub
             End If
 
             pGPParam = paramvalues.Element(2)
@@ -467,6 +468,7 @@ Public Class IXLABEXCostAllocationRaster
                     pGPUtil.Delete(pInValue)
                 Else
                     message.AddError(2, sOutputRaster & MyConst.WARN_DS_EXISTS)
+                    Exit Sub
                 End If
             End If
 
