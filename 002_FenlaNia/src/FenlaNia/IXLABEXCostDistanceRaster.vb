@@ -386,6 +386,7 @@ Public Class IXLABEXCostDistanceRaster
                 rdPt = CType(m_pGPUtil.OpenDataset(m_Value), IRasterDataset2)
             Else
                 message.AddError(2, param.Name & EmbeddedResources.GetString(50284))
+                Exit Sub
             End If
 
             param = m_pParamInfo.Element(2)
@@ -406,6 +407,7 @@ Public Class IXLABEXCostDistanceRaster
                     m_pGPUtil.Delete(m_Value)
                 Else
                     message.AddError(2, strOutFile & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 
