@@ -402,6 +402,7 @@ Public Class IXLABEXCostDistanceSource
                     CType(pUtils, IGPUtilities).Delete(pValue)
                 Else
                     message.AddError(2, strOutputName + EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 
