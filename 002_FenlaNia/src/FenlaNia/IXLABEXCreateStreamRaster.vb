@@ -414,6 +414,7 @@ FinallyExit:
 
             Else
                 message.AddError(2, GPParam.Name & ETS_Resources.My.Resources.IXLABEXCheckInputRasterDataset)
+                Exit Sub
             End If
 
             ' Get the output stream raster
@@ -433,6 +434,7 @@ FinallyExit:
                     m_gpUtilities.Delete(m_value)
                 Else
                     message.AddError(2, sPathStremRaster & ETS_Resources.My.Resources.IXLABEXMessageIsExistAndCheckOverWriteOption)
+                    Exit Sub
                 End If
             End If
 
