@@ -460,12 +460,12 @@ Public Class IXLABEXCutFillEsriTIN
 
         Try
 
-            m_pParamInfo = paramvalues
+            Dim pParamValues As IArray = paramvalues
 
             ArcGisHelpers.bLogMsg()
 
             'get surface parameters
-            pGPParamIn = m_pParamInfo.Element(0)
+            pGPParamIn = pParamValues.Element(0)
             m_value = pGPParamIn.Value
 
             ' A model variable wraps the actual value, so it is unpacked before decoding.
@@ -476,7 +476,7 @@ Public Class IXLABEXCutFillEsriTIN
             m_gpUtilities.DecodeFeatureLayer(m_value, InSurface2FC, Nothing)
 
             'get surface 2 tin  This should be the primary esri tin dataset
-            pGPParamIn = m_pParamInfo.Element(1)
+            pGPParamIn = pParamValues.Element(1)
             m_value = pGPParamIn.Value
 
             If TypeOf m_value Is IGPVariable Then
@@ -497,10 +497,11 @@ Public Class IXLABEXCutFillEsriTIN
 
                 Case Else
                     message.AddError(2, pGPParamIn.Name & ETGPErr_Invalid_Parameter)
+                    Exit Sub
             End Select
 
             'get output feature class name
-            pGPParamIn = m_pParamInfo.Element(2)
+            pGPParamIn = pParamValues.Element(2)
             m_value = pGPParamIn.Value
 
             If TypeOf m_value Is IGPVariable Then
@@ -520,13 +521,14 @@ Public Class IXLABEXCutFillEsriTIN
 
                 Else
                     message.AddError(2, InUF & ETGPErr_Overwrite)
+                    Exit Sub
 
                 End If
 
             End If
 
             'get elevation field parameter
-            pGPParamIn = m_pParamInfo.Element(3)
+            pGPParamIn = pParamValues.Element(3)
             m_value = pGPParamIn.Value
 
             If TypeOf m_value Is IGPVariable Then
@@ -536,7 +538,7 @@ Public Class IXLABEXCutFillEsriTIN
             lInField = m_value.GetAsText
 
             'get fuzzy tolerance
-            pGPParamIn = m_pParamInfo.Element(4)
+            pGPParamIn = pParamValues.Element(4)
             m_value = pGPParamIn.Value
 
             If TypeOf m_value Is IGPVariable Then
