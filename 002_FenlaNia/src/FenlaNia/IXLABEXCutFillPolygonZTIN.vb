@@ -29,8 +29,8 @@ Public Class IXLABEXCutFillPolygonZTIN
     ''' </summary>
     Private pGPValue As IGPValue
     ''' <summary>
-    ''' Built once from ParameterInfo in Validate, but Execute assigns the run's parameter values to
-    ''' it, so a later Validate on the same instance walks those instead.
+    ''' Rebuilt from ParameterInfo on each Validate; Execute assigns the run's parameter values to
+    ''' it.
     ''' </summary>
     Private pEnumVar As IArray
     Private pGPUtilities As IGPUtilities
@@ -218,7 +218,7 @@ Public Class IXLABEXCutFillPolygonZTIN
         Dim pFirstFld As String = String.Empty
 
         Try
-            If pEnumVar Is Nothing Then pEnumVar = IGPFunction_ParameterInfo
+            pEnumVar = IGPFunction_ParameterInfo
 
             ' InternalValidate returns one message per parameter in the same order, which is why
             ' ReplaceError below can use the loop index m.
@@ -410,13 +410,14 @@ Public Class IXLABEXCutFillPolygonZTIN
             Dim env As IGeoProcessorSettings = envMgr
 
             ' An existing output is deleted only when overwriting is enabled; otherwise an error
-            ' is added.
+            ' is added and the run stops.
             If pGPUtilities.Exists(pGPValue) = True Then
                 If env.OverwriteOutput = True Then
                     message.AddWarning(pDriveName & EmbeddedResources.GetString(50343))
                     pGPUtilities.Delete(pGPValue)
                 Else
                     message.AddError(2, pDriveName & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 
