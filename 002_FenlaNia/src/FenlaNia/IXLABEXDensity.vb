@@ -510,6 +510,7 @@ Public Class IXLABEXDensity
                     m_GPUtilities.Delete(m_pValue)
                 Else
                     message.AddError(2, sOutRaster & EmbeddedResources.LoadResString(50406)) 'An output raster layer already exists.  Output raster was not created.
+                    Exit Sub
                 End If
             End If
 
