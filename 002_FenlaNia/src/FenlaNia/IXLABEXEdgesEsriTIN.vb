@@ -356,6 +356,7 @@ Public Class IXLABEXEdgesEsriTIN
                 pTin = pTinLayer.Dataset
             Else
                 message.AddError(2, in_ParamInfo.Name + "-Cannot open the data source.  Incorect parameter or data type for the tool.")
+                Exit Sub
             End If
 
             '//Launch Name of Output FeatureClass (ie Edge_2.shp)
@@ -373,6 +374,7 @@ Public Class IXLABEXEdgesEsriTIN
                     pGPUtilities.Delete((pGPValue))
                 Else
                     message.AddError(2, pToolName + " shapefile EXISTS  \  overwrite existing files must be ""checked ON""  \  under Tools-Options-GeoProcessing-Overwrite must be set to ""Checked""")
+                    Exit Sub
                 End If
             End If
 
