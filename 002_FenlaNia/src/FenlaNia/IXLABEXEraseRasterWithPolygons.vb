@@ -332,9 +332,9 @@ Public Class IXLABEXEraseRasterWithPolygons
             ElseIf m_InputFeatures.DataType.Name = EmbeddedResources.msg(52002) Then 'Raster
                 pInputRasterDataset = m_GPUtilities.OpenDataset(m_InputFeatures)
             Else
-                ' For an unsupported data type the error is added but pInputRasterDataset stays
-                ' Nothing.
+                ' For an unsupported data type the error is added and the run stops.
                 message.AddError(2, pGPParam.Name & EmbeddedResources.msg(50284))
+                Exit Sub
             End If
             Dim pInputFeature As IGPValue
 
@@ -367,6 +367,7 @@ Public Class IXLABEXEraseRasterWithPolygons
                     m_GPUtilities.Delete(pRasterName)
                 Else
                     message.AddError(2, sOutputName & EmbeddedResources.msg(50406))
+                    Exit Sub
                 End If
             End If
 
