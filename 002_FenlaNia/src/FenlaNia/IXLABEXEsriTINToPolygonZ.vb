@@ -640,6 +640,7 @@ Implements IGPFunction, IGPToolBackground
                 '********************
                 message.AddError(2, pGPParameter.Name & EmbeddedResources.GetString(50284))
                 '********************
+                Return
 
             End If
 
@@ -665,6 +666,7 @@ Implements IGPFunction, IGPToolBackground
                     '********************
                     message.AddError(2, strFilename & EmbeddedResources.GetString(50406))
                     '********************
+                    Return
 
                 End If
 
