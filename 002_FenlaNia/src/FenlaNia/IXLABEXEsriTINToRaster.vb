@@ -72,7 +72,7 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
 
     Private ReadOnly Property HelpFile() As String Implements IGPFunction.HelpFile
         Get
-            Return MyServicesModule.Application.Info.DirectoryPath & "OWS.chm"
+            Return System.IO.Path.Combine(MyServicesModule.Application.Info.DirectoryPath, "OWS.chm")
         End Get
     End Property
 
@@ -324,6 +324,7 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
                 pDsTIN = pTINLayer.Dataset
             Else
                 message.AddError(2, pParam.Name & "Error: is not a TIN. Validation failed.")
+                Exit Sub
             End If
 
             pParam = CType(paramvalues.Element(1), IGPParameter)
@@ -344,6 +345,7 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
                     gpUtilities.Delete(pInValDT)
                 Else
                     message.AddError(2, pRasterDT & " Error: already exists! - it will not be overwritten and the ArcGIS GP Process will be terminated.")
+                    Exit Sub
                 End If
             End If
 
