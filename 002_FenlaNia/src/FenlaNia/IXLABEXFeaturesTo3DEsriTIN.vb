@@ -339,6 +339,9 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
                     If m_gpUtilities.Exists(m_gpParameter) Then
                         pDS = CType(m_gpUtilities.OpenDataset(m_gpParameter), IDataset)
                         pTin = CType(pDS, ITin)
+                    Else
+                        message.AddError(2, gpParam.Name & EmbeddedResources.aex(50284))  '" not a TIN"
+                        Exit Sub
                     End If
                 Case EmbeddedResources.aex(50099) 'GPTinLayerType 
 
@@ -346,6 +349,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
                     pTin = pTinLayer.Dataset
                 Case Else
                     message.AddError(2, gpParam.Name & EmbeddedResources.aex(50284))  '" not a TIN"
+                    Exit Sub
             End Select
 
 
@@ -368,6 +372,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
                     m_gpUtilities.Delete(m_gpParameter)
                 Else
                     message.AddError(2, sFC & EmbeddedResources.aex(50406)) '" Already Exists. To overwrite this output please see OverWriteOutput under Geoprocessing/Environments.")
+                    Exit Sub
                 End If
             End If
 
@@ -411,6 +416,9 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
         Catch
             ' Any exception ends the run with a single error that carries Err.Description.
             message.AddError(2, DisplayName & EmbeddedResources.aex(51713) & Err.Description) '" has failed. "
+        Finally
+            ' Let Validate rebuild the parameter definitions on its next call.
+            m_paramvalues = Nothing
         End Try
     End Sub
 
