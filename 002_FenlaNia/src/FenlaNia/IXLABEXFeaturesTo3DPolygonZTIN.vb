@@ -390,6 +390,7 @@ Public Class IXLABEXFeaturesTo3DPolygonZTIN
                     Call pGpHelper.Delete(pInputValue)
                 Else
                     message.AddError(2, sOut_Feat & EmbeddedResources.GetAString(50406))
+                    Exit Sub
                 End If
             End If
 
