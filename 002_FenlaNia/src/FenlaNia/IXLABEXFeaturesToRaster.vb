@@ -393,6 +393,7 @@ Public Class IXLABEXFeaturesToRaster
                     m_GPUtilities.Delete(pInputValue)
                 Else
                     message.AddError(2, outputName & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 
@@ -438,6 +439,9 @@ Public Class IXLABEXFeaturesToRaster
             Dim outUValRaster As IRaster = Nothing
             Dim constantRasterLayer As IRasterLayer = Nothing
             pInputValue = tempLayer.Value
+            If TypeOf pInputValue Is IGPVariable Then
+                pInputValue = m_GPUtilities.UnpackGPValue(pInputValue)
+            End If
 
             ' The constant raster is optional. When it is empty, outUValRaster stays Nothing and
             ' is passed on as Nothing.
