@@ -285,9 +285,9 @@ Public Class IXLABEXFillDepressions
                 Case EmbeddedResources.GetString(52002)
                     InputRasterDataset = m_GPUtilities.OpenDataset(pInputValue)
                 Case Else
-                    ' Adding the error does not end the method, and InputRasterDataset stays
-                    ' Nothing past this point.
+                    ' Any other type adds an error and ends the run.
                     message.AddError(2, pGPParam.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
             End Select
 
             'Parameter 2: Check name of outputs for existence
@@ -303,12 +303,13 @@ Public Class IXLABEXFillDepressions
             Dim gpEnv = CType(envMgr, IGeoProcessorSettings)
             If m_GPUtilities.Exists(pInputValue) = True Then
                 ' An existing output is deleted only when overwrite is enabled. Otherwise an error
-                ' is added and execution goes on.
+                ' is added and execution stops.
                 If gpEnv.OverwriteOutput = True Then
                     message.AddWarning(dName + EmbeddedResources.GetString(50343))
                     m_GPUtilities.Delete(pInputValue)
                 Else
                     message.AddError(2, dName + EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 
