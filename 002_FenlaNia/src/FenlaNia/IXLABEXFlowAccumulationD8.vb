@@ -154,8 +154,8 @@ Public Class IXLABEXFlowAccumulationD8
 
 
         Try
-            ' The parameter definitions are built once and reused on later validations.
-            If pInvarr Is Nothing Then pInvarr = ParameterInfo
+            ' The parameter definitions are rebuilt on every validation.
+            pInvarr = ParameterInfo
 
 
             'Have geoprocessor do basic validation
