@@ -328,6 +328,7 @@ Public Class IXLABEXChangeRasterType
                     pRasterDStemp = gp.OpenDataset(pGPValue)
                 Case Else
                     message.AddError(2, pParameter.Name & " - Incorrect Input Type.")
+                    Exit Sub
             End Select
 
             'Capture the output raster and test whether it already exists

@@ -298,6 +298,7 @@ Public Class IXLABEXExtractOutlets
                 pRDS = CType(gpUtils.OpenDataset(m_inputValue), IRasterDataset2)
             Else
                 message.AddError(2, parameter.Name & " is not or layer.")
+                Exit Sub
             End If
 
             If pRDS Is Nothing Then

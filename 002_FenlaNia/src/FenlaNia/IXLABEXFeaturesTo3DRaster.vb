@@ -431,6 +431,7 @@ Public Class IXLABEXFeaturesTo3DRaster
                 pRasterDs = CType(m_GPUtilities, IGPUtilities).OpenDataset(m_gpParam)
             Else
                 message.AddError(2, pGPParam.Name + ET_Messages.Parameter_Is_Incorrect_Type_End_Function)
+                Exit Sub
             End If
 
             pGPParam = m_paramvalues.Element(2) '

@@ -447,8 +447,7 @@ Public Class IXLABEXFeaturesToRaster
             ' is passed on as Nothing.
             If pInputValue.IsEmpty = False Then
                 ' The parameter may carry either a raster layer or a raster dataset, so the branch
-                ' is chosen by data type name. Any other type adds an error, and outUValRaster
-                ' stays Nothing.
+                ' is chosen by data type name. Any other type adds an error and ends the run.
                 If pInputValue.DataType.Name = "GPRasterLayerType" Then
                     constantRasterLayer = CType(m_GPUtilities.OpenDataset(pInputValue), IRasterLayer)
                     outUValRaster = RasterOperations.ETG_OpenRasterFromLayer(constantRasterLayer)
@@ -457,6 +456,7 @@ Public Class IXLABEXFeaturesToRaster
                     outUValRaster = inputRasterDS.CreateFullRaster
                 Else
                     message.AddError(2, tempLayer.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
                 End If
             End If
 

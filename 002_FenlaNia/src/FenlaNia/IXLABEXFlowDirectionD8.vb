@@ -389,8 +389,7 @@ Public Class IXLABEXFlowDirectionD8
 
             End If
 
-            ' Any data type other than a layer or a dataset adds an error. LAV_IN_Raster_Dataset
-            ' then stays Nothing.
+            ' Any data type other than a layer or a dataset adds an error and ends the run.
             Select Case avz.DataType.Name
 
                 Case EmbeddedResources.GetString(51975)
@@ -405,6 +404,7 @@ Public Class IXLABEXFlowDirectionD8
                 Case Else
 
                     message.AddError(2, LAV_Parameter.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
 
             End Select
 

@@ -312,6 +312,7 @@ Public Class IXLABEXFlowDirectionDinf
 
          Else
             message.AddError(2, gpParam.Name & EmbeddedResources.GetString(50284))
+            Exit Sub
          End If
 
          ' Set a reference to the output raster dataset.
@@ -335,6 +336,7 @@ Public Class IXLABEXFlowDirectionDinf
                DirectCast(gpUtilities, IGPUtilities).Delete(gpValue)
             Else
                message.AddError(2, outrasterName & EmbeddedResources.GetString(50406))
+               Exit Sub
             End If
          End If
 

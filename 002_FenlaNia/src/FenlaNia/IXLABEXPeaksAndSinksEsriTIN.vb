@@ -301,13 +301,15 @@ Public Class IXLABEXPeaksAndSinksEsriTIN
             ' or content is read.
             If TypeOf (m_pValue) Is IGPVariable Then m_pValue = m_pUtils.UnpackGPValue(m_pValue)
             ' A TIN dataset is opened only if it exists, and a TIN layer supplies its own dataset.
-            ' Any other type adds an error but does not stop the run, so pTin can reach the
-            ' processing call as Nothing.
+            ' Any other type adds an error and ends the run.
             If m_pValue.DataType.Name = EmbeddedResources.GetString(50120) Then
                 If m_pUtils.Exists(m_pValue) = True Then
                     Dim pDataset As IDataset
                     pDataset = m_pUtils.OpenDataset(m_pValue)
                     pTin = CType(pDataset, ITin)
+                Else
+                    message.AddError(2, pGPParam.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
                 End If
             ElseIf m_pValue.DataType.Name = EmbeddedResources.GetString(50099) Then
                 Dim pTinLayer As ESRI.ArcGIS.Carto.ITinLayer
@@ -315,6 +317,7 @@ Public Class IXLABEXPeaksAndSinksEsriTIN
                 pTin = pTinLayer.Dataset
             Else
                 message.AddError(2, pGPParam.Name & EmbeddedResources.GetString(50284))
+                Exit Sub
             End If
 
             '2. Get pit point featureclass from output field 

@@ -282,8 +282,7 @@ CreateOutput:
             If TypeOf m_GPValue Is IGPVariable Then
                 m_GPValue = m_gp.UnpackGPValue(m_GPValue)
             End If
-            ' For any other data type an error is added, but the run continues with
-            ' pInRasterDataset still Nothing.
+            ' For any other data type an error is added and the run ends.
             Select Case (m_GPValue.DataType.Name)
                 Case EmbeddedResources.GetSTR(51975) ' Raster
                     InputRasterLayer = m_gp.OpenDataset(m_GPValue)
@@ -292,6 +291,7 @@ CreateOutput:
                     pInRasterDataset = m_gp.OpenDataset(m_GPValue)
                 Case Else
                     message.AddError(2, pGPParam.Name & EmbeddedResources.GetSTR(50284))
+                    Exit Sub
             End Select
 
             ' get output path and File

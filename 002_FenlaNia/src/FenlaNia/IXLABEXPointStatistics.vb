@@ -558,6 +558,7 @@ Public Class IXLABEXPointStatistics
                 rasterDsCustom = CType(m_gpUtilities.OpenDataset(m_TmpParameterVals), IRasterDataset2)   ' Model 
             Else
                 message.AddError(2, gpParam.Name + " must be floating-point (TIFF) or Integer (IMG) raster layer, contact ET TalnoRo technical support.")
+                Exit Sub
             End If
 
             ' OUTPUT_POINTS 2

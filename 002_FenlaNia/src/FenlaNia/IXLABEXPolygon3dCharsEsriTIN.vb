@@ -359,19 +359,22 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
                 gva = g_pGPUtils.UnpackGPValue(gva)
             End If
             ' A dataset name is opened only if it exists, while a layer is decoded and its dataset
-            ' taken. If the dataset does not exist, TinLayer stays Nothing without an error.
+            ' taken. A dataset that does not exist adds an error and ends the run.
             If gva.DataType.Name = EmbeddedResources.GetString(50120) Then
                 If (g_pGPUtils.Exists(gva)) Then
                     Dim ds As IDataset = g_pGPUtils.OpenDataset(gva)
                     TinLayer = CType(ds, ITin)
+                Else
+                    message.AddError(2, Param.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
                 End If
             ElseIf gva.DataType.Name = EmbeddedResources.GetString(50099) Then
                 Dim ds2 As ITinLayer = CType(g_pGPUtils.DecodeLayer(gva), ITinLayer)
                 TinLayer = CType(ds2.Dataset, ITin)
             Else
-                ' Adding this error does not leave the method. The run continues with TinLayer
-                ' still Nothing.
+                ' Any other type adds an error and ends the run.
                 message.AddError(2, Param.Name & EmbeddedResources.GetString(50284))
+                Exit Sub
             End If
             Param = CType(gaParameters.Element(2), IGPParameter)
             gva = Param.Value

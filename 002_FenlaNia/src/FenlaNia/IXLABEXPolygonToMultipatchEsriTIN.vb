@@ -421,12 +421,16 @@ Namespace FenlaNia
                     If _gpUtilities.Exists(paramsToGPValue) Then
                         Dim pDataset As IDataset = _gpUtilities.OpenDataset(paramsToGPValue)
                         pTIN = CType(pDataset, ITin)
+                    Else
+                        message.AddError(2, gpParameter1.Name & ETS_Res_Strings.tcErrNopTinFoundtcErrNopTinFound)
+                        Return
                     End If
                 ElseIf paramsToGPValue.DataType.Name = ETS_Res_Strings.ResString_GPTinLayerType Then
                     Dim pTinLayer As ITinLayer = CType(_gpUtilities.DecodeLayer(paramsToGPValue), ITinLayer)
                     pTIN = pTinLayer.Dataset
                 Else
                     message.AddError(2, gpParameter1.Name & ETS_Res_Strings.tcErrNopTinFoundtcErrNopTinFound)
+                    Return
                 End If
 
                 Dim gpParameterOut As IGPParameter = [paramArray].Element(2)

@@ -358,6 +358,7 @@ Public Class IXLABEXProfileCurvature
                 pRasterDataset = m_GPUtilities.OpenDataset(m_inputGPValue)
             Else
                 message.AddError(2, pGPParam.Name & EmbeddedResources.GetText(50284))
+                Exit Sub
             End If
 
             pGPParam = m_parameterInfo.Element(1)

@@ -300,6 +300,7 @@ Public Class IXLABEXRasterAspect
                     pRasterDataset = z_GPUtilities.OpenDataset(z_ValuePackaged)
                 Case Else
                     message.AddError(2, pParam.Name & " is not a Raster")
+                    Exit Sub
             End Select
 
             pParam = z_ParamRecordSet.Element(1)

@@ -576,6 +576,7 @@ Public Class IXLABEXRasterCalculator
             Else
                 'raise an error
                 message.AddError(2, gpParam.Name & My.Resources.GPMsg_BadInputLayer)
+                Exit Sub
             End If
 
             'Get the next parameter
@@ -599,6 +600,7 @@ Public Class IXLABEXRasterCalculator
                 Else
                     'raise an error
                     message.AddError(2, gpParam.Name & My.Resources.GPMsg_BadInputLayer)
+                    Exit Sub
                 End If
             End If
 
@@ -620,6 +622,7 @@ Public Class IXLABEXRasterCalculator
                 Else
                     'raise an error
                     message.AddError(2, gpParam.Name & My.Resources.GPMsg_BadInputLayer)
+                    Exit Sub
                 End If
             End If
 
@@ -641,6 +644,7 @@ Public Class IXLABEXRasterCalculator
                 Else
                     'raise an error
                     message.AddError(2, gpParam.Name & My.Resources.GPMsg_BadInputLayer)
+                    Exit Sub
                 End If
             End If
 

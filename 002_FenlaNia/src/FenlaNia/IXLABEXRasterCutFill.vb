@@ -390,6 +390,7 @@ Public Class IXLABEXRasterCutFill
                 pInputRasterDS = DirectCast(m_gputils.OpenDataset(m_value), IRasterDataset2)
             Else
                 message.AddError(2, pInputParameter.Name & EmbeddedResources.GetString(50284))
+                Exit Sub
             End If
 
             pInputParameter = DirectCast(m_paramarray.Element(2), IGPParameter)

@@ -351,6 +351,7 @@ Public Class IXLABEXRasterHillshade
 
             Else
                 message.AddError(2, pGPParam.Name + " Invalid input for Hillshade input must be of type raster")
+                Exit Sub
 
             End If
 

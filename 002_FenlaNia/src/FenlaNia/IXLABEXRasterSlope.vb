@@ -333,6 +333,7 @@ Public Class IXLABEXRasterSlope
                     rds = CType(pGPUtils.OpenDataset(pInGPValue), IRasterDataset2)
                 Case Else
                     message.AddError(2, param.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
             End Select
             param = CType(pInParamArray.Element(1), IGPParameter)
             pInGPValue = param.Value

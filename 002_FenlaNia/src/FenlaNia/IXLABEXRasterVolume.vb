@@ -340,6 +340,7 @@ Public Class IXLABEXRasterVolume
         pInRasterDS2 = pGPUtilities.OpenDataset(pOutputWSpace)
       Else
         message.AddError(2, pParam.Name + pcnNotSupp)
+        Exit Sub
       End If
 
       'Output raster

@@ -421,6 +421,7 @@ Implements IGPToolBackground
                          IRasterDataset2)
                 Case Else
                     message.AddError(2, pInParam.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
             End Select
 
             pInParam = CType(pParamArr.Element(1), IGPParameter)
@@ -465,6 +466,7 @@ Implements IGPToolBackground
                             IRasterDataset2)
                     Case Else
                         message.AddError(2, pInParam.Name & EmbeddedResources.GetString(50284))
+                        Exit Sub
                 End Select
             End If
             'IF exists, get the fill value

@@ -495,6 +495,7 @@ Public Class IXLABEXResampleRaster
                 sInputRaster = CType(pGPUtilities.OpenDataset(pGPValue), IRasterDataset2)
             Else
                 message.AddError(2, pParameter.Name + ET_Resources.FILE_OR_NAME_INPUT_RASTER)
+                Exit Sub
             End If
 
 

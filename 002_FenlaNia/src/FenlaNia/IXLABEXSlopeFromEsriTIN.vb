@@ -250,17 +250,21 @@ Public Class IXLABEXSlopeFromEsriTIN : Implements IGPFunction, IGPToolBackground
             If TypeOf m_GpValue Is IGPVariable Then m_GpValue = m_gpUtilities.UnpackGPValue(m_GpValue)
 
             ' For a TIN on disk the dataset is opened only if it exists; for a TIN layer it is
-            ' taken from the layer. In every other case pDataset stays Nothing.
+            ' taken from the layer. Every other case adds an error and ends the run.
             If m_GpValue.DataType.Name = ET.ResourceManager.GetString("GPFunction_TinType") Then
                 If m_gpUtilities.Exists(m_GpValue) Then
                     Dim pTinDataset As IDataset = m_gpUtilities.OpenDataset(m_GpValue)
                     pDataset = pTinDataset
+                Else
+                    message.AddError(2, pGPParameter.Name & ET.ResourceManager.GetString("GPFunction_Execute_source_error"))
+                    Exit Sub
                 End If
             ElseIf m_GpValue.DataType.Name = ET.ResourceManager.GetString("GPFunction_TinLayerType") Then
                 Dim pLayer As ITinLayer = m_gpUtilities.DecodeLayer(m_GpValue)
                 pDataset = pLayer.Dataset
             Else
                 message.AddError(2, pGPParameter.Name & ET.ResourceManager.GetString("GPFunction_Execute_source_error"))
+                Exit Sub
             End If
 
             pGPParameter = Me.m_Parameters.Element(1)

@@ -429,6 +429,7 @@ Public Class IXLABEXSmoothRaster
 
             Else
                 message.AddError(2, inParam.Name & EmbeddedResources.GetString(50284))
+                Exit Sub
 
             End If
 

@@ -451,6 +451,7 @@ Public Class IXLABEXSnapPourPoints
 
       Else
         message.AddError(2, pInParam.Name & "...Exiting.")
+        Exit Sub
       End If
 
       pInParam = m_pParamValues.Element(2) 'Output Pick point feature class  --------------------------------------------

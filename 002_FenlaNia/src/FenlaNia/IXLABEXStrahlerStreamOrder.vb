@@ -64,6 +64,7 @@ Public Class IXLABEXStrahlerStreamOrder
                     pDirectionRaster = m_gpUtilities.OpenDataset(m_pValueTable)
                 Case Else
                     message.AddError(2, pValueTable.Name + " is not a raster input.")
+                    Exit Sub
             End Select
 
             pValueTable = m_inArray.Element(1)
@@ -88,6 +89,7 @@ Public Class IXLABEXStrahlerStreamOrder
                         pAccumRaster = m_gpUtilities.OpenDataset(m_pValueTable)
                     Case Else
                         message.AddError(2, pValueTable.Name + " is not a raster input.")
+                        Exit Sub
                 End Select
 
             End If

@@ -64,7 +64,7 @@ Public Class IXLABEXStreamLink
             End If
 
             ' A layer needs its dataset resolved through the helper, while a dataset value opens
-            ' directly. Any other type only adds an error.
+            ' directly. Any other type adds an error and ends the run.
             Select Case m_pInputRasterDatasetVariable.DataType.Name
                 Case Is = "GPRasterLayerType"
                     pInputRasterMapLayer = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
@@ -74,6 +74,7 @@ Public Class IXLABEXStreamLink
                     pInputRasterDataset = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                 Case Else
                     message.AddError(2, pGPParam.Name & g_msgInvalidInputType)
+                    Exit Sub
             End Select
 
             ' Get the pour point raster dataset.
@@ -97,6 +98,7 @@ Public Class IXLABEXStreamLink
                     pInputPourDataset = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                 Case Else
                     message.AddError(2, pGPParam.Name & g_msgInvalidInputType)
+                    Exit Sub
             End Select
 
             If Not pInputPourDataset Is Nothing Then

@@ -440,6 +440,7 @@ Public Class IXLABEXViewshed
           pDERasterDataset = pGPUtilities.OpenDataset(pGPValue)
         Case Else
           message.AddError(2, pGPParam.Name & EmbeddedResources.GetString(50284))
+          Exit Sub
       End Select
 
 

@@ -491,17 +491,21 @@ Public Class IXLABEXVisibilityEsriTIN
             Dim pDataset As IDataset
 
             ' A TIN dataset is opened only when it exists. A TIN layer is decoded directly. Any
-            ' other type adds an error without returning, so pInputTin stays Nothing.
+            ' other type adds an error and ends the run.
             If (pInVal.DataType.Name = EmbeddedResources.GetResourceString(50120)) Then
                 If (pGPUtils.Exists(pInVal) = True) Then
                     pDataset = pGPUtils.OpenDataset(pInVal)
                     pInputTin = CType(pDataset, ESRI.ArcGIS.Geodatabase.ITin)
+                Else
+                    message.AddError(2, pGPParam.Name + EmbeddedResources.GetResourceString(50284))
+                    Exit Sub
                 End If
             ElseIf (pInVal.DataType.Name = EmbeddedResources.GetResourceString(50099)) Then
                 Dim pLayer As ITinLayer = CType(pGPUtils.DecodeLayer(pInVal), ITinLayer)
                 pInputTin = CType(pLayer.Dataset, ESRI.ArcGIS.Geodatabase.ITin)
             Else
                 message.AddError(2, pGPParam.Name + EmbeddedResources.GetResourceString(50284))
+                Exit Sub
             End If
 
             'Output Feature class 

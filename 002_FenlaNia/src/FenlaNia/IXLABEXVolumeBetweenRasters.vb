@@ -460,9 +460,9 @@ Public Class IXLABEXVolumeBetweenRasters
 
                 Case Else
 
-                    ' An unknown data type adds an error, but the run goes on to the following
-                    ' parameters.
+                    ' An unknown data type adds an error and ends the run.
                     message.AddError(2, pGPParam.Name & EmbeddedResources.GetString(50284))
+                    Return
 
             End Select
 
@@ -508,6 +508,7 @@ Public Class IXLABEXVolumeBetweenRasters
                 Case Else
 
                     message.AddError(2, pGPParam.Name & EmbeddedResources.GetString(50284))
+                    Return
 
             End Select
 

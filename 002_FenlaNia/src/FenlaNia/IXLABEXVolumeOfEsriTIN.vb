@@ -235,13 +235,16 @@ Namespace FenlaNia
                 End If
                 Dim pDSet As IDataset
                 Dim pTheTINLayer As ITinLayer
-                ' A TIN dataset is opened only if it exists. An unrecognised type only records an
-                ' error. In either case pTheTIN can still be Nothing when it reaches the
-                ' calculator.
+                ' A TIN dataset is opened only if it exists. A TIN dataset that does not exist, or an
+                ' unrecognised type, adds an error and ends the run.
                 If pParamValue.DataType.Name = Get_GP_ArcGIS_Tin_DataType_Name Then
                     If pGpUtilities.Exists(pParamValue) Then
                         pDSet = pGpUtilities.OpenDataset(pParamValue)
                         pTheTIN = pDSet
+                    Else
+                        message.AddError(2, pInputParam.Name & _
+                            " is not an ArcGIS TIN layer or a TIN Feature Class!")
+                        Exit Sub
                     End If
                 ElseIf pParamValue.DataType.Name = Get_GP_ArcGIS_TinLayer_DataType_Name Then
                     pTheTINLayer = pGpUtilities.DecodeLayer(pParamValue)
@@ -249,6 +252,7 @@ Namespace FenlaNia
                 Else
                     message.AddError(2, pInputParam.Name & _
                         " is not an ArcGIS TIN layer or a TIN Feature Class!")
+                    Exit Sub
                 End If
 
                 'Output log file

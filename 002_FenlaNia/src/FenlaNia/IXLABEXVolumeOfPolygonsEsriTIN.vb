@@ -404,12 +404,16 @@ Public Class IXLABEXVolumeOfPolygonsEsriTIN
                 If m_pGPUtilities.Exists(m_value) = True Then
                     pDataset = m_pGPUtilities.OpenDataset(m_value)
                     pTIN = pDataset
+                Else
+                    message.AddError(2, String.Concat(pParam.Name, " - This tool supports only Esri TIN as an input."))
+                    Exit Sub
                 End If
             ElseIf m_value.DataType.Name = ETS_Constants.GP_DTTinLayer Then
                 pLyr = m_pGPUtilities.DecodeLayer(m_value)
                 pTIN = pLyr.Dataset
             Else
                 message.AddError(2, String.Concat(pParam.Name, " - This tool supports only Esri TIN as an input."))
+                Exit Sub
             End If
 
             'param 3

@@ -473,6 +473,7 @@ Public Class IXLABEXZonalStatistics
                 inraster = gp.OpenDataset(paraValue)
             Else
                 message.AddError(2, param.Name & ETTranslations.IXLABEXInvalidWorksSurface)
+                Exit Sub
             End If
 
             param = paramvalues.Element(2)
