@@ -263,12 +263,6 @@ Public Class IXLABEXFocalStatistics
 
                         strFCName = pInputRasterBandVariable.GetAsText()
                         If m_gpUtilities.Exists(pInputRasterBandVariable) = True Then
-                            ' Only the name is kept, without its folder, and it is written back
-                            ' into the parameter value.
-                            If strFCName.Contains("\") Then
-                                strFCName = WorkspaceTypeResolver.ETG_CutPath(strFCName)
-                                pInputRasterBandVariable.SetAsText(strFCName)
-                            End If
                             Dim Raster As IRaster = Nothing
                             ' Only raster layers and raster datasets are opened. The type name is
                             ' compared with a localized string, so both sides must come from the
@@ -316,10 +310,6 @@ Public Class IXLABEXFocalStatistics
 
 
                         Dim rasfilename As String = pInputRasterBandVariable.GetAsText
-                        If rasfilename.Contains("\") Then
-                            rasfilename = WorkspaceTypeResolver.ETG_CutPath(rasfilename)
-                            pInputRasterBandVariable.SetAsText(rasfilename)
-                        End If
 
                         Dim checkextension As Boolean = True
                         Dim validname As String = TempRasterManager.ETG_IsValidRasterName(rasfilename, newName, newPath, nameExtension, gridFlag, checkextension)
@@ -416,6 +406,7 @@ Public Class IXLABEXFocalStatistics
 
                 Case Else
                     message.AddError(2, paramvar.Name & m_LocalizationManager.GetString("IXLABEXFocalStatistics_34"))
+                    Exit Sub
             End Select
 
             paramvar = m_paramvalues.Element(1)
@@ -439,6 +430,7 @@ Public Class IXLABEXFocalStatistics
                     m_gpUtilities.Delete(pInputRasterBandVariable)
                 Else
                     message.AddError(2, outraster & m_LocalizationManager.GetString("_With_overwrite2")) 'already exists. Use overwrite option.
+                    Return
                 End If
             End If
 
