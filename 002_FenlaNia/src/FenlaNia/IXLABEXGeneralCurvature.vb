@@ -300,6 +300,7 @@ Namespace FenlaNia
                     inputRasterDataset = m_gpUtils.OpenDataset(m_gpValueOutput)
                 Else ' this should not happen
                     message.AddError(2, fParameter.Name + pETS_IsNotRasterError)
+                    Exit Sub
                 End If
 
                 'Get path to output dataset
@@ -319,6 +320,7 @@ Namespace FenlaNia
                         m_gpUtils.Delete(m_gpValueOutput)
                     Else
                         message.AddError(2, fnewRasterPath + pETS_FileExists)
+                        Exit Sub
                     End If
                 End If
 
