@@ -373,9 +373,10 @@ Public Class IXLABEXInvertRaster
                     pRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayer)
                 Case EmbeddedResources.ac_GetMsg(52002)
                     pRasterDataset = pGPUtilities.OpenDataset(pInRaster)
-                ' With any other type, an error is added and pRasterDataset remains Nothing.
+                ' With any other type, an error is added and the run ends.
                 Case Else
                     message.AddError(2, pParam.Name & EmbeddedResources.ac_GetMsg(50284))
+                    Exit Sub
             End Select
 
 
@@ -396,6 +397,7 @@ Public Class IXLABEXInvertRaster
                     pGPUtilities.Delete(pInRaster)
                 Else
                     message.AddError(2, sValName & EmbeddedResources.ac_GetMsg(50406))
+                    Exit Sub
                 End If
             End If
 
