@@ -232,6 +232,7 @@ Public Class IXLABEXModifyESRITIN
                             Dim strOutTIN As String = m_InputTIN.GetAsText
                             If strOutTIN.Contains(EmbeddedResources.GetString(49799)) Then
                                 strOutTIN = WorkspaceTypeResolver.SubstituteUnicodeCharacters(strOutTIN)
+                                Dim ems As ESRI.ArcGIS.Geodatabase.IGPMessage = m_InputTIN.SetAsText(strOutTIN)
                             End If
                             ' Update the Extent of the Output TIN
                             Dim IOutTIN As ESRI.ArcGIS.esriSystem.IClone = m_InputTIN
@@ -301,9 +302,9 @@ Public Class IXLABEXModifyESRITIN
                     pInputDs = itin
                     pSR = pInputDs.SpatialReference
                 Case Else
-                    ' This adds an error but does not leave the method, so the remaining
-                    ' parameters are still read.
+                    ' This adds an error and leaves the method.
                     message.AddError(2, dataset_param.Name & EmbeddedResources.GetString(50284))
+                    Exit Sub
             End Select
 
             'param1:Input Layer
