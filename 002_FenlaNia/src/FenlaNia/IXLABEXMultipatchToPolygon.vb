@@ -365,6 +365,7 @@ Public Class IXLABEXMultipatchToPolygon
                     m_gpUtillities.Delete(m_inputFC)
                 Else
                     message.AddError(2, pOutFC & " exists and cannot be overwritten!")
+                    Exit Sub
                 End If
             End If
 
