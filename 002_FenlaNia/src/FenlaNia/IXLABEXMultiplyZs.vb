@@ -97,8 +97,8 @@ Public Class IXLABEXMultiplyZs
                 Dim pGPParamEdit As IGPParameterEdit = New GPParameter
                 'Define dataType for InputFC parameter
                 pGPFeatureClassDomain = New GPFeatureClassDomain
-                ' Only polyline layers pass the input domain, although the output is declared as
-                ' polygon in Validate.
+                ' Only polyline layers pass the input domain, and the output is declared as
+                ' polyline in Validate.
                 pGPFeatureClassDomain.AddType(esriGeometryType.esriGeometryPolyline)
 
                 pGPParamEdit.DataType = New GPFeatureLayerType
@@ -256,14 +256,14 @@ Public Class IXLABEXMultiplyZs
                             Dim pOutVal As IGPValue = CType(pInGPVal, IClone).Clone
 
                             Dim pOutFC As IDEFeatureClass = CType(pOutVal, IDEFeatureClass)
-                            pOutFC.ShapeType = esriGeometryType.esriGeometryPolygon
+                            pOutFC.ShapeType = esriGeometryType.esriGeometryPolyline
 
                             Dim l_TBL As IDETable = CType(pOutFC, IDETable)
                             l_TBL.Fields = pOutFields
 
                             pOutVal = l_TBL
                             ' Packing back into the parameter lets the dialog and models see the
-                            ' polygon output schema before the tool runs.
+                            ' polyline output schema before the tool runs.
                             pGPUtils.PackGPValue(pOutVal, paramvalues.Element(pIndex))
 
                         Case 2
@@ -316,6 +316,7 @@ Public Class IXLABEXMultiplyZs
                     pGPUtils.Delete(pInGPVal)
                 Else
                     message.AddError(2, txtStr & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
 
