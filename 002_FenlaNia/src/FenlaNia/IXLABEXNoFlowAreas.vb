@@ -319,6 +319,7 @@ Public Class IXLABEXNoFlowAreas
                     pRD2 = m_gpUtilities.OpenDataset(RasterValue)
                 Case Else
                     message.AddError(2, (pParam.Name & EmbeddedResources.aex(50284)))
+                    Exit Sub
             End Select
 
             pParam = m_paramvalues.Element(1)
@@ -340,6 +341,7 @@ Public Class IXLABEXNoFlowAreas
                         m_gpUtilities.Delete(RasterValue)
                     Else
                         message.AddError(2, (OutputName & EmbeddedResources.aex(50406)))
+                        Exit Sub
                     End If
 
                 End If
