@@ -446,6 +446,7 @@ Public Class IXLABEXNodesPolygonZTIN
                 Else
                     'The fc exists and overwrite option is not set
                     message.AddError(2, sOutput & My.Resources.ET_DataAlreadyExists)
+                    Exit Sub
                 End If
             End If
 
