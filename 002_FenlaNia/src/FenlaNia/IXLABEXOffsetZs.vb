@@ -240,7 +240,7 @@ Public Class IXLABEXOffsetZs
                         ' packed back into the output parameter.
                         pQGPval = CType(inputFLayer, IClone).Clone
                         Dim fcGPoutput As IDEFeatureClass = CType(pQGPval, IDEFeatureClass)
-                        fcGPoutput.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon
+                        fcGPoutput.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline
                         deTable = CType(fcGPoutput, IDETable)
                         deTable.Fields = fields
                         pQGPval = deTable
@@ -302,6 +302,7 @@ Public Class IXLABEXOffsetZs
                     m_gp.Delete(inputFLayer)
                 Else
                     message.AddError(2, outString & EmbeddedResources.GetString(50406))
+                    Exit Sub
                 End If
             End If
             Dim offss As Double
