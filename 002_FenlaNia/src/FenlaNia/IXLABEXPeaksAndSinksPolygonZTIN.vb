@@ -325,6 +325,7 @@ Public Class IXLABEXPeaksAndSinksPolygonZTIN
                m_GPUtilities.Delete(argFeature)
             Else
                message.AddError(2, OutputFC & EmbeddedResources.GetString(50406)) '" Output exists and overwrite is set to false. Please set overwrite to true. ")
+               Exit Sub
             End If
          End If
 
