@@ -105,6 +105,12 @@ Public Class GpRasterAnalysisToolTests
         Assert.AreEqual("W", Flags(Check("ZonalStatistics", sZones, r, "", "abcd"), 3), "a prefix of more than 3 characters is cut")
     End Sub
 
+    ' An output named before the zones gets no error of its own; the empty inputs are only reported as required.
+    <Test>
+    Public Sub ZonalStatisticsOutputBeforeInput()
+        Assert.AreEqual({0, 1}, Errors(Check("ZonalStatistics", "", "", Out("zs.shp"))))
+    End Sub
+
     <Test>
     Public Sub DensityRadius()
         Dim pts As String = Points()

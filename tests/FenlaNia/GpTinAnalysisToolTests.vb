@@ -31,6 +31,12 @@ Public Class GpTinAnalysisToolTests
         Assert.AreEqual({iSurface}, Errors(Run(sTool, template)))
     End Sub
 
+    ' An output named before the input gets no error of its own; the empty input is only reported as required.
+    <Test>
+    Public Sub VolumeOfPolygonsEsriTINOutputBeforeInput()
+        Assert.AreEqual({0, 1}, Errors(Run("VolumeOfPolygonsEsriTIN", {"", "", "OUT"})))
+    End Sub
+
     ' The output log: an existing one is warned about. The input is left out: with the hidden marker string (49799,
     ' IXLABEXVolumeOfPolygonZTIN.vb:261) every input text is cut to a bare layer name, which only ArcMap's table of
     ' contents resolves, so its z check cannot be reached.

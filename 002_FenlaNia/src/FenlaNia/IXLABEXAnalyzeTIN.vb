@@ -231,6 +231,7 @@ Public Class IXLABEXAnalyzeTIN
                             ' so the fields added below never touch the input's own field set.
                             Dim pFtrval As IGPParameter = paramvalues.Element(0)
                             Dim pTINgpvalue As IGPValue = _gpUtils.UnpackGPValue(pFtrval)
+                            If pTINgpvalue.IsEmpty Then Continue For
                             Dim pTINTable As IDETable = _gpUtils.DecodeDETable(pTINgpvalue)
                             Dim pTINDETable As IDEFeatureClass = CType(pTINTable, IDEFeatureClass)
                             Dim pfields As IFieldsEdit = CType(pTINTable.Fields, IFieldsEdit)

@@ -282,12 +282,12 @@ Public Class IXLABEXBuildPolygonZTIN
                             If strFieldNames = String.Empty Then Continue For
 
                             Dim pDEFeatureClass As ESRI.ArcGIS.Geoprocessing.IGPParameter
-                            ' The input layer's value is read straight from paramvalues, so this
-                            ' case depends on parameter 0 holding something DecodeDETable can
-                            ' describe.
+                            ' The input layer's value is read straight from paramvalues. While
+                            ' parameter 0 is empty the output value is left as entered.
                             pDEFeatureClass = paramvalues.Element(0)
                             Dim pInputDEFC As ESRI.ArcGIS.Geodatabase.IGPValue
                             pInputDEFC = pUtil.UnpackGPValue(pDEFeatureClass)
+                            If pInputDEFC.IsEmpty Then Continue For
                             pTable = pUtil.DecodeDETable(pInputDEFC)
                             pDEFCEdit = pTable
                             pFields = pTable.Fields

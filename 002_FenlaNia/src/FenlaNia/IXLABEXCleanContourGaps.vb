@@ -222,6 +222,7 @@ Public Class IXLABEXCleanContourGaps
                             ' clone so that the input's own Fields object is not edited.
                             Dim InLayersPv As IGPParameter = paramvalues.Element(0)
                             Dim pInLayersVal As IGPValue = m_gpUtilities.UnpackGPValue(InLayersPv)
+                            If pInLayersVal.IsEmpty Then Exit Select
                             Dim pInFds As IDETable = m_gpUtilities.DecodeDETable(pInLayersVal)
                             Dim pSourceFC As IDEFeatureClass = pInFds
                             '2 - Create a new fields schema based on the input FC

@@ -285,6 +285,7 @@ Public Class IXLABEXCleanPolylineZSpikes
                         ' fields follow whatever input is chosen.
                         inputParameter = CType(paramvalues.Element(0), IGPParameter)
                         inputGPValue = m_gpUtilities.UnpackGPValue(inputParameter)
+                        If inputGPValue.IsEmpty Then Continue For
 
                         inputClass = m_gpUtilities.DecodeDETable(inputGPValue)
                         inputDeFeatureClass = CType(inputClass, IDEFeatureClass)

@@ -314,6 +314,7 @@ Public Class IXLABEXCutFillEsriTIN
                         'set to required which in gp takes a feault dataset or a layer.
                         pGPParamIn2 = paramvalues.Element(0)
                         pInputValue = m_gpUtilities.UnpackGPValue(pGPParamIn2)
+                        If pInputValue.IsEmpty Then Continue For
                         pIDETable = m_gpUtilities.DecodeDETable(pInputValue)
                         pInDEFC = pIDETable
                         pNewDfsEdit = pIDETable.Fields

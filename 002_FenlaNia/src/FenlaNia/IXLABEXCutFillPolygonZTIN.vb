@@ -274,6 +274,7 @@ Public Class IXLABEXCutFillPolygonZTIN
                     ' from the Z polygons.
                     Dim pivotFldParam As IGPParameter = paramvalues.Element(0)
                     Dim pFCGPValue As IGPValue = pGPUtilities.UnpackGPValue(pivotFldParam)
+                    If pFCGPValue.IsEmpty Then Continue For
                     Dim pDETable As IDETable = pGPUtilities.DecodeDETable(pFCGPValue)
                     Dim pDEFC As IDEFeatureClass = pDETable
                     Dim pFields As IFieldsEdit = pDETable.Fields

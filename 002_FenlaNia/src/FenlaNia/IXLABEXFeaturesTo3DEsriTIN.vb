@@ -224,9 +224,10 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
                         ' entered.
                         Dim sFlag As String = WorkspaceTypeResolver.st(sOutFeatureClass)
                         If sFlag <> String.Empty Then
-                            ' This needs the input at index 0 to decode. If it does not, the
-                            ' exception is reported as a Validate error.
+                            ' This needs the input at index 0 to decode. While it is empty the
+                            ' output value is left as entered.
                             Dim InputVar As IGPValue = m_gpUtilities.UnpackGPValue(CType(paramvalues.Element(0), IGPParameter))
+                            If InputVar.IsEmpty Then Exit Select
                             Dim pDETable As IDETable = m_gpUtilities.DecodeDETable(InputVar)
                             Dim pDEFeatureClass As IDEFeatureClass = CType(pDETable, IDEFeatureClass)
                             Dim pEditSchema As IFieldsEdit = CType(pDETable.Fields, IFieldsEdit)

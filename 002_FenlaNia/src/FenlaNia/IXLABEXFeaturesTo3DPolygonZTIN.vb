@@ -256,6 +256,7 @@ Public Class IXLABEXFeaturesTo3DPolygonZTIN
                                 Dim pInParam As IGPParameter
                                 pInParam = paramvalues.Element(0)
                                 pDEField = pGpHelper.UnpackGPValue(pInParam)
+                                If pDEField.IsEmpty Then Exit Select
                                 Dim pOurFC As IDETable
                                 pOurFC = pGpHelper.DecodeDETable(pDEField)
                                 Dim pFC As IDEFeatureClass

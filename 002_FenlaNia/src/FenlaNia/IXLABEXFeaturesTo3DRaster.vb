@@ -312,6 +312,7 @@ Public Class IXLABEXFeaturesTo3DRaster
                         ' untouched.
                         outDataset = paramvalues.Element(0)
                         Dim avar As IGPValue = gpUtil.UnpackGPValue(outDataset)
+                        If avar.IsEmpty Then Continue For
                         Dim inputTable As IDETable = gpUtil.DecodeDETable(avar)
                         Dim inputAdelete As IDEFeatureClass = CType(inputTable, IDEFeatureClass)
                         Dim fieldsEdit As IFieldsEdit = inputTable.Fields

@@ -296,6 +296,7 @@ Public Class IXLABEXModifyPolygonZTIN
                             ' field definition as it is.
                             Dim paramX As IGPParameter = paramvalues.Element(0)
                             Dim inPgon As IGPValue = pGPUtil.UnpackGPValue(paramX)
+                            If inPgon.IsEmpty Then Continue For
                             Dim pDETable As IDETable = pGPUtil.DecodeDETable(inPgon)
                             Dim pDEFC As IDEFeatureClass = pDETable
                             Dim inFields As IFieldsEdit = pDETable.Fields

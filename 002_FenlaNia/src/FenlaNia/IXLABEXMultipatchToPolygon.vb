@@ -197,6 +197,7 @@ Public Class IXLABEXMultipatchToPolygon
                                 Dim pDeFields As IFieldsEdit, pClone As IClone
                                 paramvar = paramvalues.Element(0)
                                 arcSDEValue = m_gpUtillities.UnpackGPValue(paramvar)
+                                If arcSDEValue.IsEmpty Then Continue For
                                 de = m_gpUtillities.DecodeDETable(arcSDEValue)
                                 fc = de
                                 tableFields = de.Fields

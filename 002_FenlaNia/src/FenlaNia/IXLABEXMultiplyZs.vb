@@ -214,6 +214,7 @@ Public Class IXLABEXMultiplyZs
 
                             Dim oFCParam As IGPParameter = paramvalues.Element(0)
                             Dim pInFCVal As IGPValue = pGPUtils.UnpackGPValue(oFCParam)
+                            If pInFCVal.IsEmpty Then Exit Select
                             Dim theFCTbl As IDETable = pGPUtils.DecodeDETable(pInFCVal)
                             Dim pFC As IDEFeatureClass = theFCTbl
                             Dim pFlds As IFieldsEdit = theFCTbl.Fields

@@ -207,6 +207,7 @@ Public Class IXLABEXOffsetZs
                         'Check whether the feature class has the correct fields
                         Dim useGPVal As IGPParameter = CType(paramvalues.Element(0), IGPParameter)
                         Dim pQGPval As IGPValue = m_gp.UnpackGPValue(useGPVal)
+                        If pQGPval.IsEmpty Then Continue For
                         Dim deTable As IDETable = m_gp.DecodeDETable(pQGPval)
                         Dim inFC As IDEFeatureClass = CType(deTable, IDEFeatureClass)
                         Dim fieldsOrg As IFieldsEdit = CType(deTable.Fields, IFieldsEdit)

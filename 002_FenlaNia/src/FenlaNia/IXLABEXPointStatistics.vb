@@ -313,6 +313,7 @@ Public Class IXLABEXPointStatistics
                             ' parameter 0.
                             gpParam2 = paramvalues.Element(0)
                             tmpPntIn = m_gpUtilities.UnpackGPValue(gpParam2)
+                            If tmpPntIn.IsEmpty Then Continue For
                             tmpDE = m_gpUtilities.DecodeDETable(tmpPntIn)
                             tmpDEPntFC = tmpDE
                             tmpFields = tmpDE.Fields

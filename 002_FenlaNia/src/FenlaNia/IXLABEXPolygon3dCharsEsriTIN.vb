@@ -216,6 +216,7 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
                                 'Validate the Field. 
                                 Dim TinLayer As IGPParameter = paramvalues.Element(0)
                                 Dim Flayer As IGPValue = g_pGPUtils.UnpackGPValue(TinLayer)
+                                If Flayer.IsEmpty Then Continue For
                                 Dim dETable As IDETable = g_pGPUtils.DecodeDETable(Flayer)
                                 Dim fcd As IDEFeatureClass = CType(dETable, IDEFeatureClass)
                                 Dim CloneFields As IClone

@@ -165,6 +165,7 @@ Public Class IXLABEXPolygon3dCharsPolygonZTIN
                                 ' field set.
                                 Dim parameterOne As IGPParameter = paramvalues.Element(0)
                                 Dim pFCGPValue As IGPValue = m_gpUtilities.UnpackGPValue(parameterOne)
+                                If pFCGPValue.IsEmpty Then Continue For
                                 Dim outDEFC As IDETable = m_gpUtilities.DecodeDETable(pFCGPValue)
                                 Dim pDEFeatureClass As IDEFeatureClass = outDEFC
 

@@ -256,10 +256,11 @@ Namespace FenlaNia
                                 If ValidName <> String.Empty Then
 
                                     ' The output schema is built from the fields of the polygon
-                                    ' source, which is read again from the values array. That
-                                    ' means parameter 0 must resolve before this step can succeed.
+                                    ' source, which is read again from the values array. While
+                                    ' parameter 0 is empty the output value is left as entered.
                                     Dim gpParameter1 As IGPParameter = paramvalues.Element(0)
                                     Dim inputvalue1 As IGPValue = _gpUtilities.UnpackGPValue(gpParameter1)
+                                    If inputvalue1.IsEmpty Then Continue For
                                     Dim polyTable As IDETable = _gpUtilities.DecodeDETable(inputvalue1)
                                     Dim polyFC As IDEFeatureClass = CType(polyTable, IDEFeatureClass)
 

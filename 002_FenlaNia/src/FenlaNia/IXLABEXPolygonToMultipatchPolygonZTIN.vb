@@ -284,6 +284,7 @@ Public Class IXLABEXPolygonToMultipatchPolygonZTIN
                         'Get the input value
                         pGPPaan = paramvalues.Element(0)
                         plyvou = m_pGPUtilities.UnpackGPValue(pGPPaan)
+                        If plyvou.IsEmpty Then Continue For
                         pTable = m_pGPUtilities.DecodeDETable(plyvou)
                         pFeatureClass_Line = pTable
                         pFieldsEdit = pTable.Fields

@@ -256,6 +256,7 @@ Public Class IXLABEXPolylineZChars
                                 ' handles the output parameter.
                                 Dim inParameter As IGPParameter = paramvalues.Element(0)
                                 Dim inValue As IGPValue = m_gpUtilities.UnpackGPValue(inParameter)
+                                If inValue.IsEmpty Then Continue For
                                 Dim deTable As IDETable = m_gpUtilities.DecodeDETable(inValue)
                                 Dim inFeatureClass As IDEFeatureClass = CType(deTable, IDEFeatureClass)
                                 Dim inFields As IFieldsEdit = CType(deTable.Fields, IFieldsEdit)

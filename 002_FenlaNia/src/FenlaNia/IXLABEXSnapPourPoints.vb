@@ -335,6 +335,7 @@ Public Class IXLABEXSnapPourPoints
             ' cloned so that adapting them does not alter the input's field set.
             Dim pInFeatureParam As ESRI.ArcGIS.Geoprocessing.IGPParameter = paramvalues.Element(0)
             Dim pInGPValue As IGPValue = m_pGPUtilities.UnpackGPValue(pInFeatureParam)
+            If pInGPValue.IsEmpty Then Continue For
             pNewTable = m_pGPUtilities.DecodeDETable(pInGPValue)
             pInDEFeatureClass = pNewTable
             pTableFields = pNewTable.Fields

@@ -264,6 +264,7 @@ Public Class IXLABEXSplitPolylineBySlope
           If sNameOnly <> String.Empty Then
             Dim DEpp = CType(paramvalues.Element(0), IGPParameter)
             Dim pDEgpval As IGPValue = m_GPUtilities.UnpackGPValue(DEpp)
+            If pDEgpval.IsEmpty Then Continue For
             Dim pde As IDETable = m_GPUtilities.DecodeDETable(pDEgpval)
             Dim pDEFC As IDEFeatureClass = CType(pde, IDEFeatureClass)
             pFields = CType(pde.Fields, IFieldsEdit)
@@ -385,7 +386,7 @@ Public Class IXLABEXSplitPolylineBySlope
             ' parameter. This makes the expected output schema known before Execute runs.
             Dim pgpval As IGPValue = CType(CType(m_gpValue, IClone).Clone, IGPValue)
             pDEFC = CType(pgpval, IDEFeatureClass)
-            pDEFC.ShapeType = esriGeometryType.esriGeometryPolygon
+            pDEFC.ShapeType = esriGeometryType.esriGeometryPolyline
             pde = CType(pDEFC, IDETable)
             pde.Fields = CType(pFields, IFields)
             pgpval = CType(pde, IGPValue)

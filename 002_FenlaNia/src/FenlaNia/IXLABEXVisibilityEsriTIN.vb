@@ -370,6 +370,7 @@ Public Class IXLABEXVisibilityEsriTIN
                             ' layer, and not from the observer layer.
                             Dim pObserverParam As IGPParameter = paramvalues.Element(0)
                             Dim pObserverGPValue As IGPValue = pGPUtils.UnpackGPValue(pObserverParam)
+                            If pObserverGPValue.IsEmpty Then Continue For
                             Dim pObserverFc As IDETable = pGPUtils.DecodeDETable(pObserverGPValue)
                             Dim pObserverDEFC As IDEFeatureClass = CType(pObserverFc, IDEFeatureClass)
 

@@ -258,6 +258,7 @@ Public Class IXLABEXVolumeOfPolygonsEsriTIN
 
                         Dim pInParam As IGPParameter = paramvalues.Element(0)
                         Dim pInValue As IGPValue = m_pGPUtilities.UnpackGPValue(pInParam)
+                        If pInValue.IsEmpty Then Continue For
                         Dim thisTin As IDETable = m_pGPUtilities.DecodeDETable(pInValue)
                         Dim thisFC As IDEFeatureClass = thisTin
                         Dim fldsEdit As IFieldsEdit = thisTin.Fields

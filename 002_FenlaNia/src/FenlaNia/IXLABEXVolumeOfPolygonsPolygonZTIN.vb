@@ -287,6 +287,7 @@ Public Class IXLABEXVolumeOfPolygonsPolygonZTIN
                         ' DE Feature class from dependent parameter 
                         Dim paramIn As IGPParameter = CType(paramvalues.Element(0), IGPParameter)
                         Dim gpTableValue As IGPValue = m_gpUtil.UnpackGPValue(paramIn)
+                        If gpTableValue.IsEmpty Then Continue For
                         Dim opTable As IDETable = m_gpUtil.DecodeDETable(gpTableValue)
                         Dim pDEFeatClass As IDEFeatureClass = CType(opTable, IDEFeatureClass)
 

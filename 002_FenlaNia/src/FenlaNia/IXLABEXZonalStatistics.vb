@@ -260,6 +260,7 @@ Public Class IXLABEXZonalStatistics
                             ' read directly from paramvalues rather than from paraValue.
                             Dim par As IGPParameter = DirectCast(paramvalues.Element(0), IGPParameter)
                             Dim lval As IGPValue = gp.UnpackGPValue(par)
+                            If lval.IsEmpty Then Continue For
                             Dim ttable As IDETable = gp.DecodeDETable(lval)
                             Dim mgeoclass As IDEFeatureClass = DirectCast(ttable, IDEFeatureClass)
                             Dim fields As IFieldsEdit = ttable.Fields
