@@ -277,7 +277,7 @@ Public Class ETS_GPEUCDirection
         Dim pPathRaster As IRasterDataset2 = Nothing
         Try
 
-            pGPParams = paramvalues
+            Dim pGPParams As IArray = paramvalues
             ArcGisHelpers.Operation_Time_Text()
             Dim pParam As IGPParameter = pGPParams.Element(0)
             pPortalLayer = pParam.Value

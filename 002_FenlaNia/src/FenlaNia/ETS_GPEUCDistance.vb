@@ -174,7 +174,7 @@ End Property
 
         Try
             ' ParameterInfo builds a new array on every call, so the definitions are cached once
-            ' here. Execute later replaces this field with the value array.
+            ' here.
             If m_paramvarray Is Nothing Then
                 m_paramvarray = Me.ParameterInfo
             End If
@@ -286,9 +286,9 @@ End Property
         Dim outRasterDataset As IRasterDataset2 = Nothing
         Dim TempText As String
         Try
-            ' From here on m_paramvarray holds the parameter values, not the definitions built by
-            ' ParameterInfo.
-            m_paramvarray = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim m_paramvarray As IArray = paramvalues
 
             ArcGisHelpers.ETW_WriteDebugData()
 

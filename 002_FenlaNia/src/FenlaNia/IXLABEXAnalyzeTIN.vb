@@ -365,7 +365,7 @@ Public Class IXLABEXAnalyzeTIN
 
 
         Try
-            _pParamsInfo = paramvalues
+            Dim _pParamsInfo As IArray = paramvalues
 
             ArcGisHelpers.ClearETBackground()
             eLayer = CType(_pParamsInfo.Element(0), IGPParameter)

@@ -273,8 +273,9 @@ Public Class IXLABEXAspectFromEsriTIN : Implements IGPFunction, IGPToolBackgroun
         Dim pFeatureClass As IFeatureClass = Nothing
 
     Try
-      ' From here on m_pInParams holds the runtime values, not the definitions from ParameterInfo.
-      m_pInParams = paramvalues
+      ' From here on a local holds the run's values, so the field keeps the definitions
+      ' that Validate uses.
+      Dim m_pInParams As IArray = paramvalues
 
       pGPParam = m_pInParams.Element(0)
       m_pInValue = pGPParam.Value

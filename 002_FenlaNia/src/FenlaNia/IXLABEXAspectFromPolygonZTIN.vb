@@ -228,9 +228,9 @@ Public Class IXLABEXAspectFromPolygonZTIN
         Dim aoiInFC As IFeatureClass = Nothing
         Dim aoiOutFC As IFeatureClass
         Try
-            ' Replaces whatever Validate stored in pArrayInfo with the user's values. From then on
-            ' Validate reuses these values, because it rebuilds the array only when it is Nothing.
-            pArrayInfo = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pArrayInfo As ESRI.ArcGIS.esriSystem.IArray = paramvalues
             Dim paramsurf As IGPParameter = CType(pArrayInfo.Element(0), IGPParameter)
 
             paramvar = paramsurf.Value

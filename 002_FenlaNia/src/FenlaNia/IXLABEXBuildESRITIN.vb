@@ -295,7 +295,7 @@ Public Class IXLABEXBuildESRITIN
     End Function
 
     ''' <summary>
-    ''' Execute replaces the template array with the run-time values. It then checks the Z field,
+    ''' Execute reads the run-time values from paramvalues. It then checks the Z field,
     ''' the shape type, the internal tables and the license, in that order, before anything is
     ''' built. Each failed check returns early, and nothing is built.
     ''' </summary>
@@ -306,7 +306,7 @@ Public Class IXLABEXBuildESRITIN
         Dim pGPParam As IGPParameter
         Try
 
-            m_paramvalues = paramvalues
+            Dim m_paramvalues As ESRI.ArcGIS.esriSystem.IArray = paramvalues
 
             ArcGisHelpers.PrepareExecution()
             ' 0 Input Point File

@@ -384,7 +384,7 @@ Public Class IXLABEXBuildPolygonZTIN
         Try
 
             '   Set the parameters
-            parameterInfoes = paramvalues
+            Dim parameterInfoes As ESRI.ArcGIS.esriSystem.IArray = paramvalues
             ArcGisHelpers.ET_InitializeTool()
 
 

@@ -309,7 +309,7 @@ Public Class IXLABEXChangeRasterType
         pTin = Nothing
         Try
             'Capture the input raster dataset
-            pArgArray = paramvalues
+            Dim pArgArray As IArray = paramvalues
             ArcGisHelpers.ETWSetAnswerStatus()
             pParameter = pArgArray.Element(0)
             pGPValue = pParameter.Value

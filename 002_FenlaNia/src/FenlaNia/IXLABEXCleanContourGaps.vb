@@ -304,8 +304,7 @@ Public Class IXLABEXCleanContourGaps
         Dim sOutFCName As String
 
         Try
-            'assign global array
-            pParamsArray = paramvalues
+            Dim pParamsArray As IArray = paramvalues
 
             ''start background logging
             ArcGisHelpers.StartBackgroundRun()

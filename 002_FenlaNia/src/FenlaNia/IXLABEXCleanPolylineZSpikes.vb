@@ -30,7 +30,7 @@ Public Class IXLABEXCleanPolylineZSpikes
     ''' </summary>
     Private m_inputValue As IGPValue
     ''' <summary>
-    ''' Filled lazily from ParameterInfo in Validate and replaced by the runtime array in Execute.
+    ''' Filled lazily from ParameterInfo in Validate and kept; Execute reads its own paramvalues.
     ''' Both methods address parameters by index, so this array must keep the order 0 input, 1
     ''' output, 2 z field, 3 azimuth, 4 z threshold.
     ''' </summary>
@@ -371,8 +371,7 @@ Public Class IXLABEXCleanPolylineZSpikes
         Dim outputClass As IFeatureClass
         Dim parameter As IGPParameter
         Try
-            '* Set m_paramvalues so we can reuse the parameter array
-            m_paramvalues = paramvalues
+            Dim m_paramvalues As IArray = paramvalues
 
             '* Check user licensing
             ArcGisHelpers.CheckUserLicensed()

@@ -402,9 +402,9 @@ Public Class IXLABEXClipRasterWithEnvelope
         Dim pInRasterLayer As IRasterLayer = Nothing            '' Dimension a raster layer as an option for a raster input.
 
         Try
-            ' From here on, parameters holds the runtime values, so Element calls read what the
-            ' user supplied.
-            parameters = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim parameters As IArray = paramvalues
             ArcGisHelpers.InitializeEnvironment()
 
             '' Dimension a raster variable depending on the data type.

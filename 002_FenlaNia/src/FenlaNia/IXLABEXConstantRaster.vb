@@ -129,7 +129,7 @@ Public Class IXLABEXConstantRaster
         Dim pSref As ISpatialReference = Nothing
         Dim pGPEnv As IGPEnvelope
         Try
-            If pGPParameters Is Nothing Then pGPParameters = ParameterInfo
+            pGPParameters = ParameterInfo
             pOutMessages = pGPUtils.InternalValidate(pGPParameters, paramvalues, updateValues, True, envMgr)
 
             For i = 0 To pGPParameters.Count - 1

@@ -318,7 +318,7 @@ Shutdown:
             Dim pQFilter As IQueryFilter = Nothing
 
             ' Parameters are read by the same fixed indexes that ParameterInfo defines.
-            m_pArray = paramvalues
+            Dim m_pArray As IArray = paramvalues
             ArcGisHelpers.PrepareTool()
             pGPParam = m_pArray.Element(0)
             m_pGPRasterValue = pGPParam.Value

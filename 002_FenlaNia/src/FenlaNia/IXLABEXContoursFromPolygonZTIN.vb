@@ -352,7 +352,7 @@ Public Class IXLABEXContoursFromPolygonZTIN
             'GP Basic Variables
             '
             '*****************************************************************************************
-            pArrayParams = paramvalues
+            Dim pArrayParams As IArray = paramvalues
 
             'Check for licensing
             ArcGisHelpers.CheckExtensionLicensing()

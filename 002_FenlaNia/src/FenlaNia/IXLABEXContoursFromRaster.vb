@@ -23,8 +23,7 @@ Public Class IXLABEXContoursFromRaster
     ''' </summary>
     Dim pBackParamvalues As IGPValue
     ''' <summary>
-    ''' Holds the parameter definitions during validation. Execute overwrites it with the runtime
-    ''' values.
+    ''' Holds the parameter definitions during validation.
     ''' </summary>
     Dim pArray As IArray
     Dim pGPUtilities As IGPUtilities
@@ -191,7 +190,7 @@ Public Class IXLABEXContoursFromRaster
 
         Try
             'GetValues
-            pArray = paramvalues
+            Dim pArray As IArray = paramvalues
             ' The counter is incremented before any input is checked, so runs that fail later are
             ' counted too.
             ArcGisHelpers.ETT_IncrementCount()

@@ -415,9 +415,6 @@ Public Class IXLABEXCostAllocationRaster
         Dim sErrMsg As String
 
         Try
-            ' This keeps the executed values on the instance, replacing the definitions cached by
-            ' Validate.
-            Me.paramvalues = paramvalues
             ArcGisHelpers.SetTool62PassFlags()
             pGPParam = paramvalues.Element(0)
             pInValue = pGPParam.Value

@@ -27,8 +27,7 @@ Public Class IXLABEXCostAllocationSource
     ''' </summary>
     Private m_gpValue As IGPValue
     ''' <summary>
-    ''' Validate builds this from ParameterInfo only when it is Nothing. After Execute it holds that
-    ''' run's values array instead.
+    ''' Validate builds this from ParameterInfo only when it is Nothing.
     ''' </summary>
     Private m_parameters As IArray
 	' Cost Allocation Parameters
@@ -396,9 +395,9 @@ Public Class IXLABEXCostAllocationSource
         outputRaster = Nothing
         Try
 
-            ' From here on, m_parameters holds the run's values rather than the definitions from
-            ' ParameterInfo.
-            m_parameters = paramvalues ' Store the parameters in case the Update function needs them.
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim m_parameters As IArray = paramvalues
 
             ArcGisHelpers.GP_Log_Tool_Info()
             param = m_parameters.Element(0)

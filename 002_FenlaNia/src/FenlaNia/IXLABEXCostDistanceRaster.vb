@@ -364,7 +364,7 @@ Public Class IXLABEXCostDistanceRaster
         Dim cdFGDS As IRasterPyramid2
 
         Try
-            m_pParamInfo = paramvalues
+            Dim m_pParamInfo As IArray = paramvalues
 
             ArcGisHelpers.DisablePointandClick()
 

@@ -215,8 +215,7 @@ Public Class IXLABEXCostDistanceSource
 
 
         Try
-            ' pArray is built once and cached for later calls. Execute also assigns the runtime
-            ' parameter values to it, so after a run this loop reads that array instead.
+            ' pArray is built once and cached for later calls.
             If (pArray Is Nothing) Then pArray = IGPFunction_ParameterInfo
 
             ' InternalValidate does the standard checks first. Message index i belongs to
@@ -364,8 +363,9 @@ Public Class IXLABEXCostDistanceSource
 
         Try
 
-            ' From here on pArray holds the runtime values, not the parameter definitions.
-            pArray = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pArray As IArray = paramvalues
 
             ArcGisHelpers.CallerBeginProgress()
 

@@ -392,9 +392,9 @@ FinallyExit:
             Dim StreamRasterDataset As IRasterDataset2 = Nothing
             Dim pOutStreamRaster As IRasterDataset2
 
-            ' From here on m_params holds the run-time values, not the definitions built by
-            ' ParameterInfo.
-            m_params = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim m_params As IArray = paramvalues
 
             ArcGisHelpers.SetLocalErrorHandler()
             '------------------------------------------------------------------

@@ -480,8 +480,7 @@ Public Class IXLABEXDensity
 
             Dim pQFilter As IQueryFilter = Nothing
 
-            ' copy the array references to module level variables
-            m_paramvalues = paramvalues
+            Dim m_paramvalues As IArray = paramvalues
 
             ' Set up background processing
             ArcGisHelpers.SetupBackground()

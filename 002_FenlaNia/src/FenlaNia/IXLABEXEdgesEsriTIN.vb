@@ -18,8 +18,7 @@ Public Class IXLABEXEdgesEsriTIN
     ''' </summary>
     Private pGPValue As IGPValue
     ''' <summary>
-    ''' Validate fills this lazily from ParameterInfo, and Execute overwrites it with the runtime
-    ''' values.
+    ''' Validate fills this lazily from ParameterInfo.
     ''' </summary>
     Private pParamInfo As IArray
     Private pGPUtilities As IGPUtilities = New GPUtilitiesClass
@@ -334,9 +333,9 @@ Public Class IXLABEXEdgesEsriTIN
 
         pTin = Nothing
         Try
-            ' From here on pParamInfo holds the runtime values, not the parameter definitions that
-            ' Validate cached.
-            pParamInfo = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pParamInfo As IArray = paramvalues
             ' Memory is checked before opening the TIN and again before the edges are created.
             ArcGisHelpers.CheckForAvailableMemory()
 

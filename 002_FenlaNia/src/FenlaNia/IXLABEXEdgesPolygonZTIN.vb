@@ -154,7 +154,6 @@ Public Class IXLABEXEdgesPolygonZTIN
 
         Try
             ' ParameterInfo builds a new array on every read, so it is built once and kept.
-            ' Execute later replaces this field with the run's values.
             If pParameterInfo Is Nothing Then pParameterInfo = ParameterInfo
             ' InternalValidate gives one message per parameter, in parameter order. GetMessage(i)
             ' below depends on that order.
@@ -290,9 +289,9 @@ Check_done:
     Private Sub IGPFunction_Execute(ByVal paramvalues As IArray, ByVal trackcancel As ITrackCancel, ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages) Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Execute
 
         Try
-            ' From here on, pParameterInfo holds the run's values, so Element(0..2) are values
-            ' rather than parameter definitions.
-            pParameterInfo = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pParameterInfo As IArray = paramvalues
 
             ArcGisHelpers.ET_GP_ValidateLicenses()
 

@@ -312,7 +312,7 @@ Public Class IXLABEXEraseRasterWithPolygons
 
             Dim pInputRasterLayer As IRasterLayer = Nothing
 
-            m_BaseParameters = paramvalues
+            Dim m_BaseParameters As IArray = paramvalues
             ArcGisHelpers.ETS_EnableBackgroundGPExtension()
 
             ' Parameters are read by position 0, 1 and 2, matching the order set up in

@@ -322,8 +322,7 @@ Implements IGPFunction, IGPToolBackground
         Try
 
             ' ParameterInfo builds a new array on every call, so the first one is kept in this
-            ' field and reused. Execute overwrites this field with its own paramvalues, and a
-            ' later Validate then reuses that array.
+            ' field and reused.
             If pEnumParameterInfo Is Nothing Then
                 pEnumParameterInfo = ParameterInfo
             End If
@@ -592,9 +591,9 @@ Implements IGPFunction, IGPToolBackground
 
         Try
 
-            ' The field now holds the runtime values, and a later Validate reuses them as its
-            ' definitions.
-            pEnumParameterInfo = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pEnumParameterInfo As IArray = paramvalues
             Dim bCheck As Boolean
             ArcGisHelpers.EnableBackground()
 

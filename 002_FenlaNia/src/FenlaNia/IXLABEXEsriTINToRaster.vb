@@ -298,9 +298,9 @@ Public Class IXLABEXEsriTINToRaster : Implements IGPFunction
         Dim pDsCS As IFeatureClass = Nothing
 
         Try
-            ' From here on, gpParams holds the runtime values instead of the cached parameter
-            ' definitions.
-            Me.gpParams = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim gpParams As IArray = paramvalues
             ArcGisHelpers.ET_GPExtInit()
 
             pParam = CType(paramvalues.Element(0), IGPParameter)

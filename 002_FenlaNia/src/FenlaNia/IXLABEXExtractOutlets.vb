@@ -154,8 +154,7 @@ Public Class IXLABEXExtractOutlets
         Validate = Nothing
         Try
 
-            ' ParameterInfo is built only on the first call. After Execute has run, this field
-            ' holds that run's parameter values, and later validations compare against those.
+            ' ParameterInfo is built only on the first call.
             If oParams Is Nothing Then
                 oParams = ParameterInfo
             End If
@@ -278,7 +277,7 @@ Public Class IXLABEXExtractOutlets
         Dim layerPath As String
 
         Try
-            oParams = paramvalues
+            Dim oParams As ESRI.ArcGIS.esriSystem.IArray = paramvalues
             ArcGisHelpers.setETSLicense()
 
             parameter = CType(oParams.Element(0), IGPParameter)

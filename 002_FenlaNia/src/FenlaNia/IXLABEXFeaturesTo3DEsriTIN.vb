@@ -310,7 +310,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
         pTin = Nothing
         Try
             'Get the input features
-            m_paramvalues = paramvalues
+            Dim m_paramvalues As IArray = paramvalues
 
             ArcGisHelpers.ajn()
 

@@ -22,8 +22,7 @@ Public Class IXLABEXFeaturesTo3DPolygonZTIN
 
 #Region "Class Level Members"
     ''' <summary>
-    ''' Built on first use in Validate from ParameterInfo; Execute replaces it with the run's
-    ''' parameter values.
+    ''' Built on first use in Validate from ParameterInfo.
     ''' </summary>
     Private pArgArray As IArray
     Private pGpHelper As New GPUtilitiesClass
@@ -340,7 +339,7 @@ Public Class IXLABEXFeaturesTo3DPolygonZTIN
         Try
             Dim pPrivateParam As IGPParameter
             ' From here, the parameter indexes refer to the values supplied for this run.
-            pArgArray = paramvalues
+            Dim pArgArray As IArray = paramvalues
 
             'Make sure EXT_DA License is Valid
             ArcGisHelpers.CheckInitEXTDA_License()

@@ -31,7 +31,7 @@ Public Class IXLABEXFeaturesTo3DRaster
     ''' </summary>
     Dim m_gpParam As IGPValue
     ''' <summary>
-    ''' Holds the parameter template in Validate and is replaced by the run's values in Execute.
+    ''' Holds the parameter template in Validate.
     ''' </summary>
     Private m_paramvalues As IArray
     Private m_GPUtilities As GPUtilities = New GPUtilities
@@ -399,8 +399,9 @@ Public Class IXLABEXFeaturesTo3DRaster
         pRasterDs = Nothing
         pRasterLayer = Nothing
         Try
-            ' From here on, the run's values are used instead of the template kept by Validate.
-            m_paramvalues = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim m_paramvalues As IArray = paramvalues
             ArcGisHelpers.ETS_LicenseCheck()
             pGPParam = m_paramvalues.Element(0) 'IGPParameter
 

@@ -229,8 +229,7 @@ Public Class IXLABEXFeaturesToRaster
         Dim spatialRef As ISpatialReference = Nothing
         Dim fc As IFeatureClass = Nothing
         Try
-            ' Definitions are built lazily on the first Validate call. Execute later replaces
-            ' m_parameters with the run values.
+            ' Definitions are built lazily on the first Validate call.
             If m_parameters Is Nothing Then m_parameters = Me.ParameterInfo
             ' InternalValidate produces one message per parameter. GetMessage(i) and
             ' ReplaceError(i, ...) therefore address the parameter at the same index.
@@ -354,9 +353,9 @@ Public Class IXLABEXFeaturesToRaster
         Dim tempLayer As IGPParameter
 
         Try
-            ' From here on, m_parameters holds the run values, not the definitions built by
-            ' ParameterInfo.
-            m_parameters = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim m_parameters As IArray = paramvalues
             ArcGisHelpers.CheckForRequiredExtensions()
             ' Get the tool's input and output parameters
             tempLayer = CType(m_parameters.Element(0), IGPParameter)

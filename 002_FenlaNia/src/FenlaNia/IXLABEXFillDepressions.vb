@@ -264,8 +264,7 @@ Public Class IXLABEXFillDepressions
         Dim pParamVar As IGPVariable
 
         Try
-            'Set class variable for output Parameter array
-            Me.geoparams = paramvalues
+            Dim geoparams As IArray = paramvalues
             ArcGisHelpers.InitializeToolBack()
 
             'Parameter 1: Open DEM as needed

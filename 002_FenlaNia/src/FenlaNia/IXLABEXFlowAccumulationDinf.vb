@@ -131,7 +131,7 @@ Public Class IXLABEXFlowAccumulationDinf
         Dim pSpatRefIn As ISpatialReference = Nothing
         Dim pGPMessages As IGPMessages = New GPMessagesClass()
         Try
-            If pInvarr Is Nothing Then pInvarr = ParameterInfo
+            pInvarr = ParameterInfo
             pGPMessages = CType(m_gpUtilities, IGPUtilities).InternalValidate(pInvarr, paramvalues, updateValues, True, envMgr)
 
             For iParamIdx = 0 To (pInvarr.Count - 1)

@@ -29,8 +29,7 @@ Public Class IXLABEXFlowDirectionD8
     ''' </summary>
     Private avz As IGPValue
     ''' <summary>
-    ''' Validate fills this with the parameter definitions only when it is Nothing. Execute replaces
-    ''' it with the values of the run.
+    ''' Validate fills this with the parameter definitions only when it is Nothing.
     ''' </summary>
     Private awa As IArray
     Private awb As GPUtilities
@@ -373,8 +372,9 @@ Public Class IXLABEXFlowDirectionD8
 
         Try
 
-            ' From here on, awa holds the values of this run, not the parameter definitions.
-            awa = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim awa As IArray = paramvalues
             '    Surface 
             ArcGisHelpers.RefreshRunInBackground()
 

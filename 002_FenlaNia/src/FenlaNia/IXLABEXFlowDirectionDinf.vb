@@ -130,9 +130,7 @@ Public Class IXLABEXFlowDirectionDinf
 
       Dim returnMessages As IGPMessages = New GPMessagesClass
       Try
-         ' The parameter definitions are built once and cached here. Execute later replaces this
-         ' field with its runtime values, so a later validation reads whichever array was assigned
-         ' last.
+         ' The parameter definitions are built once and cached here.
          If parameters Is Nothing Then parameters = IGPFunction_ParameterInfo
          ' InternalValidate returns one message per parameter, so message i below belongs to
          ' parameter i. The loop takes paramvalues to have at least as many elements as
@@ -279,9 +277,9 @@ Public Class IXLABEXFlowDirectionDinf
 
       Try
 
-         ' Runtime values replace the cached definitions, so the element reads below see what was
-         ' entered.
-         parameters = paramvalues
+         ' From here on a local holds the run's values, so the field keeps the definitions
+         ' that Validate uses.
+         Dim parameters As IArray = paramvalues
 
          ArcGisHelpers.ETG_LicenseSpatialAnalyst()
 

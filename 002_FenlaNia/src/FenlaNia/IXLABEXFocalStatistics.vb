@@ -231,8 +231,7 @@ Public Class IXLABEXFocalStatistics
         Try
 
 
-            ' The template is built once on first use. After Execute runs, the values passed to
-            ' Execute are used as the template.
+            ' The template is built once on first use.
             If m_paramvalues Is Nothing Then m_paramvalues = ParameterInfo
             ' The returned messages are indexed by parameter position, so ReplaceError and
             ' ReplaceWarning below must use the same index i.
@@ -378,9 +377,9 @@ Public Class IXLABEXFocalStatistics
         Dim DEMRasLayer As ESRI.ArcGIS.Carto.IRasterLayer = Nothing
         Dim DEMraster As IRasterDataset2 = Nothing
         Try
-            ' The values passed in replace the stored template, which the next Validate call then
-            ' uses.
-            m_paramvalues = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim m_paramvalues As IArray = paramvalues
             ArcGisHelpers.ETG_InitializeTool()
 
             Dim paramvar As IGPParameter

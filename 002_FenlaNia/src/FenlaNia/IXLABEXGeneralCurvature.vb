@@ -141,8 +141,7 @@ Namespace FenlaNia
                 Dim fFeatureClass As IFeatureClass = Nothing
                 Dim pGxDataset As IDataset = Nothing
 
-                ' Parameter definitions are built once and kept; Execute later replaces them with
-                ' the runtime values.
+                ' Parameter definitions are built once and kept.
                 If m_paramvalues Is Nothing Then m_paramvalues = ParameterInfo
 
                 'Use the ESRI implementation of the IGPFunction.Validate method.
@@ -274,8 +273,9 @@ Namespace FenlaNia
 
         Private Sub Execute(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal trackcancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal envMgr As ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager, ByVal message As ESRI.ArcGIS.Geodatabase.IGPMessages) Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Execute
             Try
-                ' The runtime values replace the definitions cached during validation.
-                m_paramvalues = paramvalues
+                ' From here on a local holds the run's values, so the field keeps the definitions
+                ' that Validate uses.
+                Dim m_paramvalues As IArray = paramvalues
 
                 'Open input surface raster
                 Dim fParameter As IGPParameter

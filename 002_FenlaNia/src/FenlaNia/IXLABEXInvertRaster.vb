@@ -350,8 +350,7 @@ Public Class IXLABEXInvertRaster
         Dim bRC As Boolean
 
         Try
-            '// Save the paramvalues array for later use.
-            pParamArray = paramvalues
+            Dim pParamArray As IArray = paramvalues
 
             '// tool initialization
             Call ArcGisHelpers.ETG_Initialize()

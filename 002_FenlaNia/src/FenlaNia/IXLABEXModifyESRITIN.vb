@@ -273,7 +273,7 @@ Public Class IXLABEXModifyESRITIN
         Dim pSR As ESRI.ArcGIS.Geometry.ISpatialReference = Nothing
         Dim pInputDs As ESRI.ArcGIS.Geodatabase.IGeoDataset = Nothing
         Try
-            m_parameterInfos = paramvalues
+            Dim m_parameterInfos As ESRI.ArcGIS.esriSystem.IArray = paramvalues
 
             Call ArcGisHelpers.ET_CheckSpatialAnalyst()
 

@@ -377,7 +377,7 @@ Public Class IXLABEXModifyPolygonZTIN
         Try
 
             ' From here on, parameters are read from the run's values by the fixed slot order.
-            pInParameters = paramvalues
+            Dim pInParameters As IArray = paramvalues
 
             ' Reset the error count.
             ArcGisHelpers.ResetErrorCount()

@@ -30,8 +30,7 @@ Public Class IXLABEXMultipatchToPolygon
     ''' </summary>
     Private m_inputFC As ESRI.ArcGIS.Geodatabase.IGPValue
     ''' <summary>
-    ''' Validate fills this from ParameterInfo only when it is Nothing. Execute replaces it with the
-    ''' values of the current run.
+    ''' Validate fills this from ParameterInfo only when it is Nothing.
     ''' </summary>
     Private m_paramvarArray As IArray
     Private m_gpUtillities As GPUtilities = New GPUtilitiesClass()
@@ -333,7 +332,7 @@ Public Class IXLABEXMultipatchToPolygon
         Dim pFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass = Nothing
         Dim ipSurfaceLayer As ESRI.ArcGIS.Geodatabase.IFeatureClass = Nothing
         Try
-            m_paramvarArray = paramvalues
+            Dim m_paramvarArray As IArray = paramvalues
             ArcGisHelpers.ValidGisTools()
 
             Dim gpParamVar As IGPParameter

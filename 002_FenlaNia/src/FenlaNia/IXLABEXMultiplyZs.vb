@@ -157,8 +157,7 @@ Public Class IXLABEXMultiplyZs
         Dim txtStr As String
 
         Try
-            ' Execute also assigns this field, so the parameter definitions are built here only
-            ' when neither method has run yet.
+            ' The parameter definitions are built here only on the first call.
             If pGPParamArr Is Nothing Then pGPParamArr = Me.IGPFunction_ParameterInfo
 
             ' Updates messages for internal validation
@@ -290,9 +289,9 @@ Public Class IXLABEXMultiplyZs
         Dim InputFeatureClass As IFeatureClass = Nothing
 
         Try
-            ' Execute replaces the cached parameter array, so a later Validate reads these values
-            ' as its parameter list.
-            pGPParamArr = paramvalues  'from the Execute sub
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pGPParamArr As IArray = paramvalues  'from the Execute sub
             ArcGisHelpers.UpdateGPVariables()
 
             l_GPParam = pGPParamArr.Element(0)

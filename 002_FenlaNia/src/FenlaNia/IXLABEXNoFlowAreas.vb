@@ -167,8 +167,7 @@ Public Class IXLABEXNoFlowAreas
         Dim pRaster2 As IRaster = Nothing
         Dim ReturnM As String
         Try
-            ' Built from ParameterInfo on first use. Execute later replaces it with the run's own
-            ' array.
+            ' Built from ParameterInfo on first use.
             If Me.m_paramvalues Is Nothing Then Me.m_paramvalues = Me.IGPFunction_ParameterInfo
             ' InternalValidate returns one message per parameter, so GetMessage(i) below lines up
             ' with parameter i.
@@ -295,8 +294,7 @@ Public Class IXLABEXNoFlowAreas
         Dim pRasterLayer As IRasterLayer = Nothing
 
         Try
-            ' Set the global array so that other routines have access.
-            m_paramvalues = paramvalues
+            Dim m_paramvalues As IArray = paramvalues
             ArcGisHelpers.ajn()
 
             'get the raster 

@@ -144,7 +144,7 @@ Public Class IXLABEXNodesEsriTIN
     Private Function IGPFunction_Validate(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal updateValues As Boolean, ByVal envMgr As IGPEnvironmentManager) As IGPMessages Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Validate
         Dim pMsgs As IGPMessages = New GPMessagesClass
         Try
-            If pParamInfo Is Nothing Then pParamInfo = ParameterInfo
+            pParamInfo = ParameterInfo
             pMsgs = pGPUtilities.InternalValidate(pParamInfo, paramvalues, updateValues, True, envMgr)
 
             For n = 0 To pParamInfo.Count - 1

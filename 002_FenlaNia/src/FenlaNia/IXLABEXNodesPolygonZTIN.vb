@@ -253,8 +253,7 @@ Public Class IXLABEXNodesPolygonZTIN
 
             'Get parameter array
             If argArray Is Nothing Then
-                ' The parameter list is built once and cached. Execute later replaces argArray
-                ' with its own paramvalues, and any Validate call after that uses those values.
+                ' The parameter list is built once and cached.
                 argArray = Me.ParameterInfo
             End If
 
@@ -387,8 +386,7 @@ Public Class IXLABEXNodesPolygonZTIN
     Private Sub Execute(ByVal paramvalues As IArray, ByVal trackcancel As ITrackCancel, ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages) Implements IGPFunction.Execute
       
         Try
-            'Set argArray (used in UI)
-            argArray = paramvalues
+            Dim argArray As IArray = paramvalues
 
             'Start Script
             '-----------------------------------------------------------------------

@@ -265,9 +265,9 @@ Public Class IXLABEXOffsetZs
     Private Sub IGPFunction_Execute(ByVal paramvalues As esriSystem.IArray, ByVal trackcancel As esriSystem.ITrackCancel, ByVal envMgr As ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager, ByVal message As ESRI.ArcGIS.Geodatabase.IGPMessages) Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Execute
         Dim inFC As IFeatureClass = Nothing
         Try
-            ' This replaces any array Validate built from ParameterInfo with the values of this
-            ' run.
-            argArray = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim argArray As IArray = paramvalues
 
             ' Without the extension the run returns before reading any parameter and adds no
             ' message.

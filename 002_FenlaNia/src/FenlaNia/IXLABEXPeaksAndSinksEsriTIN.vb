@@ -290,7 +290,7 @@ Public Class IXLABEXPeaksAndSinksEsriTIN
         Dim pEnvMgrGP As IGeoProcessorSettings
 
         Try
-            m_pParamsArr = paramvalues
+            Dim m_pParamsArr As IArray = paramvalues
             ' The error state is set before any parameter is read.
             ArcGisHelpers.ET_SetGPError()
 

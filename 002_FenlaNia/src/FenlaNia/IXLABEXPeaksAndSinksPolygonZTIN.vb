@@ -293,7 +293,7 @@ Public Class IXLABEXPeaksAndSinksPolygonZTIN
 
       Try
          ' Assign any variables to the GPValue set of parameters
-         m_paramvalues = paramvalues
+         Dim m_paramvalues As IArray = paramvalues
          ' Make sure the third party extensions installation is valid. If not, provide warning message.
          ArcGisHelpers.CheckInstallation()
 

@@ -149,8 +149,7 @@ Public Class IXLABEXPlanCurvature
             ' See ESRI ArcGIS Help topic "Using a variable parameter to store the values for successive tools"
             If m_paramvarient Is Nothing Then
                 ' ParameterInfo builds a new array on each call. Caching it lets every later
-                ' Validate call reuse the same parameter definitions, unless Execute has replaced
-                ' them.
+                ' Validate call reuse the same parameter definitions.
                 m_paramvarient = Me.IGPFunction_ParameterInfo
             End If
 
@@ -269,7 +268,7 @@ CreateOutput:
 
         Try
             ' Set the empty variable value as the paramvalue which will be returned to the user in GUI
-            m_paramvarient = paramvalues
+            Dim m_paramvarient As IArray = paramvalues
 
             ' Initialize the time keeping and get start time
             ArcGisHelpers.Is3dSafeRuntimeStartTimer()

@@ -528,10 +528,9 @@ Public Class IXLABEXPointStatistics
         Dim rasterDsCustom As IRasterDataset2 = Nothing              ' Rasterdataset
 
         Try
-            ' From here on m_pIParameters holds the run's values, not the definitions. A later
-            ' Validate on this instance uses them as they are, because ParameterInfo is only
-            ' rebuilt when the member is Nothing.
-            m_pIParameters = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim m_pIParameters As IArray = paramvalues
             Call GpInitialize()
 
             Dim pFeatClass As IFeatureClass = Nothing

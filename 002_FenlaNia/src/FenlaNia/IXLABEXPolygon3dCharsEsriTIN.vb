@@ -25,8 +25,7 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
     ''' </summary>
     Private gva As IGPValue
     ''' <summary>
-    ''' Validate fills this from ParameterInfo on first use. Execute replaces it with the run's
-    ''' values, so later Validate calls iterate over those instead.
+    ''' Validate fills this from ParameterInfo on first use.
     ''' </summary>
     Private gaParameters As IArray
     Private g_pGPUtils As GPUtilities
@@ -339,7 +338,7 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
         Dim TinLayer As ITin = Nothing
 
         Try
-            gaParameters = paramvalues
+            Dim gaParameters As IArray = paramvalues
 
             ' The extension is checked out before any input is opened.
             ArcGisHelpers.CheckOutExtension()

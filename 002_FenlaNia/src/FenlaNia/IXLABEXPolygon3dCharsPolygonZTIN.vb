@@ -32,8 +32,7 @@ Public Class IXLABEXPolygon3dCharsPolygonZTIN
     ''' </summary>
     Dim pGPValue As IGPValue
     ''' <summary>
-    ''' Validate fills this with the definitions, but Execute replaces it with the run values, so
-    ''' its contents depend on which method ran last.
+    ''' Validate fills this with the definitions.
     ''' </summary>
     Dim [paramArray] As IArray
     Public ReadOnly Property ParameterInfo() As IArray Implements IGPFunction.ParameterInfo
@@ -282,8 +281,8 @@ Public Class IXLABEXPolygon3dCharsPolygonZTIN
         Dim Tin As ITin = Nothing
         Dim pMessage As String
         Try
-            ' From here on the shared array holds the run values, not the definitions.
-            [paramArray] = paramvalues
+            ' From here on a local holds the run values, not the definitions.
+            Dim [paramArray] As IArray = paramvalues
             ArcGisHelpers.ET_VerifySupportedOS()
             ' Get input polygon layer
             parameter = [paramArray].Element(0)

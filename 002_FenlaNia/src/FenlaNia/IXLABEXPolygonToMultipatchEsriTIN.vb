@@ -24,8 +24,7 @@ Namespace FenlaNia
         Private paramsToGPValue As IGPValue
 
         ''' <summary>
-        ''' This holds the parameter definitions while Validate runs. Execute replaces it with the
-        ''' runtime values, so after an Execute it holds values rather than definitions.
+        ''' This holds the parameter definitions while Validate runs.
         ''' </summary>
         Private [paramArray] As IArray
 
@@ -394,8 +393,7 @@ Namespace FenlaNia
             Dim pTIN As ITin = Nothing
 
             Try
-                ' Define Instance Variables
-                Me.paramArray = paramvalues
+                Dim [paramArray] As IArray = paramvalues
                 ArcGisHelpers.ETS_PrepareExecute()
 
 

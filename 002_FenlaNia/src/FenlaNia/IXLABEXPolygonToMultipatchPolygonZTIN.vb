@@ -28,8 +28,7 @@ Public Class IXLABEXPolygonToMultipatchPolygonZTIN
     ''' </summary>
     Dim m_pInValue3D_Poly As IGPValue
     ''' <summary>
-    ''' Validate fills this lazily from ParameterInfo, but Execute overwrites it with the run's
-    ''' parameter values. After a run it holds values, not definitions.
+    ''' Validate fills this lazily from ParameterInfo.
     ''' </summary>
     Dim m_pParamInfoArray As IArray
     Dim m_pGPUtilities As GPUtilities
@@ -414,7 +413,7 @@ Public Class IXLABEXPolygonToMultipatchPolygonZTIN
 
         Try
             ' From here the array holds values; Element(i).Value is read below.
-            m_pParamInfoArray = paramvalues
+            Dim m_pParamInfoArray As IArray = paramvalues
             Call RasterTools.ArcGisHelpers.Initialize()
 
             'Inputs______________________________________________________________________________________

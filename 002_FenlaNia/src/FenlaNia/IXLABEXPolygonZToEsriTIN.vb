@@ -259,7 +259,7 @@ Public Class IXLABEXPolygonZToEsriTIN
         Dim gpParam As IGPParameter
         Dim inPolygonFC As IFeatureClass = Nothing
         Try
-            m_paramvalues = paramvalues
+            Dim m_paramvalues As IArray = paramvalues
             ' Runs before any parameter is read, so environment settings are in place for the
             ' whole run.
             Call ArcGisHelpers.ET_SetUO_Params_Envirner()

@@ -433,9 +433,9 @@ Public Class IXLABEXPolylineZChars
         Dim enGPParam As ESRI.ArcGIS.Geoprocessing.IGPParameter
 
         Try
-            ' From here on, the cached parameter array holds the runtime values, not the
-            ' definitions built by ParameterInfo.
-            gpParameters = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim gpParameters As IArray = paramvalues
 
             '==================================================================================
             ' set license

@@ -335,9 +335,9 @@ Public Class IXLABEXProfileCurvature
 
         Try
 
-            ' During execution the parameter array is replaced by the runtime values, so
-            ' Element(i).Value holds what the user supplied.
-            m_parameterInfo = paramvalues
+            ' During execution a local holds the runtime values, so Element(i).Value holds what
+            ' the user supplied.
+            Dim m_parameterInfo As IArray = paramvalues
 
             ArcGisHelpers.DoEvents()
 

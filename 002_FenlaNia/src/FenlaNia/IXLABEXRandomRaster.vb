@@ -26,8 +26,7 @@ Public Class IXLABEXRandomRaster
     ''' </summary>
     Private pGPValues As IGPValue
     ''' <summary>
-    ''' Built from ParameterInfo on the first Validate call. Execute replaces it with the live
-    ''' parameter values.
+    ''' Built from ParameterInfo on the first Validate call.
     ''' </summary>
     Private pGPParameters As IArray
 
@@ -496,8 +495,7 @@ Public Class IXLABEXRandomRaster
 
         Try
 
-            'store the parameter array again because it is used in the toolvalidator above
-            pGPParameters = paramvalues
+            Dim pGPParameters As IArray = paramvalues
 
             'first make sure that the extension is available again
             ArcGisHelpers.CheckGPExtensionLicense()

@@ -155,8 +155,7 @@ Public Class IXLABEXRasterAspect
         pSRF = Nothing
         Dim strValidPixel As String
         Try
-            ' The parameter definitions are built once and reused on later Validate calls. Execute
-            ' replaces this field with the values it is given.
+            ' The parameter definitions are built once and reused on later Validate calls.
             If z_ParamRecordSet Is Nothing Then
                 z_ParamRecordSet = IGPFunction_ParameterInfo
             End If
@@ -279,7 +278,7 @@ Public Class IXLABEXRasterAspect
         pRasterDataset = Nothing
 
         Try
-            z_ParamRecordSet = paramvalues
+            Dim z_ParamRecordSet As IArray = paramvalues
 
             '***Begin Standard Routines
             ArcGisHelpers.ET_RunAsBackGround()

@@ -547,8 +547,8 @@ Public Class IXLABEXRasterCalculator
 
         Try
 
-            ' The run's parameter values replace the cached parameter description.
-            paramInfoArray = paramvalues
+            ' A local holds the run's parameter values; the field keeps the cached description.
+            Dim paramInfoArray As IArray = paramvalues
 
             'Validate the AppState info
             ArcGisHelpers.ValidateAppState()

@@ -363,7 +363,7 @@ Public Class IXLABEXRasterCutFill
         Try
 
             'Read the input parameters
-            m_paramarray = paramvalues
+            Dim m_paramarray As IArray = paramvalues
             ' The licence-failure exits below close this with EndSubOperation.
             ArcGisHelpers.BeginSubOperation()
 

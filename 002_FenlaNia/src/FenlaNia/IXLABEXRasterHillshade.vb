@@ -21,8 +21,7 @@ Public Class IXLABEXRasterHillshade
     ''' </summary>
     Dim pHillshadeVar As IGPValue
     ''' <summary>
-    ''' Validate fills this from ParameterInfo only while it is Nothing; Execute assigns the run's
-    ''' values to it.
+    ''' Validate fills this from ParameterInfo only while it is Nothing.
     ''' </summary>
     Dim [paramArray] As IArray
     Private m_gpUtilities As GPUtilities = New GPUtilitiesClass
@@ -331,7 +330,7 @@ Public Class IXLABEXRasterHillshade
         Dim pRasterLayer As ESRI.ArcGIS.Carto.IRasterLayer = Nothing
         pRasterDataset = Nothing
         Try
-            [paramArray] = paramvalues
+            Dim [paramArray] As IArray = paramvalues
             ArcGisHelpers.ETS_SetToolStart()
 
             'validate inputsurface

@@ -23,8 +23,7 @@ Public Class IXLABEXRasterSlope
     ''' </summary>
     Private pInGPValue As IGPValue
     ''' <summary>
-    ''' Validate fills this with the parameter definitions only when it is Nothing. After Execute it
-    ''' holds that run's values instead.
+    ''' Validate fills this with the parameter definitions only when it is Nothing.
     ''' </summary>
     Private pInParamArray As IArray
     Private pGPUtils As GPUtilities
@@ -312,9 +311,9 @@ Public Class IXLABEXRasterSlope
         Dim rl As IRasterLayer = Nothing
         'Create output raster directly
         Try
-            ' This replaces the shared array with the run's values, so later calls to Validate no
-            ' longer rebuild the definitions.
-            pInParamArray = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pInParamArray As IArray = paramvalues
             'Precondition
             ArcGisHelpers.ETA_Ping()
             'PRECONDITIONS

@@ -168,7 +168,6 @@ Public Class IXLABEXRasterVolume
     Try
       Dim parameters As IArray = Me.pParameters
       ' Builds the parameter definitions when Validate runs before anything has cached them.
-      ' Execute later replaces pParameters with the runtime values.
       If parameters Is Nothing Then
         pParameters = Me.IGPFunction_ParameterInfo
       End If
@@ -323,8 +322,9 @@ Public Class IXLABEXRasterVolume
     Dim pRasterLayer As IRasterLayer = Nothing
     Dim pOutRds As IRasterDataset2
     Try
-      ' From here on pParameters holds the runtime values, not the definitions from ParameterInfo.
-      pParameters = paramvalues
+      ' From here on a local holds the run's values, so the field keeps the definitions
+      ' that Validate uses.
+      Dim pParameters As IArray = paramvalues
       ArcGisHelpers.UpdateBackgroundLicense()
       'Input raster
       pParam = paramvalues.Element(0)

@@ -400,7 +400,7 @@ Implements IGPToolBackground
         Dim pLayer As IRasterLayer = Nothing
         Try
             'Get input arguments
-            pParamArr = paramvalues
+            Dim pParamArr As IArray = paramvalues
             ArcGisHelpers.ETS_IsLicensed()
 
             pInParam = CType(pParamArr.Element(0), IGPParameter)

@@ -110,7 +110,7 @@ Public Class IXLABEXResampleRaster
         Get
             Try
                 ' This local variable hides the field, so each call builds a fresh array and the
-                ' field is set only by Validate or Execute.
+                ' field is set only by Validate.
                 Dim pParamInfoAr As IArray = New ESRI.ArcGIS.esriSystem.Array
 
                 'Input Surface Raster 
@@ -472,9 +472,9 @@ Public Class IXLABEXResampleRaster
 
 
         Try
-            ' Execute stores the parameter values themselves in the shared field, so a later
-            ' Validate call reuses this array instead of building parameter info.
-            pParamInfoAr = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pParamInfoAr As IArray = paramvalues
             ArcGisHelpers.ET_InitGPExecution()
 
 

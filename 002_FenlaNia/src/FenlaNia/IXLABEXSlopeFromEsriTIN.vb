@@ -149,7 +149,7 @@ Public Class IXLABEXSlopeFromEsriTIN : Implements IGPFunction, IGPToolBackground
         Try
             'Validate the updated parameters
             'Make sure parameters have been initialized
-            If m_Parameters Is Nothing Then Me.m_Parameters = myParameterInfo
+            Me.m_Parameters = myParameterInfo
             ' The framework's own checks run first, and the loop below replaces or reads messages
             ' by parameter position, so message index and parameter index must stay aligned.
             pGPMessages = m_gpUtilities.InternalValidate(Me.m_Parameters, paramvalues, updateValues, True, envMgr)
@@ -240,7 +240,7 @@ Public Class IXLABEXSlopeFromEsriTIN : Implements IGPFunction, IGPToolBackground
         Dim pFeatureClass As IFeatureClass = Nothing
 
         Try
-            'set member copy of parameters to those passed in.  This is required for validation
+            'set member copy of parameters to those passed in.
             Me.m_Parameters = paramvalues
 
             pGPParameter = Me.m_Parameters.Element(0)

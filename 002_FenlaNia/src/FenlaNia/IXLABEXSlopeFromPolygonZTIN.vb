@@ -269,9 +269,9 @@ Public Class IXLABEXSlopeFromPolygonZTIN
         Dim retMessage As String
 
         Try
-            ' From here on, a later Validate call uses these run values instead of the
-            ' ParameterInfo array.
-            myParametersArray = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim myParametersArray As IArray = paramvalues
 
             'Input polygon feature layer
             gpParameter = paramvalues.Element(0)

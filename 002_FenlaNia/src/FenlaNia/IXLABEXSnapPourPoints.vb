@@ -238,8 +238,6 @@ Public Class IXLABEXSnapPourPoints
     Try
 
       ' ParameterInfo builds a new array on every call, so the first one is kept for comparison.
-      ' Execute overwrites this field with the run values, and later Validate calls then compare
-      ' against those.
       If m_pParamValues Is Nothing Then
         m_pParamValues = Me.ParameterInfo
       End If
@@ -426,7 +424,7 @@ Public Class IXLABEXSnapPourPoints
 
     Try
 
-      m_pParamValues = paramvalues 'Class level variable used by other class routines.
+      Dim m_pParamValues As ESRI.ArcGIS.esriSystem.IArray = paramvalues
 
       ArcGisHelpers.CheckExtension()
 

@@ -454,7 +454,7 @@ Public Class IXLABEXSplitPolylineBySlope
     Dim pOutput As IFeatureClass
     Try
       'Set parameters
-      m_Parameters = paramvalues
+      Dim m_Parameters As IArray = paramvalues
       ArcGisHelpers.InitializeEnvironment()
 
       'Input Polyline input

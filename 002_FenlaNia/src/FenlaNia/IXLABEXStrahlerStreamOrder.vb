@@ -38,7 +38,7 @@ Public Class IXLABEXStrahlerStreamOrder
     Private Sub executeGP(ByVal paramvalues As IArray, ByVal trackcancel As ITrackCancel, _
       ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages) Implements IGPFunction.Execute
         Try
-            m_inArray = paramvalues
+            Dim m_inArray As IArray = paramvalues
 
             ArcGisHelpers.StartTool()
 
@@ -218,8 +218,7 @@ Public Class IXLABEXStrahlerStreamOrder
         Dim sPixType As String = String.Empty
 
         Try
-            ' Validate can run before Execute has stored the parameter array, so the array is
-            ' filled from ParameterInfo.
+            ' The parameter array is filled from ParameterInfo on the first call.
             If m_inArray Is Nothing Then
                 m_inArray = Me.IGPFunction_ParameterInfo
             End If

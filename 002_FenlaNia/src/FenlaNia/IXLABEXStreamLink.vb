@@ -46,7 +46,7 @@ Public Class IXLABEXStreamLink
 
         Try
             ' Set parameters
-            m_pInputParams = paramvalues
+            Dim m_pInputParams As IArray = paramvalues
 
             ' The extension is checked out before any parameter is read, so every later step runs
             ' with it held.
@@ -285,8 +285,7 @@ CALCULATE:
         Dim pSR As ISpatialReference = Nothing
 
         Try
-            ' Validate can run before Execute has ever set m_pInputParams, so the descriptors are
-            ' built on demand.
+            ' The descriptors are built from ParameterInfo on the first call.
             If m_pInputParams Is Nothing Then
                 m_pInputParams = IGPFunction_ParameterInfo
             End If

@@ -159,7 +159,7 @@ Public Class IXLABEXStreamRasterToFeatures
         Dim pGPMessages As IGPMessages = New GPMessages
         Dim nPixelType As Integer
         Try
-            If m_pInputParams Is Nothing Then m_pInputParams = IGPFunction_ParameterInfo
+            m_pInputParams = IGPFunction_ParameterInfo
             pGPMessages = m_pGPUtilities.InternalValidate(m_pInputParams, paramvalues, updateValues, True, envMgr)
 
             For iIdx = 0 To m_pInputParams.Count - 1

@@ -172,7 +172,7 @@ Public Class IXLABEXStreamsAndWatershed
         Dim pEnv As IEnvelope = Nothing
         Dim pSR As ISpatialReference = Nothing
         Try
-            If m_pInputParams Is Nothing Then m_pInputParams = IGPFunction_ParameterInfo
+            m_pInputParams = IGPFunction_ParameterInfo
             pGPMessages = m_pGPUtilities.InternalValidate(m_pInputParams, paramvalues, updateValues, True, envMgr)
 
             For iIdx = 0 To m_pInputParams.Count - 1

@@ -252,8 +252,7 @@ Public Class IXLABEXViewshed
     Dim pPixelTypeByte As Short
 
     Try
-      ' ParameterInfo is only built here when nothing is cached yet. After Execute has run,
-      ' pParameters holds that run's parameter values instead.
+      ' ParameterInfo is only built here when nothing is cached yet.
       If pParameters Is Nothing Then pParameters = Me.ParameterInfo
       ' InternalValidate runs first so that the framework's own messages exist and the per-index
       ' messages below can replace them.
@@ -415,7 +414,7 @@ Public Class IXLABEXViewshed
     Dim myRasterPyramid As IRasterPyramid
 
     Try
-      pParameters = paramvalues
+      Dim pParameters As IArray = paramvalues
 
       ArcGisHelpers.CheckBackgroundTool()
 

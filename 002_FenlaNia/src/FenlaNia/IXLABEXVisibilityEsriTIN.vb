@@ -458,9 +458,9 @@ Public Class IXLABEXVisibilityEsriTIN
         Dim pGPParam As IGPParameter
 
         Try
-            ' From here on pParamsEx refers to the values passed to this run and no longer to the
-            ' definitions built in ParameterInfo.
-            pParamsEx = paramvalues
+            ' From here on a local holds the run's values, so the field keeps the definitions
+            ' that Validate uses.
+            Dim pParamsEx As IArray = paramvalues
             Dim bIsValid As Boolean
 
             Call ArcGisHelpers.InitializeEnvironment()

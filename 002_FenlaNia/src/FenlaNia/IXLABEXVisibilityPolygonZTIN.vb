@@ -258,8 +258,7 @@ Public Class IXLABEXVisibilityPolygonZTIN
 
         Try
 
-            ' Built from ParameterInfo only on first use; Execute also assigns this field with the
-            ' run's values.
+            ' Built from ParameterInfo only on first use.
             If pFullParameterList Is Nothing Then pFullParameterList = Me.IGPFunction_ParameterInfo
 
             ' Standard validation runs first so every parameter has a message slot; the cases
@@ -456,7 +455,7 @@ Public Class IXLABEXVisibilityPolygonZTIN
         Try
 
             ' Get the array
-            pFullParameterList = paramvalues ' turn array into class global
+            Dim pFullParameterList As IArray = paramvalues
 
             ' Called before any parameter is read, so it runs even when decoding later fails.
             ArcGisHelpers.ET_AllowBackGroundProcess()

@@ -196,9 +196,7 @@ Public Class IXLABEXVolumeBetweenRasters
 
             'Initialize the GP tool.
             If pParams Is Nothing Then
-                ' The parameter list is built once and kept in the field. Execute overwrites
-                ' pParams with the run's values, so a later Validate loops over those instead of
-                ' rebuilding.
+                ' The parameter list is built once and kept in the field.
                 pParams = IGPFunction_ParameterInfo
             End If
 
@@ -432,7 +430,7 @@ Public Class IXLABEXVolumeBetweenRasters
         Try
             ' From here on, parameters are read by fixed index (0 input surface, 1 output, 2
             ' surface, 3 units), matching the order in ParameterInfo.
-            Me.pParams = paramvalues
+            Dim pParams As IArray = paramvalues
             'Create a new Zfactor environment
             ArcGisHelpers.ETG_SetZfactor()
 

@@ -13,8 +13,8 @@ Namespace FenlaNia
 	Public Class IXLABEXVolumeOfEsriTIN
 		Implements IGPFunction, IGPToolBackground
 		''' <summary>
-		''' These fields are shared between Validate and Execute, which both overwrite pParamValue
-		''' and pArguments.
+		''' These fields are shared between Validate and Execute, which both overwrite pParamValue.
+		''' Only Validate sets pArguments.
 		''' </summary>
 		Private pParamValue As IGPValue
 		Private pArguments As IArray
@@ -216,9 +216,9 @@ Namespace FenlaNia
             Dim pFeatureClass As IFeatureClass = Nothing
 
             Try
-                ' pArguments is shared with Validate. After a run it holds these runtime values
-                ' instead of the ParameterInfo definitions.
-                pArguments = paramvalues
+                ' This local pArguments holds the runtime values. The field keeps the ParameterInfo
+                ' definitions that Validate uses.
+                Dim pArguments As IArray = paramvalues
 
                 ' The extension is checked out before any parameter is read, so it is requested
                 ' even when the licence checks later stop the run.

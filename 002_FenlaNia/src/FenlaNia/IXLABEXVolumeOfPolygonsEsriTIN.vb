@@ -379,7 +379,7 @@ Public Class IXLABEXVolumeOfPolygonsEsriTIN
             'Extract Parameters
             '##########################################################################################################################################
             'param 1
-            m_paramvalues = paramvalues
+            Dim m_paramvalues As IArray = paramvalues
             ArcGisHelpers.ET_ResetToolStatus()
 
             pParam = m_paramvalues.Element(0)

@@ -205,8 +205,7 @@ Public Class IXLABEXVolumeOfPolygonsPolygonZTIN
         Dim m_gpParamLayer As IGPParameter
         Dim pGxFile As String = String.Empty
         Try
-            ' The parameter template is built only once. Execute also overwrites this field with
-            ' the values of the run.
+            ' The parameter template is built only once.
             If m_paramvalues Is Nothing Then
                 m_paramvalues = ETF_ParamArray
             End If
@@ -401,7 +400,7 @@ Public Class IXLABEXVolumeOfPolygonsPolygonZTIN
         Dim inputTinLayer As IFeatureClass = Nothing
         Dim inputTinFeatureClass As IFeatureClass = Nothing
         Try
-            m_paramvalues = paramvalues
+            Dim m_paramvalues As IArray = paramvalues
             ArcGisHelpers.InitializeLicense()
 
             ' Get parameters

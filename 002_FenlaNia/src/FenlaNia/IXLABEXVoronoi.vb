@@ -199,8 +199,7 @@ Public Class IXLABEXVoronoi
     pDataset = Nothing
 
     Try
-      ' Definitions are built once and cached in pArr; Execute later replaces pArr with the run's
-      ' values.
+      ' Definitions are built once and cached in pArr.
       If pArr Is Nothing Then pArr = IGPFunction_ParameterInfo
       iMessages = gpUtils.InternalValidate(pArr, paramvalues, updateValues, True, envMgr)
 
@@ -302,7 +301,7 @@ Public Class IXLABEXVoronoi
     Dim pGeoDS As IRasterDataset2 = Nothing
 
     Try
-      pArr = paramvalues
+      Dim pArr As IArray = paramvalues
       ArcGisHelpers.InitTool()
       gpParam = DirectCast(pArr.Element(0), IGPParameter)
       iValue = gpParam.Value

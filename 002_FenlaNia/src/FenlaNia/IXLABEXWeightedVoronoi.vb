@@ -233,8 +233,7 @@ Public Class IXLABEXWeightedVoronoi
         pInputFeatureClass = Nothing
 
         Try
-            ' Execute also assigns bcj, so after a run this reuses the executed parameter array
-            ' instead of rebuilding ParameterInfo.
+            ' The parameter definitions are built once and cached in bcj.
             If bcj Is Nothing Then bcj = ParameterInfo
             ' The standard checks run first. The loop below only replaces the message of a
             ' parameter whose custom check fails.
@@ -352,9 +351,9 @@ SkipAll:
         Dim pInputFeatureClass As IFeatureClass = Nothing
 
         Try
-            ' The run values replace the parameter array, so indexes 0 to 5 below follow the same
-            ' order as ParameterInfo.
-            bcj = paramvalues
+            ' A local holds the run values, so indexes 0 to 5 below follow the same order as
+            ' ParameterInfo.
+            Dim bcj As IArray = paramvalues
             ArcGisHelpers.InitializeTool()
 
             Dim pGPParam As IGPParameter

@@ -177,8 +177,7 @@ Public Class IXLABEXZonalStatistics
         Dim rl As IRasterLayer = Nothing
 
         Try
-            ' The parameter definitions are built once and cached. Execute later replaces args
-            ' with its own paramvalues, so a Validate after a run compares against those values.
+            ' The parameter definitions are built once and cached.
             If args Is Nothing Then
                 args = ParameterInfo
             End If
@@ -450,8 +449,8 @@ Public Class IXLABEXZonalStatistics
         Dim inlayer As IRasterLayer = Nothing
         inraster = Nothing
         Try
-            ' The run's values replace the cached parameter definitions.
-            args = paramvalues
+            ' A local holds the run's values; the field keeps the cached definitions.
+            Dim args As IArray = paramvalues
             'we access the first value directly as a feature class, without needing to use the IGPValue
             ArcGisHelpers.Initialize()
             param = paramvalues.Element(0)

@@ -371,7 +371,7 @@ Public Class SurfaceRasterTool
         Dim pPointFeatureClass As IFeatureClass = Nothing
 
         Try
-            m_pBackgroundParameterArray = paramvalues
+            Dim m_pBackgroundParameterArray As IArray = paramvalues
 
             ArcGisHelpers.InitializeLicense()
 
