@@ -303,10 +303,9 @@ Public Class IXLABEXVolumeOfPolygonZTIN
 
             Dim pInputTIN As IFeatureClass = Nothing
             Dim gpParam As IGPParameter
-            ' From here the field holds this run's values, so a later Validate on the same
-            ' instance reuses them instead of rebuilding ParameterInfo, because the field is no
-            ' longer Nothing.
-            gpParameterInfo = paramvalues
+            ' From here a local holds this run's values, so the cached definitions in the field
+            ' stay as they are for a later Validate on the same instance.
+            Dim gpParameterInfo As ESRI.ArcGIS.esriSystem.IArray = paramvalues
 
             ArcGisHelpers.ET_CheckOutExtension()
 
