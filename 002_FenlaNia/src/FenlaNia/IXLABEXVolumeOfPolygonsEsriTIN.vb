@@ -521,7 +521,7 @@ Public Class IXLABEXVolumeOfPolygonsEsriTIN
                 bLogOnlyToFile = True
                 LogFile.ET_WriteLogEntry(strMessage, strTitle, bLogOnlyToFile)
 
-                strMessage = "Failure"
+                strMessage = "Successful"
                 strTitle = "Tool"
                 bLogOnlyToFile = False
                 LogFile.ET_WriteLogEntry(strMessage, strTitle, bLogOnlyToFile)
