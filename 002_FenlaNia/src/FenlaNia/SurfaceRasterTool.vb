@@ -401,6 +401,7 @@ Public Class SurfaceRasterTool
                     m_gpUtilities.Delete(m_Value)
                 Else
                     message.AddError(2, strOutput & modErrors.ET_GPOverwriteFalse)
+                    Exit Sub
                 End If
             End If
             '2 - fieldID
