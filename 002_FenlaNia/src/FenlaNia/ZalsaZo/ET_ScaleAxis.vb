@@ -47,6 +47,7 @@ Namespace FenlaNia.ZalsaZo
                 ' Integer division: a 400 px pane with 40 px labels gives 10, halved to 5 labels.
                 numLabels = paneWidth \ size.Width
                 numLabels \= 2 ' double the width for readability
+                If numLabels < 1 Then numLabels = 1
 
                 ' get an approximate scale value
                 Dim scale As Double = (Me.maxValue - minValue) / numLabels
@@ -109,23 +110,32 @@ Namespace FenlaNia.ZalsaZo
                             textBrush = New SolidBrush(tColor)
                             size = g.MeasureString(current.ToString(format), axizFont)
                             If majorTick.visible Then
-                                g.DrawLine(majorTick.GetPen, pos, pane.pxBottom, pos, pane.pxBottom + majorTickLength)
+                                Using pPen As Pen = majorTick.GetPen
+                                    g.DrawLine(pPen, pos, pane.pxBottom, pos, pane.pxBottom + majorTickLength)
+                                End Using
                             End If
                             If majorGrid.visible Then
                                 ' Gridlines are skipped exactly at the range ends; ticks and
                                 ' labels are not.
                                 If current > minValue And current < maxValue Then
-                                    g.DrawLine(majorGrid.GetPen, pos, pane.pxBottom, pos, pane.pxBottom - pane.paneHeight)
+                                    Using pPen As Pen = majorGrid.GetPen
+                                        g.DrawLine(pPen, pos, pane.pxBottom, pos, pane.pxBottom - pane.paneHeight)
+                                    End Using
                                 End If
                             End If
                             g.DrawString(current.ToString(format), axizFont, textBrush, pos - size.Width / 2, pane.pxBottom + majorTickLength)
+                            textBrush.Dispose()
                         Else
                             If minorTick.visible Then
-                                g.DrawLine(minorTick.GetPen, pos, pane.pxBottom, pos, pane.pxBottom + minorTickLength)
+                                Using pPen As Pen = minorTick.GetPen
+                                    g.DrawLine(pPen, pos, pane.pxBottom, pos, pane.pxBottom + minorTickLength)
+                                End Using
                             End If
                             If minorGrid.visible Then
                                 If current > minValue And current < maxValue Then
-                                    g.DrawLine(minorGrid.GetPen, pos, pane.pxBottom, pos, pane.pxBottom - pane.paneHeight)
+                                    Using pPen As Pen = minorGrid.GetPen
+                                        g.DrawLine(pPen, pos, pane.pxBottom, pos, pane.pxBottom - pane.paneHeight)
+                                    End Using
                                 End If
                             End If
                         End If
@@ -210,23 +220,32 @@ Namespace FenlaNia.ZalsaZo
                             textBrush = New SolidBrush(tColor)
                             size = g.MeasureString(current.ToString(format), axizFont)
                             If majorTick.visible Then
-                                g.DrawLine(majorTick.GetPen, pane.pxLeft, pos, pane.pxLeft - majorTickLength, pos)
+                                Using pPen As Pen = majorTick.GetPen
+                                    g.DrawLine(pPen, pane.pxLeft, pos, pane.pxLeft - majorTickLength, pos)
+                                End Using
                             End If
                             If majorGrid.visible Then
                                 If current > minValue And current < maxValue Then
-                                    g.DrawLine(majorGrid.GetPen, pane.pxLeft, pos, pane.pxLeft + pane.paneWidth, pos)
+                                    Using pPen As Pen = majorGrid.GetPen
+                                        g.DrawLine(pPen, pane.pxLeft, pos, pane.pxLeft + pane.paneWidth, pos)
+                                    End Using
                                 End If
                             End If
                             ' Labels are right-aligned against the tick and centred vertically on
                             ' it.
                             g.DrawString(current.ToString(format), axizFont, textBrush, pane.pxLeft - majorTickLength - size.Width, pos - size.Height / 2)
+                            textBrush.Dispose()
                         Else
                             If minorTick.visible Then
-                                g.DrawLine(minorTick.GetPen, pane.pxLeft, pos, pane.pxLeft - minorTickLength, pos)
+                                Using pPen As Pen = minorTick.GetPen
+                                    g.DrawLine(pPen, pane.pxLeft, pos, pane.pxLeft - minorTickLength, pos)
+                                End Using
                             End If
                             If minorGrid.visible Then
                                 If current > minValue And current < maxValue Then
-                                    g.DrawLine(minorGrid.GetPen, pane.pxLeft, pos, pane.pxLeft + pane.paneWidth, pos)
+                                    Using pPen As Pen = minorGrid.GetPen
+                                        g.DrawLine(pPen, pane.pxLeft, pos, pane.pxLeft + pane.paneWidth, pos)
+                                    End Using
                                 End If
                             End If
                         End If
