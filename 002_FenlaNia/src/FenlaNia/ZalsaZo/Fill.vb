@@ -182,6 +182,7 @@ Public Class Fill
             ' Exceptions are swallowed, including an out-of-range alpha or a zero-size gradient
             ' rect. A failed draw leaves the surface unchanged.
             g.FillRectangle(myBrush, rect)
+            If myBrush IsNot Brushes.Transparent Then myBrush.Dispose()
         Catch ex As Exception
         End Try
 
@@ -209,6 +210,7 @@ Public Class Fill
             End If
 
             g.FillPath(myBrush, fillPath)
+            If myBrush IsNot Brushes.Transparent Then myBrush.Dispose()
         Catch ex As Exception
         End Try
 
@@ -239,6 +241,7 @@ Public Class Fill
             End Select
 
             g.FillPath(myBrush, fillPath)
+            If myBrush IsNot Brushes.Transparent Then myBrush.Dispose()
         Catch ex As Exception
         End Try
 
