@@ -248,7 +248,10 @@ Public Class Symbol
                 Dim iCount As Integer
                 Dim SName As String
                 ptPoint = macaPath.PathPoints
+                macaPath.Dispose()
                 For iCount = 0 To ptPoint.Length() - 1
+                    Dim pType As symbolType = _Type, sngSize As Single = _Size, pFillType As fillType = _Fill.pType
+                    Dim pFillColor As Color = _Fill.pColor, pBorderColor As Color = _Border.color, sngBorderWidth As Single = _Border.width
                     macaCalc = ptPoint(iCount).X
                     macaLabel = ptPoint(iCount).Y
                     'get description
@@ -267,10 +270,8 @@ Public Class Symbol
 
                             For Each obSymcat As graphDefinition In symCategories
                                 If obSymcat.pField = pName Then
-                                    ' A matching category overwrites this symbol's own type, size,
-                                    ' fill and border. Those values stay in force for the
-                                    ' following points and for later calls, so a point without a
-                                    ' category is drawn in whatever style the last match left.
+                                    ' A matching category sets this symbol's type, size, fill and
+                                    ' border for this point; they are put back after it.
                                     _Type = RasterTools.StyleParser.getSymbolType(obSymcat.pSymbol)
                                     _Size = obSymcat.pSize
                                     _Fill.pColor = obSymcat.pColor
@@ -292,6 +293,7 @@ Public Class Symbol
                     ' the label is drawn, so label coordinates, already on screen, are not shifted
                     ' a second time.
                     macaMatrix = g.Transform()
+                    Try
 
                     ' A size of zero or less skips both the marker and its label.
                     If _Size > 0 Then
@@ -344,13 +346,27 @@ Public Class Symbol
                                 Dim macaNewPen As Pen = New Pen(_LabelBorder)
                                 g.FillRectangle(macaNewBrush, macaFTmpX, macaFTmpY, macaTextSizeF.Width, macaTextSizeF.Height)
                                 g.DrawRectangle(macaNewPen, macaFTmpX, macaFTmpY, macaTextSizeF.Width, macaTextSizeF.Height)
+                                macaNewBrush.Dispose()
+                                macaNewPen.Dispose()
                             End If
                             Dim macaBrush As Brush = New SolidBrush(_LabelColor)
                             g.DrawString(SName, labelFont, macaBrush, macaFTmpX, macaFTmpY)
+                            macaBrush.Dispose()
 
                         End If
                     End If
+                    Finally
+                        g.Transform = macaMatrix
+                        macaMatrix.Dispose()
+                        _Type = pType
+                        _Size = sngSize
+                        _Fill.pColor = pFillColor
+                        _Fill.pType = pFillType
+                        _Border.color = pBorderColor
+                        _Border.width = sngBorderWidth
+                    End Try
                 Next iCount
+                g.SmoothingMode = macaSmoothing
             End If
         Catch ex As Exception
         End Try
@@ -380,6 +396,7 @@ Public Class Symbol
             Dim ptPoint() As PointF
             Dim macaCalc As Single, macaLabel As Single
             ptPoint = macaPath.PathPoints
+            macaPath.Dispose()
             ' The marker shape is built once for all points, because nothing in this loop changes
             ' the type or size.
             Dim macaMainPath As GraphicsPath = MakePath(g)
@@ -405,6 +422,7 @@ Public Class Symbol
                             _Border.Draw(g, macaMainPath)
                         End If
                         g.Transform = macaMatrix
+                        macaMatrix.Dispose()
                         ' Labels here need labelVisible above zero, while the other drawing
                         ' methods accept any non-zero value.
                         If _LabelVisible > 0 Then
@@ -434,14 +452,18 @@ Public Class Symbol
                                 Dim macaNewPen As Pen = New Pen(_LabelBorder)
                                 g.FillRectangle(macaNewBrush, macaFTmpX, macaFTmpY, macaTextSizeF.Width, macaTextSizeF.Height)
                                 g.DrawRectangle(macaNewPen, macaFTmpX, macaFTmpY, macaTextSizeF.Width, macaTextSizeF.Height)
+                                macaNewBrush.Dispose()
+                                macaNewPen.Dispose()
                             End If
                             Dim macaBrush As Brush = New SolidBrush(_LabelColor)
                             g.DrawString(SName, labelFont, macaBrush, macaFTmpX, macaFTmpY)
+                            macaBrush.Dispose()
                         End If
                     Next iCount
 
                 End Using
             End Using
+            g.SmoothingMode = macaSmoothing
 
         Catch ex As Exception
 
@@ -490,6 +512,8 @@ Public Class Symbol
                         Dim ptPoint(), ptbPoint() As PointF
                         ptPoint = macaGraph.PathPoints
                         ptbPoint = macaBottomGraph.PathPoints
+                        macaGraph.Dispose()
+                        macaBottomGraph.Dispose()
                         Dim macaMainPath As GraphicsPath = MakePath(g)
                         Using macaMainPath
                             Dim macaMainPathRect As RectangleF = macaMainPath.GetBounds()
@@ -498,6 +522,8 @@ Public Class Symbol
                                 Dim labelIndex As Integer
                                 Dim SName As String
                                 For labelIndex = 0 To ptPoint.Length - 1
+                                    Dim pType As symbolType = _Type, sngSize As Single = _Size, pFillType As fillType = _Fill.pType
+                                    Dim pFillColor As Color = _Fill.pColor, pBorderColor As Color = _Border.color, sngBorderWidth As Single = _Border.width
                                     macaCalc = ptPoint(labelIndex).X
                                     macaLabel = ptPoint(labelIndex).Y
                                     macaBCalc = ptbPoint(labelIndex).Y
@@ -514,8 +540,8 @@ Public Class Symbol
                                         pName = symPoints(labelIndex).pCategory
                                         If pName = resources.resISNo Then
                                             SName = resources.resISNo
-                                            ' This skips the category search, so the style from
-                                            ' earlier points stays in force.
+                                            ' This skips the category search, so the symbol's own
+                                            ' style applies.
                                             GoTo setLabel
                                         End If
                                         For Each obSymcat As graphDefinition In symCategories
@@ -574,14 +600,24 @@ setLabel:
                                             Dim macaNewPen As Pen = New Pen(_LabelBorder)
                                             g.FillRectangle(macaNewBrush, macaTmpX, macaTmpY, TextSizeF.Width, TextSizeF.Height)
                                             g.DrawRectangle(macaNewPen, macaTmpX, macaTmpY, TextSizeF.Width, TextSizeF.Height)
+                                            macaNewBrush.Dispose()
+                                            macaNewPen.Dispose()
                                         End If
                                         Dim macaBrush As Brush = New SolidBrush(_LabelColor)
                                         g.DrawString(SName, labelFont, macaBrush, macaTmpX, macaTmpY)
+                                        macaBrush.Dispose()
                                     End If
 endloop:
+                                    _Type = pType
+                                    _Size = sngSize
+                                    _Fill.pColor = pFillColor
+                                    _Fill.pType = pFillType
+                                    _Border.color = pBorderColor
+                                    _Border.width = sngBorderWidth
                                 Next labelIndex
                             End Using
                         End Using
+                        g.SmoothingMode = macaSmoothing
 
                     End If
                 End If
@@ -638,6 +674,7 @@ endloop:
                         Dim ptPoint() As PointF
 
                         ptPoint = macaPath.PathPoints
+                        macaPath.Dispose()
                         Dim macaMainPath As GraphicsPath = MakePath(g)
                         Using macaMainPath
                             Dim macaMainPathRect As RectangleF = macaMainPath.GetBounds()
@@ -676,13 +713,17 @@ endloop:
                                         Dim macaNewPen As Pen = New Pen(_LabelBorder)
                                         g.FillRectangle(macaNewBrush, macaCal2, macaLabel2, macaTextSizeF.Width, macaTextSizeF.Height)
                                         g.DrawRectangle(macaNewPen, macaCal2, macaLabel2, macaTextSizeF.Width, macaTextSizeF.Height)
+                                        macaNewBrush.Dispose()
+                                        macaNewPen.Dispose()
                                     End If
                                     Dim macaBrush As Brush = New SolidBrush(_LabelColor)
                                     g.DrawString(SName, labelFont, macaBrush, macaCal2, macaLabel2)
+                                    macaBrush.Dispose()
                                 Next labelIndex
 
                             End Using
                         End Using
+                        g.SmoothingMode = macaSmoothing
                     End If
                 End If
             End If
@@ -707,6 +748,7 @@ endloop:
                     _Fill.Draw(g, macaMainPath)
                     _Border.Draw(g, macaMainPath)
                     g.Transform = macaMatrix
+                    macaMatrix.Dispose()
                 End Using
             End Using
         Catch ex As Exception
@@ -801,19 +843,22 @@ endloop:
                 macaPath.Transform(trMatrix)
                 Dim ptPoint() As PointF
                 ptPoint = macaPath.PathPoints
+                macaPath.Dispose()
                 Dim macaMainPath As GraphicsPath = MakePath(g)
 
                 Dim iCount As Integer
+                Dim macaHitPen As New Pen(Color.Black, _Border.width)
                 ' The loop does not stop at the first hit, so labelInfo ends with the last,
                 ' highest matching index.
                 For iCount = 0 To ptPoint.Length() - 1
-                    If macaMainPath.IsVisible(hPoint.X - ptPoint(iCount).X, hPoint.Y - ptPoint(iCount).Y) Then
+                    If macaMainPath.IsVisible(hPoint.X - ptPoint(iCount).X, hPoint.Y - ptPoint(iCount).Y) OrElse macaMainPath.IsOutlineVisible(hPoint.X - ptPoint(iCount).X, hPoint.Y - ptPoint(iCount).Y, macaHitPen) Then
                         _result = True
                         labelInfo.labelIndex = iCount
                         labelInfo.labelX = ptPoint(iCount).X
                         labelInfo.labelY = ptPoint(iCount).Y
                     End If
                 Next iCount
+                macaHitPen.Dispose()
                 If Not macaMainPath Is Nothing Then
                     macaMainPath.Dispose()
                 End If
