@@ -113,7 +113,9 @@ Public Class Title
             End If
             ' Draw the string with the brush and font.
             brTitle = New SolidBrush(titleColorField) ' Create the string brush.
-            e.Graphics.DrawString(titleTextField, titleFontField, brTitle, 0.0F, 0.0F)
+            Using brTitle
+                e.Graphics.DrawString(titleTextField, titleFontField, brTitle, 0.0F, 0.0F)
+            End Using
 
         Catch ex As Exception
             'Do nothing
