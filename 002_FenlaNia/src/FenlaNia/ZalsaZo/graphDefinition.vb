@@ -163,7 +163,7 @@ Public Class graphDefinition
     Public Function GetImage() As Bitmap
         Try
             Dim image As New Bitmap(_imageWidth, _imageHeight)
-            Dim gr As Graphics = Graphics.FromImage(image)
+            Using gr As Graphics = Graphics.FromImage(image)
             If _type = EmbeddedResources.aex(3047) Then
                 'create default symbol
                 Dim dSymbol As New Symbol(StyleParser.getSymbolType(_symbol), _color)
@@ -199,6 +199,7 @@ Public Class graphDefinition
                 ' The fill is drawn before the border so the outline stays on top.
                 dBorder.Draw(gr, rect)
             End If
+            End Using
             Return image
         Catch ex As Exception
             Return Nothing
@@ -219,6 +220,7 @@ Public Class graphDefinition
             newDef._imageHeight = _imageHeight
             ' Each copy gets its own image, so disposing one does not affect the other. If _image
             ' is Nothing this throws and Clone returns Nothing.
+            If newDef._image IsNot Nothing Then newDef._image.Dispose()
             newDef._image = _image.Clone
             Return newDef
         Catch ex As Exception
