@@ -183,5 +183,21 @@ Public Class FormTests : Inherits MapFixture
             Assert.IsFalse(IO.File.Exists(Out("basins.tif")))
         End Using
     End Sub
+
+    ' The profile chart's bars: a category of size zero hides its own bar only; the bar drawn after it keeps the default
+    ' width.
+    <Test>
+    Public Sub ZeroSizeBarCategoryHidesOnlyItsBar()
+        Dim pSymb As New FenlaNia.ZalsaZo.profileSymbology("bars", New FenlaNia.ZalsaZo.BaseLine(System.Drawing.Color.Black, 1, True), New FenlaNia.ZalsaZo.Fill(System.Drawing.Color.Red))
+        Dim lstDefs As New List(Of FenlaNia.ZalsaZo.graphDefinition) From {New FenlaNia.ZalsaZo.graphDefinition("zero", "7", "zero") With {.pSize = 0}}
+        Dim lstPts As New List(Of FenlaNia.ZalsaZo.sPoint) From {New FenlaNia.ZalsaZo.sPoint With {.Station = 10, .bHeight = 15},
+            New FenlaNia.ZalsaZo.sPoint With {.Station = 30, .bHeight = 15, .pCategory = "zero"}}
+        Using pBitmap As New System.Drawing.Bitmap(40, 20), g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(pBitmap), pMatrix As New System.Drawing.Drawing2D.Matrix()
+            g.Clear(System.Drawing.Color.White)
+            pSymb.DrawBars(g, lstPts, lstDefs, pMatrix, 0)
+            Assert.AreEqual(System.Drawing.Color.Red.ToArgb(), pBitmap.GetPixel(10, 8).ToArgb(), "the uncategorised bar")
+            Assert.AreEqual(System.Drawing.Color.White.ToArgb(), pBitmap.GetPixel(30, 8).ToArgb(), "the zero-size bar")
+        End Using
+    End Sub
 End Class
 End Namespace

@@ -114,19 +114,20 @@ Public Class profileSymbology
         Try
             If Not visible Then Exit Sub
             Dim barHeight As Single
-            ' Width in device units, used until a matching category sets it, and kept for later
-            ' points since it is not reset inside the loop.
+            ' Width in device units, used unless a matching category sets it for a point; it is
+            ' put back after each point.
             Dim barWidth As Single = 10
             'draw the points using the corresponding symbol
             For p As Integer = pointList.Count - 1 To 0 Step -1
                 'is there a local symbol for this point?
                 Dim pPoint As sPoint = pointList.Item(p)
-                ' The shared fill and line are changed per point below, so their values are saved
-                ' here to be put back after the bar is drawn.
+                ' The shared fill, line and bar width are changed per point below, so their values
+                ' are saved here to be put back after each point.
                 Dim pColor As System.Drawing.Color = _fill.pColor
                 Dim pStyle As fillType = _fill.pType
                 Dim pLineColor As System.Drawing.Color = _line.color
                 Dim pLineWidth As Single = _line.width
+                Dim pBarWidth As Single = barWidth
                 If pPoint.pCategory <> String.Empty Then
                     'get the corresponding symbol
                     Dim pCategory As String = pPoint.pCategory
@@ -183,13 +184,15 @@ Public Class profileSymbology
                         _fill.Draw(g, thisRec)
                         _line.Draw(g, thisRec)
                     End If
-                    ' Put the saved values back so one point's category colours do not reach the
-                    ' next point.
-                    _fill.pColor = pColor
-                    _fill.pType = pStyle
-                    _line.color = pLineColor
-                    _line.width = pLineWidth
+                    thisBar.Dispose()
                 End If
+                ' Put the saved values back so one point's category colours and width do not
+                ' reach the next point.
+                _fill.pColor = pColor
+                _fill.pType = pStyle
+                _line.color = pLineColor
+                _line.width = pLineWidth
+                barWidth = pBarWidth
             Next
             'draw the labels using the corresponding symbols
             _symbol.DrawLabels(g, pointList, symCategories, trMatrix, chartBase)
@@ -199,7 +202,7 @@ Public Class profileSymbology
     Public Sub DrawLines(ByVal g As System.Drawing.Graphics, ByRef pointList As List(Of sPoint), ByRef symCategories As List(Of graphDefinition), ByRef trMatrix As System.Drawing.Drawing2D.Matrix, ByRef chartBase As Single)
         Try
             If Not visible Then Exit Sub
-            ' Saved before the loop and restored only after it, once all points are drawn.
+            ' Saved before the loop, put back before each point and again after the loop.
             Dim lColor As System.Drawing.Color = _line.color
             Dim lStyle As System.Drawing.Drawing2D.DashStyle
             Dim lWidth As Single = _line.width
@@ -208,6 +211,9 @@ Public Class profileSymbology
             For p As Integer = pointList.Count - 1 To 0 Step -1
                 'is there a local symbol for this point?
                 Dim pPoint As sPoint = pointList.Item(p)
+                _line.color = lColor
+                _line.width = lWidth
+                _line.style = lStyle
                 If pPoint.pCategory <> String.Empty Then
                     'get the corresponding symbol
                     Dim pCategory As String = pPoint.pCategory
@@ -257,6 +263,8 @@ Public Class profileSymbology
                         End If
                     End If
                     If lineOK Then line.Draw(g, lPath)
+                    lPath.Dispose()
+                    bPath.Dispose()
                 End If
             Next
             line.color = lColor
@@ -313,9 +321,10 @@ Public Class profileSymbology
                 Case "NoData"
                     line.color = AppSettingsModule.Settings.VisColorNoData
             End Select
+            thisPath.Dispose()
             'Draw breaklines using corresponding symbol
             If AppSettingsModule.Settings.VisDrawBreaklines Then
-                Dim BreaklinePath As New System.Drawing.Drawing2D.GraphicsPath
+                Using BreaklinePath As New System.Drawing.Drawing2D.GraphicsPath
                 ' AddLines needs a connected path, so breaklines with no list or a single point
                 ' are skipped.
                 If vSegment.vList Is Nothing Then Exit Sub
@@ -325,6 +334,7 @@ Public Class profileSymbology
                 'breaklines line width is 1.
                 line.width = 1
                 line.Draw(g, BreaklinePath)
+                End Using
             End If
         Catch ex As Exception
         End Try
