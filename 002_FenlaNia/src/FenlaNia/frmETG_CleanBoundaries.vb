@@ -206,7 +206,6 @@ Public Class frmETG_CleanBoundaries
                 ' this is slow but safe (in past it used to crash!!!)
                 ' moved into an independent function
                 TempRasterManager.ET_AddRasterLayerToMap(Flname, rastResult, iMap)
-                iDoc = Nothing
                 rissi.ResultLabel.Text = "Cleaning Boundaries completed"
                 LogFile.ET_WriteLogEntry("Cleaning Boundaries completed", nomeForm, True)
                 LogFile.ET_WriteLogEntry("", "", False)
@@ -230,7 +229,9 @@ Public Class frmETG_CleanBoundaries
             Me.Close()
             Me.Finalize()
             Exit Sub
-        Catch
+        Catch ex As Exception
+            LogFile.ET_WriteLogEntry("Some error occurred while cleaning boundaries: " & ex.Message, nomeForm, True)
+            MsgBox("Some error occurred while cleaning boundaries: " & ex.Message, MsgBoxStyle.OkOnly, "Error")
         Finally
             ArcGisHelpers.ET_ReleaseObject(iDoc)
             ArcGisHelpers.ET_ReleaseObject(iMap)

@@ -213,9 +213,6 @@ Public Class frmETG_ClipRasterEnvelope
 
                         If outputRasterDS IsNot Nothing Then
                             TempRasterManager.ET_AddRasterLayerToMap(outRaster, outputRasterDS, map)
-                            ' On success mxdoc is cleared here, so the Finally block passes
-                            ' Nothing for it and releases only map.
-                            mxdoc = Nothing
                             frmResult.ResultLabel.Text = STR_Completed
                             Call LogFile.ET_WriteLogEntry(STR_LogCompleted, frmName, True)
                             Call LogFile.ET_WriteLogEntry(STR_ProcessedLayer, "", False)

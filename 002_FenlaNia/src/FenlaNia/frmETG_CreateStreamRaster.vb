@@ -184,7 +184,6 @@ Public Class frmETG_CreateStreamRaster
             If Not pNewRasDs Is Nothing Then
                 Call TempRasterManager.ET_AddRasterLayerToMap(sResFile, pNewRasDs, pMap)
 
-                pMxDoc = Nothing
                 pMsgfrm.ResultLabel.Text = rstMsgs.GetMsg(110451)
                 Call LogFile.ET_WriteLogEntry(rstMsgs.GetMsg(67427), sCaption, True)
                 Call LogFile.ET_WriteLogEntry(rstMsgs.GetMsg(67444), "", False)

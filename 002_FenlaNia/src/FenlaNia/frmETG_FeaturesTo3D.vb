@@ -377,6 +377,7 @@ Public Class frmETG_FeaturesTo3D
             Me.Finalize()
 
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, String_Caption)
         Finally
             ET_ReleaseObject(pMxDoc)
             ET_ReleaseObject(pMap)

@@ -214,9 +214,6 @@ Public Class frmETG_FlowAccD8
             'add the layer to the map without legend
             Call TempRasterManager.ET_AddRasterLayerToMap(sOutName, pOutRasterDS, pMap)
 
-            'set pmxdoc to nothing to force screen update
-            pMxDoc = Nothing
-
             'write result to log file
             cFormat.ResultLabel.Text = "Finished"
             sMsg = "Completion"
@@ -243,7 +240,7 @@ Public Class frmETG_FlowAccD8
       Finally
 
          ' Exit Sub inside Try still runs this Finally, so both references are released on every
-         ' early return. pMxDoc may already be Nothing.
+         ' early return.
          ArcGisHelpers.ET_ReleaseObject(pMxDoc)
          ArcGisHelpers.ET_ReleaseObject(pMap)
       End Try

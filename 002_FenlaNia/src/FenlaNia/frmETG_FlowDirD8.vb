@@ -150,9 +150,6 @@ Public Class frmETG_FlowDirD8
         '
         TempRasterManager.ET_AddRasterLayerToMap(strLongPathName, pNewRasterDS2, pMap)
         '
-        ' release com pointer
-        pMxDoc = Nothing
-        '
         ' update GUI status file
         ' 
         frmWF.ResultLabel.Text = "ETG_FlowDirD8 completed"

@@ -181,7 +181,6 @@ Public Class frmETG_FlowDirDinf
                         Dim pRLayer As IRasterLayer
                         pRLayer = TempRasterManager.ET_AddRasterLayerToMap(sResultRLayerName, pOutRasterDS, pMap)
 
-                        pMxDoc = Nothing
                         asuModal.ResultLabel.Text = ResourcesString.strFuncCompletedOK
 
                         LogFile.ET_WriteLogEntry(ResourcesString.strFuncCompletedOK, sWizardTitle, True)

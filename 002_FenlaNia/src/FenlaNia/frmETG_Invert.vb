@@ -171,7 +171,6 @@ Partial Public Class frmETG_Invert
       If Not outputGrid Is Nothing Then 'Add the layer to the TOC
         ' The layer is added under gridName from validation, not under the full resultGrid path.
         Call ET_AddRasterLayerToMap(gridName, outputGrid, pMap)
-        pMxDoc = Nothing
         nFrm.ResultLabel.Text = ET406
         Call ET_WriteLogEntry("AE_009", mTitle, True)
         Call ET_WriteLogEntry("AE_010", "", False)
@@ -200,8 +199,7 @@ Partial Public Class frmETG_Invert
     Catch ex As Exception
       Exit Sub
     Finally
-      ' This runs on every exit, including the early Exit Sub paths. On success pMxDoc is already
-      ' Nothing here.
+      ' This runs on every exit, including the early Exit Sub paths.
       ET_ReleaseObject(pMxDoc)
       ET_ReleaseObject(pMap)
     End Try

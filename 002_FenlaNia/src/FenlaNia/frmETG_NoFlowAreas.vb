@@ -180,7 +180,6 @@ Public Class frmETG_NoFlowAreas
                 ' The layer takes the name split out by the validator, not the raw text the user
                 ' entered.
                 TempRasterManager.ET_AddRasterLayerToMap(rasterName, resultDataset, map)
-                mxDocument = Nothing
 
                 statusForm.ResultLabel.Text = EmbeddedResources.aex(110451)
 

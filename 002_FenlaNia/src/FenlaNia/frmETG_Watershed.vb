@@ -246,7 +246,6 @@ Public Class frmETG_Watershed
 
             If Not pNewBasinRasterDS Is Nothing Then ''success
                 TempRasterManager.ET_AddRasterLayerToMap(sOutputName, pNewBasinRasterDS, pMap)
-                pMxDoc = Nothing
 
                 pETFD.ResultLabel.Text = "ET_Success"
 
