@@ -199,5 +199,16 @@ Public Class FormTests : Inherits MapFixture
             Assert.AreEqual(System.Drawing.Color.White.ToArgb(), pBitmap.GetPixel(30, 8).ToArgb(), "the zero-size bar")
         End Using
     End Sub
+
+    <Test>
+    Public Sub CommandsOnAnEmptyMapSayWhyAndClose()
+        ' On a map without layers each hydrology wizard says that it needs a raster and closes; the command's
+        ' ShowDialog then meets a form that is still whole.
+        ElevationTools.MxApplication = New ESRI.ArcGIS.ArcMapUI.MxApplicationClass
+        For Each cmd As ESRI.ArcGIS.ADF.BaseClasses.BaseCommand In {New FenlaNia.ETSFillSinks(), New FenlaNia.ETSFlowDir(), New FenlaNia.ETSFlowAccu()}
+            cmd.OnClick()
+        Next
+        Assert.AreEqual(3, boxes.Count, String.Join("|", boxes))
+    End Sub
 End Class
 End Namespace

@@ -33,12 +33,14 @@ Public Class frmETG_CleanSpikes
 
         If LayersList Is Nothing Then
             Dim Response As MsgBoxResult = MsgBox(cmsg.CMSG_NEED_RASTER_DATA, MsgBoxStyle.OkOnly, cmsg.CMSG_CLEANSPIKES_TITLE)
-            Me.Close() : Exit Sub
+            AddHandler Me.Load, AddressOf CloseOnLoad
+            Exit Sub
         End If
 
         If LayersList.Count = 0 Then
             Dim Response As MsgBoxResult = MsgBox(cmsg.CMSG_NEED_RASTER_DATA, MsgBoxStyle.OkOnly, cmsg.CMSG_CLEANSPIKES_TITLE)
-            Me.Close() : Exit Sub
+            AddHandler Me.Load, AddressOf CloseOnLoad
+            Exit Sub
         End If
 
         ' The Collection is 1-based, so the loop runs from 1 to Count.
@@ -48,6 +50,10 @@ Public Class frmETG_CleanSpikes
 
         DetailsPage.HelpText = c091
 
+    End Sub
+
+    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
     End Sub
     Private Sub frmETG_CleanSpikes_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 

@@ -51,7 +51,7 @@ Public Class frmETG_ClipRasterEnvelope
         cols = LayerQueries.ETG_GetRasterLayers(False, retCount, STR_GroupLayerName)
         If cols Is Nothing Then
             Dim res As MsgBoxResult = MsgBox(STR_NoRelevantLayersFound, MsgBoxStyle.OkOnly, STR_ETGeowizards)
-            Me.Close()
+            AddHandler Me.Load, AddressOf CloseOnLoad
             Exit Sub
         End If
         ' Having no mask layer only warns; the dialog still opens.
@@ -62,7 +62,7 @@ Public Class frmETG_ClipRasterEnvelope
         ' Without any raster layer there is nothing to clip, so the dialog closes.
         If (cols.Count = 0) Then
             Dim res As MsgBoxResult = MsgBox(STR_NoRelevantLayersFound, MsgBoxStyle.OkOnly, STR_ETGeowizards)
-            Me.Close()
+            AddHandler Me.Load, AddressOf CloseOnLoad
             Exit Sub
         End If
 
@@ -90,6 +90,10 @@ Public Class frmETG_ClipRasterEnvelope
         ' Both pages share the same help text.
         ExtentPage.HelpText = LayerPage.HelpText
 
+    End Sub
+
+    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
     End Sub
     Private Sub frmETG_ClipRasterEnvelope_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Select Case e.KeyCode

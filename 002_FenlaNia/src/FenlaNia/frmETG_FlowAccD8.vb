@@ -20,7 +20,7 @@ Public Class frmETG_FlowAccD8
       'error condition?
       If colLayers Is Nothing Then
          Dim iRet As MsgBoxResult = MsgBox("NoRasterLayerInMap", MsgBoxStyle.OkOnly, "Error")
-         Me.Close()
+         AddHandler Me.Load, AddressOf CloseOnLoad
          Exit Sub
       End If
 
@@ -32,7 +32,7 @@ Public Class frmETG_FlowAccD8
       'are there any valid layers?
       If colLayers.Count = 0 Then
          Dim iRet As MsgBoxResult = MsgBox("NoRasterLayerInMap", MsgBoxStyle.OkOnly, "Error")
-         Me.Close()
+         AddHandler Me.Load, AddressOf CloseOnLoad
          Exit Sub
       End If
 
@@ -57,6 +57,10 @@ Public Class frmETG_FlowAccD8
 
       FirstPage.HelpText = "FlowAccD8_HelpText"
 
+   End Sub
+
+   Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
+      Me.Close()
    End Sub
 
 #Region "  MANAGED KEYDOWN "
