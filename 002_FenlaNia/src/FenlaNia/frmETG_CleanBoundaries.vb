@@ -195,6 +195,7 @@ Public Class frmETG_CleanBoundaries
                 rissi.Top = Me.Top - 20
                 rissi.Owner = Me.Owner
                 rissi.ShowDialog()
+                rissi.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -229,6 +230,7 @@ Public Class frmETG_CleanBoundaries
             rissi.Top = Me.Top
             rissi.Owner = Me.Owner
             rissi.ShowDialog()
+            rissi.Dispose()
 
             Me.Close()
             Me.Finalize()

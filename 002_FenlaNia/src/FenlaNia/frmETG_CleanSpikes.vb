@@ -139,6 +139,7 @@ Public Class frmETG_CleanSpikes
 
             Dim InfoResponse As System.Windows.Forms.DialogResult
             InfoResponse = locForm.ShowDialog
+            locForm.Dispose()
             Me.Close() : Me.Finalize() : Exit Sub
         End If
 
@@ -179,6 +180,7 @@ Public Class frmETG_CleanSpikes
 
         Dim Response As System.Windows.Forms.DialogResult
         Response = locForm.ShowDialog
+        locForm.Dispose()
         Me.Close() : Me.Finalize()
 
         ' Releases the COM references only after the result dialog has closed.

@@ -18,6 +18,11 @@ Public Class frmETG_ClipRasterEnvelope
     ''' </summary>
     Private m_SpatRef As ISpatialReference
 
+    ''' <summary>
+    ''' True while FillExtentValues writes the four extent boxes.
+    ''' </summary>
+    Private m_FillingExtent As Boolean
+
 #Region "Form Load / Close"
     Public Sub New()
         MyBase.New()
@@ -203,6 +208,7 @@ Public Class frmETG_ClipRasterEnvelope
                             frmResult.Top = Me.Top - 20
                             frmResult.Owner = Me.Owner
                             frmResult.ShowDialog()
+                            frmResult.Dispose()
 
                             Call Me.Close()
                             MyBase.Finalize()
@@ -238,6 +244,7 @@ Public Class frmETG_ClipRasterEnvelope
                         frmResult.Top = Me.Top
                         frmResult.Owner = Me.Owner
                         frmResult.ShowDialog()
+                        frmResult.Dispose()
 
                         Call Me.Close()
                         MyBase.Finalize()
@@ -246,9 +253,11 @@ Public Class frmETG_ClipRasterEnvelope
                 End If
 
             Catch ex As Exception
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + STR_ErrorHeader + ex.Message, frmName, True)
+                MsgBox(ex.Message, MsgBoxStyle.OkOnly, STR_ETGeowizards)
             Finally
                 ' This runs on every exit path, including each Exit Try above and any exception
-                ' swallowed by the Catch.
+                ' handled by the Catch.
                 ArcGisHelpers.ET_ReleaseObject(mxdoc)
                 ArcGisHelpers.ET_ReleaseObject(map)
             End Try
@@ -478,13 +487,15 @@ Public Class frmETG_ClipRasterEnvelope
             m_SpatRef = spatRef
 
 
-            ' Each assignment raises TextChanged and reruns ClipEnvelope against the other boxes'
-            ' current values. For example, with an old X range of 0..10 and a new extent of
-            ' 20..30, setting Xmin to 20 first meets Xmax 10.
+            ' Validation on TextChanged is held back while the four boxes are written, and
+            ' ClipEnvelope runs once against the complete new extent afterwards.
+            m_FillingExtent = True
             _txtXmin.Text = extentEnv.LowerLeft.X.ToString
             _txtXmax.Text = extentEnv.UpperRight.X.ToString
             _txtYmin.Text = extentEnv.LowerLeft.Y.ToString
             _txtYmax.Text = extentEnv.UpperRight.Y.ToString
+            m_FillingExtent = False
+            Call ClipEnvelope()
 
         Catch ex As Exception
 
@@ -512,6 +523,7 @@ Public Class frmETG_ClipRasterEnvelope
         e.Handled = ArcGisHelpers.ET_PReventDoublePoint(txtBox, e.KeyChar, True)
     End Sub
     Private Sub txtYmin_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _txtYmin.TextChanged, _txtYmax.TextChanged, _txtXmin.TextChanged, _txtXmax.TextChanged
+        If m_FillingExtent Then Exit Sub
         Call ClipEnvelope()
     End Sub
 

@@ -164,6 +164,7 @@ Public Class frmETG_ContoursToRaster
                 frmResult.Top = Me.Top - 20
                 frmResult.Owner = Me.Owner
                 frmResult.ShowDialog()
+                frmResult.Dispose()
 
                 Me.Close()
                 Call Me.Finalize()
@@ -222,6 +223,7 @@ Public Class frmETG_ContoursToRaster
             frmResult.Top = Me.Top
             frmResult.Owner = Me.Owner
             frmResult.ShowDialog()
+            frmResult.Dispose()
 
             Me.Close()
             Call Me.Finalize()

@@ -202,6 +202,7 @@ Public Class frmETG_Density
                 ' This way the wizard form acts as a parent form for our new form.
                 Dim resp As System.Windows.Forms.DialogResult
                 resp = dLYRs.ShowDialog()
+                dLYRs.Dispose()
 
                 Me.Close()
                 ' Dispose of this form.
@@ -258,6 +259,7 @@ Public Class frmETG_Density
             ' This way the wizard form acts as a parent form for our new form.
             Dim Response2 As System.Windows.Forms.DialogResult
             Response2 = dLYRs.ShowDialog()
+            dLYRs.Dispose()
 
             Me.Close()
             ' Dispose of this form.

@@ -164,6 +164,7 @@ Public Class frmETG_EsriTINToRaster
                 ETformTemp.Top = Me.Top - 20
                 ETformTemp.Owner = Me.Owner
                 Dim result2 As DialogResult = ETformTemp.ShowDialog()
+                ETformTemp.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -224,6 +225,7 @@ Public Class frmETG_EsriTINToRaster
             ETformTemp.Top = Me.Top
             ETformTemp.Owner = Me.Owner
             ETformTemp.ShowDialog()
+            ETformTemp.Dispose()
             Me.Close()
             Me.Finalize()
             Exit Sub

@@ -255,6 +255,7 @@ Public Class frmETG_EsriTinToPolygonZWizard
             pForm.Top = Me.Top - 20
             pForm.Owner = Me.Owner
             pForm.ShowDialog()
+            pForm.Dispose()
             Me.Close()
             Me.Finalize()
             Exit Sub
@@ -290,6 +291,7 @@ Public Class frmETG_EsriTinToPolygonZWizard
         pForm.Top = Me.Top
         pForm.Owner = Me.Owner
         pForm.ShowDialog()
+        pForm.Dispose()
 
         Me.Close()
         Me.Finalize()

@@ -183,6 +183,7 @@ Public Class frmETG_ExtractOutlets
                 pdsLayerForm.Top = Me.Top - 20
                 pdsLayerForm.Owner = Me.Owner
                 Dim pRes As DialogResult = pdsLayerForm.ShowDialog
+                pdsLayerForm.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -223,6 +224,7 @@ Public Class frmETG_ExtractOutlets
             pdsLayerForm.Top = Me.Top
             pdsLayerForm.Owner = Me.Owner
             Dim aRes As DialogResult = pdsLayerForm.ShowDialog
+            pdsLayerForm.Dispose()
             Me.Close()
             Me.Finalize()
 

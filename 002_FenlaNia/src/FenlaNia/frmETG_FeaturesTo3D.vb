@@ -292,6 +292,7 @@ Public Class frmETG_FeaturesTo3D
                 frmTRdone.Top = Me.Top - 20
                 frmTRdone.Owner = Me.Owner
                 Dim bH As DialogResult = frmTRdone.ShowDialog
+                frmTRdone.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -377,6 +378,7 @@ Public Class frmETG_FeaturesTo3D
             frmTRdone.Top = Me.Top
             frmTRdone.Owner = Me.Owner
             Dim b As DialogResult = frmTRdone.ShowDialog
+            frmTRdone.Dispose()
             Me.Close()
             Me.Finalize()
 

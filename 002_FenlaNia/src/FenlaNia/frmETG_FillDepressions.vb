@@ -123,6 +123,7 @@ Public Class frmETG_FillDepressions
                 frmOut.Top = Me.Top - 20
                 frmOut.Owner = Me.Owner
                 frmOut.ShowDialog()
+                frmOut.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -165,6 +166,7 @@ Public Class frmETG_FillDepressions
             frmOut.Top = Me.Top
             frmOut.Owner = Me.Owner
             Dim showform1 As DialogResult = frmOut.ShowDialog
+            frmOut.Dispose()
             Me.Close()
             Me.Finalize()
 

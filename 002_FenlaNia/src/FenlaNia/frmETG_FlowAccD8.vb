@@ -186,6 +186,7 @@ Public Class frmETG_FlowAccD8
                .Owner = Me.Owner
             End With
             iRet = cFormat.ShowDialog()
+            cFormat.Dispose()
 
             Me.Close()
             Me.Finalize()
@@ -234,6 +235,7 @@ Public Class frmETG_FlowAccD8
             .Owner = Me.Owner
          End With
          cFormat.ShowDialog()
+         cFormat.Dispose()
 
          'close this form and release the focus map
          Me.Close()

@@ -197,6 +197,7 @@ Public Class frmETG_FlowAccDinf
                 pProgress.Top = Me.Top - 20
                 pProgress.Owner = Me.Owner
                 pProgress.ShowDialog()
+                pProgress.Dispose()
                 Me.Close() : Me.Finalize() : Exit Sub
             End If
 
@@ -239,6 +240,7 @@ Public Class frmETG_FlowAccDinf
             pProgress.Top = Me.Top
             pProgress.Owner = Me.Owner
             Dim intRes As DialogResult = pProgress.ShowDialog()
+            pProgress.Dispose()
             Me.Close() : Me.Finalize() : Exit Sub
 
         Catch excThrown As System.Exception
