@@ -229,6 +229,7 @@ Public Class frmETG_ContoursToRaster
             Call Me.Finalize()
 
         Catch excep As Exception
+            MsgBox(excep.Message, MsgBoxStyle.OkOnly, cError)
         Finally
             Call ET_ReleaseObject(pMxDoc)
             Call ET_ReleaseObject(pMap)
@@ -373,7 +374,7 @@ Public Class frmETG_ContoursToRaster
             Exit Sub
         End If
 
-        If CDbl(CellSizeBox.Text) = 0.0# Then
+        If Not IsNumeric(CellSizeBox.Text) OrElse CDbl(CellSizeBox.Text) = 0.0# Then
             MainWizard.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
