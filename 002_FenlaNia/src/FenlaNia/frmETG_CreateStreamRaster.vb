@@ -149,9 +149,13 @@ Public Class frmETG_CreateStreamRaster
             ' Variables for the tool parameters
             Dim accumulationThreshold As Double
 
-            ' The string converts implicitly to Double. The KeyPress handler limits input to
-            ' integer keys, and FinishEnable blocks an empty box.
-            accumulationThreshold = ThresholdTextBox.Text
+            ' The KeyPress handler limits typed input to integer keys, and FinishEnable blocks an
+            ' empty box. A pasted value that is not a number is refused here.
+            If Not Double.TryParse(ThresholdTextBox.Text, accumulationThreshold) Then
+                MsgBoxResult = MsgBox(ThresholdLabel.Text, MsgBoxStyle.OkOnly, sCaption)
+                ThresholdTextBox.Focus()
+                Exit Sub
+            End If
 
             sInName = String.Empty
 
@@ -170,6 +174,7 @@ Public Class frmETG_CreateStreamRaster
                 pMsgfrm.Top = Me.Top - 20
                 pMsgfrm.Owner = Me.Owner
                 pMsgfrm.ShowDialog()
+                pMsgfrm.Dispose()
 
                 Me.Close()
                 Me.Finalize()
@@ -208,11 +213,14 @@ Public Class frmETG_CreateStreamRaster
             pMsgfrm.Owner = Me.Owner
             Dim ReturnValue As System.Windows.Forms.DialogResult
             ReturnValue = pMsgfrm.ShowDialog()
+            pMsgfrm.Dispose()
 
             Me.Close()
             Me.Finalize()
             Exit Sub
-        Catch
+        Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ex.Message, sCaption, True)
+            MsgBoxResult = MsgBox(ex.Message, MsgBoxStyle.OkOnly, sCaption)
         Finally
             ' Finally also runs on each Exit Sub inside the Try, so the early validation exits
             ' release these as well.
