@@ -143,7 +143,7 @@ Public Class frmETG_Density
         ' this call leaves is what ET_AddRasterLayerToMap receives.
         rasterName = RasterTools.TempRasterManager.ETG_IsValidRasterName(sOutput, inText, path, ext, valError, AddToMap)
 
-        ' Any exception ends the run with no message. The Finally block still releases mapDoc and
+        ' Any exception ends the run with a message. The Finally block still releases mapDoc and
         ' tdapMap, including after the early Exit Sub returns.
         Try
             If rasterName <> ET_Success Then
@@ -266,6 +266,7 @@ Public Class frmETG_Density
             Me.Finalize()
             Exit Sub
         Catch ex As Exception
+            MsgBox(ex.Message, , ET_ErrMsg_DLGTitle)
             Exit Sub
         Finally
             Dim releaseObj As Object = mapDoc
@@ -357,6 +358,7 @@ Public Class frmETG_Density
             'Check the page to see if the next button should be enabled.
             CheckPg1()
         Catch ex As Exception
+            MsgBox(ex.Message, , ET_ErrMsg_DLGTitle)
         End Try
 
     End Sub
@@ -397,15 +399,17 @@ Public Class frmETG_Density
             WizardControl.CurrentPage.FinishEnabled = False
             Exit Sub
         Else
-            If CDbl(CellSizeBox.Text) <= 0 Then
+            Dim cellVal As Double
+            If Not Double.TryParse(CellSizeBox.Text, cellVal) OrElse cellVal <= 0 Then
                 WizardControl.CurrentPage.FinishEnabled = False
                 Exit Sub
             End If
         End If
+        Dim cutVal As Double
         If CutoffBox.Text = String.Empty Then
             WizardControl.CurrentPage.FinishEnabled = False
             Exit Sub
-        ElseIf CDbl(CutoffBox.Text) <= 0 Then
+        ElseIf Not Double.TryParse(CutoffBox.Text, cutVal) OrElse cutVal <= 0 Then
             WizardControl.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
@@ -471,6 +475,7 @@ Public Class frmETG_Density
             OutUnitCombo.Enabled = True
         Else
             If InStr(1, UCase(coords), ET_FootUnitWord, CompareMethod.Binary) <= 0 Then
+                OutUnitCombo.Text = ET_Cells
                 OutUnitCombo.Enabled = False
             Else
                 OutUnitCombo.Enabled = True
