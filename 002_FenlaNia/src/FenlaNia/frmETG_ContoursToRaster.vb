@@ -178,18 +178,18 @@ Public Class frmETG_ContoursToRaster
 
             'Get input feature class
             pFLayer = ET_getLayer(sUserLayer)
-            ' A missing layer or feature class returns silently and leaves the wizard open after
-            ' the start entry has been logged.
-            If pFLayer Is Nothing Then Exit Sub
-
-            pFClass = pFLayer.FeatureClass
-            If pFClass Is Nothing Then Exit Sub
+            ' A missing layer or feature class takes the failure branch below.
+            If pFLayer IsNot Nothing Then
+                pFClass = pFLayer.FeatureClass
+            End If
 
             'Set the data type no data value here.
             dNoDataValue = -1000000000.0#
 
             ' Nothing signals failure, and the details are expected in sLogFile.
-            pDEMRasterDs = ETG_CreateRasterDs(pFClass, sUserOutput, ValueField, CellSize, sLogFile)
+            If pFClass IsNot Nothing Then
+                pDEMRasterDs = ETG_CreateRasterDs(pFClass, sUserOutput, ValueField, CellSize, sLogFile)
+            End If
             If pDEMRasterDs IsNot Nothing Then
                 'Finally make a calculation of statistic pyramid
                 Call ETG_CalcStatsPyr(pDEMRasterDs)

@@ -127,8 +127,7 @@ Public Class frmETG_EsriTINToRaster
             'Get Parameters values from the form
             strSelLayer = Me.cmbLay.Text                        'name of layer selected for input
             strOutlay = Me.txtResult.Text                       'output file name, visible in Esri TOC
-            ' Text that does not parse as a number throws here and ends in the Catch, with no
-            ' message.
+            ' Text that does not parse as a number throws here and ends in the Catch.
             dblCellsize = Convert.ToDouble(Me.CellSizeTextBox.Text) 'output file cell size
 
             Dim strInDrive As String = String.Empty             'input drive
@@ -177,19 +176,17 @@ Public Class frmETG_EsriTINToRaster
 
             'Get tin handle
             pTinLayer = LayerQueries.ET_GetTinLayer(strSelLayer)
-            If pTinLayer Is Nothing Then
-                Exit Sub
-            End If
-            pTin = pTinLayer.Dataset
-            If pTin Is Nothing Then
-                Exit Sub
+            If pTinLayer IsNot Nothing Then
+                pTin = pTinLayer.Dataset
             End If
 
             Dim dblZminAdjustment As Double
             dblZminAdjustment = -1000000000.0#
 
             'Call function to carry out conversion 
-            pRasterDS = ModuleFlags.ET_TINToRaster(pTin, strOutlay, dblCellsize, lstring)
+            If pTin IsNot Nothing Then
+                pRasterDS = ModuleFlags.ET_TINToRaster(pTin, strOutlay, dblCellsize, lstring)
+            End If
 
             ' TypeOf is False for Nothing, so a null result from the conversion also takes the
             ' failure branch.
@@ -231,7 +228,10 @@ Public Class frmETG_EsriTINToRaster
             Exit Sub
 
         Catch Except As Exception
-            ' Any exception ends the run without a message and leaves the form open.
+            ' Any exception ends the run with a message and leaves the form open.
+            Dim strErr As String = Except.Message
+            Call LogFile.ET_WriteLogEntry(strErr, Me.Text, True)
+            MsgBox(Except.Message, MsgBoxStyle.OkOnly, LRS_MessageBoxes(0))
             Exit Sub
         Finally
             ' Finally also runs after every Exit Sub inside the Try, so the document and map are
@@ -380,10 +380,11 @@ Public Class frmETG_EsriTINToRaster
 
         ' Finish stays off for an empty or zero cell size. Only the page shown at the moment is
         ' changed.
+        Dim dblCellCheck As Double
         If Me.CellSizeTextBox.Text = String.Empty Then
             Me.SurfaceWizard.CurrentPage.FinishEnabled = False
             Exit Sub
-        ElseIf CDbl(Me.CellSizeTextBox.Text) = 0 Then
+        ElseIf Not Double.TryParse(Me.CellSizeTextBox.Text, dblCellCheck) OrElse dblCellCheck = 0 Then
             Me.SurfaceWizard.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
