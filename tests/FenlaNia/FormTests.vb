@@ -210,5 +210,32 @@ Public Class FormTests : Inherits MapFixture
         Next
         Assert.AreEqual(3, boxes.Count, String.Join("|", boxes))
     End Sub
+
+    <Test>
+    Public Sub ExtractOutletsKeepsTheOutputToReplaceWhenTheInputIsNoFlowGrid()
+        ' A raster from 100 up is no flow direction grid: Finish says so and leaves the existing output that it was to replace.
+        bCloseWizards = True
+        AddRaster("hill", 20, 20, AddressOf Hill)
+        WriteShape(Out("outlets.shp"), wkbGeometryType.wkbPoint, {MakePoint(1050, 1950)}, "V", FieldType.OFTReal, {1.0})
+        Dim d As New ElevationTools.FCdetails
+        d.locationPath = sDir
+        d.baseName = "outlets"
+        d.locationCategory = "Folder"
+        d.fullName = Out("outlets.shp")
+        d.classReplace = True
+        Using f As New FenlaNia.frmETG_ExtractOutlets
+            f.Show()
+            GetType(FenlaNia.frmETG_ExtractOutlets).GetField("outputDetails", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, d)
+            f.LayerComboBox.SelectedItem = "hill"
+            GetType(FenlaNia.frmETG_ExtractOutlets).GetMethod("MainWizard_FinishClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, Nothing)
+        End Using
+        ' The opening warning (no layer is judged a D8 grid) and Finish's message.
+        Assert.AreEqual(2, boxes.Count, String.Join("|", boxes))
+        Assert.IsTrue(IO.File.Exists(Out("outlets.shp")))
+    End Sub
+
+    Private Shared Function Hill(ByVal iCol As Integer, ByVal iRow As Integer) As Double
+        Return 100 + iCol + iRow
+    End Function
 End Class
 End Namespace

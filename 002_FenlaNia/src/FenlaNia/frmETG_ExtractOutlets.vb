@@ -134,17 +134,6 @@ Public Class frmETG_ExtractOutlets
         pFC = Nothing
 
         Try
-            If outputDetails.classReplace Then
-                ' The existing output is deleted before the input is checked. If the raster later
-                ' proves invalid, the old feature class is already gone.
-                If ElevationTools.ET_DeleteFC(outputDetails.locationPath, outputDetails.baseName, outputDetails.locationCategory) = False Then
-                    MainWizard.labDescription.Text = "Selected output feature class " & outputDetails.fullName & " exists, but cannot be deleted"
-                    MainWizard.labDescription.ForeColor = Color.Red
-                    txtResult.Text = ""
-                    Exit Sub
-                End If
-
-            End If
             'Check input data-set
             Dim pRstLay As ESRI.ArcGIS.Carto.IRasterLayer = LayerQueries.ET_GetRasterLayer(LayerComboBox.Text)
             ' A layer or dataset that cannot be resolved ends the run silently, and the form stays
@@ -159,6 +148,18 @@ Public Class frmETG_ExtractOutlets
             If Not GridHelpers.ETG_IsFlowDirD8(pInRasDs) And Not GridHelpers.ETG_IsFlowDirDinf(pInRasDs) Then
                 MsgBox(pInRasDs.CompleteName & " is not a flow direction grid")
                 Exit Sub
+            End If
+
+            If outputDetails.classReplace Then
+                ' The existing output is deleted only after the input has been checked, so an
+                ' invalid raster leaves the old feature class in place.
+                If ElevationTools.ET_DeleteFC(outputDetails.locationPath, outputDetails.baseName, outputDetails.locationCategory) = False Then
+                    MainWizard.labDescription.Text = "Selected output feature class " & outputDetails.fullName & " exists, but cannot be deleted"
+                    MainWizard.labDescription.ForeColor = Color.Red
+                    txtResult.Text = ""
+                    Exit Sub
+                End If
+
             End If
 
             Dim pOutPocketOatFullName As String = String.Empty
@@ -229,8 +230,9 @@ Public Class frmETG_ExtractOutlets
             Me.Finalize()
 
         Catch ex As Exception
-            ' Any exception ends the run with no message. The Finally block still releases the COM
+            ' Any exception ends the run with a message. The Finally block still releases the COM
             ' references to the document and map.
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, MyName)
             Exit Sub
         Finally
             Call ArcGisHelpers.ET_ReleaseObject(CObj(pMxDoc))

@@ -264,17 +264,6 @@ Public Class frmETG_FeaturesTo3D
         sFullOutput = uiFC.fullName
         pFC3Dlayer = Nothing
         Try
-            ' The existing class is deleted before any input check below, so a later early exit
-            ' leaves neither the old class nor a new one.
-            If (uiFC.classReplace) Then 'Replace existing FC
-                If Not (ElevationTools.ET_DeleteFC(uiFC.locationPath, uiFC.baseName, uiFC.locationCategory)) Then
-                    MainWizard.labDescription.Text = String_FC & uiFC.fullName & String_exists
-                    MainWizard.labDescription.ForeColor = Color.Red
-                    Me.txtResult.Text = ""
-                    Exit Sub
-                End If
-            End If
-
             Dim pLyr As IFeatureLayer = ET_getLayer(sInputLayerName)
             If pLyr Is Nothing Then Exit Sub
             Dim pFC As IFeatureClass = pLyr.FeatureClass
@@ -296,6 +285,16 @@ Public Class frmETG_FeaturesTo3D
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
+            End If
+            ' The existing class is deleted only after the input checks above, so an invalid input
+            ' leaves it in place.
+            If (uiFC.classReplace) Then 'Replace existing FC
+                If Not (ElevationTools.ET_DeleteFC(uiFC.locationPath, uiFC.baseName, uiFC.locationCategory)) Then
+                    MainWizard.labDescription.Text = String_FC & uiFC.fullName & String_exists
+                    MainWizard.labDescription.ForeColor = Color.Red
+                    Me.txtResult.Text = ""
+                    Exit Sub
+                End If
             End If
             Dim sAfterProc As Boolean = ET_WriteLogEntry(String_Started, sCurrentTask, True) 'Start Log
 
