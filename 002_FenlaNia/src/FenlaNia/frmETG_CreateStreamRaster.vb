@@ -294,10 +294,10 @@ Public Class frmETG_CreateStreamRaster
             retunValue = cmbFormat.Items.Add(rstMsgs.GetMsg(112160))
 
             Dim str1 As String
-            ' Reads the last four characters, so "C:\out\dem.img" gives ".img" and keeps its name.
+            ' Reads the last four characters, so "C:\out\dem.img" or "dem.IMG" keeps its name.
             ' Any other ending is rewritten to the first format below.
             str1 = Str.Substring(Len(Str) - 4)
-            If InStr(str1, ".img") = 0 Then
+            If InStr(str1, ".img", CompareMethod.Text) = 0 Then
                 Dim str2 As String
                 str2 = TempRasterManager.ETG_ChangeRasterFormat(Str, rstMsgs.GetMsg(67400))
                 txtResult.Text = str2

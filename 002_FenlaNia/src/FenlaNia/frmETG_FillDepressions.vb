@@ -170,7 +170,8 @@ Public Class frmETG_FillDepressions
             Me.Close()
             Me.Finalize()
 
-        Catch
+        Catch ex As Exception
+            Dim Resulttmp5 As MsgBoxResult = MsgBox(ex.Message, MsgBoxStyle.OkOnly, modErrorTexts.c_ErrTitle)
         Finally
             ' Exit Sub inside the Try still runs this block, so the early exits on a bad name,
             ' missing layer or missing dataset also release the document and map.
@@ -233,12 +234,12 @@ Public Class frmETG_FillDepressions
                             Dim indexGDB As Integer = Me.cmbFormat.Items.Add(modErrorTexts.c_ErrGDB)
                             Dim indexGRID As Integer = Me.cmbFormat.Items.Add(modErrorTexts.c_ErrGRID)
                             Dim indexIMG As Integer = Me.cmbFormat.Items.Add(modErrorTexts.c_ErrIMG)
-                            ' Only the last four characters are checked, and the match is
-                            ' case-sensitive. "dem.img" keeps its name and IMG format; "dem.IMG"
-                            ' or "dem.tif" is renamed through ETG_ChangeRasterFormat to the GDB
+                            ' Only the last four characters are checked, and the match ignores
+                            ' case. "dem.img" or "dem.IMG" keeps its name and IMG format;
+                            ' "dem.tif" is renamed through ETG_ChangeRasterFormat to the GDB
                             ' format.
                             Dim sext As String = selectedfullname.Substring(Len(selectedfullname) - 4)
-                            Dim pos As Integer = InStr(sext, "img", CompareMethod.Binary)
+                            Dim pos As Integer = InStr(sext, "img", CompareMethod.Text)
                             If pos = 0 Then
                                 Dim newname As String = TempRasterManager.ETG_ChangeRasterFormat(selectedfullname, modErrorTexts.c_ErrGDB)
                                 Me.txtResult.Text = newname
