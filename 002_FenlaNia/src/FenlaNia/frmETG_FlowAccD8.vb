@@ -241,7 +241,8 @@ Public Class frmETG_FlowAccD8
          Me.Close()
          Me.Finalize()
 
-      Catch
+      Catch ex As Exception
+         MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Error")
 
       Finally
 
