@@ -244,6 +244,7 @@ Public Class frmETG_FlowAccDinf
             Me.Close() : Me.Finalize() : Exit Sub
 
         Catch excThrown As System.Exception
+            Dim DummyErr As MsgBoxResult = MsgBox(excThrown.Message, , gcMSG_ERROR)
         Finally
             ' This Finally block also runs on every early Exit Sub inside the Try, so the map and
             ' document are released on each validation failure.
@@ -310,8 +311,8 @@ Public Class frmETG_FlowAccDinf
         ElseIf strFormat = gcIMG Then
             txtResult.Text = strGridname
             cmbFormat.Items.Clear()
-            Dim dummy As Integer = cmbFormat.Items.Add(gcGRID)
-            cmbFormat.Text = gcGRID
+            Dim dummy As Integer = cmbFormat.Items.Add(gcIMG)
+            cmbFormat.Text = gcIMG
         ElseIf strFormat = gcBIL Then
             txtResult.Text = strGridname
             cmbFormat.Items.Clear()
@@ -403,7 +404,7 @@ Public Class frmETG_FlowAccDinf
             End If
             ' IsNumeric accepts decimals, which CInt rounds to even: "0.5" becomes 0 and keeps
             ' Finish disabled, and "2.5" becomes 2.
-            If CInt(ThresholdTextBox.Text) <= 0 Then
+            If CDbl(ThresholdTextBox.Text) > Integer.MaxValue OrElse CDbl(ThresholdTextBox.Text) < Integer.MinValue OrElse CInt(ThresholdTextBox.Text) <= 0 Then
                 MainWizard.CurrentPage.FinishEnabled = False
                 Exit Sub
             End If
