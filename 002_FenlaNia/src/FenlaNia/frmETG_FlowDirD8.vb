@@ -137,6 +137,7 @@ Public Class frmETG_FlowDirD8
         frmWF.Top = Me.Top - 20
         frmWF.Owner = Me.Owner
         frmWF.ShowDialog()
+        frmWF.Dispose()
         Me.Close()
         Me.Finalize()   ' This is to avoid memory access violation exception when closing ArcMap
         Return
@@ -189,11 +190,13 @@ Public Class frmETG_FlowDirD8
       frmWF.Top = Me.Top
       frmWF.Owner = Me.Owner
       frmWF.ShowDialog()
+      frmWF.Dispose()
       Me.Close()
       Me.Finalize()   ' This is to avoid memory access violation exception when closing ArcMap
       Return
 
     Catch ex As Exception
+      MsgBox(ex.Message, MsgBoxStyle.OkOnly, strHostForm)
       Return
     Finally
       ' Runs on every exit path, including the early returns above.
@@ -259,7 +262,7 @@ Public Class frmETG_FlowDirD8
       Dim idx3 As Integer = cmbFormat.Items.Add("IMG")
       ' Looks only at the last four characters for a dot, e.g. "dem_fd" gives "m_fd" with no dot,
       ' so the name is converted to Grid; "out.img" keeps its extension and reported format.
-      Dim strSuffix As String = strResult.Substring(Len(strResult) - 4)
+      Dim strSuffix As String = strResult.Substring(Math.Max(0, Len(strResult) - 4))
       If InStr(strSuffix, ".") = 0 Then
         Dim strFullName As String = TempRasterManager.ETG_ChangeRasterFormat(strResult, "Grid")
         txtResult.Text = strFullName
