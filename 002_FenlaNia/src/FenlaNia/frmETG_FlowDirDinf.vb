@@ -169,6 +169,7 @@ Public Class frmETG_FlowDirDinf
                         asuModal.Top = Me.Top - 20
                         asuModal.Owner = Me.Owner
                         asuModal.ShowDialog()
+                        asuModal.Dispose()
                         Me.Close()
                         Me.Finalize()
                         Exit Sub
@@ -208,11 +209,14 @@ Public Class frmETG_FlowDirDinf
                     asuModal.Top = Me.Top
                     asuModal.Owner = Me.Owner
                     asuModal.ShowDialog()
+                    asuModal.Dispose()
                     Me.Close()
                     Me.Finalize()
                 End If
             End If
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & ResourcesString.strErrTerminatedWithErrors & ex.Message, sWizardTitle, True)
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, ResourcesString.strCapError)
         Finally
             'Clean memory
             ArcGisHelpers.ET_ReleaseObject(pMxDoc)
