@@ -168,9 +168,12 @@ Public Class frmETG_FocalStats
             End If
 
             ' Finish is only enabled when this text is numeric, and the TextChanged handler has
-            ' already made it odd and at least 3. A value outside the Short range throws, and the
-            ' Catch below ends the run without a message.
+            ' already made it odd; a window of 1 is taken as 3 here. A value outside the Short
+            ' range throws, and the Catch below shows the error.
             Dim lngSize As Short = Int(CShort(SizeTextBox.Text))
+            If lngSize = 1 Then
+                lngSize = 3
+            End If
 
             strDisplayName = String.Empty
 
@@ -188,6 +191,7 @@ Public Class frmETG_FocalStats
                 hFrm.Top = Me.Top - 20
                 hFrm.Owner = Me.Owner
                 intResult = hFrm.ShowDialog
+                hFrm.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -223,11 +227,13 @@ Public Class frmETG_FocalStats
             hFrm.Top = Me.Top
             hFrm.Owner = Me.Owner
             intResult = hFrm.ShowDialog
+            hFrm.Dispose()
             Me.Close()
             Me.Finalize()
             Exit Sub
 
         Catch ex As System.Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, My.Resources.str137)
         Finally
             ' This runs on every exit path, including the early Exit Sub returns above.
             ET_ReleaseObject(pDoc)
@@ -409,23 +415,21 @@ Public Class frmETG_FocalStats
         eventArgs.Handled = ET_CheckInteger(txtBox, eventArgs.KeyChar, False)
     End Sub
     ''' <summary>
-    ''' Each edit is forced to an odd window of at least 3. Even values go up by one and 1 becomes
-    ''' 3, so 4 gives 5, 0 gives 1 and then 3, and 1 gives 3. Writing Text raises this handler
-    ''' again, but the second pass gets an odd value other than 1 and writes the same digits, so it
-    ''' settles.
+    ''' Each edit is forced to an odd window. Even values go up by one, so 4 gives 5 and 0 gives 1.
+    ''' A window of 1 is taken as 3 when Finish runs, so sizes such as 11 can still be typed.
+    ''' Writing Text raises this handler again, but the second pass gets an odd value and writes
+    ''' the same digits, so it settles.
     ''' </summary>
     Private Sub SizeTextBox_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles SizeTextBox.TextChanged
 
-        If IsNumeric(SizeTextBox.Text) Then
+        If IsNumeric(SizeTextBox.Text) AndAlso CDbl(SizeTextBox.Text) <= Integer.MaxValue Then
             Dim rr As Integer = Int(CInt(SizeTextBox.Text))
             If rr Mod 2 = 0 Then
                 rr = rr + 1
             End If
-            If rr = 1 Then
-                rr = 3
-            End If
             SizeTextBox.Text = rr.ToString
         End If
+        DoFinishCheck()
 
     End Sub
 
