@@ -237,5 +237,20 @@ Public Class FormTests : Inherits MapFixture
     Private Shared Function Hill(ByVal iCol As Integer, ByVal iRow As Integer) As Double
         Return 100 + iCol + iRow
     End Function
+
+    <Test>
+    Public Sub ContoursSmoothingRevalidatesFinish()
+        ' frmETG_InterpolateContours: ticking smoothing with an empty box turns Finish off; typing a value turns it on.
+        Using f As New FenlaNia.frmETG_InterpolateContours(EMarsFunction)
+            f.Show()
+            f.IntervalTextBox.Text = "10"
+            f.SmoothTextBox.Text = String.Empty
+            Assert.IsTrue(f.ContourWizard.CurrentPage.FinishEnabled)
+            f.SmoothCheckBox.Checked = True
+            Assert.IsFalse(f.ContourWizard.CurrentPage.FinishEnabled, "no smoothing value")
+            f.SmoothTextBox.Text = "2"
+            Assert.IsTrue(f.ContourWizard.CurrentPage.FinishEnabled)
+        End Using
+    End Sub
 End Class
 End Namespace

@@ -156,9 +156,9 @@ Public Class frmETG_InterpolateContours
     End Sub
 
     ''' <summary>
-    ''' Order matters here: the old output is deleted, the inputs are parsed, the size is
-    ''' pre-checked, then the contours run. Any exception in the Try lands in the empty Catch, so
-    ''' the handler ends with no message. That includes CShort overflow on a smoothing value above
+    ''' Order matters here: the inputs are parsed, the size is pre-checked, the old output is
+    ''' deleted, then the contours run. Any exception in the Try lands in the Catch, which
+    ''' shows its message. That includes CShort overflow on a smoothing value above
     ''' 32767.
     ''' </summary>
     Private Sub Wizard1_FinishClick() Handles ContourWizard.FinishClick
@@ -169,6 +169,7 @@ Public Class frmETG_InterpolateContours
         pMxDoc = theApp.Document
         pMap = pMxDoc.FocusMap
         Dim pFC As IFeatureClass = Nothing
+        Dim frm2 As ResultLogForm = Nothing
         Dim sTitle As String
         sTitle = Me.Text
 
@@ -182,18 +183,6 @@ Public Class frmETG_InterpolateContours
 
         Try
             Dim bResult As Boolean
-
-            ' When the chosen output already exists and is to be replaced, it must be removed
-            ' first. If the delete fails, the run stops with the reason shown in red, and nothing
-            ' is generated.
-            If Me.StartFC.classReplace Then
-                If Not ElevationTools.ET_DeleteFC(Me.StartFC.locationPath, Me.StartFC.baseName, Me.StartFC.locationCategory) Then
-                    ContourWizard.labDescription.Text = "    The previous Dataset     " & Me.StartFC.fullName & "    could not be deleted."
-                    ContourWizard.labDescription.ForeColor = Color.Red
-                    Me.txtResult.Text = ""
-                    Exit Sub
-                End If
-            End If
 
             Dim dZBase As Double
             Dim dZInterval As Double
@@ -215,7 +204,7 @@ Public Class frmETG_InterpolateContours
 
             Dim strProgressBar As String = String.Empty
 
-            Dim frm2 As ResultLogForm = New ResultLogForm
+            frm2 = New ResultLogForm
             frm2.Text = sTitle
 
             Select Case LayerQueries.FenlaNiaLayerType(sRasterL)
@@ -276,6 +265,18 @@ Public Class frmETG_InterpolateContours
             End Select
 
 
+            ' When the chosen output already exists and is to be replaced, it must be removed
+            ' first. If the delete fails, the run stops with the reason shown in red, and nothing
+            ' is generated.
+            If Me.StartFC.classReplace Then
+                If Not ElevationTools.ET_DeleteFC(Me.StartFC.locationPath, Me.StartFC.baseName, Me.StartFC.locationCategory) Then
+                    ContourWizard.labDescription.Text = "    The previous Dataset     " & Me.StartFC.fullName & "    could not be deleted."
+                    ContourWizard.labDescription.ForeColor = Color.Red
+                    Me.txtResult.Text = ""
+                    Exit Sub
+                End If
+            End If
+
             ' The log entry opens before the run, so a failure is still logged under this title.
             Call LogFile.ET_WriteLogEntry("", sTitle, True)
             bResult = Me.InterpolateContoursFC(sRasterL, sFullOutputFC, dZBase, dZInterval, bZ, dSmooth)
@@ -307,12 +308,14 @@ Public Class frmETG_InterpolateContours
             Me.Close()
             Me.Finalize()
 
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, sTitle)
         Finally
             ' The document and map COM references are released on every path, including after an
             ' exception.
             ArcGisHelpers.ET_ReleaseObject(pMxDoc)
             ArcGisHelpers.ET_ReleaseObject(pMap)
+            If frm2 IsNot Nothing Then frm2.Dispose()
 
         End Try
 
@@ -521,6 +524,10 @@ Public Class frmETG_InterpolateContours
         ValidaFinish()
     End Sub
 
+    Private Sub txtSmooth_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SmoothTextBox.TextChanged
+        ValidaFinish()
+    End Sub
+
     Private Sub txtBase_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles BaseTextBox.KeyPress
         ' Both boxes share this filter. They differ only in the flag passed for base (True) and
         ' interval (False).
@@ -534,8 +541,7 @@ Public Class frmETG_InterpolateContours
     End Sub
 
     ''' <summary>
-    ''' This only toggles visibility. The smoothing value is still validated by ValidaFinish when a
-    ''' base or interval edit triggers it.
+    ''' This toggles visibility and then revalidates Finish through ValidaFinish.
     ''' </summary>
     Private Sub chkSmooth_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles SmoothCheckBox.CheckedChanged
         If Me.SmoothCheckBox.Checked = True Then
@@ -545,6 +551,7 @@ Public Class frmETG_InterpolateContours
             Me.SmoothLabel.Visible = False
             Me.SmoothTextBox.Visible = False
         End If
+        ValidaFinish()
     End Sub
 End Class
 End Namespace

@@ -155,6 +155,7 @@ Public Class frmETG_PolygonZToESRITinWizard
                 .Top = Me.Top - 20
                 .Owner = Owner
                 Dim resp2 As DialogResult = .ShowDialog
+                .Dispose()
             End With
 
             Me.Close()
@@ -218,6 +219,7 @@ Public Class frmETG_PolygonZToESRITinWizard
                 .Top = Me.Top
                 .Owner = Owner
                 Dim resp2 As DialogResult = .ShowDialog
+                .Dispose()
             End With
             Me.Close()
             Me.Finalize()
