@@ -163,6 +163,7 @@ Partial Public Class frmETG_Invert
         nFrm.Top = Me.Top - 20
         nFrm.Owner = Me.Owner
         Call nFrm.ShowDialog()
+        nFrm.Dispose()
         Me.Close()
         Me.Finalize()
         Exit Sub
@@ -195,12 +196,15 @@ Partial Public Class frmETG_Invert
       nFrm.Top = Me.Top
       nFrm.Owner = Me.Owner
       Call nFrm.ShowDialog()
+      nFrm.Dispose()
       Me.Close()
       Me.Finalize()
 
       Exit Sub
 
     Catch ex As Exception
+      Call ET_WriteLogEntry(ET_GetVerString() & ETExceptionString & ex.Message, mTitle, True)
+      Dim rErr As MsgBoxResult = MsgBox(ex.Message, MsgBoxStyle.OkOnly, mTitle)
       Exit Sub
     Finally
       ' This runs on every exit, including the early Exit Sub paths.
@@ -283,8 +287,8 @@ Partial Public Class frmETG_Invert
       Dim strResultType As String
       ' Takes the last four characters to look for an extension. "dem.tif" gives ".tif" and keeps
       ' the name, while "mydem" gives "ydem" and is converted to GRID. A name shorter than four
-      ' characters throws an ArgumentOutOfRangeException.
-      strResultType = name_Renamed.Substring(Len(name_Renamed) - 4)
+      ' characters is examined whole.
+      strResultType = Strings.Right(name_Renamed, 4)
       If InStr(strResultType, ".") = 0 Then
         Dim outName As String
         outName = ETG_ChangeRasterFormat(name_Renamed, ET100)
