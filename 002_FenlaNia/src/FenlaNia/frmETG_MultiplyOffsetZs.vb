@@ -201,6 +201,7 @@ Public Class frmETG_MultiplyOffsetZs
                 dw.Owner = Me.Owner
 
                 DialogRst = dw.ShowDialog()
+                dw.Dispose()
                 Me.Close()
                 Finalize() 'Force it to call the Class Finalize method.
                 Exit Sub
@@ -217,6 +218,7 @@ Public Class frmETG_MultiplyOffsetZs
                 bEscapePress = RasterTools.ArcGisHelpers.ET_GP_EscapeKeyPress(sape)
                 sMessage = ETSCommonApp.gResourceManager.GetString("Process_Finished_Successfully___No_items_needed_to_process")
                 blog = RasterTools.LogFile.ET_WriteLogEntry(sMessage, sape, True)
+                dw.Dispose()
 
                 Me.Close()
                 Finalize() 'Force it to call the Class Finalize method.
@@ -253,10 +255,13 @@ Public Class frmETG_MultiplyOffsetZs
             dw.Owner = Me.Owner
 
             DialogRst = dw.ShowDialog()
+            dw.Dispose()
             Me.Close()
             Finalize() 'Force it to call the Class Finalize method.
 
         Catch ex As System.Exception
+            RasterTools.LogFile.ET_WriteLogEntry(ex.Message, sape, True)
+            MsgBox(ex.Message, , sape)
 
         Finally
             'freeing com object
