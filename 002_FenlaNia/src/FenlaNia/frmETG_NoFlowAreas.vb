@@ -165,6 +165,7 @@ Public Class frmETG_NoFlowAreas
                 statusForm.Top = Me.Top - 20
                 statusForm.Owner = Me.Owner
                 statusForm.ShowDialog()
+                statusForm.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -218,11 +219,13 @@ Public Class frmETG_NoFlowAreas
             statusForm.Owner = Me.Owner
 
             statusForm.ShowDialog()
+            statusForm.Dispose()
             Me.Close()
             Me.Finalize()
             Exit Sub
 
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, formTitle)
         Finally
             ' The Finally block runs on every exit path, including the early Exit Sub branches
             ' above.
@@ -318,9 +321,9 @@ Public Class frmETG_NoFlowAreas
 
             Dim extension As String
 
-            ' This takes the last four characters, so "dem.tif" gives ".tif". rasterName must be
-            ' at least four characters long or Substring throws.
-            extension = rasterName.Substring(Len(rasterName) - 4)
+            ' This takes the last four characters, so "dem.tif" gives ".tif". A shorter rasterName
+            ' is taken whole.
+            extension = rasterName.Substring(Math.Max(0, Len(rasterName) - 4))
             ' If the ending lacks the aex(3758) text, the name is converted to the first default
             ' format, and that format is selected.
             If InStr(extension, EmbeddedResources.aex(3758)) = 0 Then
