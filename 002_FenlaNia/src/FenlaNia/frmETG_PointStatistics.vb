@@ -117,18 +117,6 @@ Public Class frmETG_PointStatistics
         Dim pFC As ESRI.ArcGIS.Geodatabase.IFeatureClass = Nothing
 
         Try
-            ' If the existing class cannot be deleted, the run stops before any processing.
-            ' txtResult is cleared so the user has to pick the output again.
-            If Comcat.classReplace Then
-                'delete the existing FC before continuing
-                If ElevationTools.ET_DeleteFC(Comcat.locationPath, Comcat.baseName, Comcat.locationCategory) = False Then
-                    SurfaceWizard.labDescription.Text = "Surface " & Comcat.fullName & " has been successfully deleted" & vbNewLine & "You can overwrite an existing surface."
-                    SurfaceWizard.labDescription.ForeColor = Color.Red
-                    txtResult.Text = ""
-                    Return
-                End If
-            End If
-
             Dim pFeatLay As ESRI.ArcGIS.Carto.IFeatureLayer
             Dim pInFC As ESRI.ArcGIS.Geodatabase.IFeatureClass
             pFeatLay = LayerQueries.ET_getLayer(sStart)
@@ -143,6 +131,18 @@ Public Class frmETG_PointStatistics
             pRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(rasterLay)
             If pRasterDataset Is Nothing Then Exit Sub
 
+            ' If the existing class cannot be deleted, the run stops before any processing.
+            ' txtResult is cleared so the user has to pick the output again.
+            If Comcat.classReplace Then
+                'delete the existing FC before continuing
+                If ElevationTools.ET_DeleteFC(Comcat.locationPath, Comcat.baseName, Comcat.locationCategory) = False Then
+                    SurfaceWizard.labDescription.Text = "Surface " & Comcat.fullName & " has been successfully deleted" & vbNewLine & "You can overwrite an existing surface."
+                    SurfaceWizard.labDescription.ForeColor = Color.Red
+                    txtResult.Text = ""
+                    Return
+                End If
+            End If
+
 
             'Processing parameters
             Dim shape As String
@@ -151,8 +151,8 @@ Public Class frmETG_PointStatistics
             If SquareOption.Checked = True Then shape = "SQUARE"
             If CircleOption.Checked = True Then shape = "CIRCLE"
 
-            ' A value above the Short range overflows here, and the empty Catch below ends Finish
-            ' with no message.
+            ' A value above the Short range overflows here, and the Catch below reports the
+            ' error.
             Dim pointshape As Short = CInt(SizeTextBox.Text)
 
             Dim maxpoint As String
@@ -172,6 +172,7 @@ Public Class frmETG_PointStatistics
                 mfrm.Top = Me.Top - 20
                 mfrm.Owner = Owner
                 mfrm.ShowDialog()
+                mfrm.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Return
@@ -221,11 +222,14 @@ Public Class frmETG_PointStatistics
             mfrm.Top = Me.Top
             mfrm.Owner = Owner
             Dim rep As DialogResult = mfrm.ShowDialog()
+            mfrm.Dispose()
             Me.Close()
             Me.Finalize()
             Return
 
-        Catch
+        Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & ModEtgConstants.LOGMODULETEXT_ERROR & ex.Message, taskname, True)
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Designer® Surface")
         Finally
             ArcGisHelpers.ET_ReleaseObject(mxDoc)
             ArcGisHelpers.ET_ReleaseObject(pMap)
