@@ -252,5 +252,19 @@ Public Class FormTests : Inherits MapFixture
             Assert.IsTrue(f.ContourWizard.CurrentPage.FinishEnabled)
         End Using
     End Sub
+
+    <Test>
+    Public Sub RasterCalcDelimiterSeparatesArguments()
+        ' frmETG_RasterCalc: the argument delimiter button puts the parser's separator between two arguments.
+        Using f As New FenlaNia.frmETG_RasterCalc
+            f.Show()
+            f.ExpressionBox.Text = "max(2"
+            f.ExpressionBox.SelectionStart = f.ExpressionBox.TextLength
+            f.DelimiterButton.PerformClick()
+            f.ExpressionBox.Text = f.ExpressionBox.Text & "3)"
+            f.ValidateButton.PerformClick()
+            StringAssert.StartsWith("Expression is valid", f.ResultLabel.Text, f.ExpressionBox.Text)
+        End Using
+    End Sub
 End Class
 End Namespace

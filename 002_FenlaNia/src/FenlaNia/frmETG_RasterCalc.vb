@@ -52,17 +52,17 @@ Public Class frmETG_RasterCalc
         ' This overrides the designer Text and Tag of the decimal and delimiter buttons.
         ' cmdInsert_Click inserts Text, so what is set here is what lands in the expression.
         If StrDp = "." Then
-            strDesc = "Delimit"
+            strDesc = ","
             DecimalButton.Text = StrDp
             DecimalButton.Tag = StrDp
-            DelimiterButton.Text = "Delimit"
-            DelimiterButton.Tag = "Delimit"
+            DelimiterButton.Text = ","
+            DelimiterButton.Tag = ","
         Else
-            strDesc = "Not Equal"
+            strDesc = ";"
             DecimalButton.Text = StrDp
             DecimalButton.Tag = StrDp
-            DelimiterButton.Text = "Not Equal"
-            DelimiterButton.Tag = "Not Equal"
+            DelimiterButton.Text = ";"
+            DelimiterButton.Tag = ";"
         End If
 
         ' The argument separator shown in these tooltips follows the same locale branch as the
@@ -275,6 +275,7 @@ Public Class frmETG_RasterCalc
 
             ' check to see if expression is valid before calculating
             EvalExpression(strExp)
+            If Not GoButton.Enabled Then Exit Sub
 
             ' select the raster to calculate from
             pRasLayer = LayerQueries.ET_GetRasterLayer(ComboA.Text)
@@ -329,14 +330,14 @@ Public Class frmETG_RasterCalc
             Dim mosaicDB As String 'name of mosaic dataset coordinate system interrogated
 
             mosaicDB = String.Empty
-            ' create a dialog to report the coordinate system check
-            frmE = New ResultLogForm()
-            frmE.Text = strMessage
-
             ' When the check fails, its report goes to mosaicDB and is shown in a modal dialog.
             ' The dialog sits 20 pixels up and left of this form, and this form then closes
             ' without computing.
             If LookupTables2.ET_ChkCoordSys_Mult(mosaicDB, Nothing) = False Then
+
+                ' create a dialog to report the coordinate system check
+                frmE = New ResultLogForm()
+                frmE.Text = strMessage
 
                 frmE.ResultLabel.Text = mosaicDB
                 frmE.StartPosition = FormStartPosition.Manual
@@ -346,6 +347,7 @@ Public Class frmETG_RasterCalc
 
                 Dim result As DialogResult
                 result = frmE.ShowDialog
+                frmE.Dispose()
                 Me.Close()
 
                 Me.Finalize()
@@ -819,7 +821,7 @@ Public Class frmETG_RasterCalc
 
             End If
 
-            dblRulMaxA = dblminT
+            If blnHasStats Then dblRulMaxA = dblminT
             ' resets the raster B list to have all rasters in the raster TOC except for the chosen raster
             ComboB.Items.Clear()    'resets Raster B
             ComboC.Items.Clear()    'resets Raster C
@@ -1040,6 +1042,7 @@ Public Class frmETG_RasterCalc
         If Not frmLog Is Nothing And Not frmLog.Disposing Then
             Dim result As DialogResult
             result = frmLog.ShowDialog()
+            frmLog.Dispose()
         End If
 
     End Sub
