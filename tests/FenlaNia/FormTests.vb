@@ -266,5 +266,15 @@ Public Class FormTests : Inherits MapFixture
             StringAssert.StartsWith("Expression is valid", f.ResultLabel.Text, f.ExpressionBox.Text)
         End Using
     End Sub
+
+    <Test>
+    Public Sub RasterDistanceCellSizeStartedWithTheSeparator()
+        ' frmETG_RasterDistance: a cell size typed as ".5" reads "." first; that keeps Finish off, with no exception.
+        Using f As New FenlaNia.frmETG_RasterDistance("Distance")
+            f.Show()
+            f.CellSizeTextBox.Text = "."
+            Assert.IsFalse(f.MainWizard.CurrentPage.FinishEnabled)
+        End Using
+    End Sub
 End Class
 End Namespace

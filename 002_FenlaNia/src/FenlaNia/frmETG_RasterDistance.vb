@@ -177,6 +177,7 @@ Public Class frmETG_RasterDistance
         pDlg.Top = Me.Top - 20
         pDlg.Owner = Me.Owner
         Dim Result As DialogResult = pDlg.ShowDialog()
+        pDlg.Dispose()
         Me.Close()
         Me.Finalize()
         Exit Sub
@@ -230,9 +231,11 @@ Public Class frmETG_RasterDistance
       pDlg.Top = Me.Top
       pDlg.Owner = Me.Owner
       Dim resultDlg As DialogResult = pDlg.ShowDialog()
+      pDlg.Dispose()
       Me.Close()
       Me.Finalize()
-    Catch
+    Catch ex As Exception
+      MsgBox(ex.Message, vbOKOnly, LRS(137))
     Finally
       ' Runs on every exit, including the early Exit Sub returns inside the Try.
       ET_ReleaseObject(pDoc)
@@ -318,7 +321,7 @@ Public Class frmETG_RasterDistance
       cmbFormat.Items.Add(LRS(112160))
       ' Takes the last four characters to look for an extension. "dist.tif" gives ".tif" (dot
       ' found, name kept); "distgrid" gives "grid" (no dot, default format applied).
-      Dim sRight As String = sFilename.Substring(Len(sFilename) - 4)
+      Dim sRight As String = Strings.Right(sFilename, 4)
       Dim pos As Integer = InStr(sRight, ".")
       If pos = 0 Then
         Dim sNewName As String = ETG_ChangeRasterFormat(sFilename, LRS(67400))
@@ -386,9 +389,10 @@ Public Class frmETG_RasterDistance
       MainWizard.CurrentPage.FinishEnabled = False
       Exit Sub
     End If
-    ' Only zero is rejected here; which characters can reach the box is decided by
-    ' ET_KeyPressEventHandler.
-    If CDbl(CellSizeTextBox.Text) = 0 Then
+    ' Zero and text that does not read as a number are rejected here; which characters can reach
+    ' the box is decided by ET_KeyPressEventHandler.
+    Dim dCellSize As Double
+    If Not Double.TryParse(CellSizeTextBox.Text, dCellSize) OrElse dCellSize = 0 Then
       MainWizard.CurrentPage.FinishEnabled = False
       Exit Sub
     End If
