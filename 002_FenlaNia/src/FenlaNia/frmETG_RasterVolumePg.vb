@@ -216,6 +216,7 @@ Public Class frmETG_RasterVolumePg
                 frmRes.Top = Me.Top - 20
                 frmRes.Owner = Me.Owner
                 Dim di As System.Windows.Forms.DialogResult = frmRes.ShowDialog()
+                frmRes.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -254,11 +255,13 @@ Public Class frmETG_RasterVolumePg
             frmRes.Top = Me.Top
             frmRes.Owner = Me.Owner
             Dim dReponse As System.Windows.Forms.DialogResult = frmRes.ShowDialog()
+            frmRes.Dispose()
             Me.Close()
             Me.Finalize()
 
-        Catch
-
+        Catch ex As Exception
+            Dim rep As VB.MsgBoxResult = MsgBox(ex.Message, , sTitle)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & g_oMsg.SPACE4 & ex.Message, sTitle, True)
         Finally
             'Serious cleanup required
             ArcGisHelpers.ET_ReleaseObject(pMxDoc)
@@ -341,7 +344,7 @@ Public Class frmETG_RasterVolumePg
                             ' The last four characters count as an extension only if they contain
                             ' a dot. For example "dem.tif" gives ".tif", which is kept, while
                             ' "C:\out\dem" gives "\dem", which is renamed to grid format.
-                            Dim sLastExt As String = sFullResultName.Substring(Len(sFullResultName) - 4)
+                            Dim sLastExt As String = Strings.Right(sFullResultName, 4)
 
                             If InStr(sLastExt, ".") = 0 Then 'Validate Dataset type
                                 'build raster name
