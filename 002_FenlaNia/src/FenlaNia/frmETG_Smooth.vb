@@ -161,6 +161,7 @@ Public Class frmETG_Smooth
                     l_frmSeq.Top = Me.Top - 20
                     l_frmSeq.Owner = Me.Owner
                     Call l_frmSeq.ShowDialog()
+                    l_frmSeq.Dispose()
                     Me.Close()
                     Me.Finalize()
                     Exit Sub
@@ -175,6 +176,7 @@ Public Class frmETG_Smooth
             If Not l_pOutRasterDataset Is Nothing Then
                 ' l_sResultPath comes from the validation call above.
                 Call TempRasterManager.ET_AddRasterLayerToMap(l_sResultPath, l_pOutRasterDataset, m_focusMap)
+                Call ArcGisHelpers.ET_ReleaseObject(m_docPage)
                 m_docPage = Nothing
 
                 l_frmSeq.ResultLabel.Text = FenlaNia50.modMain.pLanguageFile.Lookup(110451)
@@ -196,10 +198,13 @@ Public Class frmETG_Smooth
             l_frmSeq.Top = Me.Top
             l_frmSeq.Owner = Me.Owner
             Call l_frmSeq.ShowDialog()
+            l_frmSeq.Dispose()
             Me.Close()
             Me.Finalize()
             Exit Sub
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString & ex.Message, l_sFormName, True)
+            MsgBox(ex.Message, , FenlaNia50.modMain.pLanguageFile.Lookup(137))
             Exit Sub
         Finally
             ' The Finally block runs on every Exit Sub inside the Try, so these COM references are
@@ -264,9 +269,9 @@ Public Class frmETG_Smooth
                                 cmbFormat.Items.Add(FenlaNia50.modMain.pLanguageFile.Lookup(112151))
                                 cmbFormat.Items.Add(FenlaNia50.modMain.pLanguageFile.Lookup(112160))
                                 Dim l_sCurFormat2 As String
-                                ' The last four characters are taken as the extension, so a name
-                                ' shorter than four characters makes Substring throw.
-                                l_sCurFormat2 = l_sRasterName.Substring(Len(l_sRasterName) - 4)
+                                ' The last four characters are taken as the extension; a name
+                                ' shorter than four characters is taken whole.
+                                l_sCurFormat2 = Strings.Right(l_sRasterName, 4)
                                 ' A name whose extension does not contain ET_AscName is converted
                                 ' to the first format in the list, and that format is shown as
                                 ' selected.
