@@ -155,18 +155,6 @@ Public Class frmETG_SnapPourPoints
 
         Try
 
-            ' A replace chosen in the output dialog deletes the existing class before anything
-            ' else runs. If that fails, the run stops and the output name is cleared, so Next
-            ' stays off until a new output is chosen.
-            If ptoutFCDetails.classReplace Then
-                If ElevationTools.ET_DeleteFC(ptoutFCDetails.locationPath, ptoutFCDetails.baseName, ptoutFCDetails.locationCategory) = False Then
-                    PourWizard.labDescription.Text = "There was an error deleting the query feature class " & ptoutFCDetails.fullName & ". "
-                    PourWizard.labDescription.ForeColor = Color.Red
-                    txtResult.Text = ""
-                    Exit Sub
-                End If
-            End If
-
             Dim searchDistance As Double
             Dim resultsForm As ResultLogForm
             Dim InFeatureclass As ESRI.ArcGIS.Geodatabase.IFeatureClass
@@ -194,6 +182,7 @@ Public Class frmETG_SnapPourPoints
                 resultsForm.Top = Me.Top - 20
                 resultsForm.Owner = Me.Owner
                 resultsForm.ShowDialog()
+                resultsForm.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -236,13 +225,25 @@ Public Class frmETG_SnapPourPoints
             ' Each option maps to a fixed method string passed unchanged to ETG_SnapPourPoints.
             ' Keep these strings in step with what that routine accepts.
             If Me.StreamOption.Checked Then
-                method = "BASED_ON_ACC"
-            ElseIf Me.ElevationOption.Checked Then
                 method = "BASED_ON_FD"
-            ElseIf Me.AccumulationOption.Checked Then
+            ElseIf Me.ElevationOption.Checked Then
                 method = "BASED_ON_SLOPE"
+            ElseIf Me.AccumulationOption.Checked Then
+                method = "BASED_ON_ACC"
             Else
                 Exit Sub
+            End If
+
+            ' A replace chosen in the output dialog deletes the existing class once the inputs
+            ' are checked. If that fails, the run stops and the output name is cleared, so Next
+            ' stays off until a new output is chosen.
+            If ptoutFCDetails.classReplace Then
+                If ElevationTools.ET_DeleteFC(ptoutFCDetails.locationPath, ptoutFCDetails.baseName, ptoutFCDetails.locationCategory) = False Then
+                    PourWizard.labDescription.Text = "There was an error deleting the query feature class " & ptoutFCDetails.fullName & ". "
+                    PourWizard.labDescription.ForeColor = Color.Red
+                    txtResult.Text = ""
+                    Exit Sub
+                End If
             End If
 
             'Call the Esri SnapPourPoint function here
@@ -280,11 +281,14 @@ Public Class frmETG_SnapPourPoints
             resultsForm.Top = Me.Top
             resultsForm.Owner = Me.Owner
             resultsForm.ShowDialog()
+            resultsForm.Dispose()
             Me.Close()
             Me.Finalize()
             Exit Sub
 
         Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ex.Message, InputClass, True)
+            Dim msgvalueErr As MsgBoxResult = MsgBox(ex.Message, vbOKOnly, g_msgTitle)
             Exit Sub
         Finally
             ' This runs on every path, including the early Exit Subs and a caught exception, so
