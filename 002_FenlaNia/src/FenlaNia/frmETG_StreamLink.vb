@@ -168,10 +168,10 @@ Public Class frmETG_StreamLink
                 If pStreamRaster Is Nothing Then Exit Sub
             End If
 
-            ' Finish goes on only when ETG_IsFlowDirD8 accepts the selected stream raster.
+            ' Finish goes on only when ETG_IsFlowDirD8 accepts the selected flow direction raster.
             ' Otherwise a message naming the flow direction layer is shown and the wizard stays
             ' open.
-            If Not ETG_IsFlowDirD8(pStreamRaster) Then
+            If Not ETG_IsFlowDirD8(pFlowdirD8) Then
                 Dim pMgsBoxRes As MsgBoxResult
 
                 pMgsBoxRes = MsgBox(LayerComboBox.Text & pETG69)
@@ -195,6 +195,7 @@ Public Class frmETG_StreamLink
 
                 Dim resInit As System.Windows.Forms.DialogResult
                 resInit = frmProg.ShowDialog
+                frmProg.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -233,10 +234,12 @@ Public Class frmETG_StreamLink
 
             Dim res As System.Windows.Forms.DialogResult
             res = frmProg.ShowDialog
+            frmProg.Dispose()
             Me.Close()
             Me.Finalize()
             Exit Sub
         Catch ex As Exception
+            MsgBox(ex.Message, , sWizName)
             Exit Sub
         Finally
             ' This runs on every exit from the Try, including the early Exit Sub lines, so pMxDoc
@@ -346,7 +349,7 @@ Public Class frmETG_StreamLink
                     ' This looks for an extension in the last 4 characters. For example,
                     ' "rivers.tif" gives ".tif", which has a dot, so it is kept. "rivers" gives
                     ' "vers", so it is converted to the pAnnot20 format.
-                    bstr = sTip.Substring(Len(sTip) - 4)
+                    bstr = VB.Right(sTip, 4)
                     If InStr(bstr, ".") = 0 Then
                         Dim sCheckName As String
                         sCheckName = ETG_ChangeRasterFormat(sTip, pAnnot20)
