@@ -122,28 +122,6 @@ Public Class frmETG_StreamRasterToFeatures
         Dim bOutputIsExisting As Boolean = pFCSelected.classReplace
 
         Try
-            'test result feature class
-            If bOutputIsExisting = True Then
-                ' An existing output class is deleted before the run; if the delete fails, the run
-                ' stops, the message is shown in red and the result path is cleared.
-                If ElevationTools.ET_DeleteFC(pFCSelected.locationPath, pFCSelected.baseName, pFCSelected.locationCategory) = False Then
-                    MainWizard.labDescription.Text = "Cannot delete existing points feature class: " & pFCSelected.fullName & "." & vbNewLine & "Locked?"
-                    MainWizard.labDescription.ForeColor = Color.Red
-                    txtResult.Text = ""
-                    Exit Sub
-                End If
-            End If
-            'test node feature class
-            bOutputIsExisting = pNodeSelected.classReplace
-            ' The node class follows the same replace rule as the result class.
-            If bOutputIsExisting = True Then
-                If ElevationTools.ET_DeleteFC(pNodeSelected.locationPath, pNodeSelected.baseName, pNodeSelected.locationCategory) = False Then
-                    MainWizard.labDescription.Text = "Cannot delete existing points feature class: " & pNodeSelected.fullName & "." & vbNewLine & "Locked?"
-                    MainWizard.labDescription.ForeColor = Color.Red
-                    txtResult.Text = ""
-                    Exit Sub
-                End If
-            End If
             '
             'get selected stream raster layer
             If Len(Trim(cmbLay.Text)) <= 0 Then Exit Sub
@@ -169,6 +147,28 @@ Public Class frmETG_StreamRasterToFeatures
                 Dim dresult1 As MsgBoxResult = MsgBox(cmbRasterLay.Text & " is not a D8 flow direction grid.", , Nothing)
                 Exit Sub
             End If
+            'test result feature class
+            If bOutputIsExisting = True Then
+                ' An existing output class is deleted before the run; if the delete fails, the run
+                ' stops, the message is shown in red and the result path is cleared.
+                If ElevationTools.ET_DeleteFC(pFCSelected.locationPath, pFCSelected.baseName, pFCSelected.locationCategory) = False Then
+                    MainWizard.labDescription.Text = "Cannot delete existing points feature class: " & pFCSelected.fullName & "." & vbNewLine & "Locked?"
+                    MainWizard.labDescription.ForeColor = Color.Red
+                    txtResult.Text = ""
+                    Exit Sub
+                End If
+            End If
+            'test node feature class
+            bOutputIsExisting = pNodeSelected.classReplace
+            ' The node class follows the same replace rule as the result class.
+            If bOutputIsExisting = True Then
+                If ElevationTools.ET_DeleteFC(pNodeSelected.locationPath, pNodeSelected.baseName, pNodeSelected.locationCategory) = False Then
+                    MainWizard.labDescription.Text = "Cannot delete existing points feature class: " & pNodeSelected.fullName & "." & vbNewLine & "Locked?"
+                    MainWizard.labDescription.ForeColor = Color.Red
+                    txtNode.Text = ""
+                    Exit Sub
+                End If
+            End If
 
             Dim sStreamNodesPath As String = String.Empty
             ' An empty node path means no node features are written or added to the map.
@@ -188,6 +188,7 @@ Public Class frmETG_StreamRasterToFeatures
                 pfrmInProgress.Owner = Me.Owner
                 'show in progress form
                 Dim dResult As Windows.Forms.DialogResult = pfrmInProgress.ShowDialog()
+                pfrmInProgress.Dispose()
                 '
                 Me.Close()
                 Me.Finalize()
@@ -234,6 +235,7 @@ Public Class frmETG_StreamRasterToFeatures
             pfrmInProgress.Owner = Me.Owner
             'show in progress form
             Dim dResult2 As Windows.Forms.DialogResult = pfrmInProgress.ShowDialog()
+            pfrmInProgress.Dispose()
             '
             Me.Close()
             Me.Finalize()
@@ -241,6 +243,8 @@ Public Class frmETG_StreamRasterToFeatures
             Exit Sub
 
         Catch ex As Exception
+            Call LogFile.ET_WriteLogEntry(ex.Message, sCom, True)
+            MsgBox(ex.Message, , sCom)
             Exit Sub
         Finally
             ' Finally also runs on every early Exit Sub inside the Try, so these references are
