@@ -169,6 +169,25 @@ Public Class frmETG_StreamsAndWatershed
             ' outer Catch, which ends the run.
             dblThreshhold = CDbl(ThresholdBox.Text)
 
+            Dim aNameOut As String = txtWatershed.Text
+            Dim directOutput As String = ""
+            Dim nameOut As String = ""
+            Dim strFormat As String = String.Empty
+
+            Dim boolIsSmartName As Boolean = False
+            ' The watershed raster is optional. With an empty name, directOutput, nameOut and
+            ' strFormat stay empty, and the raster step at 609 is skipped.
+            If Not aNameOut = String.Empty Then
+
+                ' Validation splits the name into folder, name and format. Only the result string
+                ' from resource 51280 counts as success.
+                Dim strValidResult As String = TempRasterManager.ETG_IsValidRasterName(aNameOut, directOutput, nameOut, strFormat, boolIsSmartName, True)
+                If strValidResult <> EmbeddedResources.GetString(51280) Then
+                    MsgBox(strValidResult, MsgBoxStyle.OkOnly)
+                    Exit Sub
+                End If
+            End If
+
             'If Not snapped layer exist and already in directory
             If fpdStream.classReplace = True Then
                 ' The existing stream class is removed before the run only when the user chose to
@@ -192,25 +211,6 @@ Public Class frmETG_StreamsAndWatershed
             End If
             strNodeClass = txtNode.Text
 
-            Dim aNameOut As String = txtWatershed.Text
-            Dim directOutput As String = ""
-            Dim nameOut As String = ""
-            Dim strFormat As String = String.Empty
-
-            Dim boolIsSmartName As Boolean = False
-            ' The watershed raster is optional. With an empty name, directOutput, nameOut and
-            ' strFormat stay empty, and the raster step at 609 is skipped.
-            If Not aNameOut = String.Empty Then
-
-                ' Validation splits the name into folder, name and format. Only the result string
-                ' from resource 51280 counts as success.
-                Dim strValidResult As String = TempRasterManager.ETG_IsValidRasterName(aNameOut, directOutput, nameOut, strFormat, boolIsSmartName, True)
-                If strValidResult <> EmbeddedResources.GetString(51280) Then
-                    MsgBox(strValidResult, MsgBoxStyle.OkOnly)
-                    Exit Sub
-                End If
-            End If
-
             Dim pTitle As String = String.Empty
             Dim frmChangeName As New ResultLogForm
             frmChangeName.Text = aoTitle
@@ -225,6 +225,7 @@ Public Class frmETG_StreamsAndWatershed
                 frmChangeName.Owner = Me.Owner
 
                 Dim eResp As System.Windows.Forms.DialogResult = frmChangeName.ShowDialog()
+                frmChangeName.Dispose()
                 Me.Close() : Me.Finalize()
                 Exit Sub
 
@@ -306,11 +307,15 @@ leave:      frmChangeName.StartPosition = System.Windows.Forms.FormStartPosition
             frmChangeName.Top = Me.Top
             frmChangeName.Owner = Me.Owner
             frmChangeName.ShowDialog()
+            frmChangeName.Dispose()
 
             Me.Close()
             Me.Finalize()
 
         Catch excep As System.Exception
+
+            LogFile.ET_WriteLogEntry(excep.Message, aoTitle, True)
+            MsgBox(excep.Message, MsgBoxStyle.OkOnly, aoTitle)
 
         Finally
 
@@ -443,8 +448,8 @@ leave:      frmChangeName.StartPosition = System.Windows.Forms.FormStartPosition
                 cmbFormat.Items.Add(FORMAT_SECOND_CHOICE)
                 cmbFormat.Items.Add(FORMAT_THIRD_CHOICE)
                 ' This takes the last four characters, e.g. "C:\out\ws.tif" gives ".tif". A result
-                ' shorter than four characters makes Substring throw ArgumentOutOfRangeException.
-                Dim strExtension As String = strGetRasterResult.Substring(Len(strGetRasterResult) - 4)
+                ' shorter than four characters is taken whole.
+                Dim strExtension As String = Strings.Right(strGetRasterResult, 4)
                 ' A path without DOT_TIF in its last four characters is rewritten to the first
                 ' format.
                 If InStr(strExtension, DOT_TIF) = 0 Then
