@@ -262,6 +262,7 @@ Public Class frmETG_TIN2EdgesNodes
                 pFR.Owner = Me.Owner
 
                 Dim k As DialogResult = pFR.ShowDialog()
+                pFR.Dispose()
                 Me.Close()
                 Call Me.Finalize()
                 Exit Sub
@@ -360,16 +361,18 @@ Public Class frmETG_TIN2EdgesNodes
 
             ' ShowDialog blocks, so the wizard closes only after the result window is dismissed.
             Dim j As DialogResult = pFR.ShowDialog()
+            pFR.Dispose()
 
             Me.Close()
             Call Me.Finalize()
             Exit Sub
 
-        Catch
+        Catch ex As Exception
+            Dim jErr As MsgBoxResult = MsgBox(ex.Message, MsgBoxStyle.OkOnly Or MsgBoxStyle.Critical, sWizTitle)
 
         Finally
-            ' Runs on every exit, including the early Exit Sub returns and exceptions swallowed by
-            ' the empty Catch. Only the document and map references are released here.
+            ' Runs on every exit, including the early Exit Sub returns and exceptions reported by
+            ' the Catch. Only the document and map references are released here.
             Call RasterTools.ArcGisHelpers.ET_ReleaseObject((pDoc1))
             Call RasterTools.ArcGisHelpers.ET_ReleaseObject((pMap))
 
