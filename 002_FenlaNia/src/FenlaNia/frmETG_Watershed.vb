@@ -231,6 +231,7 @@ Public Class frmETG_Watershed
                 pETFD.Owner = Owner
                 Dim Rst As DialogResult
                 Rst = pETFD.ShowDialog()
+                pETFD.Dispose()
 
                 Me.Close()
                 Me.Finalize()
@@ -280,15 +281,18 @@ Public Class frmETG_Watershed
             pETFD.Owner = Owner
             Dim pETResult As DialogResult
             pETResult = pETFD.ShowDialog()
+            pETFD.Dispose()
 
             Me.Close()
             Me.Finalize()
             Exit Sub
 
 
-        Catch
-            ' Any exception ends the run quietly, with no message or log entry. Close is skipped,
+        Catch ex As Exception
+            ' Any exception ends the run with a message and a log entry. Close is skipped,
             ' so the form stays open.
+            LogFile.ET_WriteLogEntry("ET_Failed" & ex.Message, sCaption, True)
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, sCaption)
             Exit Sub ''error bail
 
         Finally
@@ -378,9 +382,9 @@ Public Class frmETG_Watershed
             cmbFormat.Items.Add("ET_GP_TIFF")
 
             Dim sNameCheck As String
-            ' Only the last four characters are checked, so the name must be at least four
-            ' characters long here. A matching suffix is switched to GRID format.
-            sNameCheck = sResultName.Substring(Len(sResultName) - 4)
+            ' Only the last four characters are checked; a shorter name is checked whole. A
+            ' matching suffix is switched to GRID format.
+            sNameCheck = Strings.Right(sResultName, 4)
             If InStr(sNameCheck, "ET_GP_TIFFSuffix", CompareMethod.Binary) <> 0 Then
                 Dim strOutputName As String
                 strOutputName = TempRasterManager.ETG_ChangeRasterFormat(sResultName, "ET_GP_GRID")
