@@ -149,18 +149,6 @@ Public Class frmETG_ZonalStatistics
 
         Try
 
-            'Delete existing output fc
-            If m_pFCDetails.classReplace Then
-                Dim bSucc1 As Boolean
-                bSucc1 = ElevationTools.ET_DeleteFC(m_pFCDetails.locationPath, m_pFCDetails.baseName, m_pFCDetails.locationCategory)
-                If bSucc1 = False Then
-                    MainWizard.labDescription.Text = "Objects from the existing " & m_pFCDetails.fullName & " feature class are selected. However these objects cannot be removed since the old feature class is open in ArcMap. Remove the feature class from the map and delete it from disk before running this tool."
-                    MainWizard.labDescription.ForeColor = Color.Red
-                    txtResult.Text = ""
-                    Exit Sub
-                End If
-            End If
-
             'Get the surface layer and get enough information to create a data access model
             Dim pInputFL As ESRI.ArcGIS.Carto.IFeatureLayer = LayerQueries.ET_getLayer(sInputLay)
             ' A missing layer, class or raster ends the run with no message, and the form stays
@@ -175,6 +163,18 @@ Public Class frmETG_ZonalStatistics
             If pRasterLayer Is Nothing Then Exit Sub
             Dim pRasterDS As ESRI.ArcGIS.Geodatabase.IRasterDataset2 = RasterOperations.ETG_RasterDatasetFromLayer(pRasterLayer)
             If pRasterDS Is Nothing Then Exit Sub
+
+            'Delete existing output fc
+            If m_pFCDetails.classReplace Then
+                Dim bSucc1 As Boolean
+                bSucc1 = ElevationTools.ET_DeleteFC(m_pFCDetails.locationPath, m_pFCDetails.baseName, m_pFCDetails.locationCategory)
+                If bSucc1 = False Then
+                    MainWizard.labDescription.Text = "Objects from the existing " & m_pFCDetails.fullName & " feature class are selected. However these objects cannot be removed since the old feature class is open in ArcMap. Remove the feature class from the map and delete it from disk before running this tool."
+                    MainWizard.labDescription.ForeColor = Color.Red
+                    txtResult.Text = ""
+                    Exit Sub
+                End If
+            End If
 
             Dim strErr As String = String.Empty
 
@@ -193,6 +193,7 @@ Public Class frmETG_ZonalStatistics
                 statForm.Owner = Me.Owner
                 Dim dlgAns As DialogResult
                 dlgAns = statForm.ShowDialog
+                statForm.Dispose()
                 Call Me.Close()
                 MyBase.Finalize()
                 Exit Sub
@@ -229,7 +230,7 @@ Public Class frmETG_ZonalStatistics
             Else
 
                 If strErr = String.Empty Then
-                    statForm.ResultLabel.Text = ET_Constants.c_strDialogSuccess
+                    statForm.ResultLabel.Text = "The output feature class could not be created."
                 Else
                     statForm.ResultLabel.Text = strErr
                 End If
@@ -246,15 +247,18 @@ Public Class frmETG_ZonalStatistics
             statForm.Owner = Me.Owner
             Dim msgAns As DialogResult
             msgAns = statForm.ShowDialog
+            statForm.Dispose()
             Call Me.Close()
             MyBase.Finalize()
             Exit Sub
 
-        Catch
+        Catch ex As Exception
+            LogFile.ET_WriteLogEntry(ET_Constants.c_strLogfileEnd, sFormCaption, True)
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, sFormCaption)
         Finally
             ' Finally runs on every exit from the Try, including each Exit Sub, so these
-            ' references are always released. The empty Catch ends the method with no message on
-            ' any exception.
+            ' references are always released. The Catch reports any exception in a message box and
+            ' writes an end entry in the log.
             ArcGisHelpers.ET_ReleaseObject(pMxDoc)
             ArcGisHelpers.ET_ReleaseObject(pMap)
         End Try
