@@ -24,6 +24,7 @@ Public Class frmETSCommand
             ' ShowDialog is modal, so this launcher cannot be used until the wizard closes.
             frmMain.ShowDialog()
         End If
+        frmMain.Dispose()
     End Sub
 
     Private Sub frmETSCommand_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load

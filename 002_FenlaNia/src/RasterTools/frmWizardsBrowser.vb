@@ -216,7 +216,9 @@ Friend Class WizardLauncherForm
     Private Sub GoButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles GoButton.Click
         If activeRow < 0 Then Exit Sub
         Dim pType As Type = GetType(WizardLauncherForm).Assembly.GetType("FenlaNia.frmETG_" & CStr(WizardsGrid.Rows(activeRow).Cells(1).Value))
-        Dim dlgResult As DialogResult = CType(Activator.CreateInstance(pType), Form).ShowDialog()
+        Dim pWizard As Form = CType(Activator.CreateInstance(pType), Form)
+        Dim dlgResult As DialogResult = pWizard.ShowDialog()
+        pWizard.Dispose()
     End Sub
 End Class
 End Namespace
