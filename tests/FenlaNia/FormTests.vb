@@ -276,5 +276,25 @@ Public Class FormTests : Inherits MapFixture
             Assert.IsFalse(f.MainWizard.CurrentPage.FinishEnabled)
         End Using
     End Sub
+
+    <Test>
+    Public Sub InterLineApplyKeepsAnUnlistedWidth()
+        ' frmETS_InterLineOptions on a line 12 wide, a width its list (1 to 10) lacks: Apply keeps that width and
+        ' stores the other settings.
+        Using profile As New FenlaNia.frmETS_Profile
+            profile.cControl.addProfile(New FenlaNia.ZalsaZo.pInter("l"))
+            Dim pSym As FenlaNia.ZalsaZo.profileSymbology = profile.cControl.ColSymbology("l")
+            pSym.line.width = 12
+            pSym.symbol.labelVisible = 8
+            Using f As New FenlaNia.frmETS_InterLineOptions(profile)
+                f.initInterLineProperties(pSym)
+                f.Show()
+                f.LabelsCheck.Checked = False
+                f.ApplyButton.PerformClick()
+            End Using
+            Assert.AreEqual(0, pSym.symbol.labelVisible, "the labels hidden")
+            Assert.AreEqual(12.0F, pSym.line.width)
+        End Using
+    End Sub
 End Class
 End Namespace

@@ -207,7 +207,9 @@ Public Class frmETS_InterLineOptions
         Try
             workProfile.line.style = StyleParser.getDashStyle(LineTypeCombo.Text)
             workProfile.line.color = LineColorButton.BackColor
-            workProfile.line.width = CInt(LineThicknessCombo.SelectedItem.ToString)
+            If LineThicknessCombo.SelectedItem IsNot Nothing Then
+                workProfile.line.width = CInt(LineThicknessCombo.SelectedItem.ToString)
+            End If
             workProfile.layerSymbol = (LayerOption.Checked)
             'points
             workProfile.symbol.labelFont = LabelFontButton.Font

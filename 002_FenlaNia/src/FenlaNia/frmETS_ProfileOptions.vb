@@ -338,9 +338,11 @@ Public Class frmETS_ProfileOptions
             'general line
             workProfile.line.style = StyleParser.getDashStyle(Me.LineTypeCombo.Text)
             workProfile.line.color = Me.LineColorButton.BackColor
-            ' SelectedItem is Nothing when initProfileProperties found no matching width. ToString
-            ' then throws and the update stops here.
-            workProfile.line.width = CInt(Me.LineThicknessCombo.SelectedItem.ToString)
+            ' SelectedItem is Nothing when initProfileProperties found no matching width; the
+            ' stored width is then kept.
+            If Me.LineThicknessCombo.SelectedItem IsNot Nothing Then
+                workProfile.line.width = CInt(Me.LineThicknessCombo.SelectedItem.ToString)
+            End If
             'general fill
             workProfile.fill.pType = StyleParser.getFillStyle(Me.FillTypeCombo.Text)
             workProfile.fill.pColor = Me.FillColorButton.BackColor
@@ -374,7 +376,9 @@ Public Class frmETS_ProfileOptions
             'verticals
             workProfile.symbol.verticalVisible = (CInt(Me.VerticalMaxCheck.Checked) * -4) + (CInt(Me.VerticalMinCheck.Checked) * -2) + (CInt(Me.VerticalVertexCheck.Checked) * -1)
             workProfile.symbol.Vertical.style = StyleParser.getDashStyle(Me.VerticalStyleCombo.Text)
-            workProfile.symbol.Vertical.width = CInt(Me.VerticalWidthCombo.SelectedItem.ToString)
+            If Me.VerticalWidthCombo.SelectedItem IsNot Nothing Then
+                workProfile.symbol.Vertical.width = CInt(Me.VerticalWidthCombo.SelectedItem.ToString)
+            End If
             workProfile.symbol.Vertical.color = Me.VerticalColorButton.BackColor
 
             'position
