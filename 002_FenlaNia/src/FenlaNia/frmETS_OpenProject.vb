@@ -137,9 +137,9 @@ Public Class frmETS_OpenProject
             Dim iObj As ZalsaZo.importDef
             iObj = rowObject
             If iObj.pStatus = "" Then
-                Return ""
+                Return 0
             Else
-                Return ""
+                Return 1
             End If
         Catch ex As Exception
             Dim myErr As String = "Error: " & ex.Message & ArcGisHelpers.ET_GetVerString()
