@@ -115,7 +115,7 @@ Public Class frmETS_Options
             Else
                 ' user defined scale
                 UserZScaleRadio.Checked = True
-                ZScaleTextBox.Text = AppSettingsModule.Settings.UserZScale.ToString("0")
+                ZScaleTextBox.Text = AppSettingsModule.Settings.UserZScale.ToString
                 ZScaleTextBox.ReadOnly = False
             End If
             If AppSettingsModule.Settings.ChartBaseAuto = True Then
@@ -135,7 +135,9 @@ Public Class frmETS_Options
             MinElevationLabel.Text = "Min Elevation: " & cProc.cControl.minHeight.ToString("0")
             MaxElevationLabel.Text = "Max Elevation: " & cProc.cControl.maxHeight.ToString("0")
             ' ---------------- current chart base ---------------
-            ChartBaseTextBox.Text = cProc.cControl.chartPane.chartBase.ToString("0.00")
+            If AutoBaseRadio.Checked = True Then
+                ChartBaseTextBox.Text = cProc.cControl.chartPane.chartBase.ToString("0.00")
+            End If
             SampleDistanceTextBox.Text = AppSettingsModule.Settings.SampleDistance.ToString
             SampleCheckBox.Checked = AppSettingsModule.Settings.TinUseSample
 
