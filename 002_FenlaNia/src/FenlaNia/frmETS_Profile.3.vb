@@ -68,7 +68,7 @@ Handles gxj.Click
       End If
 
       Dim surfaceName As String = String.Empty
-      Dim pForm As New frmETS_AddSurface(Me)
+      Using pForm As New frmETS_AddSurface(Me)
       pForm.profNames = ldSurfaces
       Dim pt As System.Drawing.Point
       ' Opens the dialog 20 px right of and 40 px below this form. Each coordinate is clamped to
@@ -90,6 +90,7 @@ Handles gxj.Click
         ' A Nothing profile is dropped without a message.
         If pProf IsNot Nothing Then addNewProfile(pProf)
       End If
+      End Using
 
     Catch ex As Exception
       ' bMsgBox is False, so failures go to the log file and the user sees nothing.
@@ -383,9 +384,9 @@ Handles gyo.Click
   Private Sub ExportImageClick(ByVal a As Object, ByVal b As EventArgs) _
 Handles gxw.Click
 
+    Dim bmp As Bitmap = Nothing
     Try
       ' creates a bitmap and draws the panel into it
-      Dim bmp As Bitmap
       ' define a rectangle in control coordinates ...
       Dim rect As New Rectangle
       ' ... and initialise it with the graphics object x,y & dimensions
@@ -396,8 +397,10 @@ Handles gxw.Click
       rect.Width = CInt(cControl.controlPane.Rect.Width)
       rect.Height = CInt(cControl.controlPane.Rect.Height)
 
-      bmp = New Bitmap(rect.Width, rect.Height)
-      cControl.DrawToBitmap(bmp, rect)
+      Dim full As New Bitmap(rect.Right, rect.Bottom)
+      cControl.DrawToBitmap(full, New Rectangle(0, 0, rect.Right, rect.Bottom))
+      bmp = full.Clone(rect, full.PixelFormat)
+      full.Dispose()
 
       ' Default only; the extension check below always replaces or rejects it.
       Dim imgFormat As System.Drawing.Imaging.ImageFormat = System.Drawing.Imaging.ImageFormat.Bmp
@@ -434,6 +437,8 @@ Handles gxw.Click
       Dim bMsgBox As Boolean = False
       Dim bWrite As Boolean = LogFile.ET_WriteLogEntry(itemName, sProc, bMsgBox)
 
+    Finally
+      If bmp IsNot Nothing Then bmp.Dispose()
     End Try
   End Sub
 
