@@ -155,9 +155,10 @@ Partial Public Class frmETS_Profile
                 ps.labelPoints = False
             End If
 
-            ' Only the list is redrawn here, not the chart.
+            ' Redraw the selected row, then the chart.
             Me.ProfileTreeList.RefreshItem(Me.ProfileTreeList.Items(Me.ProfileTreeList.SelectedIndex))
             Me.ProfileTreeList.Invalidate()
+            Me.cControl.Refresh()
 
         Catch ex As Exception
             RasterTools.LogFile.ET_WriteLogEntry(ET.appErrorMsg & ex.Message & RasterTools.ArcGisHelpers.ET_GetVerString(), Name & ":gwz_Click", False)
