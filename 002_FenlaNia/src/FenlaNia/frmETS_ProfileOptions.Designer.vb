@@ -530,7 +530,7 @@ Partial Class frmETS_ProfileOptions
         '
         'PointLineButton
         '
-        Me.PointLineButton.Location = New System.Drawing.Point(170, 72)
+        Me.PointLineButton.Location = New System.Drawing.Point(228, 72)
         Me.PointLineButton.Name = "PointLineButton"
         Me.PointLineButton.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.PointLineButton.Size = New System.Drawing.Size(52, 23)
@@ -539,7 +539,7 @@ Partial Class frmETS_ProfileOptions
         '
         'PointFillButton
         '
-        Me.PointFillButton.Location = New System.Drawing.Point(228, 72)
+        Me.PointFillButton.Location = New System.Drawing.Point(170, 72)
         Me.PointFillButton.Name = "PointFillButton"
         Me.PointFillButton.Size = New System.Drawing.Size(52, 23)
         Me.PointFillButton.TabIndex = 11
