@@ -211,12 +211,16 @@ Public Class frmETS_SaveNewLayer
                 layerTitle = eFeatureType
             End If
 
+            pFeatCursor.Flush()
+            ArcGisHelpers.ET_ReleaseObject(pFeatCursor)
+
             ' Add layer to ArcMap.
             LayerQueries.ET_AddLayerToMap(pFClass, pMap)
             MsgBox(EmbeddedResources.ETS_MSG_NewLayerAdded + layerTitle + EmbeddedResources.ETS_MSG_051_Added.ToString + vResultFC.baseName)
 
         Catch ex As Exception
             LogFile.ET_WriteLogEntry(EmbeddedResources.ETS_MSG_UnexpectedError + ex.Message + ArcGisHelpers.ET_GetVerString(), Name + ".InsertPoints", False)
+            Throw
         Finally
             pMxDoc = Nothing
             pMap = Nothing
