@@ -296,5 +296,33 @@ Public Class FormTests : Inherits MapFixture
             Assert.AreEqual(12.0F, pSym.line.width)
         End Using
     End Sub
+
+    <Test>
+    Public Sub StatsCountThePointAfterNoData()
+        ' frmETS_Stats on a profile NoData, 100, 50: the point after NoData is the highest.
+        Using profile As New FenlaNia.frmETS_Profile
+            Dim pProf As New FenlaNia.ZalsaZo.Profile("s")
+            pProf.pointList = New List(Of FenlaNia.ZalsaZo.profPoint)
+            pProf.pointList.Add(New FenlaNia.ZalsaZo.profPoint With {.Station = 0, .Height = -1000000000.0F})
+            pProf.pointList.Add(New FenlaNia.ZalsaZo.profPoint With {.Station = 10, .Height = 100})
+            pProf.pointList.Add(New FenlaNia.ZalsaZo.profPoint With {.Station = 20, .Height = 50})
+            profile.cControl.ColProfiles.Add(pProf, "s")
+            Using f As New FenlaNia.frmETS_Stats(profile)
+                f.Show()
+                f.SurfaceComboBox.Items.Add("s")
+                f.SurfaceComboBox.SelectedIndex = 0
+                ' Windows raises TextChanged on a pick from a drop-down list; Mono's combo does not.
+                GetType(ComboBox).GetMethod("OnTextChanged", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f.SurfaceComboBox, {EventArgs.Empty})
+                Dim sMax As String = String.Empty
+                Dim sMin As String = String.Empty
+                For Each pRow As DataGridViewRow In f.SurfaceGrid.Rows
+                    If CStr(pRow.Cells(0).Value) = "Maximum Elevation [m]" Then sMax = CStr(pRow.Cells(1).Value)
+                    If CStr(pRow.Cells(0).Value) = "Minimum Elevation [m]" Then sMin = CStr(pRow.Cells(1).Value)
+                Next
+                Assert.AreEqual((100.0).ToString("f2"), sMax)
+                Assert.AreEqual((50.0).ToString("f2"), sMin)
+            End Using
+        End Using
+    End Sub
 End Class
 End Namespace

@@ -169,6 +169,8 @@ Public Class frmETS_Stats
                         ' defined, so a defined point between two undefined ones is not counted.
                         If pointCurr.Height > dMax Then dMax = pointCurr.Height
                         If pointCurr.Height < dMin Then dMin = pointCurr.Height
+                        If pointLast.Height > dMax Then dMax = pointLast.Height
+                        If pointLast.Height < dMin Then dMin = pointLast.Height
                     Else
                         'One point is undefined, the length of these sections is summed separately
                         dOverhangLength = dOverhangLength + dLength
