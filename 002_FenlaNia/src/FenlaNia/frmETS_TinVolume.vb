@@ -74,7 +74,7 @@ Partial Public Class frmETS_TinVolume
         Dim status As Boolean
         Dim minV As Double, maxV As Double, pointCount As Double, area As Double
         Dim MessageStr As String
-        Dim f As ResultLogForm
+        Dim f As ResultLogForm = Nothing
         '----------------------------------------------------------------------------------
         Dim pApp As ESRI.ArcGIS.Framework.IApplication = ElevationTools.MxApplication
         Dim pMxDoc As IMxDocument = pApp.Document
@@ -202,8 +202,11 @@ Partial Public Class frmETS_TinVolume
             Me.Finalize()
 
         Catch exc As Exception
+            MsgBox(exc.Message, MsgBoxStyle.OkOnly, gT.errTitle)
+            LogFile.ET_WriteLogEntry(exc.Message, myItem, True)
         Finally
             ' This runs on every exit from the Try, including the early Exit Sub paths.
+            If f IsNot Nothing Then f.Dispose()
             Call ArcGisHelpers.ET_ReleaseObject(pMxDoc)
             Call ArcGisHelpers.ET_ReleaseObject(pMap)
         End Try

@@ -151,6 +151,7 @@ Public Class frmETS_VolumeForPolygons
 
         Dim sOutshape As String = m_FCDetails.fullName
         RetFeatClass = Nothing
+        Dim pAProp As ResultLogForm = Nothing
 
         Try
             'Delete
@@ -200,7 +201,7 @@ Public Class frmETS_VolumeForPolygons
             ' the run, a non-empty value is shown instead of the generic failure text.
             sSuffix = String.Empty
 
-            Dim pAProp As New ResultLogForm
+            pAProp = New ResultLogForm
             pAProp.Text = sReportTitle
             ' The surface type decides how the TIN is opened: as an ArcGIS TIN dataset or as a
             ' feature class. Any other type leaves RetFeatClass as Nothing, which is reported as a
@@ -314,6 +315,7 @@ Public Class frmETS_VolumeForPolygons
         Finally
             ' The Finally block runs on every exit, including each early Exit Sub in the Try
             ' block, so the document and map references are always released.
+            If pAProp IsNot Nothing Then pAProp.Dispose()
             ET_ReleaseObject(CObj(pMxDoc))
             ET_ReleaseObject(CObj(pMap))
         End Try
