@@ -311,7 +311,9 @@ Public Class frmETS_VolumeForPolygons
 
             Close()
             MyBase.Finalize()
-        Catch
+        Catch ex As Exception
+            ET_WriteLogEntry(ex.Message, sReportTitle, True)
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, g_str_Error)
         Finally
             ' The Finally block runs on every exit, including each early Exit Sub in the Try
             ' block, so the document and map references are always released.
