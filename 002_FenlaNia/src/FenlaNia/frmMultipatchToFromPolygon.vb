@@ -262,6 +262,7 @@ Public Class frmMultipatchToFromPolygon
         ' by the time this runs.
         resultName = Me.m_FCdetails.fullName
         pResultFC = Nothing
+        Dim pFLTesting As ResultLogForm = Nothing
 
         Try
             ' The existing output class is deleted before the input layer is checked. Any later
@@ -295,7 +296,7 @@ Public Class frmMultipatchToFromPolygon
             Dim outMPFloc As String
             outMPFloc = String.Empty
 
-            Dim pFLTesting As New ResultLogForm
+            pFLTesting = New ResultLogForm
             pFLTesting.Text = titleText
 
             Dim bTestResult As Boolean
@@ -455,10 +456,14 @@ Public Class frmMultipatchToFromPolygon
             Me.Close()
             Me.Finalize()
             Exit Sub
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, titleText)
+            LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & gstrLogFAILURE & ex.Message, titleText, True)
+            LogFile.ET_WriteLogEntry(gstrLogExit, "", False)
         Finally
             ' Finally runs on every Exit Sub inside the Try, so pDoc and pMap are released on
             ' early exits too.
+            If pFLTesting IsNot Nothing Then pFLTesting.Dispose()
             ArcGisHelpers.ET_ReleaseObject(pDoc)
             ArcGisHelpers.ET_ReleaseObject(pMap)
         End Try
