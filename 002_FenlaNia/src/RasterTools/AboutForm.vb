@@ -7,7 +7,7 @@ Friend Class AboutForm
 	Inherits System.Windows.Forms.Form
 	
 	
-	Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Long) As Long
+	Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Integer
 	
 	''' <summary>
 	''' Events are wired here rather than through Handles clauses; the two product labels and

@@ -1,7 +1,7 @@
 Namespace RasterTools
 Friend Class ConnectionForm
 
-    Public Declare Ansi Function SetForegroundWindow Lib "user32" (ByVal hwnd As Long) As Long
+    Public Declare Ansi Function SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Integer
 
     <System.Diagnostics.DebuggerNonUserCode()> _
     Public Sub New()

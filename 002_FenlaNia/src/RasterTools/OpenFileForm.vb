@@ -1,7 +1,7 @@
 Namespace RasterTools
 Friend Class OpenFileForm
 
-    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Long) As Long
+    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Integer
 
     ''' <summary>
     ''' Handlers are attached after InitializeComponent, because OpenDialog exists only once it has

@@ -2,7 +2,7 @@ Namespace RasterTools
 Friend Class SaveExportForm
     Inherits System.Windows.Forms.Form
 
-    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Long) As Long
+    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As IntPtr) As Integer
 
     ''' <summary>
     ''' Handlers are attached here, after InitializeComponent has created SaveButton and MailButton.
