@@ -654,9 +654,9 @@ Namespace RasterTools
                         Case cINSIDE
                             ' cINSIDE finds target features lying within pGeometry, and cOUTSIDE
                             ' finds target features that contain pGeometry.
-                            .SpatialRel = esriSpatialRelEnum.esriSpatialRelWithin
-                        Case cOUTSIDE
                             .SpatialRel = esriSpatialRelEnum.esriSpatialRelContains
+                        Case cOUTSIDE
+                            .SpatialRel = esriSpatialRelEnum.esriSpatialRelWithin
                     End Select
                     .Geometry = pGeometry
                 End With
@@ -694,9 +694,9 @@ Namespace RasterTools
                         Case cCROSS
                             .SpatialRel = esriSpatialRelEnum.esriSpatialRelCrosses
                         Case cINSIDE
-                            .SpatialRel = esriSpatialRelEnum.esriSpatialRelWithin
-                        Case cOUTSIDE
                             .SpatialRel = esriSpatialRelEnum.esriSpatialRelContains
+                        Case cOUTSIDE
+                            .SpatialRel = esriSpatialRelEnum.esriSpatialRelWithin
                     End Select
                     .Geometry = pGeometry
                 End With
@@ -885,10 +885,10 @@ Namespace RasterTools
                 eMailstring = cMAILTO + eMailstring
             End If
             If Subject <> "" Then
-                eMailstring = eMailstring & cQMARK & cSUBJECT & Subject
+                eMailstring = eMailstring & cQMARK & cSUBJECT & Uri.EscapeDataString(Subject)
             End If
             If Body <> "" Then
-                eMailstring = eMailstring & cAND & cBODY & Body
+                eMailstring = eMailstring & cAND & cBODY & Uri.EscapeDataString(Body)
             End If
 
             Try
