@@ -44,7 +44,7 @@ Namespace RasterTools
                 Dim fi As New FileInfo(sInFileName)
 
                 If fi.Exists Then
-                    Dim sr As StreamReader = fi.OpenText
+                    Using sr As StreamReader = fi.OpenText
                     Dim s As String
                     Do While sr.Peek() >= 0
                         s = sr.ReadLine()
@@ -82,7 +82,7 @@ Namespace RasterTools
                         dClassBreaksCustom.Add(dBreak, sClassBreaksCustom)
 
                     Loop
-                    sr.Close()
+                    End Using
                     ' Adds a catch-all class above every break, named from the last label: "7"
                     ' becomes "8", and "Steep" becomes "Class Steep".
                     If IsNumeric(sClassBreaksCustom) Then
