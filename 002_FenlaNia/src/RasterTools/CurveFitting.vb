@@ -85,9 +85,9 @@ Module CurveFitting
                 '
                 u = CDbl(n) / CDbl(npt)
                 dInt = (u * n1)
-                ' When dInt lies within eps of npi + degF - 2, the last input point is used
+                ' When dInt lies within eps of n1, the last input point is used
                 ' instead of the ET_BFunk weights.
-                If System.Math.Abs(dInt - CDbl(npi + degF - 2)) <= eps Then
+                If System.Math.Abs(dInt - CDbl(n1)) <= eps Then
                     out1(n) = in1(npi)
                 Else
                     ' b must hold at least npi + 1 weights, one per input point.
@@ -140,9 +140,9 @@ Module CurveFitting
             For n = 1 To n2 - 1
                 '
                 g = CDbl(n) / CDbl(n2)  'Zuordnung der neuen Punkte für Pc
-                j = CInt(g * n1) + 1  'Position in Pi!
+                j = CInt(System.Math.Floor(g * n1)) + 1  'Position in Pi!
                 ' The cap keeps j - 1 and j inside Pi and ti. Example: n1 = 4, n2 = 10 and n = 9
-                ' give g*n1 = 3.6, which CInt rounds to 4, so j = 5 and is capped to 4.
+                ' give g*n1 = 3.6, which is floored to 3, so j = 4.
                 If j > n1 Then
                     j = n1
                 End If
