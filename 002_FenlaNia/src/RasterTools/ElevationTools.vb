@@ -227,6 +227,7 @@ NextLayer:
 
                 Return False
             Catch
+                Return True
             End Try
         End Function
 
@@ -302,6 +303,7 @@ NextLayer:
             Dim pWorkspaceName As IWorkspaceName
             Dim pWsMngr As IFeatureWorkspaceManage
             Dim pPS As IPropertySet
+            Dim bFailed As Boolean = False
 
             Try
                 ET_DeleteFC = False
@@ -343,11 +345,12 @@ NextLayer:
                             ET_DeleteFC = True
                         Else
                             ET_DeleteFC = False
+                            bFailed = True
                         End If
                     End If
                     pDSName = pEnumDSName.Next
                 Loop
-                ET_DeleteFC = True
+                ET_DeleteFC = Not bFailed
 
             Catch ex As Exception
                 MsgBox("Could not delete the dataset " & sPath & "\" & sName & vbCrLf & ex.Message)
@@ -561,7 +564,7 @@ NextLayer:
                 If pProjectedCS IsNot Nothing Then
                     Return False
                 Else
-                    Return False
+                    Return True
                 End If
             Catch ex As Exception
                 Return True
