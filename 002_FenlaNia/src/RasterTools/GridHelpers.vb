@@ -653,11 +653,11 @@ Namespace RasterTools
             dDiff = dReal Mod dCell
 
             If dDiff > dCell * 0.5 Then
-                ' Residual above half a cell: Round already moves up, and the +1 adds one more.
+                ' Residual above half a cell: the offset moves up to the next cell.
                 ' For example, dReal = -1010 and dCell = 30 gives a residual of 20, which is more
-                ' than 15, so the result is Round(33.67) + 1 = 35. With dReal = 1000 the residual
+                ' than 15, so the result is Floor(33.67) + 1 = 34. With dReal = 1000 the residual
                 ' is 10, so the result is 33.
-                ETG_GetOffset = Math.Round(dReal / dCell) + 1
+                ETG_GetOffset = Math.Floor(dReal / dCell) + 1
             Else
                 ETG_GetOffset = Math.Round(dReal / dCell)
             End If
@@ -681,7 +681,7 @@ Namespace RasterTools
                         isNodata = False 'means value is data
                     End If
                 Else
-                    t = Math.Abs(dVal / dNodata)
+                    t = dVal / dNodata
                     If Math.Abs(1 - t) < dBuff Then
                         isNodata = True 'means value is nodata
                     Else
