@@ -582,7 +582,7 @@ Partial Module LayerQueries
     ''' IntegrateSurface gives rasters and TINs without those feature layers, and BuildVectorfield
     ''' gives all three. Returns Nothing for an empty map or on any exception.
     ''' </summary>
-    Public Function ET_GfenlaNiaLayers(ByVal pTyp As String, Optional ByVal bVis As Boolean = False, Optional ByVal lInvalidCount As Integer = 0) As Collection
+    Public Function ET_GfenlaNiaLayers(ByVal pTyp As String, Optional ByVal bVis As Boolean = False, Optional ByRef lInvalidCount As Integer = 0) As Collection
 
         Dim pApp As IApplication = MxApplication
         Dim pMxDoc As IMxDocument = pApp.Document
@@ -1138,7 +1138,7 @@ next_pFeatureLayer:
     ''' into its TIN lists. The collection has no keys, so a repeated layer name appears twice.
     ''' Returns Nothing for an empty map or on an exception.
     ''' </summary>
-    Public Function ETS_GetETTINLayers(Optional ByVal bVis As Boolean = False, Optional ByVal lInvalidCount As Integer = 0) As Collection
+    Public Function ETS_GetETTINLayers(Optional ByVal bVis As Boolean = False, Optional ByRef lInvalidCount As Integer = 0) As Collection
         Dim pApp As IApplication = MxApplication
         Dim pMxDoc As IMxDocument = pApp.Document
         Dim pMap As IMap = pMxDoc.FocusMap
