@@ -450,10 +450,10 @@ Module MapDrawingHelpers
             ' ETS_GetDefaultSymbol returns ISymbol. Assigning it to ILineSymbol relies on the late
             ' cast allowed by Option Strict Off.
             pLineSymbol = ETS_GetDefaultSymbol(ReString(3030))
-            pEnv = pPl.Envelope
             pAV = pMap
             pGC = pMxd.FocusMap
             If Not pPl Is Nothing Then
+                pEnv = pPl.Envelope
                 pLE = New LineElementClass
                 pLE.Symbol = pLineSymbol
                 pElement = pLE
@@ -496,11 +496,11 @@ Module MapDrawingHelpers
             Dim pAV As IActiveView
             Dim pGC As IGraphicsContainer
 
-            pEnv = pPolygon.Envelope
             pFillSym = ETS_GetDefaultSymbol(ReString(3015))
             pAV = pMap
             pGC = pMxd.FocusMap
             If Not pPolygon Is Nothing Then
+                pEnv = pPolygon.Envelope
                 pFillEl = New PolygonElementClass
                 pFillEl.Symbol = pFillSym
                 pElement = pFillEl
@@ -1392,7 +1392,7 @@ Module MapDrawingHelpers
             ' selection loop.
             pGraphCont.AddElement(pClone2, 0)
 
-            pActView.PartialRefresh(esriViewDrawPhase.esriViewForeground, Nothing, pEnvelope)
+            pActView.PartialRefresh(esriViewDrawPhase.esriViewGraphics, Nothing, pEnvelope)
             ET_GroupSelectedGraphics = True
 
         Catch ex As Exception
