@@ -32,7 +32,7 @@ Friend Module PerpendicularGeometry
             ' Both branches raise the perpendicular at pP1. Passing the points reversed turns the
             ' angle by 180 degrees, so with bFrom False the two candidate ends trade places.
             If bFrom Then
-                pP = ET_PerpPoint(pPt0, pPt1, bFrom, dLen)
+                pP = ET_PerpPoint(pPt0, pPt1, bFrom, -dLen)
             Else
                 pP = ET_PerpPoint(pPt1, pPt0, bFrom, dLen)
             End If
