@@ -89,7 +89,7 @@ Namespace RasterTools
             ' exception returns -99. After a cancel or the limit, the file keeps the records
             ' written so far.
             Dim pInFeatureCursor As IFeatureCursor = Nothing
-            Dim binWriter As System.IO.BinaryWriter
+            Dim binWriter As System.IO.BinaryWriter = Nothing
             Dim iP As Integer
             Dim pFeature As IFeature
             Dim fldIndex As Integer
@@ -530,6 +530,7 @@ lineExit:
                 LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString, cETErrorMsg, False)
                 Return -99
             Finally
+                If binWriter IsNot Nothing Then binWriter.Close()
                 ArcGisHelpers.ET_ReleaseObject(pInFeatureCursor)
                 bRSuccess = ArcGisHelpers.ET_Progressor_OFF(pProgDialog2, stepPro, pTrackCancel)
             End Try
@@ -559,7 +560,7 @@ lineExit:
             ' file leaves an empty output class behind while Nothing is returned. Cancel and the
             ' limit both return the class with the nodes inserted so far.
             Dim pPoint As IPoint
-            Dim binReader As BinaryReader
+            Dim binReader As BinaryReader = Nothing
             Dim counter As Integer 'The counter where the position of the array is
             Dim INTheight As Integer 'node limit of the limited version
             Dim fLengt As Long 'The length of the file
@@ -696,6 +697,7 @@ LExit:
                 LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString, cETM_Node, False)
                 Return Nothing
             Finally
+                If binReader IsNot Nothing Then binReader.Close()
                 ArcGisHelpers.ET_ReleaseObject(pFCursor)
                 ArcGisHelpers.ET_ReleaseObject(pFeatBuff)
                 bRSuccess = ArcGisHelpers.ET_Progressor_OFF(pProgDialog2, stepPro, pTrackCancel)
@@ -730,7 +732,7 @@ LExit:
             Dim wksZ(1) As ESRI.ArcGIS.esriSystem.WKSPointZ
             Dim ipBridge As IGeometryBridge2 = New GeometryEnvironmentClass
             Dim cntStruc(1) As pointStruct
-            Dim binReader As BinaryReader
+            Dim binReader As BinaryReader = Nothing
             Dim INTheight As Integer 'edge limit of the limited version
             Dim fLengt As Long 'The length of the file
             Dim pFClass As IFeatureClass
@@ -918,6 +920,7 @@ lineExit:
                 LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString, cETM_Edge, False)
                 Return Nothing
             Finally
+                If binReader IsNot Nothing Then binReader.Close()
                 ArcGisHelpers.ET_ReleaseObject(pFCursor)
                 ArcGisHelpers.ET_ReleaseObject(pFeatBuff)
                 bRSuccess = ArcGisHelpers.ET_Progressor_OFF(pProgDialog2, stepPro, pTrackCancel)
@@ -944,7 +947,7 @@ lineExit:
             Dim cntStruc(2) As pointStruct
             Dim wksp(3) As ESRI.ArcGIS.esriSystem.WKSPointZ
             Dim ipBridge As IGeometryBridge2 = New GeometryEnvironmentClass
-            Dim binReader As BinaryReader
+            Dim binReader As BinaryReader = Nothing
             Dim counter As Integer
             Dim INTheight As Integer 'triangle limit of the limited version
             Dim fLengt As Long 'The number of point records in the file
@@ -1135,7 +1138,7 @@ lineExit:
                 Next counter
 lineExit2:
                 ' The progressor is turned off here so the spatial index step can start its own.
-                bRSuccess = ArcGisHelpers.ET_Progressor_OFF(pProgDialog2, stepPro, pTrackCancel)
+                bRSuccess = ArcGisHelpers.ET_Progressor_OFF(pProgDialog2, stepPro, pTrackCancel) AndAlso bRSuccess
                 binReader.Close()
 
                 If bRSuccess = False Then
@@ -1155,6 +1158,7 @@ lineExit2:
                 LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString, cETM_Polygon, False)
                 Return Nothing
             Finally
+                If binReader IsNot Nothing Then binReader.Close()
                 ArcGisHelpers.ET_ReleaseObject(pFCursor)
                 ArcGisHelpers.ET_ReleaseObject(pFeatBuff)
                 bRSuccess = ArcGisHelpers.ET_Progressor_OFF(pProgDialog2, stepPro, pTrackCancel)
