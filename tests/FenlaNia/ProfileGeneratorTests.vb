@@ -44,5 +44,30 @@ Public Class ProfileGeneratorTests
         Assert.AreEqual({New Single() {5, 15}, New Single() {10, 20}, New Single() {15, 10}}, Pts(0), "interpolated ends, surface vertex inside, NoData left out")
         Assert.AreEqual({New Single() {18, 4}, New Single() {20, 0}, New Single() {25, 0}}, Pts(1), "beyond the surface's end: its last height")
     End Sub
+    ' A raster profile of a line whose middle vertex is repeated: on a 6 by 6 DEM of 10 m cells (top left 1000, 2000)
+    ' with height 100 + column, the vertices at stations 0, 20, 20 and 40 keep their heights.
+    <Test>
+    Public Sub RasterProfileKeepsARepeatedVertex()
+        Dim sDir As String = HydrologyTests.NewFolder("prof")
+        Try
+            Dim z(35) As Single
+            For i As Integer = 0 To 35
+                z(i) = 100 + i Mod 6
+            Next
+            HydrologyTests.WriteTif(System.IO.Path.Combine(sDir, "dem.tif"), 6, 6, z, OSGeo.GDAL.DataType.GDT_Float32, HydrologyTests.Grid(1000, 2000, 10), -9999)
+            Dim pWorkspace As ESRI.ArcGIS.DataSourcesRaster.IRasterWorkspace = CType(New ESRI.ArcGIS.DataSourcesRaster.RasterWorkspaceFactory().OpenFromFile(sDir, 0), ESRI.ArcGIS.DataSourcesRaster.IRasterWorkspace)
+            Dim pRaster As ESRI.ArcGIS.DataSourcesRaster.IRaster2 = CType(CType(pWorkspace.OpenRasterDataset("dem.tif"), ESRI.ArcGIS.Geodatabase.IRasterDataset2).CreateFullRaster(), ESRI.ArcGIS.DataSourcesRaster.IRaster2)
+            Dim dMin As Double = 999999999.0
+            Dim dMax As Double = -999999999.0
+            Dim bDone As Boolean
+            Dim pProfile() As ProfileGenerator.profileStruct = ProfileGenerator.ETS_GzalsaZo_Raster(Line(False, 1005, 1995, 0, 1025, 1995, 0, 1025, 1995, 0, 1045, 1995, 0), _
+                pRaster, 100, dMin, dMax, New ESRI.ArcGIS.ArcMapUI.MxApplicationClass, bDone)
+            Assert.AreEqual(4, pProfile.Length)
+            Assert.AreEqual({0.0, 20, 20, 40}, {pProfile(0).station, pProfile(1).station, pProfile(2).station, pProfile(3).station})
+            Assert.AreEqual({100.0, 102, 102, 104}, {pProfile(0).height, pProfile(1).height, pProfile(2).height, pProfile(3).height})
+        Finally
+            HydrologyTests.RemoveFolder(sDir)
+        End Try
+    End Sub
 End Class
 End Namespace

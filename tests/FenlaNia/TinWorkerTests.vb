@@ -194,5 +194,16 @@ Public Class TinWorkerTests
         Assert.AreEqual(4, nPieces)
         Assert.IsTrue(ReadFeatures(Out("cut.shp"), String.Empty).All(Function(f) Math.Abs(f.Item1.Length() - Math.Sqrt(200)) < 0.000001))
     End Sub
+    ' The height of the Polygon Z TIN under a point inside one triangle, (10, 5), and under one on the edge two triangles
+    ' share, (5, 5): 5 for both, as every face rises at 45 degrees.
+    <Test>
+    Public Sub HeightOfPolygonZTinUnderAPoint()
+        Dim pZTin As IFeatureClass = ConversionFlags.TinTriangleClass(pTin, Out("tri.shp"))
+        Dim pPoint As ESRI.ArcGIS.Geometry.IPoint = New ESRI.ArcGIS.Geometry.Point
+        pPoint.PutCoords(10, 5)
+        Assert.AreEqual(5.0, ProfileGenerator.ETS_GetETTinPointValue(pZTin, pPoint), 0.001, "inside one triangle")
+        pPoint.PutCoords(5, 5)
+        Assert.AreEqual(5.0, ProfileGenerator.ETS_GetETTinPointValue(pZTin, pPoint), 0.001, "on a shared edge")
+    End Sub
 End Class
 End Namespace

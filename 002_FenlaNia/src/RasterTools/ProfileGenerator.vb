@@ -463,12 +463,12 @@ Module ProfileGenerator
             pTinSel2 = pTin
             ' The selection is cleared first so only the elements selected by this polygon are
             ' enumerated below, where they are read back as edges.
-            pTinSel2.ClearSelection(CType(1, ESRI.ArcGIS.Geodatabase.esriTinElementType))
-            pTinSel2.SelectByArea(CType(1, ESRI.ArcGIS.Geodatabase.esriTinElementType), pPolygon, True, True, CType(0, ESRI.ArcGIS.Geodatabase.esriTinSelectionType))
+            pTinSel2.ClearSelection(ESRI.ArcGIS.Geodatabase.esriTinElementType.esriTinEdge)
+            pTinSel2.SelectByArea(ESRI.ArcGIS.Geodatabase.esriTinElementType.esriTinEdge, pPolygon, True, True, CType(0, ESRI.ArcGIS.Geodatabase.esriTinSelectionType))
 
             pStepProgressor.Position = 4
             pStepProgressor.Step()
-            pEnumTinEdge = DirectCast(pTinSel2.GetSelection(CType(1, ESRI.ArcGIS.Geodatabase.esriTinElementType)), ESRI.ArcGIS.Geodatabase.IEnumTinEdge)
+            pEnumTinEdge = DirectCast(pTinSel2.GetSelection(ESRI.ArcGIS.Geodatabase.esriTinElementType.esriTinEdge), ESRI.ArcGIS.Geodatabase.IEnumTinEdge)
 
             If pEnumTinEdge Is Nothing Then
                 ETS_GzalsaZo_EsriTIN = pProfile
@@ -625,9 +625,8 @@ Module ProfileGenerator
                 Else
                     pPl.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pTinPoint, False, pPointProfile, pLO, dRO, bRightSide)
                 End If
-                ' Each vertex station must be distinct. Add throws on a repeat, and the Catch then
-                ' returns a single default entry.
-                aSampPoints.Add(pLO, pLO)
+                ' A repeated vertex station is added to aSampPoints only once.
+                If Not aSampPoints.ContainsKey(pLO) Then aSampPoints.Add(pLO, pLO)
                 pProfile(ii).station = Math.Round(pLO, 2)
                 pProfile(ii).height = dHeight
                 pProfile(ii).Kind = 1
@@ -752,9 +751,8 @@ Module ProfileGenerator
                 Else
                     pPl.QueryPointAndDistance(esriSegmentExtension.esriNoExtension, pTinPoint, False, pPointProfile, pLO, dRO, bRightSide)
                 End If
-                ' Each vertex station must be distinct. Add throws on a repeat, and the Catch
-                ' returns a single default entry.
-                aSampPoints.Add(pLO, pLO)
+                ' A repeated vertex station is added to aSampPoints only once.
+                If Not aSampPoints.ContainsKey(pLO) Then aSampPoints.Add(pLO, pLO)
                 pProfile(ii).station = Math.Round(pLO, 2)
                 pProfile(ii).height = dHeight
                 pProfile(ii).Kind = 1
@@ -836,7 +834,7 @@ Module ProfileGenerator
         Dim pStepProgressor As IStepProgressor
         Dim pRelOp As IRelationalOperator
         Dim pStatusBar As IStatusBar '4.1.9
-        Dim pFeatCur As IFeatureCursor
+        Dim pFeatCur As IFeatureCursor = Nothing
         Dim pFeat As IFeature
         Dim pTopo As ITopologicalOperator2
         Dim pPointCol As IPointCollection
@@ -933,6 +931,8 @@ NextFeat:
             pSpatialFilter.SpatialRel = ESRI.ArcGIS.Geodatabase.esriSpatialRelEnum.esriSpatialRelIntersects
             pSpatialFilter.GeometryField = pSurfaceFC.ShapeFieldName
             lFeatureCount = pSurfaceFC.FeatureCount(pSpatialFilter)
+            ArcGisHelpers.ET_ReleaseObject(pFeatCur)
+            pFeatCur = Nothing
             pFeatCur = pSurfaceFC.Search(pSpatialFilter, False)
             pFeat = pFeatCur.NextFeature
             pStepProgressor.Position = 5
@@ -1009,6 +1009,8 @@ nextFeature:
             LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString(), "ETS_GzalsaZo_ETTIN.3065", False)
             ReDim pProfile(0)
             Return pProfile
+        Finally
+            ArcGisHelpers.ET_ReleaseObject(pFeatCur)
         End Try
 
     End Function
@@ -1185,7 +1187,7 @@ nextFeature:
                     If aProcessedPoints.ContainsKey(i) = True Then Continue For
                     pPoint = pGeoCol.Point(i)
                     'add point if not aleady added
-                    If pRelOp.Contains(pPoint) Then
+                    If pRelOp.Contains(pPoint) Or pRelOp.Touches(pPoint) Then
                         dGroundElev = ETS_GetZFromTriangle(pPoint, pPolygon)
                         ' The last vertex keeps the full length from the vertex pass rather than a
                         ' projected distance.
@@ -1214,7 +1216,8 @@ NextFeature:
                 ix = ix + 1
                 pFeat = pFeatCur.NextFeature
             Loop
-            ' Points that no returned triangle contains are added after the others with the
+            ArcGisHelpers.ET_ReleaseObject(pFeatCur)
+            ' Points that no returned triangle contains or touches are added after the others with the
             ' -1000000000 height and leave dYMin1 and dYMax1 untouched. The result is grouped by
             ' triangle, then these leftovers, and is not sorted by station.
             If pGeoCol.PointCount <> aProcessedPoints.Count Then
@@ -1321,7 +1324,7 @@ NextFeature:
 
         Dim dZ As Double
         Dim pFeat As IFeature
-        Dim pFeatCur As IFeatureCursor
+        Dim pFeatCur As IFeatureCursor = Nothing
         Dim pPolygon As IPolygon
         Dim pRelOp As IRelationalOperator
         Dim lFeatureCount As Integer
@@ -1379,12 +1382,15 @@ NextFeature:
 NextFeature:
                         pFeat = pFeatCur.NextFeature
                     Loop
+                    ArcGisHelpers.ET_ReleaseObject(pFeatCur)
                     pFeatCur = Nothing
             End Select
 
         Catch ex As Exception
             Return -1000000000
 
+        Finally
+            ArcGisHelpers.ET_ReleaseObject(pFeatCur)
         End Try
     End Function
 
