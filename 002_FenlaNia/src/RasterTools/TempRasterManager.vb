@@ -822,8 +822,8 @@ Module TempRasterManager
                     sRasterFullName = sPath & "\" & sName
                     ' The name is cut at the first ".img", so "C:\s\dem.img" and "C:\s\dem" test
                     ' the same base "C:\s\dem".
-                    If InStr(1, sRasterFullName, ".img") > 0 Then
-                        sFinalName = Microsoft.VisualBasic.Left(sRasterFullName, InStr(1, sRasterFullName, ".img") - 1)
+                    If InStr(1, sRasterFullName, ".img", CompareMethod.Text) > 0 Then
+                        sFinalName = Microsoft.VisualBasic.Left(sRasterFullName, InStr(1, sRasterFullName, ".img", CompareMethod.Text) - 1)
                     Else
                         sFinalName = sRasterFullName
                     End If
@@ -846,8 +846,8 @@ Module TempRasterManager
 
                 Case "TIFF"
                     sRasterFullName = sPath & "\" & sName
-                    If InStr(1, sRasterFullName, ".tif") > 0 Then
-                        sFinalName = Microsoft.VisualBasic.Left(sRasterFullName, InStr(1, sRasterFullName, ".tif") - 1)
+                    If InStr(1, sRasterFullName, ".tif", CompareMethod.Text) > 0 Then
+                        sFinalName = Microsoft.VisualBasic.Left(sRasterFullName, InStr(1, sRasterFullName, ".tif", CompareMethod.Text) - 1)
                     Else
                         sFinalName = sRasterFullName
                     End If
