@@ -38,5 +38,11 @@ Public Class TerrainAnalysisTests
         Assert.IsNotNull(TerrainAnalysis.CreateContours(Triangle(), Out("c.shp"), 2.5, 5, 0, False, sMsg), sMsg)
         Assert.AreEqual({2.5, 7.5}, ReadFeatures(Out("c.shp"), "Contour").Select(Function(t) t.Item2).ToArray())
     End Sub
+    ' The curvature drop over 10000 ft in a projection in feet: 3048 m give 3048^2 / 1.274e7 = 0.729 m, that is 2.39 ft.
+    <Test>
+    Public Sub CurvatureDropIsInTheUnitsOfAFeetProjection()
+        Dim pFeet As New ESRI.ArcGIS.Geometry.ProjectedCoordinateSystemClass("PROJCS[""feet"",GEOGCS[""WGS 84"",DATUM[""WGS_1984"",SPHEROID[""WGS 84"",6378137,298.257223563]],PRIMEM[""Greenwich"",0],UNIT[""degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],UNIT[""foot"",0.3048]]")
+        Assert.AreEqual(3048.0 * 3048 / 12740000 / 0.3048, TerrainAnalysis.EarthCurv2(pFeet, 10000), 0.0001)
+    End Sub
 End Class
 End Namespace

@@ -515,7 +515,7 @@ Namespace RasterTools
                                     Else
                                         pFPointBuffer.Value(lPntClassField) = EmbeddedResources.GetString(4901)
                                     End If
-                                    pFPointBuffer.Value(lPntDistField) = dAz + dPrevAz
+                                    pFPointBuffer.Value(lPntDistField) = dEndDist
                                     pOutPtFCursor.InsertFeature(pFPointBuffer)
 
                                 End If
@@ -589,7 +589,7 @@ Namespace RasterTools
                                 lInFLDstField = pListOutFields.FindField(lMapFieldDic.Item(pListInField.Name))
                                 If lInFLDstField = -1 Then Continue For
                                 If sOutType = EmbeddedResources.GetString(2614) Then
-                                    If pInFeature.Value(j) Is Nothing Then
+                                    If IsDBNull(pInFeature.Value(j)) Then
                                         pFBuffer.Value(lInFLDstField) = ET_FixNullValues(pInFeature, j)
                                     Else
                                         pFBuffer.Value(lInFLDstField) = pInFeature.Value(j)
@@ -649,6 +649,8 @@ skipFeature:
                 ' The Finally runs on every exit, including the early Exit Function returns above.
                 ArcGisHelpers.ET_ReleaseObject(pOutFFCursor)
                 ArcGisHelpers.ET_ReleaseObject(pFBuffer)
+                ArcGisHelpers.ET_ReleaseObject(pOutPtFCursor)
+                ArcGisHelpers.ET_ReleaseObject(pFPointBuffer)
                 'Release the progressor and set the progressor position to 0
                 bProgOK = ArcGisHelpers.ET_ReleaseProgressor(pProgDialog2, pStepProg, pTrackCancel)
 
@@ -943,6 +945,7 @@ skipFeature:
                 ' entry for it. The attribute copy below never overwrites it.
                 lVisField = pOutputFC.FindField(EmbeddedResources.GetString(66310))
                 pListInFields = pPointsFC.Fields
+                ArcGisHelpers.ET_ReleaseObject(pInFCursor)
                 pInFCursor = pPointsFC.Search(Nothing, False)
                 pInFeature = pInFCursor.NextFeature
                 pOutFCursor = pOutputFC.Insert(True)
@@ -1215,6 +1218,7 @@ skipFeature:
                 WorkspaceTypeResolver.ET_AddField(pOutputFC, EmbeddedResources.GetString(66310), EmbeddedResources.GetString(3978), 5, 0, EmbeddedResources.GetString(7431), 0)
                 lVisField = pOutputFC.FindField(EmbeddedResources.GetString(66310))
                 pListInFields = pPointsFC.Fields
+                ArcGisHelpers.ET_ReleaseObject(pInFCursor)
                 pInFCursor = pPointsFC.Search(Nothing, False)
                 pInFeature = pInFCursor.NextFeature
                 pOutFCursor = pOutputFC.Insert(True)
@@ -1431,7 +1435,7 @@ skipFeature:
         End Function
 
         ''' <summary>
-        ''' Returns the height drop over dDist as dDist² / (1.274e7 × meters per unit × dRadio),
+        ''' Returns the height drop over dDist as dDist² / (1.274e7 / meters per unit × dRadio),
         ''' scaled by (1 - dRefraction). Any exception is logged and returns 0, which means no
         ''' curvature.
         ''' </summary>
@@ -1448,9 +1452,9 @@ skipFeature:
                 ' factor of 1.
                 dMetersPerUnit = ET_MetersPerCoordUnit(pSRef)
 
-                ' Operator precedence makes this 1.274 × 10^7 × dMetersPerUnit, because ^ binds
-                ' before *.
-                Dim dEffEarthRad As Double = 1.274 * 10 ^ 7 * dMetersPerUnit
+                ' Operator precedence makes this (1.274 × 10^7) / dMetersPerUnit, because ^ binds
+                ' before /.
+                Dim dEffEarthRad As Double = 1.274 * 10 ^ 7 / dMetersPerUnit
                 Dim dKfact As Double = dRefraction
                 ' A larger dRadio enlarges the divisor and so shrinks the drop. With dRadio = 2
                 ' the drop is halved.
@@ -1980,6 +1984,7 @@ skipPoly:
                     End If
 
                     'Loop on target feature class
+                    ArcGisHelpers.ET_ReleaseObject(pOutTFCursor)
                     pOutTFCursor = pTargetFC.Search(Nothing, False)
                     ' The target cursor is reopened for each observer, so every observer is paired
                     ' with every target.
