@@ -240,6 +240,7 @@ Partial Module TinConverter
                 intIDCnt = intIDCnt + 1
                 pInFeature = pInFCursor.NextFeature
             Loop
+            ET_ReleaseObject(pInFCursor)
             pInFCursor = Nothing
 
 
@@ -585,6 +586,7 @@ Partial Module TinConverter
                 pFeature = pInFCursor.NextFeature
                 i = i + 1
             Loop
+            ET_ReleaseObject(pInFCursor)
             pInFCursor = Nothing
             ' Cancellation is only possible with a dialog, so silent runs always run to the end of
             ' the cursor.
@@ -606,6 +608,7 @@ Partial Module TinConverter
             ET_ReleaseObject(pInFCursor)
             ET_ReleaseObject(pOutFBuf)
             ET_ReleaseObject(pOutFCursor)
+            bResultsOK = ET_EndProgressDialog(pd, stepprog, tc)
         End Try
     End Function
 
@@ -695,6 +698,8 @@ Partial Module TinConverter
             'write log entry
             ET_WriteLogEntry(Err.Description & ET_GetVerString(), "Add point ET values to ET Points", False)
             Return Nothing
+        Finally
+            bResultsOK = ET_EndProgressDialog(pd, stepprog, tc)
         End Try
     End Function
 
