@@ -75,7 +75,7 @@ Partial Module TinVolumeCalculator
                         z = pTinNode.Z
                         ' A node with no height (NaN) drops the whole triangle from the totals.
                         ' The Exit For only leaves the node loop.
-                        If CStr(z) = "NaN" Then bIsin = False : Exit For
+                        If Double.IsNaN(z) Then bIsin = False : Exit For
                     Next nt
                 End If
                 If bIsin Then 'Get the plane properties
@@ -241,6 +241,7 @@ Partial Module TinVolumeCalculator
                 Return Nothing
             End If
             pTempFC = ET_LoadTriangles(pTinFC, pFC, sOutFName, sLevelField, dLevel, False)
+            WorkspaceTypeResolver.ET_DeleteShapeFile(pTinFC)
             If pTempFC Is Nothing Then
                 sMessage = "Function failed!"
                 Return Nothing
@@ -599,6 +600,8 @@ ContinueNextTriangle:
                     End If
                     ' The per-polygon selection and triangle sets are deleted once the polygon is
                     ' done, so they do not build up over the loop.
+                    ArcGisHelpers.ET_ReleaseObject(pSearCur)
+                    pSearCur = Nothing
                     WorkspaceTypeResolver.ET_DeleteShapeFile(pTriFC)
                     WorkspaceTypeResolver.ET_DeleteShapeFile(pTempFC)
                 End If
@@ -609,6 +612,7 @@ ContinueNextTriangle:
             ' reference. Then the reprojected polygons and the intermediate output are deleted.
             If bProjected = True Then
                 'Project the results to the original coordinate system.
+                pFCurAreaInsert.Flush()
                 dictRepFieldMapPGFC = New Dictionary(Of String, String)
                 pFC2 = FieldConverter.ET_ReprojectFC(pFeatCl, sOutFName, "FC.shp", pSRef, dictRepFieldMapPGFC, bSaveToRaster, False)
                 'Delete the intermediate temp feature classes.
