@@ -14,10 +14,11 @@ Namespace RasterTools
 Partial Module TinVolumeTools
     '{Read features from polygon feature class into polygon collection}
     Public Function ET_GetPolygonCollection(ByVal pQueryFeatureClass As IFeatureClass) As IGeometryCollection
+        Dim pFeatureCursor As IFeatureCursor = Nothing
         Try
             Dim nGeom As Integer
             Dim pFeature As IFeature
-            Dim pFeatureCursor As IFeatureCursor = pQueryFeatureClass.Search(Nothing, False)
+            pFeatureCursor = pQueryFeatureClass.Search(Nothing, False)
             pFeature = pFeatureCursor.NextFeature
 
             Dim pGeomColl As IGeometryCollection
@@ -61,6 +62,8 @@ NextShape:
         Catch ex As Exception
             LogFile.ET_WriteLogEntry(Err.Description, m_ErrorLogFile, False)
             Return Nothing
+        Finally
+            ArcGisHelpers.ET_ReleaseObject(pFeatureCursor)
         End Try
     End Function
     Public Function ET_SelectWithGeomExport(ByVal pInFC As IFeatureClass, ByVal sOutFName As String, _
@@ -360,6 +363,7 @@ NextKeyGeop:
             Dim nStartUID As Integer
             sName = ""
             nStartUID = 0
+            pTargetFeatCur.Flush()
             'now cut lines
             pCutFC = ConversionFlags.ET_FCLineCut(pOutFC, sOutFName, True, dFuzz, 1000, sName, nStartUID)
             ' The result comes from ET_FCLineCut. The Finally block then deletes the temporary
@@ -1161,6 +1165,7 @@ next_feature:
                 Return Nothing
             End If
 
+            ArcGisHelpers.ET_ReleaseObject(pFeatureCur0)
             pFeatureCur0 = pFCVert.Search(Nothing, False)
             pFeature = pFeatureCur0.NextFeature
             Do While Not pFeature Is Nothing
@@ -1180,6 +1185,7 @@ next_feature:
 next_feature:
                 pFeature = pFeatureCur0.NextFeature
             Loop
+            ArcGisHelpers.ET_ReleaseObject(pFeatureCur0)
             WorkspaceTypeResolver.ET_DelFC(pFCVert)
             'add the TIN vertices inside the polygon
             pRelOp = pInPolygon
@@ -1864,6 +1870,7 @@ next_feature0:
                 Return Nothing
             End If
 
+            ArcGisHelpers.ET_ReleaseObject(pFeatureCur0)
             pFeatureCur0 = pFCVert.Search(Nothing, False)
             pFeature = pFeatureCur0.NextFeature
             Do While Not pFeature Is Nothing
