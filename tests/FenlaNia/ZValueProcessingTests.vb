@@ -29,6 +29,15 @@ Public Class ZValueProcessingTests
         Return ReadFeatures(sPath, "Id").SelectMany(Function(f) Enumerable.Range(0, f.Item1.GetPointCount()).Select(Function(i) f.Item1.GetZ(i))).ToArray()
     End Function
 
+    ' The Z of the vertices of one line.
+    Private Shared Function Zs(ByVal g As Geometry) As Double()
+        Dim z(g.GetPointCount() - 1) As Double
+        For i As Integer = 0 To z.Length - 1
+            z(i) = g.GetZ(i)
+        Next
+        Return z
+    End Function
+
     <Test>
     Public Sub MultiplyZsMultipliesEachZ()
         Assert.IsNotNull(ZValueProcessing.ETS_MultiplyOffsetZs(LineZ({1, 2, 3}), Out("mz.shp"), "Z", 2))
@@ -55,6 +64,27 @@ Public Class ZValueProcessingTests
         Assert.IsNotNull(ZValueProcessing.ETS_CleanSpikes(LineZ({10, 50, 12}), Out("cs.shp"), 500, True, -9999))
         Assert.AreEqual({10.0, 11, 12}, Zs(Out("cs.shp")))
         Assert.AreEqual(7, ReadFeatures(Out("cs.shp"), "Id")(0).Item2)
+    End Sub
+
+    ' A line of two parts, Z 10, 50, 12 along y = 0 and Z 20, 20, 20 along y = 100: each part keeps its own vertices, and
+    ' only the first has a tip to level.
+    <Test>
+    Public Sub CleanSpikesKeepsThePartsOfALine()
+        Dim dZ() As Double = {10, 50, 12, 20, 20, 20}
+        Dim g As New Geometry(wkbGeometryType.wkbMultiLineString25D)
+        For iPart As Integer = 0 To 1
+            Dim gPart As New Geometry(wkbGeometryType.wkbLineString25D)
+            For i As Integer = 0 To 2
+                gPart.AddPoint(10 * i, 100 * iPart, dZ(3 * iPart + i))
+            Next
+            g.AddGeometry(gPart)
+        Next
+        Dim pFC As IFeatureClass = Features("ml", wkbGeometryType.wkbLineString25D, {g}, "Id", {7}, FieldType.OFTInteger)
+        Assert.IsNotNull(ZValueProcessing.ETS_CleanSpikes(pFC, Out("csm.shp"), 500, True, -9999))
+        Dim gOut As Geometry = ReadFeatures(Out("csm.shp"), "Id")(0).Item1
+        Assert.AreEqual(2, gOut.GetGeometryCount(), "two parts")
+        Assert.AreEqual({10.0, 11, 12}, Zs(gOut.GetGeometryRef(0)))
+        Assert.AreEqual({20.0, 20, 20}, Zs(gOut.GetGeometryRef(1)))
     End Sub
 
     <Test>

@@ -69,7 +69,7 @@ Friend Module ZValueProcessing
             sShptype = ET_GetShapeType(pInFeatureClass)
 
             'create the output feature class
-            pMeasurementSurface = ET_CreateFeatureClass(pInFeatureClass, sOutFName, sShptype, "Default", dicFields, pSpRef, bZ, bM)
+            pMeasurementSurface = ET_CreateFeatureClass(pInFeatureClass, sOutName, sShptype, "Default", dicFields, pSpRef, bZ, bM)
 
             If pMeasurementSurface Is Nothing Then
                 Return Nothing
@@ -299,8 +299,11 @@ Friend Module ZValueProcessing
 
                             'Do spikes cleaning
                             pPolyline = pInGeometry
-                            pPtCol = pPolyline
-                            pNewPtCol = New Polyline
+                            Dim pInParts As IGeometryCollection = pPolyline
+                            Dim pOutParts As IGeometryCollection = New Polyline
+                            For iPart As Integer = 0 To pInParts.GeometryCount - 1
+                            pPtCol = pInParts.Geometry(iPart)
+                            pNewPtCol = New Path
 
                             ' Only interior vertices are tested; the first and last keep their Z.
                             ' With two vertices the loop does not run.
@@ -358,9 +361,11 @@ Friend Module ZValueProcessing
                             End If
                             pPtA = pPtCol.Point(pPtCol.PointCount - 1)
                             pNewPtCol.AddPoint(pPtA)
+                            pOutParts.AddGeometry(pNewPtCol)
+                            Next iPart
 
                             Dim pZAw As IZAware
-                            pPolyline = pNewPtCol
+                            pPolyline = pOutParts
                             pZAw = pPolyline
                             ' As in ETS_MultiplyOffsetZs, the new line is marked Z-aware before it
                             ' is stored.
