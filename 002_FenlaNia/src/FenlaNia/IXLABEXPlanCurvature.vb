@@ -183,6 +183,9 @@ Public Class IXLABEXPlanCurvature
                                 Case EmbeddedResources.GetSTR(52002)  'RasterDataset
                                     pInRasterDataset = m_gp.OpenDataset(m_GPValue)
                                     pInRaster = pInRasterDataset.CreateFullRaster
+                                Case Else
+                                    pMsgs.ReplaceError(j, 2, pParam.Name & EmbeddedResources.GetSTR(50284))
+                                    GoTo CreateOutput
                             End Select
                             ' The extent and spatial reference read here are applied to the output
                             ' at index 1, so the input must stay at index 0 and be checked first.

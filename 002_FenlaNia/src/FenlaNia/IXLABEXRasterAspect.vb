@@ -194,6 +194,9 @@ Public Class IXLABEXRasterAspect
                             Case "DERasterDatasetType"
                                 pRasterDataset = z_GPUtilities.OpenDataset(z_ValuePackaged)
                                 pRaster = pRasterDataset.CreateFullRaster()
+                            Case Else
+                                pMessages.ReplaceError(i, 2, pParamRecord.Name & " is not a Raster")
+                                Continue For
                         End Select
                         pGeoDataset = pRaster
                         pEnvelope = pGeoDataset.Extent

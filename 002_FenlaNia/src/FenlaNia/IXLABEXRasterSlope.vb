@@ -211,9 +211,8 @@ Public Class IXLABEXRasterSlope
                                     surfaceDEG = WorkspaceTypeResolver.ET_Left(surfaceDEG)
                                     pInGPValue.SetAsText(surfaceDEG)
                                 End If
-                                ' Only the layer and dataset type names open a raster. For any
-                                ' other type, inRaster stays Nothing, the property reads below
-                                ' throw, and the Catch reports a general error.
+                                ' Only the layer and dataset type names open a raster. Any other
+                                ' type gets an error on this parameter.
                                 Select Case pInGPValue.DataType.Name
                                     Case EmbeddedResources.GetString(51975)
                                         rLayer = CType(pGPUtils.OpenDataset(pInGPValue), IRasterLayer)
@@ -221,6 +220,9 @@ Public Class IXLABEXRasterSlope
                                     Case EmbeddedResources.GetString(52002)
                                         rds2 = CType(pGPUtils.OpenDataset(pInGPValue), IRasterDataset2)
                                         inRaster = rds2.CreateFullRaster
+                                    Case Else
+                                        gpMessages.ReplaceError(paramID, 2, param.Name & EmbeddedResources.GetString(50284))
+                                        Continue For
                                 End Select
                                 pGeoDataset = CType(inRaster, IGeoDataset)
                                 extent = pGeoDataset.Extent

@@ -262,6 +262,9 @@ Public Class IXLABEXStrahlerStreamOrder
                                         pRasterDataset2 = m_gpUtilities.OpenDataset(m_pValueTable)
                                         pOutputRaster = pRasterDataset2.CreateFullRaster
 
+                                    Case Else
+                                        pMessages.ReplaceError(i, 2, pParam.Name + " is not a raster input.")
+                                        Continue For
                                 End Select
 
                                 pDataset = pOutputRaster

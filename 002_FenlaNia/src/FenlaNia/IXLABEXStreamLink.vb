@@ -320,6 +320,9 @@ CALCULATE:
                                 Case "DERasterDatasetType"
                                     pInputRasterDataset = m_pGPUtilities.OpenDataset(m_pInputRasterDatasetVariable)
                                     pInputRaster = pInputRasterDataset.CreateFullRaster
+                                Case Else
+                                    pGPMessages.ReplaceError(idx, 2, pGPParam.Name & g_msgInvalidInputType)
+                                    Continue For
                             End Select
                             ' Option Strict Off allows this implicit IRaster to IGeoDataset cast.
                             ' Extent and spatial reference are taken from the opened raster.

@@ -300,6 +300,9 @@ Public Class IXLABEXViewshed
                   Case EmbeddedResources.GetString(52002)
                     pRasterDataset = pGPUtilities.OpenDataset(pGPValue)
                     pInputBareDemRaster = pRasterDataset.CreateFullRaster
+                  Case Else
+                    gpMsgs.ReplaceError(idx, 2, updatedParam.Name & EmbeddedResources.GetString(50284))
+                    Continue For
                 End Select
                 Dim pGeoDataSet As IGeoDataset = pInputBareDemRaster
                 pExt = pGeoDataSet.Extent

@@ -248,6 +248,9 @@ Public Class IXLABEXVolumeBetweenRasters
                                             pRasterDataset2 = pGPUtilities.OpenDataset(m_pGPParam)
                                             pRaster = pRasterDataset2.CreateFullRaster
 
+                                        Case Else
+                                            pMessages.ReplaceError(iLoop, 2, pTmpGPParam.Name & EmbeddedResources.GetString(50284))
+                                            Continue For
                                     End Select
 
                                 End If
