@@ -232,6 +232,7 @@ Public Class IXLABEXPointStatistics
 
                 m_TmpParameterVals = m_gpUtilities.UnpackGPValue(gpParamValue)
                 aMessage = msgs.GetMessage(iParam)
+                If iParam = 5 Then m_strPreFix = String.Empty
 
                 ' If empty input is OK, then check data type
                 If (m_TmpParameterVals.IsEmpty() = False) Then
