@@ -41,7 +41,7 @@ Public Class IXLABEXPolylineZChars
     End Property
     Private ReadOnly Property HelpFile() As String Implements IGPFunction.HelpFile
         Get
-            Return My.Application.Info.DirectoryPath & "..\docs\toolHelp.chm"
+            Return My.Application.Info.DirectoryPath & "\..\docs\toolHelp.chm"
         End Get
     End Property
     Private ReadOnly Property MetadataFile() As String Implements IGPFunction.MetadataFile
