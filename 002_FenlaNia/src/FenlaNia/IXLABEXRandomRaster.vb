@@ -231,7 +231,7 @@ Public Class IXLABEXRandomRaster
         Dim pOutPutRasterDS As IDERasterDataset
         Dim pOutMessage As IGPMessage
 
-        Dim pSref As ISpatialReference = Nothing
+        Dim pSref As ISpatialReference = New UnknownCoordinateSystem
 
 
         Try
@@ -407,8 +407,8 @@ Public Class IXLABEXRandomRaster
                                 If pGPEnv IsNot Nothing Then
                                     If Not pGPEnv.Extent.IsEmpty Then
                                         pOutPutDS.Extent = pGPEnv.Extent
-                                        ' pSref may still be Nothing here if parameter 1 was
-                                        ' empty, because empty parameters skip case 1.
+                                        ' pSref keeps its unknown default here if parameter 1
+                                        ' was empty, because empty parameters skip case 1.
                                         pOutPutDS.SpatialReference = pSref
                                         pOutPutRasterDS = DirectCast(pOutPutDS, IDERasterDataset)
                                         ' The tool always declares one band on the output
