@@ -84,6 +84,13 @@ Public Class GpRasterAnalysisToolTests
     End Sub
 
     <Test>
+    Public Sub HillshadeTakesIntegerAndFloat()
+        ' The message asks for an integer or float surface: an Int32 and a Float32 DEM pass.
+        Assert.AreEqual(".", Flags(Check("RasterHillshade", Raster("int.tif", DataType.GDT_Int32)), 0))
+        Assert.AreEqual(".", Flags(Check("RasterHillshade", Raster("dem.tif", DataType.GDT_Float32)), 0))
+    End Sub
+
+    <Test>
     Public Sub WeightedVoronoiCellCoordinate()
         Dim pts As String = Points()
         Assert.AreEqual(".....", Flags(Check("WeightedVoronoi", pts, "", "V", "V", "1005", "1995"), 0, 2, 3, 4, 5))

@@ -242,7 +242,7 @@ Public Class IXLABEXRasterHillshade
                         myExtent = pGeoDataset.Extent
                         myPjcs = pGeoDataset.SpatialReference
                         sPixelType = RasterOperations.ETG_GetPixelType(pRaster, eType)
-                        If eType <= rstPixelType.PT_FLOAT Or eType = 99 Then
+                        If eType > rstPixelType.PT_DOUBLE Or eType = 99 Then
                             gpMessages.ReplaceError(p, 2, pParam.Name & " (Input Raster Surface)Invalid input for slope must be of type integer or float")
                         End If
 
