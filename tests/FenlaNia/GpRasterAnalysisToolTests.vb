@@ -168,6 +168,12 @@ Public Class GpRasterAnalysisToolTests
     End Sub
 
     <Test>
+    Public Sub ResampleRefusesNegativeCellSize()
+        Dim r As String = Raster("dem.tif", DataType.GDT_Float32)
+        Assert.AreEqual("E", Flags(Check("ResampleRaster", r, "", "-5"), 2))
+    End Sub
+
+    <Test>
     Public Sub ReleaseLicenseWantsOneValue()
         Assert.AreEqual("...", Flags(Check("ReleaseLicense", "", Raster("dem.tif", DataType.GDT_Float32)), 0, 1, 2))
         Assert.AreEqual("...+E", Flags(Check("ReleaseLicense"), 0, 1, 2), "nothing given")

@@ -331,6 +331,8 @@ Public Class IXLABEXResampleRaster
                         ' in Execute.
                         If (Not (IsNumeric((pGPValue.GetAsText)))) Then
                             gpMessages.ReplaceError(iCount, 2, pParam.Name + ET_Resources.PLEASE_ENTER_NUMERIC)
+                        ElseIf CDbl(pGPValue.GetAsText()) < 0 Then
+                            gpMessages.ReplaceError(iCount, 2, pParam.DisplayName + ET_Resources.P_CELL_SIZE_NEGATIVE)
                         End If
 
 
@@ -386,7 +388,7 @@ Public Class IXLABEXResampleRaster
                             If (pGPValue IsNot pInputRGPValue) Then
                                 pInputRGPValue = pGPValue ' remember the variable to know when user changes it
                                 'Update the 'processing extent of the ET_GPResample raster tool'
-                                pGPParam = CType(paramvalues.Element(5), IGPParameter)
+                                pGPParam = CType(paramvalues.Element(4), IGPParameter)
                                 If pGPParam.Altered = False Then ' user did not change it
                                     Dim sInput As IDEGeoDataset = CType(pGPUtilities.UnpackGPValue(pGPValue), IDEGeoDataset)
                                     Dim pEnv As IGPEnvelope = New GPEnvelope
