@@ -78,11 +78,12 @@ Public Class HydrologyWorkerTests
         Dim r() As Single = Cells(ModuleFlags2.AppCreateStreamRaster(pAcc, Out("str.tif"), 3, sMsg))
         Assert.AreEqual({3, 4, 6, 8}, Enumerable.Range(0, 10).Where(Function(i) r(i) = 1).ToArray())
         Dim pStream As IRasterDataset2 = IntGrid("streams.tif", Streams()), pDir As IRasterDataset2 = IntGrid("dir.tif", StreamTests.Dirs)
-        r = Cells(ModuleFlags2.ETG_CreateStrahlerStreamOrderRaster(pStream, pDir, Out("order.tif"), sMsg))
+        r = Cells(ModuleFlags2.ETG_CreateStrahlerStreamOrderRaster(pDir, pStream, Out("order.tif"), sMsg))
         Assert.AreEqual({1, 1, 1, 2, 2}, {r(0), r(6), r(4), r(12), r(22)})
         r = Cells(ModuleFlags2.AppStreamLink(pStream, pDir, Out("link.tif"), sMsg))
         Assert.AreEqual(r(0), r(6)) : Assert.AreEqual(r(12), r(22))
         Assert.AreEqual(3, New HashSet(Of Single)({r(0), r(4), r(12)}).Count)
+        Assert.AreEqual(r, Cells(ModuleFlags2.ETG_CreateStreamLinkDataset(pDir, pStream, Out("link2.tif"), sMsg)), "the tools hand on the direction first")
     End Sub
 
     <Test>

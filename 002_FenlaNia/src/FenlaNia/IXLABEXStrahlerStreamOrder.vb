@@ -94,9 +94,9 @@ Public Class IXLABEXStrahlerStreamOrder
 
             End If
 
-            If pAccumRaster IsNot Nothing Then
-                If Not GridHelpers.ETG_IsFlowDirD8(pAccumRaster) Then
-                    message.AddError(2, pValueTable.Name + " is not D8 direction raster. Has to be D8 to create Strahler Order Raster.")
+            If pDirectionRaster IsNot Nothing Then
+                If Not GridHelpers.ETG_IsFlowDirD8(pDirectionRaster) Then
+                    message.AddError(2, CType(m_inArray.Element(0), IGPParameter).Name + " is not D8 direction raster. Has to be D8 to create Strahler Order Raster.")
                     Exit Sub
                 End If
             End If
@@ -478,8 +478,7 @@ Public Class IXLABEXStrahlerStreamOrder
                 pParam.DisplayName = GP_DisplayNameStrahlerStreamOrderInAccum
                 pParam.Enabled = True
                 pParam.Name = GP_NameStrahlerStreamOrderinAccum
-                ' Execute treats an empty value here as no accumulation raster and skips the D8
-                ' check on it.
+                ' Execute treats an empty value here as no accumulation raster.
                 pParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
 
                 pParameters.Add(pParam)

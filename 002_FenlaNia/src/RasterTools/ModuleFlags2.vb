@@ -172,7 +172,7 @@ Partial Friend Module ModuleFlags2
         Return GridStep("strahler", sOut, DataType.GDT_Int32, Int32.MinValue, 0, Nothing, Nothing, sMsg, pStream, pDir)
     End Function
 
-    Friend Function ETG_CreateStrahlerStreamOrderRaster(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
+    Friend Function ETG_CreateStrahlerStreamOrderRaster(ByVal pDir As IRasterDataset2, ByVal pStream As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
         Return AppStrahlerStreamOrder(pStream, pDir, sOut, sMsg)
     End Function
 
@@ -181,7 +181,7 @@ Partial Friend Module ModuleFlags2
         Return GridStep("link", sOut, DataType.GDT_Int32, Int32.MinValue, 0, Nothing, Nothing, sMsg, pStream, pDir)
     End Function
 
-    Friend Function ETG_CreateStreamLinkDataset(ByVal pStream As IRasterDataset2, ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
+    Friend Function ETG_CreateStreamLinkDataset(ByVal pDir As IRasterDataset2, ByVal pStream As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
         Return AppStreamLink(pStream, pDir, sOut, sMsg)
     End Function
 
