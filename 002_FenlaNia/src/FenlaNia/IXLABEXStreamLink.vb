@@ -77,6 +77,13 @@ Public Class IXLABEXStreamLink
                     Exit Sub
             End Select
 
+            If Not pInputRasterDataset Is Nothing Then
+                If GridHelpers.ETG_IsFlowDirD8(pInputRasterDataset) = False Then
+                    message.AddError(2, pGPParam.Name & g_msgInvalidFlowDir)
+                    Exit Sub
+                End If
+            End If
+
             ' Get the pour point raster dataset.
             pGPParam = m_pInputParams.Element(1)
 
@@ -100,13 +107,6 @@ Public Class IXLABEXStreamLink
                     message.AddError(2, pGPParam.Name & g_msgInvalidInputType)
                     Exit Sub
             End Select
-
-            If Not pInputPourDataset Is Nothing Then
-                If GridHelpers.ETG_IsFlowDirD8(pInputPourDataset) = False Then
-                    message.AddError(2, pGPParam.Name & g_msgInvalidFlowDir)
-                    Exit Sub
-                End If
-            End If
 
 CALCULATE:
             pGPParam = m_pInputParams.Element(2)
