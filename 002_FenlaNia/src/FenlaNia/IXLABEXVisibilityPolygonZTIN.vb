@@ -361,6 +361,7 @@ Public Class IXLABEXVisibilityPolygonZTIN
                         ' Point to the observer points
                         Dim pGPValue As IGPParameter = CType(paramvalues.Element(0), IGPParameter)
                         Dim pPathValue As IGPValue = pGPUtilities.UnpackGPValue(pGPValue)
+                        If pPathValue.IsEmpty Then Continue For
 
                         Dim pDETable As IDETable = pGPUtilities.DecodeDETable(pPathValue)
                         ' The same object is viewed as a feature class here so its shape type can
