@@ -18,8 +18,8 @@ Public Class IXLABEXZonalStatistics
     Private args As IArray
     Private gp As IGPUtilities = New GPUtilitiesClass()
     ''' <summary>
-    ''' Case 3 of Validate sets this, but case 2 reads it earlier in the same loop. Case 2 therefore
-    ''' uses the value left by the previous Validate call. Case 2 also rewrites it with the default
+    ''' Case 3 of Validate sets this, but case 2 runs earlier in the same loop. Case 2 therefore
+    ''' reads parameter 3 directly from paramvalues. Case 2 also rewrites it with the default
     ''' suffix appended.
     ''' </summary>
     Private prefix As String = String.Empty
@@ -191,8 +191,7 @@ Public Class IXLABEXZonalStatistics
                 Dim pp As IGPParameter = paramvalues.Element(i)
                 paraValue = gp.UnpackGPValue(pp)
                 Dim gperror As IGPMessage = msgs.GetMessage(i)
-                ' An empty value skips all checks. A blank optional prefix leaves the field prefix
-                ' holding whatever the previous call stored.
+                ' An empty value skips all checks.
                 If paraValue.IsEmpty() Then Continue For
                 ' infeatures
                 Select Case i
@@ -303,10 +302,15 @@ Public Class IXLABEXZonalStatistics
                             ' ZonalStatisticsDefault, and "EL" becomes "EL" &
                             ' ZonalStatisticsDefault. An empty prefix stays empty, so the
                             ' statistic fields get the bare suffix names.
-                            If Len(prefix) > 3 Then
-                                prefix = Left(prefix, 3) & ReservedWords.ZonalStatisticsDefault
-                            ElseIf Len(prefix) <> 0 Then
-                                prefix = prefix & ReservedWords.ZonalStatisticsDefault
+                            Dim rawPrefix As String = String.Empty
+                            Dim prefixValue As IGPValue = gp.UnpackGPValue(paramvalues.Element(3))
+                            If Not prefixValue.IsEmpty() Then rawPrefix = prefixValue.GetAsText
+                            If Len(rawPrefix) > 3 Then
+                                prefix = Left(rawPrefix, 3) & ReservedWords.ZonalStatisticsDefault
+                            ElseIf Len(rawPrefix) <> 0 Then
+                                prefix = rawPrefix & ReservedWords.ZonalStatisticsDefault
+                            Else
+                                prefix = String.Empty
                             End If
                             ' Each statistic field is added only when no field of that name
                             ' exists, so an existing field keeps its own type and no name is added
