@@ -172,7 +172,9 @@ Public Class frmETS_SaveInLayer
                     Dim pZaware As IZAware = pNewPolyline
                     pZaware.ZAware = True
 
-                    pInvalidArea.Add(pNewPolyline)
+                    pInvalidArea.Add(pNewPolyline.Envelope)
+                    pNewPolyline.SpatialReference = pMap.SpatialReference
+                    pNewPolyline.Project(ipSpatial)
                     pFeatBuf.Shape = pNewPolyline
                     Dim pFeatId As Object = pFeatCur.InsertFeature(pFeatBuf)
                 End If
