@@ -35,7 +35,7 @@ Public Class frmETG_CleanBoundaries
             rismsg = MsgBox("No Raster available." & vbCrLf & _
                             "The function needs at least one raster.", MsgBoxStyle.OkOnly, "Error")
             '
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         '
@@ -49,7 +49,7 @@ Public Class frmETG_CleanBoundaries
             Dim rismsg As MsgBoxResult
             rismsg = MsgBox("No Raster available." & vbCrLf & _
                             "The function needs at least one raster.", MsgBoxStyle.OkOnly, "Error")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         Dim iu As Integer
@@ -70,10 +70,6 @@ Public Class frmETG_CleanBoundaries
         WizardPage.HelpText = "This function takes a thematic raster (Watersheds)." & vbCrLf & _
                                "The result is a clean watershed without boundaries. During the process, multiple boundary cells are removed and holes within watersheds are filled."
         Exit Sub
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     ''' <summary>

@@ -33,13 +33,13 @@ Public Class frmETG_CleanSpikes
 
         If LayersList Is Nothing Then
             Dim Response As MsgBoxResult = MsgBox(cmsg.CMSG_NEED_RASTER_DATA, MsgBoxStyle.OkOnly, cmsg.CMSG_CLEANSPIKES_TITLE)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
         If LayersList.Count = 0 Then
             Dim Response As MsgBoxResult = MsgBox(cmsg.CMSG_NEED_RASTER_DATA, MsgBoxStyle.OkOnly, cmsg.CMSG_CLEANSPIKES_TITLE)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -50,10 +50,6 @@ Public Class frmETG_CleanSpikes
 
         DetailsPage.HelpText = c091
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
     Private Sub frmETG_CleanSpikes_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 

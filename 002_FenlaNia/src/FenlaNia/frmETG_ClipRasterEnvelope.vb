@@ -56,7 +56,7 @@ Public Class frmETG_ClipRasterEnvelope
         cols = LayerQueries.ETG_GetRasterLayers(False, retCount, STR_GroupLayerName)
         If cols Is Nothing Then
             Dim res As MsgBoxResult = MsgBox(STR_NoRelevantLayersFound, MsgBoxStyle.OkOnly, STR_ETGeowizards)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         ' Having no mask layer only warns; the dialog still opens.
@@ -67,7 +67,7 @@ Public Class frmETG_ClipRasterEnvelope
         ' Without any raster layer there is nothing to clip, so the dialog closes.
         If (cols.Count = 0) Then
             Dim res As MsgBoxResult = MsgBox(STR_NoRelevantLayersFound, MsgBoxStyle.OkOnly, STR_ETGeowizards)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -95,10 +95,6 @@ Public Class frmETG_ClipRasterEnvelope
         ' Both pages share the same help text.
         ExtentPage.HelpText = LayerPage.HelpText
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
     Private Sub frmETG_ClipRasterEnvelope_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Select Case e.KeyCode

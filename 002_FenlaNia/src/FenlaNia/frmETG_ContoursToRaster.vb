@@ -28,13 +28,13 @@ Public Class frmETG_ContoursToRaster
         ' combos.
         If colLayers Is Nothing Then
             MsgBox("", MsgBoxStyle.OkOnly, cError)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
         If colLayers.Count = 0 Then
             MsgBox("", MsgBoxStyle.OkOnly, cError)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -52,10 +52,6 @@ Public Class frmETG_ContoursToRaster
 
         LayerPage.HelpText = ""
         CellSizePage.HelpText = LayerPage.HelpText
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     Private Sub frmETG_ContoursToRaster_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

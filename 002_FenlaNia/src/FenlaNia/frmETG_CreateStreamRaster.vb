@@ -31,7 +31,7 @@ Public Class frmETG_CreateStreamRaster
         dictRasterLayers = LayerQueries.ETG_GetRasterLayers(True, nLayers, rstMsgs.GetMsg(50059))
         If (dictRasterLayers Is Nothing) Then
             MsgBoxResult = MsgBox(rstMsgs.GetMsg(109736), MsgBoxStyle.OkOnly, rstMsgs.GetMsg(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -41,7 +41,7 @@ Public Class frmETG_CreateStreamRaster
 
         If (0 = dictRasterLayers.Count) Then
             MsgBoxResult = MsgBox(rstMsgs.GetMsg(109736), MsgBoxStyle.OkOnly, rstMsgs.GetMsg(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -66,10 +66,6 @@ Public Class frmETG_CreateStreamRaster
         MainWizard.HelpTitle = rstMsgs.GetMsg(45496)
         DetailsPage.HelpText = rstMsgs.GetMsg(45537)
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     Private Sub frmETG_CreateStreamRaster_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

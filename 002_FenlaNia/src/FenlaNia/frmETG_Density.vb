@@ -30,14 +30,14 @@ Public Class frmETG_Density
         If Layers Is Nothing Then
             Dim Response As MsgBoxResult
             Response = MsgBox(ET_ErrMsg_18, , ET_ErrMsg_DLGTitle)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf RasterTools.ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         cCount = Layers.Count
         If cCount = 0 Then
             Dim Response As MsgBoxResult
             Response = MsgBox(ET_ErrMsg_18, , ET_ErrMsg_DLGTitle)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf RasterTools.ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -74,10 +74,6 @@ Public Class frmETG_Density
         FirstPage.HelpText = ET_Den_Input
         SecondPage.HelpText = FirstPage.HelpText
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     'Event handler to show help when pressing the F1 key

@@ -42,13 +42,13 @@ Public Class frmETG_EsriTINToRaster
         ' A null collection and an empty one give the same message.
         If pLayerCollection Is Nothing Then
             MsgBox(LRS_Form(2), MsgBoxStyle.OkOnly, LRS_MessageBoxes(0))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
         If pLayerCollection.Count = 0 Then
             MsgBox(LRS_Form(2), MsgBoxStyle.OkOnly, LRS_MessageBoxes(0))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -73,10 +73,6 @@ Public Class frmETG_EsriTINToRaster
         ' Both pages share the same help text.
         Me.ResultPage.HelpText = Me.SettingsPage.HelpText
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
     Private Sub Wizard1_Cancel() Handles SurfaceWizard.CancelClick
         Dim response As MsgBoxResult

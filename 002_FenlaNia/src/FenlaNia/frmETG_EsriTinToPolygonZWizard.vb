@@ -33,13 +33,13 @@ Public Class frmETG_EsriTinToPolygonZWizard
 
         If pColl Is Nothing Then
             MsgBox(EmbeddedResources.GetString(109736), MsgBoxStyle.OkOnly, EmbeddedResources.GetString(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
         If pColl.Count = 0 Then
             MsgBox(EmbeddedResources.GetString(109736), MsgBoxStyle.OkOnly, EmbeddedResources.GetString(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -50,10 +50,6 @@ Public Class frmETG_EsriTinToPolygonZWizard
 
         FirstPage.HelpText = EmbeddedResources.GetString(170079)
         SecondPage.HelpText = FirstPage.HelpText
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     Private Sub frmETG_EsriTinToPolygonZWizard_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown

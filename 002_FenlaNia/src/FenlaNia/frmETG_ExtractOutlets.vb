@@ -45,7 +45,7 @@ Public Class frmETG_ExtractOutlets
         If pColl Is Nothing Then 'no grid in current map
             Dim mRet As MsgBoxResult
             mRet = MsgBox("No raster data layers available in current map", MsgBoxStyle.OkOnly, MyName)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         Else
 
@@ -60,7 +60,7 @@ Public Class frmETG_ExtractOutlets
             'populate the combobox
             If pColl.Count = 0 Then
                 MsgBox("No raster data layers available in current map", MsgBoxStyle.OkOnly, MyName)
-                AddHandler Me.Load, AddressOf CloseOnLoad
+                AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                 Exit Sub
             End If
 
@@ -79,10 +79,6 @@ Public Class frmETG_ExtractOutlets
         MainWizard.HelpTitle = "Extract outlets"
         ExtractPage.HelpText = "Specify a flow direction grid"
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
 

@@ -32,7 +32,7 @@ Public Class frmETG_FeaturesTo3D
 
         If lColl Is Nothing Then
             MsgBox(String_NoPointLayers & String_LayerMustBePoint, MsgBoxStyle.OkOnly, String_Caption)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Return
         End If
         If (bNoPointFC) Then
@@ -42,7 +42,7 @@ Public Class frmETG_FeaturesTo3D
 
         If lColl.Count = 0 Then
             MsgBox(String_NoPointLayers & String_LayerMustBePoint, MsgBoxStyle.OkOnly, String_Caption)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Return
         End If
 
@@ -59,7 +59,7 @@ Public Class frmETG_FeaturesTo3D
 
         If (lColl Is Nothing) Then
             MsgBox(String_NoPointLayers & String_LayerMustBePoint, MsgBoxStyle.OkOnly, String_Caption)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Return
         End If
 
@@ -71,7 +71,7 @@ Public Class frmETG_FeaturesTo3D
 
         If (cnt = 0) Then
             MsgBox(String_NoPointLayers & String_LayerMustBePoint, MsgBoxStyle.OkOnly, String_Caption)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Return
         End If
 
@@ -84,10 +84,6 @@ Public Class frmETG_FeaturesTo3D
         MainWizard.HelpTitle = String_FeaturesTo3D
         ShapePage.HelpText = String_FeaturesTo3DHelpText
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     ''' <summary>

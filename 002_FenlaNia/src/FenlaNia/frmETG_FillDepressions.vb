@@ -26,7 +26,7 @@ Public Class frmETG_FillDepressions
         layers = LayerQueries.ETG_GetRasterLayers(False, countcaches, modCommonErrorTexts.c_ErrNoInputRaster)
         If layers Is Nothing Then
             Dim Resulttmp0 As MsgBoxResult = MsgBox(modCommonErrorTexts.c_ErrNoValidInputLayer, MsgBoxStyle.OkOnly, modCommonErrorTexts.c_ToolName)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         ' A missing raster cache is only a warning, and the dialog still opens.
@@ -37,7 +37,7 @@ Public Class frmETG_FillDepressions
         ' filled.
         If layers.Count = 0 Then
             Dim Resulttmp2 As MsgBoxResult = MsgBox(modCommonErrorTexts.c_ErrNoValidInputLayer, MsgBoxStyle.OkOnly, modCommonErrorTexts.c_ToolName)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         ' Collection is 1-based, so the loop runs from 1 to Count.
@@ -54,10 +54,6 @@ Public Class frmETG_FillDepressions
         SelectionPage.HelpText = c_FillDepressionsHelp
 
     End Sub 'New
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
-    End Sub
 
     Private Sub frmETG_FillDepressions_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim KeyCode As System.Windows.Forms.Keys = eventArgs.KeyCode

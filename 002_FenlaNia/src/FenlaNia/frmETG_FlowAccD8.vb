@@ -20,7 +20,7 @@ Public Class frmETG_FlowAccD8
       'error condition?
       If colLayers Is Nothing Then
          Dim iRet As MsgBoxResult = MsgBox("NoRasterLayerInMap", MsgBoxStyle.OkOnly, "Error")
-         AddHandler Me.Load, AddressOf CloseOnLoad
+         AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
          Exit Sub
       End If
 
@@ -32,7 +32,7 @@ Public Class frmETG_FlowAccD8
       'are there any valid layers?
       If colLayers.Count = 0 Then
          Dim iRet As MsgBoxResult = MsgBox("NoRasterLayerInMap", MsgBoxStyle.OkOnly, "Error")
-         AddHandler Me.Load, AddressOf CloseOnLoad
+         AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
          Exit Sub
       End If
 
@@ -57,10 +57,6 @@ Public Class frmETG_FlowAccD8
 
       FirstPage.HelpText = "FlowAccD8_HelpText"
 
-   End Sub
-
-   Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-      Me.Close()
    End Sub
 
 #Region "  MANAGED KEYDOWN "

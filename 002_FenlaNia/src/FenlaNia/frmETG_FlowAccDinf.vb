@@ -27,7 +27,7 @@ Public Class frmETG_FlowAccDinf
         '-- No raster available?
         If col Is Nothing Then
             Dim Dummy As MsgBoxResult = MsgBox(gcNO_ELEV_GRID, , gcMSG_ERROR)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -40,7 +40,7 @@ Public Class frmETG_FlowAccDinf
         '-- Check if at least one dataset was found
         If (col.Count = 0) Then
             Dim Dummy As MsgBoxResult = MsgBox(gcNO_ELEV_GRID, , gcMSG_ERROR)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         Else
             '-- Put found rasters to combobox
@@ -66,10 +66,6 @@ Public Class frmETG_FlowAccDinf
         MainWizard.HelpTitle = gcLocHydFlowAccGI
         FirstPage.HelpText = gcFlowAccDinf
         SecondPage.HelpText = FirstPage.HelpText
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     '-----------------------------------------------------------------

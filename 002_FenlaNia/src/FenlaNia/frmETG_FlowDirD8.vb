@@ -13,7 +13,7 @@ Public Class frmETG_FlowDirD8
     colLayers = LayerQueries.ETG_GetRasterLayers(False, intLayerCount, EmbeddedResources.aex(50059))
     If colLayers Is Nothing Then
       MsgBox(EmbeddedResources.aex(109736), MsgBoxStyle.OkOnly, "Information")
-      AddHandler Me.Load, AddressOf CloseOnLoad
+      AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
       Return
     End If
     ' A count below 1 only warns; the wizard still closes only when the collection itself is
@@ -23,7 +23,7 @@ Public Class frmETG_FlowDirD8
     End If
     If colLayers.Count = 0 Then
       MsgBox(EmbeddedResources.aex(109736), MsgBoxStyle.OkOnly, "Information")
-      AddHandler Me.Load, AddressOf CloseOnLoad
+      AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
       Return
     End If
     For intIdx = 1 To colLayers.Count
@@ -37,10 +37,6 @@ Public Class frmETG_FlowDirD8
     Me.Text = EmbeddedResources.aex(42249)
     SetupWizard.HelpTitle = EmbeddedResources.aex(42249)
     FlowWizardPage.HelpText = EmbeddedResources.aex(42284)
-  End Sub
-
-  Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-    Me.Close()
   End Sub
 
   Private Sub frmETG_FlowDirD8_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown

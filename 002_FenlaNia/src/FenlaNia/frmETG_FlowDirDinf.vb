@@ -28,7 +28,7 @@ Public Class frmETG_FlowDirDinf
         If Layers Is Nothing Then
             Dim SResponse As MsgBoxResult
             SResponse = MsgBox("There are no raster layers in the ArcMap document. Create a raster layer first to calculate a DEM.", MsgBoxStyle.OkOnly, ResourcesString.strCapError)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -39,7 +39,7 @@ Public Class frmETG_FlowDirDinf
         If Layers.Count = 0 Then
             Dim SResponse As MsgBoxResult
             SResponse = MsgBox("There are no raster layers in the ArcMap document. Create a raster layer first to calculate a DEM.", MsgBoxStyle.OkOnly, ResourcesString.strCapError)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         Dim l As Integer
@@ -64,10 +64,6 @@ Public Class frmETG_FlowDirDinf
         Me.Text = ResourcesString.strFlowDirDinfTitle
         WizardControl.HelpTitle = ResourcesString.strFlowDirDinfTitle
         WizardPageControl.HelpText = ResourcesString.strHelpTextETG_GenerateFlowDirDinf
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
 #End Region

@@ -36,7 +36,7 @@ Public Class frmETG_FocalStats
         ' A Nothing result and an empty collection both give the same message and close the form.
         If colRasterLayers Is Nothing Then
             MsgBox(My.Resources.str109736, MsgBoxStyle.OkOnly, My.Resources.str137)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         If numLay >= 1 Then
@@ -47,7 +47,7 @@ Public Class frmETG_FocalStats
         If colRasterLayers.Count = 0 Then
             Dim msgResponse As MsgBoxResult
             msgResponse = MsgBox(My.Resources.str109736, MsgBoxStyle.OkOnly, My.Resources.str137)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         For cntr = 1 To colRasterLayers.Count
@@ -66,10 +66,6 @@ Public Class frmETG_FocalStats
 
         Me.OptionsPage.HelpText = strHelpText
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     ''' <summary>

@@ -61,7 +61,7 @@ Public Class frmETG_InterpolateContours
                     siNo3 = MsgBox("No Surface Layers were found in the current Map!!!", MsgBoxStyle.OkOnly, "No Dataset Open!")
                     ' Close waits for Load, so the caller's ShowDialog gets a whole form. Exit Sub is
                     ' what stops the empty list from being filled.
-                    AddHandler Me.Load, AddressOf CloseOnLoad
+                    AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                     Exit Sub
                 End If
 
@@ -74,7 +74,7 @@ Public Class frmETG_InterpolateContours
                     Dim siNo3 As MsgBoxResult
 
                     siNo3 = MsgBox("No Surface Layers were found in the current Map!!!", MsgBoxStyle.OkOnly, "No Dataset Open!")
-                    AddHandler Me.Load, AddressOf CloseOnLoad
+                    AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                     Exit Sub
                 End If
 
@@ -85,14 +85,14 @@ Public Class frmETG_InterpolateContours
                 colFC = LayerQueries.ET_GfenlaNiaLayers("ValuesSelPoint", False, 0)
                 If colFC Is Nothing Then
                     MsgBox("No Surface Layers were found in the current Map!!!", MsgBoxStyle.OkOnly, "No Dataset Open!")
-                    AddHandler Me.Load, AddressOf CloseOnLoad
+                    AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                     Exit Sub
                 End If
 
                 If colFC.Count = 0 Then
                     Dim siNo3 As MsgBoxResult
                     siNo3 = MsgBox("No Surface Layers were found in the current Map!!!", MsgBoxStyle.OkOnly, "No Dataset Open!")
-                    AddHandler Me.Load, AddressOf CloseOnLoad
+                    AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                     Exit Sub
 
                 End If
@@ -106,10 +106,6 @@ Public Class frmETG_InterpolateContours
 
         Next
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     ''' <summary>

@@ -33,7 +33,7 @@ Partial Public Class frmETG_Invert
     If rasTable Is Nothing Then
       Dim r As MsgBoxResult
       r = MsgBox(ET95, MsgBoxStyle.OkOnly, ET5) 'There is no layer of this type
-      AddHandler Me.Load, AddressOf CloseOnLoad
+      AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
       Exit Sub
     End If
 
@@ -46,7 +46,7 @@ Partial Public Class frmETG_Invert
     If (rasTable.Count = 0) Then
       Dim r As MsgBoxResult
       r = MsgBox(ET95, MsgBoxStyle.OkOnly, ET5) 'There is no layer of this type
-      AddHandler Me.Load, AddressOf CloseOnLoad
+      AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
       Exit Sub
     End If
 
@@ -70,10 +70,6 @@ Partial Public Class frmETG_Invert
 
     SettingsPage.HelpText = ET736    'Help on the Invert Values tool
 
-  End Sub
-
-  Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-    Me.Close()
   End Sub
   Private Sub frmETG_Invert_KeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
     Dim KeyCode As Short = eventArgs.KeyCode

@@ -40,12 +40,12 @@ Public Class frmETG_MultiplyOffsetZs
         ' A Nothing result and an empty collection are both handled as "no Z-aware layers".
         If layers Is Nothing Then
             MsgBox(ETSCommonApp.gResourceManager.GetString("No_Z_Aware_Layers_in_Current_Map"), , ETSCommonApp.gResourceManager.GetString("Multiply_Offset_Zs"))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf RasterTools.ToolHelpers.CloseOnLoad
             Exit Sub 'No Z-aware layer in the map
         Else
             If layers.Count = 0 Then ' No 3D feature layers available
                 MsgBox(ETSCommonApp.gResourceManager.GetString("No_Z_Aware_Layers_in_Current_Map"), , ETSCommonApp.gResourceManager.GetString("Multiply_Offset_Zs"))
-                AddHandler Me.Load, AddressOf CloseOnLoad
+                AddHandler Me.Load, AddressOf RasterTools.ToolHelpers.CloseOnLoad
                 Exit Sub
             End If
         End If
@@ -71,10 +71,6 @@ Public Class frmETG_MultiplyOffsetZs
             Me.MainWizard.HelpTitle = ETSCommonApp.gResourceManager.GetString("Multiply_Offset_Zs")
             Me.FirstPage.HelpText = ETSCommonApp.gResourceManager.GetString("This_tool_will_multiply_the_Z_values_by_the_given_offset_value")
         End If
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
 #End Region

@@ -31,7 +31,7 @@ Public Class frmETG_NoFlowAreas
         layers = LayerQueries.ETG_GetRasterLayers(False, layerStatus, EmbeddedResources.aex(50059))
         If layers Is Nothing Then
             MsgBox(EmbeddedResources.aex(109736), MsgBoxStyle.OkOnly, EmbeddedResources.aex(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -43,7 +43,7 @@ Public Class frmETG_NoFlowAreas
         ' A missing collection and an empty one get the same message and both close the form.
         If layers.Count = 0 Then
             MsgBox(EmbeddedResources.aex(109736), MsgBoxStyle.OkOnly, EmbeddedResources.aex(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -60,10 +60,6 @@ Public Class frmETG_NoFlowAreas
         Me.Text = EmbeddedResources.aex(41007)
         MainWizard.HelpTitle = EmbeddedResources.aex(41007)
         FirstPage.HelpText = EmbeddedResources.aex(178040)
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     ''' <summary>

@@ -35,14 +35,14 @@ Public Class frmETG_PointStatistics
         MyCol = LayerQueries.ET_GetProjectedFL("", existsWarning)
         If MyCol Is Nothing Then
             theMsg = MsgBox("No projected Feature Layers in the actual map.", MsgBoxStyle.OkOnly, "Designer® Surface")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         Else
             If existsWarning Then MsgBox("At least a projected FL is badly defined in the TOC." & vbNewLine & "Consider deleting it.")
             myCount = MyCol.Count
             If myCount = 0 Then
                 theMsg = MsgBox("No projected Feature Layers in the actual map.", MsgBoxStyle.OkOnly, "Designer® Surface")
-                AddHandler Me.Load, AddressOf CloseOnLoad
+                AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                 Exit Sub
             Else
                 ' Collection is 1-based, so the loop runs from 1 to Count.
@@ -58,14 +58,14 @@ Public Class frmETG_PointStatistics
         MyCol = LayerQueries.ET_GfenlaNiaLayers("", False, warningRaster)
         If MyCol Is Nothing Then
             theMsg = MsgBox("No projected Feature Layers in the actual map.", MsgBoxStyle.OkOnly, "Designer® Surface")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         Else
             If warningRaster > 0 Then MsgBox("At least a raster layer is badly defined in the TOC." & vbNewLine & "Consider deleting it.")
             myCount = MyCol.Count
             If myCount = 0 Then
                 theMsg = MsgBox("No projected Feature Layers in the actual map.", MsgBoxStyle.OkOnly, "Designer® Surface")
-                AddHandler Me.Load, AddressOf CloseOnLoad
+                AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                 Exit Sub
             Else
                 ' The list is cleared so only the layers from this query are offered.
@@ -82,10 +82,6 @@ Public Class frmETG_PointStatistics
         SurfaceWizard.HelpTitle = ModEtgConstants.SHP_POINTSTATISTICS_NAME
         SelectionPage.HelpText = ModEtgConstants.SHP_POINTSTATISTICS_DESCRIPTION
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     Private Sub SurfaceWizard_CancelClick() Handles SurfaceWizard.CancelClick

@@ -50,7 +50,7 @@ Public Class frmETG_PolygonZToESRITinWizard
         If lyrPoly Is Nothing Then
             Dim resp As MsgBoxResult
             resp = MsgBox(ET_ErrorCodes.ET_ER_LAYNONE, , ET_WIZARDTITLE)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
 
         End If
@@ -60,7 +60,7 @@ Public Class frmETG_PolygonZToESRITinWizard
         If NL = 0 Then
             Dim resp As MsgBoxResult
             resp = MsgBox(ET_ErrorCodes.ET_ER_LAYNONE, , ET_WIZARDTITLE)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -73,10 +73,6 @@ Public Class frmETG_PolygonZToESRITinWizard
         Me.FirstPage.HelpText = "This Wizard will convert your selected polygon Z layer into an ESRI TIN layer."
 
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 #End Region
 

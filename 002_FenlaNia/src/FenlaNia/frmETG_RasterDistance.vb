@@ -30,12 +30,12 @@ Public Class frmETG_RasterDistance
     ' boxes are filled.
     If pEnumDSName Is Nothing Then
       MsgBox(LRS(109736), vbOKOnly, LRS(137))
-      AddHandler Me.Load, AddressOf CloseOnLoad
+      AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
       Exit Sub
     End If
     If pEnumDSName.Count = 0 Then
       MsgBox(LRS(109736), vbOKOnly, LRS(137))
-      AddHandler Me.Load, AddressOf CloseOnLoad
+      AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
       Exit Sub
     End If
     ' Collection items are 1-based, so the loop runs 1 To Count.
@@ -70,10 +70,6 @@ Public Class frmETG_RasterDistance
     End Select
     ' Set after the Select so both pages show the help text chosen for sFunc.
     ParametersPage.HelpText = OutputPage.HelpText
-  End Sub
-
-  Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-    Me.Close()
   End Sub
 #End Region
 

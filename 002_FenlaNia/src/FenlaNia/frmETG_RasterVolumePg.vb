@@ -37,13 +37,13 @@ Public Class frmETG_RasterVolumePg
 
         If myLayers Is Nothing Then
             Dim rep As VB.MsgBoxResult = MsgBox(g_oMsg.NoFeatureLayersinMap, , g_oMsg.ReflectionPoint)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         Else
             iCount = myLayers.Count
             If iCount = 0 Then
                 Dim rep As VB.MsgBoxResult = MsgBox(g_oMsg.NoFeatureLayersinMap, , g_oMsg.ReflectionPoint)
-                AddHandler Me.Load, AddressOf CloseOnLoad
+                AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                 Exit Sub
             End If
             For i = 1 To myLayers.Count
@@ -57,7 +57,7 @@ Public Class frmETG_RasterVolumePg
             myLayers = LayerQueries.ETG_GetRasterLayers(True, iRLyCount, g_oMsg.RASTER_LAYER_FILTER)
             If myLayers Is Nothing Then
                 Dim rep As VB.MsgBoxResult = MsgBox(g_oMsg.NoFeatureLayersinMap, , g_oMsg.ReflectionPoint)
-                AddHandler Me.Load, AddressOf CloseOnLoad
+                AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                 Exit Sub
             End If
 
@@ -69,7 +69,7 @@ Public Class frmETG_RasterVolumePg
 
             If myLayers.Count = 0 Then
                 Dim rep As VB.MsgBoxResult = MsgBox(g_oMsg.NoFeatureLayersinMap, , g_oMsg.ReflectionPoint)
-                AddHandler Me.Load, AddressOf CloseOnLoad
+                AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                 Exit Sub
             End If
 
@@ -98,10 +98,6 @@ Public Class frmETG_RasterVolumePg
 
         '===========================================
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     Private Sub frmETG_RasterVolumePg_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown

@@ -23,7 +23,7 @@ Public Class frmETG_Smooth
         If l_pTempLayerCol Is Nothing Then
             ' Returning here skips filling the format list and setting the localised titles.
             MsgBox(FenlaNia50.modMain.pLanguageFile.Lookup(109736), , FenlaNia50.modMain.pLanguageFile.Lookup(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         Else
             ' Invalid layers only trigger a warning; the valid ones are still listed.
@@ -39,7 +39,7 @@ Public Class frmETG_Smooth
                 Case 0
                     Dim l_msgboxResult As Microsoft.VisualBasic.MsgBoxResult
                     l_msgboxResult = MsgBox(FenlaNia50.modMain.pLanguageFile.Lookup(109736), , FenlaNia50.modMain.pLanguageFile.Lookup(137))
-                    AddHandler Me.Load, AddressOf CloseOnLoad
+                    AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
                     Exit Sub
             End Select
             ' VB Collection indices start at 1.
@@ -60,10 +60,6 @@ Public Class frmETG_Smooth
 
         FormatPage.HelpText = FenlaNia50.modMain.pLanguageFile.Lookup(199704)
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     Private Sub frmETG_Smooth_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

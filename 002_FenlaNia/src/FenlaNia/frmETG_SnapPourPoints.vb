@@ -35,7 +35,7 @@ Public Class frmETG_SnapPourPoints
         ' Nothing and an empty collection are both treated as no usable layers.
         If ptFeatureLayer Is Nothing Then
             Dim msgvalue1 As MsgBoxResult = MsgBox("No point feature layers available", vbOKOnly, g_msgTitle)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -46,7 +46,7 @@ Public Class frmETG_SnapPourPoints
         Dim numlayers As Integer = ptFeatureLayer.Count
         If numlayers = 0 Then
             Dim msgvalue As MsgBoxResult = MsgBox("No point feature layers available", vbOKOnly, g_msgTitle)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -60,7 +60,7 @@ Public Class frmETG_SnapPourPoints
         RasterLayer = LayerQueries.ETG_GetRasterLayers(True, Project_Raster_As_New)
         If RasterLayer Is Nothing Then
             Dim msgvalue As MsgBoxResult = MsgBox("No point feature layers available", vbOKOnly, g_msgTitle)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -71,7 +71,7 @@ Public Class frmETG_SnapPourPoints
 
         If RasterLayer.Count = 0 Then
             Dim msgvalue As MsgBoxResult = MsgBox("No point feature layers available", vbOKOnly, g_msgTitle)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -88,10 +88,6 @@ Public Class frmETG_SnapPourPoints
         LayerPage.HelpText = "Select the input pour point layer and name the output feature class, then choose the snapping method."
         RasterPage.HelpText = LayerPage.HelpText
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
 #Region "Dialog Events"

@@ -41,7 +41,7 @@ Public Class frmETG_StreamLink
 
         If pRasterLayers Is Nothing Then
             MsgBox(LayerAnnotation.pMsg071, , pMsg029)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         ElseIf iNumLayers >= 1 Then
             ' A nonzero iNumLayers only adds the pMsg870 notice. Loading still continues.
@@ -52,7 +52,7 @@ Public Class frmETG_StreamLink
         'Check to see if any layers
         If pRasterLayers.Count = 0 Then
             MsgBox(LayerAnnotation.pMsg071, , pMsg029)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -74,10 +74,6 @@ Public Class frmETG_StreamLink
         Me.Text = pETG00
         Me.MainWizard.HelpTitle = pETG00
         Me.LayerPage.HelpText = pETG01
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
     ''' <summary>
     ''' This handler receives F1 from any child control because KeyPreview is true.

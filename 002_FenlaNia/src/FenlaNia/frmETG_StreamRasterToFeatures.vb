@@ -40,7 +40,7 @@ Public Class frmETG_StreamRasterToFeatures
         pColLayers = LayerQueries.ETG_GetRasterLayers(False, nRasters, ETtxt(146813))  'no double checks
         If pColLayers Is Nothing Then     'if no applicable layers exit
             MsgBox("There are no selected raster layers in the Table of contents.", , ETtxt(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -53,7 +53,7 @@ Public Class frmETG_StreamRasterToFeatures
         nLayers = pColLayers.Count
         If nLayers = 0 Then
             Dim dresult1 As MsgBoxResult = MsgBox("There are no selected raster layers in the Table of contents.", , ETtxt(137))
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
         '
@@ -67,10 +67,6 @@ Public Class frmETG_StreamRasterToFeatures
         Me.MainWizard.HelpTitle = ETtxt(46624)
         Me.MainPage.HelpText = ETtxt(46675)
         '
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
 #End Region

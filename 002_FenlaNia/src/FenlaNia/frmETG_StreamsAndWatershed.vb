@@ -43,7 +43,7 @@ Public Class frmETG_StreamsAndWatershed
         colLayers = LayerQueries.ETG_GetRasterLayers(False, layerCount, EmbeddedResources.GetString(50059))
         If colLayers Is Nothing Then
             MsgBox(EmbeddedResources.GetString(109736), MsgBoxStyle.OkOnly, MSG4)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -55,7 +55,7 @@ Public Class frmETG_StreamsAndWatershed
 
         If colLayers.Count = 0 Then
             MsgBox(EmbeddedResources.GetString(109736), MsgBoxStyle.OkOnly, MSG4)
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -75,10 +75,6 @@ Public Class frmETG_StreamsAndWatershed
         MainWizard.HelpTitle = EmbeddedResources.GetString(181937)
         FirstPage.HelpText = EmbeddedResources.GetString(48348)
         SecondPage.HelpText = FirstPage.HelpText
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
 #Region "Form Events"

@@ -48,14 +48,14 @@ Public Class frmETG_TIN2EdgesNodes
         If pLayers Is Nothing Then
             Dim j As MsgBoxResult = MsgBox(ETM.ETStringTable.et_TIN & " / " & ETM.ETStringTable.et_GRID & " Layer, " & vbNewLine & "not found in active dataframe !", MsgBoxStyle.OkOnly, ET.ETStringTable.et_FormatError)
 
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf RasterTools.ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
         If pLayers.Count = 0 Then
             Dim j As MsgBoxResult = MsgBox(ETM.ETStringTable.et_TIN & " / " & ETM.ETStringTable.et_GRID & " Layer, " & vbNewLine & "not found in active dataframe !", MsgBoxStyle.OkOnly, ET.ETStringTable.et_FormatError)
 
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf RasterTools.ToolHelpers.CloseOnLoad
             Exit Sub
 
         Else
@@ -110,10 +110,6 @@ Public Class frmETG_TIN2EdgesNodes
                 Me.TypeLabel.Text = ETR.ETResStringTable.et_OutPutNodes
         End Select
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     '

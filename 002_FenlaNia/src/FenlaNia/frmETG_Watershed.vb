@@ -42,7 +42,7 @@ Public Class frmETG_Watershed
         ' Nothing and an empty collection both end setup with the same message.
         If cLayers Is Nothing Then
             Dim R = MsgBox("ET_GeoWaterNoLayers", MsgBoxStyle.OkOnly, "ET_GeoWaterTxt_Title")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -53,7 +53,7 @@ Public Class frmETG_Watershed
 
         If cLayers.Count = 0 Then
             Dim R = MsgBox("ET_GeoWaterNoLayers", MsgBoxStyle.OkOnly, "ET_GeoWaterTxt_Title")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
 
         Else
@@ -99,10 +99,6 @@ Public Class frmETG_Watershed
         Me.RasterPage.HelpText = "ETG_WatershedW1Help"
         Me.FeaturePage.HelpText = Me.RasterPage.HelpText
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     Private Sub frmETG_Watershed_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown

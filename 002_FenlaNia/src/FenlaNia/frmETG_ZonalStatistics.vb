@@ -23,7 +23,7 @@ Public Class frmETG_ZonalStatistics
         If colSurfaces Is Nothing Then
             Dim msgval As MsgBoxResult
             msgval = MsgBox("Cannot load a multipoint or a point layer with a specified projection.", MsgBoxStyle.OkOnly, "Surface Toolbox")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -36,7 +36,7 @@ Public Class frmETG_ZonalStatistics
 
         If colSurfaces.Count = 0 Then
             MsgBox("Cannot load a multipoint or a point layer with a specified projection.", MsgBoxStyle.OkOnly, "Surface Toolbox")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -54,7 +54,7 @@ Public Class frmETG_ZonalStatistics
         If colSurfaces Is Nothing Then
             Dim msgval3 As MsgBoxResult
             msgval3 = MsgBox("Cannot load a multipoint or a point layer with a specified projection.", MsgBoxStyle.OkOnly, "Surface Toolbox")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -65,7 +65,7 @@ Public Class frmETG_ZonalStatistics
         If colSurfaces.Count = 0 Then
             Dim msgval5 As MsgBoxResult
             msgval5 = MsgBox("Cannot load a multipoint or a point layer with a specified projection.", MsgBoxStyle.OkOnly, "Surface Toolbox")
-            AddHandler Me.Load, AddressOf CloseOnLoad
+            AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
@@ -80,10 +80,6 @@ Public Class frmETG_ZonalStatistics
         MainWizard.HelpTitle = "Zonal statistics"
         ResultPage.HelpText = "Please use the buttons from the dialog to set the input parameters or user the help within the respective combo box to get more information on how to use the dialog."
 
-    End Sub
-
-    Private Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Close()
     End Sub
 
     Private Sub frmETG_ZonalStatistics_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

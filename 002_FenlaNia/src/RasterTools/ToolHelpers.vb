@@ -133,6 +133,14 @@ Namespace RasterTools
         End Function
 #End Region
 
+#Region "Wizard forms"
+        ' A wizard whose constructor finds no input closes once it is shown: Close in the constructor would dispose it
+        ' before the caller's ShowDialog.
+        Public Sub CloseOnLoad(ByVal sender As Object, ByVal e As EventArgs)
+            CType(sender, Form).Close()
+        End Sub
+#End Region
+
 #Region "Geometry and fields"
         ' A polyline made of one segment.
         Public Function ET_LineToPolyline(ByVal pLine As ILine) As IPolyline
