@@ -3,7 +3,7 @@ Imports OSGeo.OGR
 
 Namespace Hydrology
 ''' <summary>
-''' Helpers of the conversions in T.bb.vb: heights for geometries, density, distance and
+''' Helpers of the conversions in RasterConversions.Features.vb: heights for geometries, density, distance and
 ''' allocation from line cells, the mid-lines between contour zones, and the nodata rule of the
 ''' polygon clips.
 ''' </summary>

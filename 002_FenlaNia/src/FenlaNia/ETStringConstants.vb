@@ -1,4 +1,4 @@
-' The log and option texts of the hydrologic functions of ETSCore (imported by ETSCore.9.vb).
+' The log and option texts of the hydrologic functions of ETSCore (imported by ETSCore.FlowAndStreams.vb).
 Namespace FenlaNia
 
     Friend NotInheritable Class ETStringConstants
