@@ -29,8 +29,8 @@ Partial Class frmETG_StreamsAndWatershed
         Me.ThresholdBox = New System.Windows.Forms.TextBox
         Me.labS1 = New System.Windows.Forms.Label
         Me.OptionGroup = New System.Windows.Forms.GroupBox
-        Me.DinfOption = New System.Windows.Forms.RadioButton
         Me.D8Option = New System.Windows.Forms.RadioButton
+        Me.DinfOption = New System.Windows.Forms.RadioButton
         Me.cmbLay = New System.Windows.Forms.ComboBox
         Me.labS0 = New System.Windows.Forms.Label
         Me.SecondPage = New ETwizard.WizardPage
@@ -110,8 +110,8 @@ Partial Class frmETG_StreamsAndWatershed
         '
         'OptionGroup
         '
-        Me.OptionGroup.Controls.Add(Me.DinfOption)
         Me.OptionGroup.Controls.Add(Me.D8Option)
+        Me.OptionGroup.Controls.Add(Me.DinfOption)
         Me.OptionGroup.Location = New System.Drawing.Point(9, 77)
         Me.OptionGroup.Name = "fraOption"
         Me.OptionGroup.Size = New System.Drawing.Size(270, 68)
@@ -120,27 +120,27 @@ Partial Class frmETG_StreamsAndWatershed
         Me.OptionGroup.Text = "Flow direction"
         Me.OptionGroup.Visible = False
         '
-        'DinfOption
-        '
-        Me.DinfOption.AutoSize = True
-        Me.DinfOption.Location = New System.Drawing.Point(6, 42)
-        Me.DinfOption.Name = "opD8"
-        Me.DinfOption.Size = New System.Drawing.Size(132, 17)
-        Me.DinfOption.TabIndex = 1
-        Me.DinfOption.Text = "Eight direction (D-8)"
-        Me.DinfOption.UseVisualStyleBackColor = True
-        '
         'D8Option
         '
         Me.D8Option.AutoSize = True
-        Me.D8Option.Checked = True
-        Me.D8Option.Location = New System.Drawing.Point(6, 19)
-        Me.D8Option.Name = "opDinf"
-        Me.D8Option.Size = New System.Drawing.Size(99, 17)
-        Me.D8Option.TabIndex = 0
-        Me.D8Option.TabStop = True
-        Me.D8Option.Text = "Infinity (D-infi)"
+        Me.D8Option.Location = New System.Drawing.Point(6, 42)
+        Me.D8Option.Name = "opD8"
+        Me.D8Option.Size = New System.Drawing.Size(132, 17)
+        Me.D8Option.TabIndex = 1
+        Me.D8Option.Text = "Eight direction (D-8)"
         Me.D8Option.UseVisualStyleBackColor = True
+        '
+        'DinfOption
+        '
+        Me.DinfOption.AutoSize = True
+        Me.DinfOption.Checked = True
+        Me.DinfOption.Location = New System.Drawing.Point(6, 19)
+        Me.DinfOption.Name = "opDinf"
+        Me.DinfOption.Size = New System.Drawing.Size(99, 17)
+        Me.DinfOption.TabIndex = 0
+        Me.DinfOption.TabStop = True
+        Me.DinfOption.Text = "Infinity (D-infi)"
+        Me.DinfOption.UseVisualStyleBackColor = True
         '
         'cmbLay
         '
@@ -375,8 +375,8 @@ Partial Class frmETG_StreamsAndWatershed
     Public WithEvents cmdRaster As System.Windows.Forms.Button
     Public WithEvents txtWatershed As System.Windows.Forms.TextBox
 	Friend WithEvents OptionGroup As System.Windows.Forms.GroupBox
-	Friend WithEvents DinfOption As System.Windows.Forms.RadioButton
 	Friend WithEvents D8Option As System.Windows.Forms.RadioButton
+	Friend WithEvents DinfOption As System.Windows.Forms.RadioButton
     Public WithEvents labS1 As System.Windows.Forms.Label
 	Friend WithEvents ThresholdBox As System.Windows.Forms.TextBox
     Public WithEvents cmdStream As System.Windows.Forms.Button

@@ -150,11 +150,9 @@ Public Class frmETG_StreamsAndWatershed
 
             Dim strMethod As String = String.Empty
 
-            ' The mapping follows the captions, not the control names. D8Option shows the infinity
-            ' caption and DinfOption shows the eight-direction caption.
-            If D8Option.Checked = True Then
+            If DinfOption.Checked = True Then
                 strMethod = INFINITY
-            ElseIf DinfOption.Checked = True Then
+            ElseIf D8Option.Checked = True Then
                 strMethod = EightDirection
             Else
                 Exit Sub
