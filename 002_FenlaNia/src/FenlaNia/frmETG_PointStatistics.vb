@@ -4,7 +4,7 @@ Namespace FenlaNia
 Public Class frmETG_PointStatistics
 
     '/// GENERAL VARIABLES
-    Private Comcat As ElevationTools.FCdetails
+    Private outputDetails As ElevationTools.FCdetails
 
 
     '----------------------------------------------------------------------------------
@@ -107,9 +107,9 @@ Public Class frmETG_PointStatistics
 
         Dim taskname As String = Me.Text
         Dim sStart As String = LayerComboBox.Text
-        ' Comcat is filled only by cmdResultShape_Click. Finish needs a non-empty txtResult, and
+        ' outputDetails is filled only by cmdResultShape_Click. Finish needs a non-empty txtResult, and
         ' txtResult gets text only when ET_GetFileNames succeeds.
-        Dim sOut As String = Comcat.fullName
+        Dim sOut As String = outputDetails.fullName
         Dim pFC As ESRI.ArcGIS.Geodatabase.IFeatureClass = Nothing
 
         Try
@@ -129,10 +129,10 @@ Public Class frmETG_PointStatistics
 
             ' If the existing class cannot be deleted, the run stops before any processing.
             ' txtResult is cleared so the user has to pick the output again.
-            If Comcat.classReplace Then
+            If outputDetails.classReplace Then
                 'delete the existing FC before continuing
-                If ElevationTools.ET_DeleteFC(Comcat.locationPath, Comcat.baseName, Comcat.locationCategory) = False Then
-                    SurfaceWizard.labDescription.Text = "Surface " & Comcat.fullName & " has been successfully deleted" & vbNewLine & "You can overwrite an existing surface."
+                If ElevationTools.ET_DeleteFC(outputDetails.locationPath, outputDetails.baseName, outputDetails.locationCategory) = False Then
+                    SurfaceWizard.labDescription.Text = "Surface " & outputDetails.fullName & " has been successfully deleted" & vbNewLine & "You can overwrite an existing surface."
                     SurfaceWizard.labDescription.ForeColor = Color.Red
                     txtResult.Text = ""
                     Return
@@ -260,8 +260,8 @@ Public Class frmETG_PointStatistics
             Exit Sub
         End If
 
-        If ElevationTools.ET_GetFileNames(ModEtgConstants.ET_SHPPOINTSTATISTIC_DEFCLASSIFICATION, Comcat, Me) = True Then
-            txtResult.Text = Comcat.fullName
+        If ElevationTools.ET_GetFileNames(ModEtgConstants.ET_SHPPOINTSTATISTIC_DEFCLASSIFICATION, outputDetails, Me) = True Then
+            txtResult.Text = outputDetails.fullName
         Else
             txtResult.Text = String.Empty
         End If

@@ -278,10 +278,10 @@ Public Class frmETG_ZonalStatistics
     Private Sub cmdResultShape_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdResultShape.Click
 
         'Make sure that data are selected
-        Dim nundex As Integer
-        nundex = cmbLay.SelectedIndex
+        Dim nIndex As Integer
+        nIndex = cmbLay.SelectedIndex
         ' ET_Data needs an input layer, so the output dialog is refused until one is selected.
-        If nundex < 0 Then
+        If nIndex < 0 Then
             Dim msgval As MsgBoxResult
             msgval = MsgBox("Please select an input data set.", MsgBoxStyle.OkOnly, "Surface Toolbox")
             Exit Sub
@@ -304,10 +304,10 @@ Public Class frmETG_ZonalStatistics
     Private Sub finish2Enable()
 
         'Get current indexes
-        Dim nundex As Integer
-        nundex = cmbLay.SelectedIndex
+        Dim nIndex As Integer
+        nIndex = cmbLay.SelectedIndex
 
-        If nundex < 0 Then
+        If nIndex < 0 Then
             MainWizard.CurrentPage.FinishEnabled = False
         ElseIf txtResult.Text = String.Empty Then
             MainWizard.CurrentPage.FinishEnabled = False

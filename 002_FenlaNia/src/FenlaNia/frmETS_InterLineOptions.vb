@@ -43,7 +43,7 @@ Public Class frmETS_InterLineOptions
     Public Sub initInterLineProperties(ByRef pProfileSym As ZalsaZo.profileSymbology)
         Dim i, j As Integer
         Dim pInterProf As ZalsaZo.pInter
-        Dim species As ZalsaZo.layerDef
+        Dim pLayerDef As ZalsaZo.layerDef
 
         Try
             workProfile = pProfileSym
@@ -115,9 +115,9 @@ Public Class frmETS_InterLineOptions
             End Select
 
             ' Only names of type "surface" are offered as the surface this line belongs to.
-            For Each species In profileForm.cControl.colNames
-                If species.pType = "surface" Then
-                    SurfaceCombo.Items.Add(species.pName)
+            For Each pLayerDef In profileForm.cControl.colNames
+                If pLayerDef.pType = "surface" Then
+                    SurfaceCombo.Items.Add(pLayerDef.pName)
                 End If
             Next
             pInterProf = profileForm.cControl.ColProfiles(pProfileSym.Name)
