@@ -28,12 +28,12 @@ Partial Class frmETG_TIN2EdgesNodes
         Me.WizardPage = New ETwizard.WizardPage
         Me.TypeLabel = New System.Windows.Forms.Label
         Me.TypeComboBox = New System.Windows.Forms.ComboBox
-        Me.TypeCheckBox = New System.Windows.Forms.CheckBox
+        Me.ZValuesCheckBox = New System.Windows.Forms.CheckBox
         Me.cmdResultShape = New System.Windows.Forms.Button
         Me.txtResult = New System.Windows.Forms.TextBox
         Me.LayerComboBox = New System.Windows.Forms.ComboBox
-        Me.Side1Label = New System.Windows.Forms.Label
-        Me.Side0Label = New System.Windows.Forms.Label
+        Me.OutputLabel = New System.Windows.Forms.Label
+        Me.LayerPromptLabel = New System.Windows.Forms.Label
         Me.Wizard.SuspendLayout()
         Me.WizardPage.SuspendLayout()
         Me.SuspendLayout()
@@ -56,12 +56,12 @@ Partial Class frmETG_TIN2EdgesNodes
         Me.WizardPage.BackEnabled = True
         Me.WizardPage.Controls.Add(Me.TypeLabel)
         Me.WizardPage.Controls.Add(Me.TypeComboBox)
-        Me.WizardPage.Controls.Add(Me.TypeCheckBox)
+        Me.WizardPage.Controls.Add(Me.ZValuesCheckBox)
         Me.WizardPage.Controls.Add(Me.cmdResultShape)
         Me.WizardPage.Controls.Add(Me.txtResult)
         Me.WizardPage.Controls.Add(Me.LayerComboBox)
-        Me.WizardPage.Controls.Add(Me.Side1Label)
-        Me.WizardPage.Controls.Add(Me.Side0Label)
+        Me.WizardPage.Controls.Add(Me.OutputLabel)
+        Me.WizardPage.Controls.Add(Me.LayerPromptLabel)
         Me.WizardPage.FinishEnabled = True
         Me.WizardPage.HelpText = "...."
         Me.WizardPage.Location = New System.Drawing.Point(0, 50)
@@ -90,16 +90,16 @@ Partial Class frmETG_TIN2EdgesNodes
         Me.TypeComboBox.TabIndex = 21
         Me.TypeComboBox.Visible = False
         '
-        'TypeCheckBox
+        'ZValuesCheckBox
         '
-        Me.TypeCheckBox.AutoSize = True
-        Me.TypeCheckBox.Location = New System.Drawing.Point(18, 139)
-        Me.TypeCheckBox.Name = "chkZ"
-        Me.TypeCheckBox.Size = New System.Drawing.Size(160, 17)
-        Me.TypeCheckBox.TabIndex = 20
-        Me.TypeCheckBox.Text = "3D Features [Add Z Values]"
-        Me.TypeCheckBox.UseVisualStyleBackColor = True
-        Me.TypeCheckBox.Visible = False
+        Me.ZValuesCheckBox.AutoSize = True
+        Me.ZValuesCheckBox.Location = New System.Drawing.Point(18, 139)
+        Me.ZValuesCheckBox.Name = "chkZ"
+        Me.ZValuesCheckBox.Size = New System.Drawing.Size(160, 17)
+        Me.ZValuesCheckBox.TabIndex = 20
+        Me.ZValuesCheckBox.Text = "3D Features [Add Z Values]"
+        Me.ZValuesCheckBox.UseVisualStyleBackColor = True
+        Me.ZValuesCheckBox.Visible = False
         '
         'cmdResultShape
         '
@@ -146,32 +146,32 @@ Partial Class frmETG_TIN2EdgesNodes
         Me.LayerComboBox.Size = New System.Drawing.Size(251, 22)
         Me.LayerComboBox.TabIndex = 17
         '
-        'Side1Label
+        'OutputLabel
         '
-        Me.Side1Label.BackColor = System.Drawing.SystemColors.Control
-        Me.Side1Label.Cursor = System.Windows.Forms.Cursors.Default
-        Me.Side1Label.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Side1Label.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.Side1Label.Location = New System.Drawing.Point(15, 82)
-        Me.Side1Label.Name = "labS1"
-        Me.Side1Label.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.Side1Label.Size = New System.Drawing.Size(254, 17)
-        Me.Side1Label.TabIndex = 16
-        Me.Side1Label.Text = "Output Feature Class :"
-        Me.Side1Label.Visible = False
+        Me.OutputLabel.BackColor = System.Drawing.SystemColors.Control
+        Me.OutputLabel.Cursor = System.Windows.Forms.Cursors.Default
+        Me.OutputLabel.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.OutputLabel.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.OutputLabel.Location = New System.Drawing.Point(15, 82)
+        Me.OutputLabel.Name = "labS1"
+        Me.OutputLabel.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.OutputLabel.Size = New System.Drawing.Size(254, 17)
+        Me.OutputLabel.TabIndex = 16
+        Me.OutputLabel.Text = "Output Feature Class :"
+        Me.OutputLabel.Visible = False
         '
-        'Side0Label
+        'LayerPromptLabel
         '
-        Me.Side0Label.BackColor = System.Drawing.SystemColors.Control
-        Me.Side0Label.Cursor = System.Windows.Forms.Cursors.Default
-        Me.Side0Label.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Side0Label.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.Side0Label.Location = New System.Drawing.Point(15, 25)
-        Me.Side0Label.Name = "labS0"
-        Me.Side0Label.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.Side0Label.Size = New System.Drawing.Size(220, 17)
-        Me.Side0Label.TabIndex = 15
-        Me.Side0Label.Text = "Select Grid [Surface] Layer :"
+        Me.LayerPromptLabel.BackColor = System.Drawing.SystemColors.Control
+        Me.LayerPromptLabel.Cursor = System.Windows.Forms.Cursors.Default
+        Me.LayerPromptLabel.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.LayerPromptLabel.ForeColor = System.Drawing.SystemColors.ControlText
+        Me.LayerPromptLabel.Location = New System.Drawing.Point(15, 25)
+        Me.LayerPromptLabel.Name = "labS0"
+        Me.LayerPromptLabel.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.LayerPromptLabel.Size = New System.Drawing.Size(220, 17)
+        Me.LayerPromptLabel.TabIndex = 15
+        Me.LayerPromptLabel.Text = "Select Grid [Surface] Layer :"
         '
         'frmETG_TIN2EdgesNodes
         '
@@ -194,9 +194,9 @@ Partial Class frmETG_TIN2EdgesNodes
     Public WithEvents cmdResultShape As System.Windows.Forms.Button
     Public WithEvents txtResult As System.Windows.Forms.TextBox
     Public WithEvents LayerComboBox As System.Windows.Forms.ComboBox
-    Public WithEvents Side1Label As System.Windows.Forms.Label
-    Public WithEvents Side0Label As System.Windows.Forms.Label
-    Friend WithEvents TypeCheckBox As System.Windows.Forms.CheckBox
+    Public WithEvents OutputLabel As System.Windows.Forms.Label
+    Public WithEvents LayerPromptLabel As System.Windows.Forms.Label
+    Friend WithEvents ZValuesCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents TypeLabel As System.Windows.Forms.Label
     Friend WithEvents TypeComboBox As System.Windows.Forms.ComboBox
 

@@ -238,7 +238,7 @@ Public Class frmETG_TIN2EdgesNodes
 
             End If
 
-            bOutPutZ = Me.TypeCheckBox.Checked
+            bOutPutZ = Me.ZValuesCheckBox.Checked
 
             ' The type string picks the TIN or GRID branch. If it matches neither, pFC stays
             ' Nothing and the error path below runs.
@@ -380,10 +380,10 @@ Public Class frmETG_TIN2EdgesNodes
     '=================================================================================================
     '
     Private Sub LayerComboBox_selChange(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LayerComboBox.SelectedIndexChanged
-        Me.Side1Label.Visible = True
+        Me.OutputLabel.Visible = True
         Me.txtResult.Visible = True
         Me.cmdResultShape.Visible = True
-        Me.TypeCheckBox.Visible = True
+        Me.ZValuesCheckBox.Visible = True
 
         ' Edges-only mode has no node type to choose, so the type label and combo stay hidden.
         If m_sFun <> ES.ETStringTable.et_TIN2Edges Then
