@@ -187,7 +187,7 @@ Public Class frmETG_CleanBoundaries
             If LookupTables2.ET_GridInfoADO(dispo, Nothing) = False Then
                 rissi.ResultLabel.Text = dispo
                 rissi.StartPosition = FormStartPosition.Manual
-                rissi.Left = CInt(Me.Left - 20)
+                rissi.Left = Me.Left - 20
                 rissi.Top = Me.Top - 20
                 rissi.Owner = Me.Owner
                 rissi.ShowDialog()

@@ -196,7 +196,7 @@ Public Class frmETG_InterpolateContours
 
             dZBase = CDbl(Me.BaseTextBox.Text)
             dZInterval = CDbl(Me.IntervalTextBox.Text)
-            bZ = CBool(Me.ZCheckBox.Checked)
+            bZ = Me.ZCheckBox.Checked
 
             Dim strProgressBar As String = String.Empty
 

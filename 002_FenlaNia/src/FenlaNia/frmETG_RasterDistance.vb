@@ -342,7 +342,7 @@ Public Class frmETG_RasterDistance
   Private Sub Check()
 
     ' Only gates Next on the output page; Finish is handled by CheckWizard0.
-    If CInt(LayerComboBox.SelectedIndex) < 0 Then
+    If LayerComboBox.SelectedIndex < 0 Then
       MainWizard.CurrentPage.NextEnabled = False
       Exit Sub
     End If

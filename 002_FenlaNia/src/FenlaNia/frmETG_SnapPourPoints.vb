@@ -141,7 +141,7 @@ Public Class frmETG_SnapPourPoints
         'Get User Entered Information
         Dim SnapPourPoint As ESRI.ArcGIS.Geodatabase.IFeatureClass
         ' The form caption, not a layer name, labels the log entries and titles the result window.
-        Dim InputClass As String = CStr(Me.Text)
+        Dim InputClass As String = Me.Text
         Dim OutputName As String
         ' The selected point layer name is looked up below as the layer whose points get snapped.
         Dim OutputClass As String = cmbLay.Text

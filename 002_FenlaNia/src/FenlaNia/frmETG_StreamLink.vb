@@ -145,7 +145,7 @@ Public Class frmETG_StreamLink
             If Len(Trim(LayerComboBox.Text)) > 0 Then
                 pLayer = ET_GetRasterLayer(LayerComboBox.Text)
                 If pLayer Is Nothing Then Exit Sub
-                pFlowdirD8 = ETG_RasterDatasetFromLayer(CType(pLayer, IRasterLayer))
+                pFlowdirD8 = ETG_RasterDatasetFromLayer(pLayer)
                 If pFlowdirD8 Is Nothing Then
                     Exit Sub
                 End If
@@ -160,7 +160,7 @@ Public Class frmETG_StreamLink
                 If pRasterLayer Is Nothing Then Exit Sub
 
                 'Get the selected stream raster ds
-                pStreamRaster = ETG_RasterDatasetFromLayer(CType(pRasterLayer, IRasterLayer))
+                pStreamRaster = ETG_RasterDatasetFromLayer(pRasterLayer)
                 If pStreamRaster Is Nothing Then Exit Sub
             End If
 
@@ -254,7 +254,7 @@ Public Class frmETG_StreamLink
         pD8Layer = ET_GetRasterLayer(LayerComboBox.Text)
         If pD8Layer Is Nothing Then Exit Sub
 
-        pD8Raster = ETG_RasterDatasetFromLayer(CType(pD8Layer, IRasterLayer))
+        pD8Raster = ETG_RasterDatasetFromLayer(pD8Layer)
 
         If pD8Raster Is Nothing Then Exit Sub
 

@@ -84,7 +84,7 @@ Public Class frmETG_ZonalStatistics
 
     Private Sub frmETG_ZonalStatistics_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
-        Dim KeyCode As Keys = CType(e.KeyCode, Keys)
+        Dim KeyCode As Keys = e.KeyCode
 
         Select Case KeyCode
 

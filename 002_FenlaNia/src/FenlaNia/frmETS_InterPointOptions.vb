@@ -193,7 +193,7 @@ Public Class frmETS_InterPointOptions
             workProfile.symbol.labelBackground = LabelBackButton.BackColor
             workProfile.symbol.labelBorder = LabelLineButton.BackColor
             ' 8 marks labels as visible and 0 as hidden.
-            If CBool(LabelsCheckBox.Checked) Then
+            If LabelsCheckBox.Checked Then
                 workProfile.symbol.labelVisible = 8
             Else
                 workProfile.symbol.labelVisible = 0
