@@ -9,12 +9,12 @@ Friend Class WizardLauncherForm
     ''' </summary>
     Private activeRow As Integer = -1
     Private iniFile As String = MyServicesModule.Application.Info.DirectoryPath & EmbeddedResources.GetString(12139)
-    Private wizardPanel As New Dictionary(Of String, String)
+    Private wizardCategories As New Dictionary(Of String, String)
     Dim helpDisplay As Boolean
     Dim activeIndex As Integer = 1
     Dim activeCategory As String = EmbeddedResources.GetString(3047)
-    Dim buttonImageFive As Image = ImageResources.btn15
-    Dim buttonImageTwentyFive As Image = ImageResources.btn25
+    Dim buttonImageIdle As Image = ImageResources.btn15
+    Dim buttonImageActive As Image = ImageResources.btn25
     Dim buttonImageWhite As Image = ImageResources.btnGrey
 
     Dim ToolTip1 As New ToolTip
@@ -76,7 +76,7 @@ Friend Class WizardLauncherForm
                 ' Reset before and after filling the grid, so that no wizard counts as picked
                 ' until the user clicks one.
                 activeRow = -1
-                findForEvents(activeCategory)
+                fillWizardsGrid(activeCategory)
                 WizardsGrid.Dock = DockStyle.Fill
                 WizardsGrid.BringToFront()
                 WizardsGrid.Refresh()
@@ -150,7 +150,7 @@ Friend Class WizardLauncherForm
     ''' their name with their category.
     ''' </summary>
     Private Sub myLoadWizards()
-        wizardPanel.Clear()
+        wizardCategories.Clear()
         For Each pType As Type In GetType(WizardLauncherForm).Assembly.GetTypes()
             If Not pType.Name.StartsWith("frmETG_") OrElse Not GetType(Form).IsAssignableFrom(pType) OrElse pType.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
             Dim sName As String = pType.Name.Substring(7)
@@ -161,7 +161,7 @@ Friend Class WizardLauncherForm
                     Exit For
                 End If
             Next
-            wizardPanel(sName) = sCategory
+            wizardCategories(sName) = sCategory
         Next
     End Sub
 
@@ -174,9 +174,9 @@ Friend Class WizardLauncherForm
         If iIndex < 1 OrElse iIndex > arrButtons.Length Then Exit Sub
         For i As Integer = 0 To arrButtons.Length - 1
             If i = iIndex - 1 Then
-                arrButtons(i).BackgroundImage = buttonImageTwentyFive
+                arrButtons(i).BackgroundImage = buttonImageActive
             Else
-                arrButtons(i).BackgroundImage = buttonImageFive
+                arrButtons(i).BackgroundImage = buttonImageIdle
             End If
         Next
         activeIndex = iIndex
@@ -184,10 +184,10 @@ Friend Class WizardLauncherForm
     End Sub
 
     ' Fills the grid with the wizards of the category, by name.
-    Private Sub findForEvents(ByVal sCategory As String)
+    Private Sub fillWizardsGrid(ByVal sCategory As String)
         Dim lstNames As New List(Of String)
         WizardsGrid.Rows.Clear()
-        For Each pWizard As KeyValuePair(Of String, String) In wizardPanel
+        For Each pWizard As KeyValuePair(Of String, String) In wizardCategories
             If pWizard.Value = sCategory Then lstNames.Add(pWizard.Key)
         Next
         lstNames.Sort()
@@ -202,7 +202,7 @@ Friend Class WizardLauncherForm
             PolylinesButton.Click, PolygonsButton.Click, ConvertButton.Click
         handleBtns(Array.IndexOf(CategoryButtons(), sender) + 1)
         activeRow = -1
-        findForEvents(activeCategory)
+        fillWizardsGrid(activeCategory)
     End Sub
 
     ' A click on a row chooses its wizard; a click on its Run cell also opens it.
