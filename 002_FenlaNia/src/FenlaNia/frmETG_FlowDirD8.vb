@@ -48,9 +48,9 @@ Public Class frmETG_FlowDirD8
     End Select
   End Sub
 
-  Private Sub labS2_Click() Handles SetupWizard.HelpClick
+  Private Sub SetupWizard_HelpClick() Handles SetupWizard.HelpClick
     HelpBrowser.ET_ShowHelp(Me.Handle.ToInt32, "FenlaNia.chm>10052")
-  End Sub 'labS2_Click
+  End Sub 'SetupWizard_HelpClick
 
   Private Sub cmdCancel_Click() Handles SetupWizard.CancelClick
     Dim intAnswer As Integer

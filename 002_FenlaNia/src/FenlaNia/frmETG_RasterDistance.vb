@@ -373,8 +373,8 @@ Public Class frmETG_RasterDistance
   End Sub
 #End Region
 
-#Region "Class: frmETG_RasterDistance | Sub:  txtDataField_TextChanged"
-  Private Sub txtDataField_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FieldComboBox.SelectedIndexChanged
+#Region "Class: frmETG_RasterDistance | Sub:  FieldComboBox_SelectedIndexChanged"
+  Private Sub FieldComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FieldComboBox.SelectedIndexChanged
     Call CheckWizard0()
   End Sub
 #End Region

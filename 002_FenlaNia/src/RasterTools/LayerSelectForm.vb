@@ -31,7 +31,7 @@ Friend Class LayerSelectForm
     ''' The list is rebuilt on every drop-down so it shows the focus map's current layers. Clearing
     ''' it first prevents duplicates, and each item index matches the layer index at that moment.
     ''' </summary>
-    Private Sub cmbLayer_Enter(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LayerComboBox.DropDown
+    Private Sub cmbLayer_DropDown(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles LayerComboBox.DropDown
         Try
             If LayerComboBox.Items.Count <> 0 Then
                 LayerComboBox.Items.Clear()
