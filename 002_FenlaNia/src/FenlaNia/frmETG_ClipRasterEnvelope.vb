@@ -407,8 +407,7 @@ Public Class frmETG_ClipRasterEnvelope
 
 
     Private Sub cmbFormat_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbFormat.SelectedIndexChanged
-        Dim sNewFormat As String = TempRasterManager.ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
-        txtResult.Text = sNewFormat
+        txtResult.Text = TempRasterManager.ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
     End Sub
     ''' <summary>
     ''' Typing is suppressed, so the format can only be chosen from the list, and

@@ -343,8 +343,7 @@ Public Class frmETG_Density
                 Dim curExt As String = FileName.Substring(Len(FileName) - 4)
                 Dim chkExt As Integer = InStr(curExt, ".")
                 If chkExt = 0 Then
-                    Dim NewName As String = RasterTools.TempRasterManager.ETG_ChangeRasterFormat(FileName, ET_ERDAS)
-                    txtResult.Text = NewName
+                    txtResult.Text = RasterTools.TempRasterManager.ETG_ChangeRasterFormat(FileName, ET_ERDAS)
                     Me.cmbFormat.Text = ET_ERDAS
                 Else
                     Me.cmbFormat.Text = layType

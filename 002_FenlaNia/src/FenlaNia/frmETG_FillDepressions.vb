@@ -237,8 +237,7 @@ Public Class frmETG_FillDepressions
                             Dim sext As String = selectedfullname.Substring(Len(selectedfullname) - 4)
                             Dim pos As Integer = InStr(sext, "img", CompareMethod.Text)
                             If pos = 0 Then
-                                Dim newname As String = TempRasterManager.ETG_ChangeRasterFormat(selectedfullname, modErrorTexts.c_ErrGDB)
-                                Me.txtResult.Text = newname
+                                Me.txtResult.Text = TempRasterManager.ETG_ChangeRasterFormat(selectedfullname, modErrorTexts.c_ErrGDB)
                                 Me.cmbFormat.Text = modErrorTexts.c_ErrGDB
                             Else
                                 Me.cmbFormat.Text = selectedtype
@@ -270,8 +269,7 @@ Public Class frmETG_FillDepressions
     End Sub 'CheckEnabling
 
     Private Sub cmbFormat_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmbFormat.SelectedIndexChanged
-        Dim tmpstring As String = TempRasterManager.ETG_ChangeRasterFormat(Me.txtResult.Text, Me.cmbFormat.Text)
-        Me.txtResult.Text = tmpstring
+        Me.txtResult.Text = TempRasterManager.ETG_ChangeRasterFormat(Me.txtResult.Text, Me.cmbFormat.Text)
     End Sub 'cmbFormat_SelectedIndexChanged
 
     Private Sub cmbFormat_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles cmbFormat.KeyPress

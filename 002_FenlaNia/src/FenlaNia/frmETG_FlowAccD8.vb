@@ -322,8 +322,7 @@ Public Class frmETG_FlowAccD8
                ' and TIFF is selected.
                sExt = sResult.Substring(Len(sResult) - 4)
                If InStr(sExt, "DotTif") = 0 Then
-                  Dim sFileName As String = TempRasterManager.ETG_ChangeRasterFormat(sResult, "TIFF")
-                  txtResult.Text = sFileName
+                  txtResult.Text = TempRasterManager.ETG_ChangeRasterFormat(sResult, "TIFF")
                   cmbFormat.Text = "TIFF"
                Else
                   ' Setting cmbFormat.Text to a listed item selects it and raises

@@ -346,8 +346,7 @@ Public Class frmETG_FlowAccDinf
 
     Private Sub cmbFormat_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmbFormat.SelectedIndexChanged
         ' Changing the format rewrites the extension of the output path already entered.
-        Dim strFile As String = TempRasterManager.ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
-        txtResult.Text = strFile
+        txtResult.Text = TempRasterManager.ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
     End Sub
     '-------------------------------------------------------------------------
     '-- Enable or disable next button

@@ -260,8 +260,7 @@ Public Class frmETG_FlowDirD8
       ' so the name is converted to Grid; "out.img" keeps its extension and reported format.
       Dim strSuffix As String = strResult.Substring(Math.Max(0, Len(strResult) - 4))
       If InStr(strSuffix, ".") = 0 Then
-        Dim strFullName As String = TempRasterManager.ETG_ChangeRasterFormat(strResult, "Grid")
-        txtResult.Text = strFullName
+        txtResult.Text = TempRasterManager.ETG_ChangeRasterFormat(strResult, "Grid")
         cmbFormat.Text = "Grid"
       Else
         cmbFormat.Text = strLayerFormat

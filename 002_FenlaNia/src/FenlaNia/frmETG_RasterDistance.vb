@@ -320,8 +320,7 @@ Public Class frmETG_RasterDistance
       Dim sRight As String = Strings.Right(sFilename, 4)
       Dim pos As Integer = InStr(sRight, ".")
       If pos = 0 Then
-        Dim sNewName As String = ETG_ChangeRasterFormat(sFilename, LRS(67400))
-        txtResult.Text = sNewName
+        txtResult.Text = ETG_ChangeRasterFormat(sFilename, LRS(67400))
         cmbFormat.Text = LRS(67400)
       Else
         ' Setting Text can select a list item and fire cmbFormat_SelectedIndexChanged, which
@@ -445,8 +444,7 @@ Public Class frmETG_RasterDistance
   ''' Keeps the output name's format suffix in step with the chosen format.
   ''' </summary>
   Private Sub cmbFormat_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmbFormat.SelectedIndexChanged
-    Dim sNewName As String = ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
-    txtResult.Text = sNewName
+    txtResult.Text = ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
 
   End Sub
 #End Region

@@ -344,9 +344,7 @@ Public Class frmETG_RasterVolumePg
 
                             If InStr(sLastExt, ".") = 0 Then 'Validate Dataset type
                                 'build raster name
-                                Dim sNewFullResultName As String = TempRasterManager.ETG_ChangeRasterFormat(sFullResultName, g_oMsg.FORMAT_GRID)
-
-                                txtResult.Text = sNewFullResultName
+                                txtResult.Text = TempRasterManager.ETG_ChangeRasterFormat(sFullResultName, g_oMsg.FORMAT_GRID)
                                 cmbFormat.Text = g_oMsg.FORMAT_GRID
                             Else
                                 ' cmbFormat keeps the default DropDown style, so its Text can hold
@@ -441,8 +439,7 @@ Public Class frmETG_RasterVolumePg
 
     Private Sub cmbFormat_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbFormat.SelectedIndexChanged
         ' Each format change rewrites the output path to match the chosen format.
-        Dim sCurrentRaster As String = TempRasterManager.ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
-        txtResult.Text = sCurrentRaster
+        txtResult.Text = TempRasterManager.ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
     End Sub
 
     Private Sub cmbRasterLay_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbRasterLay.SelectedIndexChanged

@@ -394,8 +394,7 @@ Public Class frmETG_StreamLink
     ''' cmbFormat.Text to a listed item, because that selects the item.
     ''' </summary>
     Private Sub cmbFormat_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbFormat.SelectedIndexChanged
-        Dim sCheckName As String = ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
-        txtResult.Text = sCheckName
+        txtResult.Text = ETG_ChangeRasterFormat(txtResult.Text, cmbFormat.Text)
     End Sub
 End Class 
 End Namespace

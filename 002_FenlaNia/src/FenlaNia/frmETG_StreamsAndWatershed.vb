@@ -447,8 +447,7 @@ leave:      frmChangeName.StartPosition = System.Windows.Forms.FormStartPosition
                 ' A path without DOT_TIF in its last four characters is rewritten to the first
                 ' format.
                 If InStr(strExtension, DOT_TIF) = 0 Then
-                    Dim strResult As String = TempRasterManager.ETG_ChangeRasterFormat(strGetRasterResult, FORMAT_FIRST_CHOICE)
-                    txtWatershed.Text = strResult
+                    txtWatershed.Text = TempRasterManager.ETG_ChangeRasterFormat(strGetRasterResult, FORMAT_FIRST_CHOICE)
                     cmbFormat.Text = FORMAT_FIRST_CHOICE
                 Else
                     cmbFormat.Text = strFormat
@@ -464,8 +463,7 @@ leave:      frmChangeName.StartPosition = System.Windows.Forms.FormStartPosition
     Private Sub cmbFormat_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmbFormat.SelectedIndexChanged
         ' Selecting a format rewrites the path in txtWatershed to match. Setting cmbFormat.Text to
         ' a listed item in cmdRaster_Click also selects it.
-        Dim path As String = TempRasterManager.ETG_ChangeRasterFormat(txtWatershed.Text, cmbFormat.Text)
-        txtWatershed.Text = path
+        txtWatershed.Text = TempRasterManager.ETG_ChangeRasterFormat(txtWatershed.Text, cmbFormat.Text)
     End Sub
 
     ''' <summary>
