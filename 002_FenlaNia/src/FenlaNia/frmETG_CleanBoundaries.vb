@@ -180,18 +180,18 @@ Public Class frmETG_CleanBoundaries
             Dim dispo As String
             dispo = String.Empty
             '
-            Dim rissi As New ResultLogForm
-            rissi.Text = nomeForm
+            Dim frmResult As New ResultLogForm
+            frmResult.Text = nomeForm
             ' On False, dispo is shown as the reason and the wizard closes without cleaning
             ' anything. This result window is placed 20 pixels up and left of the wizard.
             If LookupTables2.ET_GridInfoADO(dispo, Nothing) = False Then
-                rissi.ResultLabel.Text = dispo
-                rissi.StartPosition = FormStartPosition.Manual
-                rissi.Left = Me.Left - 20
-                rissi.Top = Me.Top - 20
-                rissi.Owner = Me.Owner
-                rissi.ShowDialog()
-                rissi.Dispose()
+                frmResult.ResultLabel.Text = dispo
+                frmResult.StartPosition = FormStartPosition.Manual
+                frmResult.Left = Me.Left - 20
+                frmResult.Top = Me.Top - 20
+                frmResult.Owner = Me.Owner
+                frmResult.ShowDialog()
+                frmResult.Dispose()
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -207,26 +207,26 @@ Public Class frmETG_CleanBoundaries
                 ' this is slow but safe (in past it used to crash!!!)
                 ' moved into an independent function
                 TempRasterManager.ET_AddRasterLayerToMap(Flname, rastResult, iMap)
-                rissi.ResultLabel.Text = "Cleaning Boundaries completed"
+                frmResult.ResultLabel.Text = "Cleaning Boundaries completed"
                 LogFile.ET_WriteLogEntry("Cleaning Boundaries completed", nomeForm, True)
                 LogFile.ET_WriteLogEntry("", "", False)
             Else
                 If dispo = String.Empty Then
-                    rissi.ResultLabel.Text = "Some error occurred while cleaning boundaries"
+                    frmResult.ResultLabel.Text = "Some error occurred while cleaning boundaries"
                 Else
-                    rissi.ResultLabel.Text = dispo
+                    frmResult.ResultLabel.Text = dispo
                 End If
                 ' The version string is prefixed only on the failure entry.
                 LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & "Some error occurred while cleaning boundaries: " & dispo, nomeForm, True)
                 LogFile.ET_WriteLogEntry("", "", False)
             End If
             '
-            rissi.StartPosition = FormStartPosition.Manual
-            rissi.Left = Me.Left
-            rissi.Top = Me.Top
-            rissi.Owner = Me.Owner
-            rissi.ShowDialog()
-            rissi.Dispose()
+            frmResult.StartPosition = FormStartPosition.Manual
+            frmResult.Left = Me.Left
+            frmResult.Top = Me.Top
+            frmResult.Owner = Me.Owner
+            frmResult.ShowDialog()
+            frmResult.Dispose()
 
             Me.Close()
             Me.Finalize()

@@ -180,25 +180,25 @@ Public Class frmETG_Density
 
             Dim Msg As String
             Msg = String.Empty
-            Dim dLYRs As New RasterTools.ResultLogForm
-            dLYRs.Text = sAPPName
+            Dim frmResult As New RasterTools.ResultLogForm
+            frmResult.Text = sAPPName
             Dim proceed As Boolean
             ' A False result ends the run before any log entry or computation. The result form
             ' shows Msg, and the wizard then closes.
             proceed = RasterTools.LookupTables2.ET_UserAbort(Msg, Nothing)
             If proceed = False Then
-                dLYRs.ResultLabel.Text = Msg
+                frmResult.ResultLabel.Text = Msg
 
-                dLYRs.StartPosition = FormStartPosition.Manual
-                dLYRs.Left = Me.Left - 20
-                dLYRs.Top = Me.Top - 20
-                dLYRs.Owner = Me.Owner
+                frmResult.StartPosition = FormStartPosition.Manual
+                frmResult.Left = Me.Left - 20
+                frmResult.Top = Me.Top - 20
+                frmResult.Owner = Me.Owner
                 'Showing the new form modally with the class object as its owner will make
                 'both the wizard dialog and the new form behave as a "Form Set"
                 ' This way the wizard form acts as a parent form for our new form.
                 Dim resp As System.Windows.Forms.DialogResult
-                resp = dLYRs.ShowDialog()
-                dLYRs.Dispose()
+                resp = frmResult.ShowDialog()
+                frmResult.Dispose()
 
                 Me.Close()
                 ' Dispose of this form.
@@ -220,7 +220,7 @@ Public Class frmETG_Density
             Dim sFormat As String
             If sGRF IsNot Nothing Then
                 RasterTools.TempRasterManager.ET_AddRasterLayerToMap(path, sGRF, tdapMap)
-                dLYRs.ResultLabel.Text = ET_sucessMsg
+                frmResult.ResultLabel.Text = ET_sucessMsg
                 'Write to Log file
                 sEntry = MsgSuccess
                 AddToMap = True
@@ -233,9 +233,9 @@ Public Class frmETG_Density
             Else
                 ' An empty Msg falls back to the generic unsuccessful text.
                 If Msg = String.Empty Then
-                    dLYRs.ResultLabel.Text = ET_UnSuccessful
+                    frmResult.ResultLabel.Text = ET_UnSuccessful
                 Else
-                    dLYRs.ResultLabel.Text = Msg
+                    frmResult.ResultLabel.Text = Msg
                 End If
                 'Write to Log file
                 sFormat = RasterTools.ArcGisHelpers.ET_GetVerString() & " - " & Msg
@@ -246,16 +246,16 @@ Public Class frmETG_Density
                 AddToMap = False
                 RasterTools.LogFile.ET_WriteLogEntry(sFormat, sEntry, AddToMap)
             End If
-            dLYRs.StartPosition = FormStartPosition.Manual
-            dLYRs.Left = Me.Left
-            dLYRs.Top = Me.Top
-            dLYRs.Owner = Me.Owner
+            frmResult.StartPosition = FormStartPosition.Manual
+            frmResult.Left = Me.Left
+            frmResult.Top = Me.Top
+            frmResult.Owner = Me.Owner
             'Showing the new form modally with the class object as its owner will make
             'both the wizard dialog and the new form behave as a "Form Set"
             ' This way the wizard form acts as a parent form for our new form.
             Dim Response2 As System.Windows.Forms.DialogResult
-            Response2 = dLYRs.ShowDialog()
-            dLYRs.Dispose()
+            Response2 = frmResult.ShowDialog()
+            frmResult.Dispose()
 
             Me.Close()
             ' Dispose of this form.

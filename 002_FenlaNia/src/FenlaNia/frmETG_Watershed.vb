@@ -212,22 +212,22 @@ Public Class frmETG_Watershed
 
             sNewFDOutput = String.Empty
 
-            Dim pETFD As New ResultLogForm
-            pETFD.Text = sCaption
+            Dim frmResult As New ResultLogForm
+            frmResult.Text = sCaption
 
 
             ' When this returns False, sNewFDOutput holds the text to show. The dialog closes
             ' without building a raster, with the log placed 20 pixels up and left of this form.
             If Not LookupTables2.ETG_GP_WatershedModule(sNewFDOutput, Nothing) Then
 
-                pETFD.ResultLabel.Text = sNewFDOutput
-                pETFD.StartPosition = FormStartPosition.Manual
-                pETFD.Left = Me.Left - 20
-                pETFD.Top = Me.Top - 20
-                pETFD.Owner = Owner
+                frmResult.ResultLabel.Text = sNewFDOutput
+                frmResult.StartPosition = FormStartPosition.Manual
+                frmResult.Left = Me.Left - 20
+                frmResult.Top = Me.Top - 20
+                frmResult.Owner = Owner
                 Dim Rst As DialogResult
-                Rst = pETFD.ShowDialog()
-                pETFD.Dispose()
+                Rst = frmResult.ShowDialog()
+                frmResult.Dispose()
 
                 Me.Close()
                 Me.Finalize()
@@ -248,7 +248,7 @@ Public Class frmETG_Watershed
             If Not pNewBasinRasterDS Is Nothing Then ''success
                 TempRasterManager.ET_AddRasterLayerToMap(sOutputName, pNewBasinRasterDS, pMap)
 
-                pETFD.ResultLabel.Text = "ET_Success"
+                frmResult.ResultLabel.Text = "ET_Success"
 
                 LogFile.ET_WriteLogEntry("Creating Watershed Basin", sCaption, True)
                 LogFile.ET_WriteLogEntry("Sucess", "", False)
@@ -257,11 +257,11 @@ Public Class frmETG_Watershed
                 ' A specific failure text from the creation call takes precedence over the generic
                 ' one.
                 If sNewFDOutput <> String.Empty Then
-                    pETFD.ResultLabel.Text = sNewFDOutput
+                    frmResult.ResultLabel.Text = sNewFDOutput
 
                 Else
 
-                    pETFD.ResultLabel.Text = "ETG_WSP_Failed"
+                    frmResult.ResultLabel.Text = "ETG_WSP_Failed"
                 End If
 
 
@@ -271,13 +271,13 @@ Public Class frmETG_Watershed
 
             End If
 
-            pETFD.StartPosition = FormStartPosition.Manual
-            pETFD.Left = Me.Left
-            pETFD.Top = Me.Top
-            pETFD.Owner = Owner
+            frmResult.StartPosition = FormStartPosition.Manual
+            frmResult.Left = Me.Left
+            frmResult.Top = Me.Top
+            frmResult.Owner = Owner
             Dim pETResult As DialogResult
-            pETResult = pETFD.ShowDialog()
-            pETFD.Dispose()
+            pETResult = frmResult.ShowDialog()
+            frmResult.Dispose()
 
             Me.Close()
             Me.Finalize()
