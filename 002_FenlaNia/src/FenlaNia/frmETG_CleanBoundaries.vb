@@ -254,13 +254,13 @@ Public Class frmETG_CleanBoundaries
     End Sub
 
     Private Sub cmdResultShape_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdResultShape.Click
-        Dim natro As Boolean
+        Dim bExists As Boolean
         Dim lpFilename As String
-        Dim ishp As String
+        Dim sMessage As String
         Dim tipo As String
         Dim Buffer As String
         Buffer = String.Empty
-        ishp = String.Empty
+        sMessage = String.Empty
         lpFilename = String.Empty
         tipo = String.Empty
         '
@@ -271,9 +271,9 @@ Public Class frmETG_CleanBoundaries
         End If
         '
         ' get the user's folder choice
-        Buffer = TempRasterManager.ETG_GetUserRasterName("clean", lpFilename, Buffer, tipo, natro, ishp, Me)
+        Buffer = TempRasterManager.ETG_GetUserRasterName("clean", lpFilename, Buffer, tipo, bExists, sMessage, Me)
         '
-        If ishp <> "OK" Then
+        If sMessage <> "OK" Then
             txtResult.Text = String.Empty
         ElseIf Buffer = String.Empty Then
             txtResult.Text = String.Empty

@@ -113,7 +113,7 @@ Public Class frmETG_FlowAccDinf
         Dim pFlowAccLayer As ESRI.ArcGIS.Carto.IRasterLayer
         Dim pFlowDirGrid As ESRI.ArcGIS.Geodatabase.IRasterDataset2
         Dim pD8FlowAccGrid As ESRI.ArcGIS.Geodatabase.IRasterDataset2
-        Dim bolA As Boolean
+        Dim bExists As Boolean
         Dim strWork As String
         Dim pProgress As ResultLogForm
 
@@ -135,9 +135,9 @@ Public Class frmETG_FlowAccDinf
         Dim strPath As String = String.Empty
         Dim strName As String = String.Empty
         Dim strFormat As String = String.Empty
-        bolA = False
+        bExists = False
         ' Check if a path was specified by user
-        strTempRaster = TempRasterManager.ETG_IsValidRasterName(strResultLay, strPath, strName, strFormat, bolA, True)
+        strTempRaster = TempRasterManager.ETG_IsValidRasterName(strResultLay, strPath, strName, strFormat, bExists, True)
 
         Try
             If strTempRaster <> gcOK Then
