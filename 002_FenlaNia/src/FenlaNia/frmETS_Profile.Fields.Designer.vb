@@ -73,15 +73,15 @@ Partial Class frmETS_Profile
     Friend WithEvents ShowCrossSectionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ShowOnLayoutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ShowOverheadToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gwa As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gwr As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gxa As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gxj As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gxt As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gxu As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gxv As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gxw As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents gyo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SampleDistanceMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportSurfaceDataMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AddLayerProfileMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AddSurfaceProfileMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveProfileInLayerMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveProfileAsNewLayerMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShowProfileDataMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportChartImageMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StatisticsMenuItem As System.Windows.Forms.ToolStripMenuItem
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -17,7 +17,7 @@ Partial Public Class frmETS_Profile
   ''' adds the chosen profile.
   ''' </summary>
   Private Sub AddSurfaceProfileClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gxj.Click
+Handles AddSurfaceProfileMenuItem.Click
 
     Try
       'Choices : add a surface
@@ -107,7 +107,7 @@ Handles gxj.Click
   ''' layers give points with heights.
   ''' </summary>
   Private Sub AddLayerProfileClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gxa.Click
+Handles AddLayerProfileMenuItem.Click
 
     Dim itemName As String
     Try
@@ -272,7 +272,7 @@ Handles gxa.Click
   ''' Only point and polyline layers are offered as targets.
   ''' </summary>
   Private Sub SaveToLayerClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gxt.Click
+Handles SaveProfileInLayerMenuItem.Click
 
     Try
       Dim pFCList As New List(Of ESRI.ArcGIS.Geometry.esriGeometryType)
@@ -309,7 +309,7 @@ Handles gxt.Click
   ''' Saves profile data to a new layer. The dialog gets the surface entries and the current line.
   ''' </summary>
   Private Sub SaveNewLayerClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gxu.Click
+Handles SaveProfileAsNewLayerMenuItem.Click
 
     Try
       Dim dSave As frmETS_SaveNewLayer = New frmETS_SaveNewLayer(Me)
@@ -333,7 +333,7 @@ Handles gxu.Click
   ''' The dialog receives only surface-type entries and the current line.
   ''' </summary>
   Private Sub ShowSaveDataDialog(ByVal a As Object, ByVal b As EventArgs) _
-Handles gxv.Click
+Handles ShowProfileDataMenuItem.Click
     Try
       Dim dSave As frmETS_SaveData = New frmETS_SaveData(Me)
       For Each ldef In Me.cControl.colNames
@@ -357,7 +357,7 @@ Handles gxv.Click
   ''' Statistics are offered only for surface-type entries.
   ''' </summary>
   Private Sub ShowStatsClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gyo.Click
+Handles StatisticsMenuItem.Click
     Try
       Dim dStats As frmETS_Stats = New frmETS_Stats(Me)
       For Each ldef In Me.cControl.colNames
@@ -382,7 +382,7 @@ Handles gyo.Click
   ''' extension.
   ''' </summary>
   Private Sub ExportImageClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gxw.Click
+Handles ExportChartImageMenuItem.Click
 
     Dim bmp As Bitmap = Nothing
     Try
@@ -501,7 +501,7 @@ Handles LosSettingsMenu.Click
   End Sub
 
   Private Sub SampleDistanceClick(ByVal a As Object, ByVal b As EventArgs) _
-Handles gwa.Click
+Handles SampleDistanceMenuItem.Click
 
     Try
       Dim dSample As frmETS_SampleDistance = New frmETS_SampleDistance
@@ -544,7 +544,7 @@ Handles gwa.Click
   ''' Opens the same save-data dialog as ShowSaveDataDialog, from a different control.
   ''' </summary>
   Private Sub ShowSaveDataForSurfaces(ByVal a As Object, ByVal b As EventArgs) _
-Handles gwr.Click
+Handles ExportSurfaceDataMenuItem.Click
 
     Try
       Dim dSave As frmETS_SaveData = New frmETS_SaveData(Me)

@@ -81,16 +81,16 @@ Partial Class frmETS_Profile
         Me.ProfileColumn = New BrightIdeasSoftware.OLVColumn
         Me.ExportStatisticsMenu = New System.Windows.Forms.ToolStripMenuItem
         Me.OpenProjectMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.gxj = New System.Windows.Forms.ToolStripMenuItem
-        Me.gxa = New System.Windows.Forms.ToolStripMenuItem
-        Me.gxt = New System.Windows.Forms.ToolStripMenuItem
-        Me.gxu = New System.Windows.Forms.ToolStripMenuItem
-        Me.gxv = New System.Windows.Forms.ToolStripMenuItem
-        Me.gwr = New System.Windows.Forms.ToolStripMenuItem
-        Me.gxw = New System.Windows.Forms.ToolStripMenuItem
-        Me.gyo = New System.Windows.Forms.ToolStripMenuItem
+        Me.AddSurfaceProfileMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.AddLayerProfileMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.SaveProfileInLayerMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.SaveProfileAsNewLayerMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ShowProfileDataMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ExportSurfaceDataMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ExportChartImageMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.StatisticsMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ProfileToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem
-        Me.gwa = New System.Windows.Forms.ToolStripMenuItem
+        Me.SampleDistanceMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.AddLabelToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.CleanUpAxisToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ShowCrossSectionToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
@@ -122,7 +122,7 @@ Partial Class frmETS_Profile
         '
         'FileMenuItem
         '
-        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ViewMenuItem, Me.ProfileSeparator, Me.CloseMenuItem, Me.AboutMenuItem, Me.HelpMenuItem, Me.SeparatorFour2, Me.AdvancedMenuItem, Me.ColorsMenuItem, Me.SeparatorFive2, Me.SnapMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.ExportStatisticsMenu, Me.OpenProjectMenuItem, Me.gxj, Me.gxa, Me.gxt, Me.gxu, Me.gxv, Me.gwr, Me.gxw, Me.gyo, Me.ProfileToolStripMenuItem1, Me.DataMenuItem})
+        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ViewMenuItem, Me.ProfileSeparator, Me.CloseMenuItem, Me.AboutMenuItem, Me.HelpMenuItem, Me.SeparatorFour2, Me.AdvancedMenuItem, Me.ColorsMenuItem, Me.SeparatorFive2, Me.SnapMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.ExportStatisticsMenu, Me.OpenProjectMenuItem, Me.AddSurfaceProfileMenuItem, Me.AddLayerProfileMenuItem, Me.SaveProfileInLayerMenuItem, Me.SaveProfileAsNewLayerMenuItem, Me.ShowProfileDataMenuItem, Me.ExportSurfaceDataMenuItem, Me.ExportChartImageMenuItem, Me.StatisticsMenuItem, Me.ProfileToolStripMenuItem1, Me.DataMenuItem})
         Me.FileMenuItem.Name = "FileToolStripMenuItem"
         Me.FileMenuItem.Size = New System.Drawing.Size(35, 20)
         Me.FileMenuItem.Text = "File"
@@ -204,7 +204,7 @@ Partial Class frmETS_Profile
         '
         'ExportMenuItem
         '
-        Me.ExportMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ProfileSettingsMenu, Me.LosSettingsMenu, Me.PrintMenuItem, Me.gwa})
+        Me.ExportMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ProfileSettingsMenu, Me.LosSettingsMenu, Me.PrintMenuItem, Me.SampleDistanceMenuItem})
         Me.ExportMenuItem.Name = "ExportMenuItem"
         Me.ExportMenuItem.Size = New System.Drawing.Size(58, 20)
         Me.ExportMenuItem.Text = "ExportMenuItem"
@@ -658,53 +658,53 @@ Partial Class frmETS_Profile
         Me.OpenProjectMenuItem.Size = New System.Drawing.Size(259, 22)
         Me.OpenProjectMenuItem.Text = "Open Profile Project..."
         '
-        'gxj
+        'AddSurfaceProfileMenuItem
         '
-        Me.gxj.Name = "gxj"
-        Me.gxj.Size = New System.Drawing.Size(259, 22)
-        Me.gxj.Text = "Add Surface Profile..."
+        Me.AddSurfaceProfileMenuItem.Name = "gxj"
+        Me.AddSurfaceProfileMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.AddSurfaceProfileMenuItem.Text = "Add Surface Profile..."
         '
-        'gxa
+        'AddLayerProfileMenuItem
         '
-        Me.gxa.Name = "gxa"
-        Me.gxa.Size = New System.Drawing.Size(259, 22)
-        Me.gxa.Text = "Add Layer Profile..."
+        Me.AddLayerProfileMenuItem.Name = "gxa"
+        Me.AddLayerProfileMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.AddLayerProfileMenuItem.Text = "Add Layer Profile..."
         '
-        'gxt
+        'SaveProfileInLayerMenuItem
         '
-        Me.gxt.Name = "gxt"
-        Me.gxt.Size = New System.Drawing.Size(259, 22)
-        Me.gxt.Text = "Save Profile in Layer..."
+        Me.SaveProfileInLayerMenuItem.Name = "gxt"
+        Me.SaveProfileInLayerMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SaveProfileInLayerMenuItem.Text = "Save Profile in Layer..."
         '
-        'gxu
+        'SaveProfileAsNewLayerMenuItem
         '
-        Me.gxu.Name = "gxu"
-        Me.gxu.Size = New System.Drawing.Size(259, 22)
-        Me.gxu.Text = "Save Profile as New Layer..."
+        Me.SaveProfileAsNewLayerMenuItem.Name = "gxu"
+        Me.SaveProfileAsNewLayerMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SaveProfileAsNewLayerMenuItem.Text = "Save Profile as New Layer..."
         '
-        'gxv
+        'ShowProfileDataMenuItem
         '
-        Me.gxv.Name = "gxv"
-        Me.gxv.Size = New System.Drawing.Size(259, 22)
-        Me.gxv.Text = "Show Profile Data..."
+        Me.ShowProfileDataMenuItem.Name = "gxv"
+        Me.ShowProfileDataMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ShowProfileDataMenuItem.Text = "Show Profile Data..."
         '
-        'gwr
+        'ExportSurfaceDataMenuItem
         '
-        Me.gwr.Name = "gwr"
-        Me.gwr.Size = New System.Drawing.Size(259, 22)
-        Me.gwr.Text = "Export Surface Data..."
+        Me.ExportSurfaceDataMenuItem.Name = "gwr"
+        Me.ExportSurfaceDataMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ExportSurfaceDataMenuItem.Text = "Export Surface Data..."
         '
-        'gxw
+        'ExportChartImageMenuItem
         '
-        Me.gxw.Name = "gxw"
-        Me.gxw.Size = New System.Drawing.Size(259, 22)
-        Me.gxw.Text = "Export Chart Image..."
+        Me.ExportChartImageMenuItem.Name = "gxw"
+        Me.ExportChartImageMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ExportChartImageMenuItem.Text = "Export Chart Image..."
         '
-        'gyo
+        'StatisticsMenuItem
         '
-        Me.gyo.Name = "gyo"
-        Me.gyo.Size = New System.Drawing.Size(259, 22)
-        Me.gyo.Text = "Statistics..."
+        Me.StatisticsMenuItem.Name = "gyo"
+        Me.StatisticsMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.StatisticsMenuItem.Text = "Statistics..."
         '
         'ProfileToolStripMenuItem1
         '
@@ -712,11 +712,11 @@ Partial Class frmETS_Profile
         Me.ProfileToolStripMenuItem1.Size = New System.Drawing.Size(259, 22)
         Me.ProfileToolStripMenuItem1.Text = "Surface Statistics..."
         '
-        'gwa
+        'SampleDistanceMenuItem
         '
-        Me.gwa.Name = "gwa"
-        Me.gwa.Size = New System.Drawing.Size(259, 22)
-        Me.gwa.Text = "Sample Distance..."
+        Me.SampleDistanceMenuItem.Name = "gwa"
+        Me.SampleDistanceMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SampleDistanceMenuItem.Text = "Sample Distance..."
         '
         'AddLabelToolStripMenuItem
         '
