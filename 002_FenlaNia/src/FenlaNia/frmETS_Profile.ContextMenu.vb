@@ -140,7 +140,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub SetLabelPointsVisibility(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PageSetupMenuItem.Click
+    Private Sub SetLabelPointsVisibility(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LabelPointsMenuItem.Click
 
         Try
 
@@ -149,7 +149,7 @@ Partial Public Class frmETS_Profile
             Dim ps As ZalsaZo.profileSymbology
             ps = cControl.ColSymbology(dictName)
 
-            If Me.PageSetupMenuItem.Checked = True Then
+            If Me.LabelPointsMenuItem.Checked = True Then
                 ps.labelPoints = True
             Else
                 ps.labelPoints = False

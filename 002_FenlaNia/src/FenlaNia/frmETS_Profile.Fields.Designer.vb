@@ -4,11 +4,11 @@ Partial Class frmETS_Profile
 
     Friend WithEvents MainMenu As System.Windows.Forms.MenuStrip
     Friend WithEvents FileMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ViewMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents HelpMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToggleProfileListMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportToTxtMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ExportMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents PrintMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents CloseMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UpdateTableMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents OpenFileDialog As System.Windows.Forms.OpenFileDialog
     Friend WithEvents SaveProfileDialog As System.Windows.Forms.SaveFileDialog
     Friend WithEvents ProfileChart As FenlaNia.ZalsaZo.chartControl
@@ -18,23 +18,23 @@ Partial Class frmETS_Profile
     Friend WithEvents PanLeftButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents PanRightButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ChartContextMenu As System.Windows.Forms.ContextMenuStrip
-    Friend WithEvents ShowGridMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AddFeatureToLayerMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ContextSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents RefreshButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents SaveButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents LoadButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents ZoomMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ResetMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ScaleMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShowCrosshairsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CrosshairColorMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents UnitsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents LegendMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MarkersMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents TitleMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents StatusLabel As System.Windows.Forms.ToolStripLabel
-    Friend WithEvents PrintPreviewMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents PageSetupMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ColorsMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents FontMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ZoomInMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LabelPointsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveCurrentLayersMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PanMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolbarSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents SecondaryToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents CopyButton As System.Windows.Forms.ToolStripButton
@@ -42,7 +42,7 @@ Partial Class frmETS_Profile
     Friend WithEvents UndoButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents RedoButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents DeleteButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents AdvancedMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PrintCurrentViewMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ProfileTreeList As BrightIdeasSoftware.TreeListView
     Friend WithEvents ProfileColumn As BrightIdeasSoftware.OLVColumn
     Friend WithEvents TreeToolStrip As System.Windows.Forms.ToolStrip
@@ -52,15 +52,15 @@ Partial Class frmETS_Profile
     Friend WithEvents MoveDownButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents SelectAllButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ClearButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents SnapMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LoadProfileSymbologyMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents GridMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AxisMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents DataMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExitMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ExportFileDialog As System.Windows.Forms.SaveFileDialog
     Friend WithEvents HideMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ShowHiddenMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ProfileSeparator As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents AboutMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveProfileMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AddLabelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents CleanUpAxisToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents EditSymbologyMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -426,7 +426,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub TogglePanelClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewMenuItem.Click
+    Private Sub TogglePanelClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToggleProfileListMenuItem.Click
         Try
             ' _chartVisible True here means ProfileTreeList is shown.
             If _chartVisible = True Then
@@ -442,7 +442,7 @@ Partial Public Class frmETS_Profile
                 MainToolStrip.Left = MainToolStrip.Left - 200
                 SecondaryToolStrip.Left = SecondaryToolStrip.Left - 200
                 TreeToolStrip.Left = TreeToolStrip.Left - 200
-                ViewMenuItem.Text = EmbeddedResources.GetDictionaryValue(95660)
+                ToggleProfileListMenuItem.Text = EmbeddedResources.GetDictionaryValue(95660)
                 _chartVisible = False
             Else
                 ProfileTreeList.Visible = True
@@ -454,7 +454,7 @@ Partial Public Class frmETS_Profile
                 MainToolStrip.Left = MainToolStrip.Left + 200
                 SecondaryToolStrip.Left = SecondaryToolStrip.Left + 200
                 TreeToolStrip.Left = TreeToolStrip.Left + 200
-                ViewMenuItem.Text = EmbeddedResources.GetDictionaryValue(90457)
+                ToggleProfileListMenuItem.Text = EmbeddedResources.GetDictionaryValue(90457)
                 _chartVisible = True
 
             End If

@@ -463,15 +463,15 @@ Partial Public Class frmETS_Profile
                     ' labelPoints.
                     If v IsNot Nothing Then
                         Me.ShowDataPointsMenu.Enabled = True
-                        Me.PrintPreviewMenuItem.Enabled = True
-                        Me.PageSetupMenuItem.Enabled = True
+                        Me.ZoomInMenuItem.Enabled = True
+                        Me.LabelPointsMenuItem.Enabled = True
                         Dim modelObj As ZalsaZo.profileSymbology = CType(Me.cControl.ColSymbology.Item(pName), ZalsaZo.profileSymbology)
                         Me.ShowDataPointsMenu.Checked = modelObj.symbol.visible
-                        Me.PageSetupMenuItem.Checked = modelObj.labelPoints
+                        Me.LabelPointsMenuItem.Checked = modelObj.labelPoints
                     Else
                         Me.ShowDataPointsMenu.Enabled = False
-                        Me.PrintPreviewMenuItem.Enabled = False
-                        Me.PageSetupMenuItem.Enabled = False
+                        Me.ZoomInMenuItem.Enabled = False
+                        Me.LabelPointsMenuItem.Enabled = False
                     End If
                 End If
             End If

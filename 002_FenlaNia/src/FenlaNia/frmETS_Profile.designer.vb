@@ -11,26 +11,26 @@ Partial Class frmETS_Profile
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmETS_Profile))
         Me.MainMenu = New System.Windows.Forms.MenuStrip
         Me.FileMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.ViewMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ToggleProfileListMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ProfileSeparator = New System.Windows.Forms.ToolStripSeparator
-        Me.CloseMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.AboutMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.HelpMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.UpdateTableMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.SaveProfileMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ExportToTxtMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.SeparatorFour2 = New System.Windows.Forms.ToolStripSeparator
-        Me.AdvancedMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.ColorsMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.PrintCurrentViewMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.SaveCurrentLayersMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.SeparatorFive2 = New System.Windows.Forms.ToolStripSeparator
-        Me.SnapMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.LoadProfileSymbologyMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.GridMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.AxisMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.DataMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ExitMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ExportMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ProfileSettingsMenu = New System.Windows.Forms.ToolStripMenuItem
         Me.LosSettingsMenu = New System.Windows.Forms.ToolStripMenuItem
         Me.PrintMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.ZoomMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.ResetMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.ScaleMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ViewMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ShowCrosshairsMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.CrosshairColorMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.UnitsMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.LegendMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.MarkersMenuItem = New System.Windows.Forms.ToolStripMenuItem
@@ -40,11 +40,11 @@ Partial Class frmETS_Profile
         Me.OpenFileDialog = New System.Windows.Forms.OpenFileDialog
         Me.SaveProfileDialog = New System.Windows.Forms.SaveFileDialog
         Me.ChartContextMenu = New System.Windows.Forms.ContextMenuStrip(Me.components)
-        Me.ShowGridMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.AddFeatureToLayerMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ShowDataPointsMenu = New System.Windows.Forms.ToolStripMenuItem
-        Me.PrintPreviewMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.PageSetupMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.FontMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ZoomInMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.LabelPointsMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.PanMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.MainToolStrip = New System.Windows.Forms.ToolStrip
         Me.ZoomInButton = New System.Windows.Forms.ToolStripButton
         Me.ZoomOutButton = New System.Windows.Forms.ToolStripButton
@@ -79,7 +79,7 @@ Partial Class frmETS_Profile
         Me.ExportFileDialog = New System.Windows.Forms.SaveFileDialog
         Me.ProfileTreeList = New BrightIdeasSoftware.TreeListView
         Me.ProfileColumn = New BrightIdeasSoftware.OLVColumn
-        Me.ExportStatisticsMenu = New System.Windows.Forms.ToolStripMenuItem
+        Me.SaveProfileSymbologyMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.OpenProjectMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.AddSurfaceProfileMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.AddLayerProfileMenuItem = New System.Windows.Forms.ToolStripMenuItem
@@ -113,7 +113,7 @@ Partial Class frmETS_Profile
         'MainMenu
         '
         Me.MainMenu.Dock = System.Windows.Forms.DockStyle.None
-        Me.MainMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileMenuItem, Me.ExportMenuItem, Me.ZoomMenuItem, Me.UnitsMenuItem})
+        Me.MainMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileMenuItem, Me.ExportMenuItem, Me.ViewMenuItem, Me.UnitsMenuItem})
         Me.MainMenu.Location = New System.Drawing.Point(200, 0)
         Me.MainMenu.Name = "MenuStrip1"
         Me.MainMenu.Size = New System.Drawing.Size(284, 24)
@@ -122,67 +122,67 @@ Partial Class frmETS_Profile
         '
         'FileMenuItem
         '
-        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ViewMenuItem, Me.ProfileSeparator, Me.CloseMenuItem, Me.AboutMenuItem, Me.HelpMenuItem, Me.SeparatorFour2, Me.AdvancedMenuItem, Me.ColorsMenuItem, Me.SeparatorFive2, Me.SnapMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.ExportStatisticsMenu, Me.OpenProjectMenuItem, Me.AddSurfaceProfileMenuItem, Me.AddLayerProfileMenuItem, Me.SaveProfileInLayerMenuItem, Me.SaveProfileAsNewLayerMenuItem, Me.ShowProfileDataMenuItem, Me.ExportSurfaceDataMenuItem, Me.ExportChartImageMenuItem, Me.StatisticsMenuItem, Me.ProfileToolStripMenuItem1, Me.DataMenuItem})
+        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToggleProfileListMenuItem, Me.ProfileSeparator, Me.UpdateTableMenuItem, Me.SaveProfileMenuItem, Me.ExportToTxtMenuItem, Me.SeparatorFour2, Me.PrintCurrentViewMenuItem, Me.SaveCurrentLayersMenuItem, Me.SeparatorFive2, Me.LoadProfileSymbologyMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.SaveProfileSymbologyMenuItem, Me.OpenProjectMenuItem, Me.AddSurfaceProfileMenuItem, Me.AddLayerProfileMenuItem, Me.SaveProfileInLayerMenuItem, Me.SaveProfileAsNewLayerMenuItem, Me.ShowProfileDataMenuItem, Me.ExportSurfaceDataMenuItem, Me.ExportChartImageMenuItem, Me.StatisticsMenuItem, Me.ProfileToolStripMenuItem1, Me.ExitMenuItem})
         Me.FileMenuItem.Name = "FileToolStripMenuItem"
         Me.FileMenuItem.Size = New System.Drawing.Size(35, 20)
         Me.FileMenuItem.Text = "File"
         '
-        'ViewMenuItem
+        'ToggleProfileListMenuItem
         '
-        Me.ViewMenuItem.Name = "LoadProfileToolStripMenuItem"
-        Me.ViewMenuItem.Size = New System.Drawing.Size(259, 22)
-        Me.ViewMenuItem.Text = "Load Profile Values from file..."
+        Me.ToggleProfileListMenuItem.Name = "LoadProfileToolStripMenuItem"
+        Me.ToggleProfileListMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ToggleProfileListMenuItem.Text = "Load Profile Values from file..."
         '
         'ProfileSeparator
         '
         Me.ProfileSeparator.Name = "ToolStripSeparator1"
         Me.ProfileSeparator.Size = New System.Drawing.Size(256, 6)
         '
-        'CloseMenuItem
+        'UpdateTableMenuItem
         '
-        Me.CloseMenuItem.Name = "UpdateTableToolStripMenuItem"
-        Me.CloseMenuItem.Size = New System.Drawing.Size(259, 22)
-        Me.CloseMenuItem.Text = "Update Table Attributes"
+        Me.UpdateTableMenuItem.Name = "UpdateTableToolStripMenuItem"
+        Me.UpdateTableMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.UpdateTableMenuItem.Text = "Update Table Attributes"
         '
-        'AboutMenuItem
+        'SaveProfileMenuItem
         '
-        Me.AboutMenuItem.Name = "SaveProfileToolStripMenuItem"
-        Me.AboutMenuItem.Size = New System.Drawing.Size(259, 22)
-        Me.AboutMenuItem.Text = "Save Profile..."
+        Me.SaveProfileMenuItem.Name = "SaveProfileToolStripMenuItem"
+        Me.SaveProfileMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SaveProfileMenuItem.Text = "Save Profile..."
         '
-        'HelpMenuItem
+        'ExportToTxtMenuItem
         '
-        Me.HelpMenuItem.Name = "ExportToTXTToolStripMenuItem"
-        Me.HelpMenuItem.Size = New System.Drawing.Size(259, 22)
-        Me.HelpMenuItem.Text = "Export Profile table to TXT..."
+        Me.ExportToTxtMenuItem.Name = "ExportToTXTToolStripMenuItem"
+        Me.ExportToTxtMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ExportToTxtMenuItem.Text = "Export Profile table to TXT..."
         '
         'SeparatorFour2
         '
         Me.SeparatorFour2.Name = "ToolStripSeparator2"
         Me.SeparatorFour2.Size = New System.Drawing.Size(256, 6)
         '
-        'AdvancedMenuItem
+        'PrintCurrentViewMenuItem
         '
-        Me.AdvancedMenuItem.Name = "PrintCurrentViewToolStripMenuItem"
-        Me.AdvancedMenuItem.Size = New System.Drawing.Size(259, 22)
-        Me.AdvancedMenuItem.Text = "Print"
+        Me.PrintCurrentViewMenuItem.Name = "PrintCurrentViewToolStripMenuItem"
+        Me.PrintCurrentViewMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.PrintCurrentViewMenuItem.Text = "Print"
         '
-        'ColorsMenuItem
+        'SaveCurrentLayersMenuItem
         '
-        Me.ColorsMenuItem.Name = "SaveProfileSymbologyToolStripMenuItem"
-        Me.ColorsMenuItem.Size = New System.Drawing.Size(259, 22)
-        Me.ColorsMenuItem.Text = "Save current layers"
+        Me.SaveCurrentLayersMenuItem.Name = "SaveProfileSymbologyToolStripMenuItem"
+        Me.SaveCurrentLayersMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SaveCurrentLayersMenuItem.Text = "Save current layers"
         '
         'SeparatorFive2
         '
         Me.SeparatorFive2.Name = "ToolStripSeparator4"
         Me.SeparatorFive2.Size = New System.Drawing.Size(256, 6)
         '
-        'SnapMenuItem
+        'LoadProfileSymbologyMenuItem
         '
-        Me.SnapMenuItem.Name = "LoadProfileSymbologyToolStripMenuItem"
-        Me.SnapMenuItem.Size = New System.Drawing.Size(259, 22)
-        Me.SnapMenuItem.Text = "Load profile symbology and layers to ArcMap"
+        Me.LoadProfileSymbologyMenuItem.Name = "LoadProfileSymbologyToolStripMenuItem"
+        Me.LoadProfileSymbologyMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.LoadProfileSymbologyMenuItem.Text = "Load profile symbology and layers to ArcMap"
         '
         'GridMenuItem
         '
@@ -196,11 +196,11 @@ Partial Class frmETS_Profile
         Me.AxisMenuItem.Size = New System.Drawing.Size(259, 22)
         Me.AxisMenuItem.Text = "AxisMenuItem"
         '
-        'DataMenuItem
+        'ExitMenuItem
         '
-        Me.DataMenuItem.Name = "ExitToolStripMenuItem"
-        Me.DataMenuItem.Size = New System.Drawing.Size(259, 22)
-        Me.DataMenuItem.Text = "Exit"
+        Me.ExitMenuItem.Name = "ExitToolStripMenuItem"
+        Me.ExitMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.ExitMenuItem.Text = "Exit"
         '
         'ExportMenuItem
         '
@@ -227,24 +227,24 @@ Partial Class frmETS_Profile
         Me.PrintMenuItem.Size = New System.Drawing.Size(184, 22)
         Me.PrintMenuItem.Text = "PrintMenuItem"
         '
-        'ZoomMenuItem
+        'ViewMenuItem
         '
-        Me.ZoomMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ResetMenuItem, Me.ScaleMenuItem, Me.AddLabelToolStripMenuItem, Me.CleanUpAxisToolStripMenuItem, Me.ShowCrossSectionToolStripMenuItem, Me.ShowOverheadToolStripMenuItem, Me.ShowOnLayoutToolStripMenuItem})
-        Me.ZoomMenuItem.Name = "ViewToolStripMenuItem"
-        Me.ZoomMenuItem.Size = New System.Drawing.Size(42, 20)
-        Me.ZoomMenuItem.Text = "View"
+        Me.ViewMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ShowCrosshairsMenuItem, Me.CrosshairColorMenuItem, Me.AddLabelToolStripMenuItem, Me.CleanUpAxisToolStripMenuItem, Me.ShowCrossSectionToolStripMenuItem, Me.ShowOverheadToolStripMenuItem, Me.ShowOnLayoutToolStripMenuItem})
+        Me.ViewMenuItem.Name = "ViewToolStripMenuItem"
+        Me.ViewMenuItem.Size = New System.Drawing.Size(42, 20)
+        Me.ViewMenuItem.Text = "View"
         '
-        'ResetMenuItem
+        'ShowCrosshairsMenuItem
         '
-        Me.ResetMenuItem.Name = "ShowCrossHairsToolStripMenuItem"
-        Me.ResetMenuItem.Size = New System.Drawing.Size(186, 22)
-        Me.ResetMenuItem.Text = "Show Crosshairs"
+        Me.ShowCrosshairsMenuItem.Name = "ShowCrossHairsToolStripMenuItem"
+        Me.ShowCrosshairsMenuItem.Size = New System.Drawing.Size(186, 22)
+        Me.ShowCrosshairsMenuItem.Text = "Show Crosshairs"
         '
-        'ScaleMenuItem
+        'CrosshairColorMenuItem
         '
-        Me.ScaleMenuItem.Name = "CrosshairColorToolStripMenuItem"
-        Me.ScaleMenuItem.Size = New System.Drawing.Size(186, 22)
-        Me.ScaleMenuItem.Text = "Crosshair Color..."
+        Me.CrosshairColorMenuItem.Name = "CrosshairColorToolStripMenuItem"
+        Me.CrosshairColorMenuItem.Size = New System.Drawing.Size(186, 22)
+        Me.CrosshairColorMenuItem.Text = "Crosshair Color..."
         '
         'UnitsMenuItem
         '
@@ -293,15 +293,15 @@ Partial Class frmETS_Profile
         '
         'ChartContextMenu
         '
-        Me.ChartContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ShowGridMenuItem, Me.ShowDataPointsMenu, Me.PrintPreviewMenuItem, Me.PageSetupMenuItem, Me.FontMenuItem, Me.EditSymbologyMenuItem, Me.SetActiveProfileMenuItem, Me.RemoveProfileMenuItem})
+        Me.ChartContextMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.AddFeatureToLayerMenuItem, Me.ShowDataPointsMenu, Me.ZoomInMenuItem, Me.LabelPointsMenuItem, Me.PanMenuItem, Me.EditSymbologyMenuItem, Me.SetActiveProfileMenuItem, Me.RemoveProfileMenuItem})
         Me.ChartContextMenu.Name = "cmuDisplay"
         Me.ChartContextMenu.Size = New System.Drawing.Size(185, 114)
         '
-        'ShowGridMenuItem
+        'AddFeatureToLayerMenuItem
         '
-        Me.ShowGridMenuItem.Name = "cmuAddFeatureToLayer"
-        Me.ShowGridMenuItem.Size = New System.Drawing.Size(184, 22)
-        Me.ShowGridMenuItem.Text = "Add Feature to Layer"
+        Me.AddFeatureToLayerMenuItem.Name = "cmuAddFeatureToLayer"
+        Me.AddFeatureToLayerMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.AddFeatureToLayerMenuItem.Text = "Add Feature to Layer"
         '
         'ShowDataPointsMenu
         '
@@ -310,26 +310,26 @@ Partial Class frmETS_Profile
         Me.ShowDataPointsMenu.Size = New System.Drawing.Size(184, 22)
         Me.ShowDataPointsMenu.Text = "Toggle Edit Attributes"
         '
-        'PrintPreviewMenuItem
+        'ZoomInMenuItem
         '
-        Me.PrintPreviewMenuItem.Name = "cmuZoomIn"
-        Me.PrintPreviewMenuItem.Size = New System.Drawing.Size(184, 22)
-        Me.PrintPreviewMenuItem.Text = "Zoom In"
+        Me.ZoomInMenuItem.Name = "cmuZoomIn"
+        Me.ZoomInMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.ZoomInMenuItem.Text = "Zoom In"
         '
-        'PageSetupMenuItem
+        'LabelPointsMenuItem
         '
-        Me.PageSetupMenuItem.Checked = True
-        Me.PageSetupMenuItem.CheckOnClick = True
-        Me.PageSetupMenuItem.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.PageSetupMenuItem.Name = "cmuZoomOut"
-        Me.PageSetupMenuItem.Size = New System.Drawing.Size(184, 22)
-        Me.PageSetupMenuItem.Text = "Zoom Out"
+        Me.LabelPointsMenuItem.Checked = True
+        Me.LabelPointsMenuItem.CheckOnClick = True
+        Me.LabelPointsMenuItem.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.LabelPointsMenuItem.Name = "cmuZoomOut"
+        Me.LabelPointsMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.LabelPointsMenuItem.Text = "Zoom Out"
         '
-        'FontMenuItem
+        'PanMenuItem
         '
-        Me.FontMenuItem.Name = "cmuPan"
-        Me.FontMenuItem.Size = New System.Drawing.Size(184, 22)
-        Me.FontMenuItem.Text = "Pan"
+        Me.PanMenuItem.Name = "cmuPan"
+        Me.PanMenuItem.Size = New System.Drawing.Size(184, 22)
+        Me.PanMenuItem.Text = "Pan"
         '
         'MainToolStrip
         '
@@ -646,11 +646,11 @@ Partial Class frmETS_Profile
         Me.ProfileColumn.Text = "Name"
         Me.ProfileColumn.Width = 196
         '
-        'ExportStatisticsMenu
+        'SaveProfileSymbologyMenuItem
         '
-        Me.ExportStatisticsMenu.Name = "SaveProfileSymbology"
-        Me.ExportStatisticsMenu.Size = New System.Drawing.Size(259, 22)
-        Me.ExportStatisticsMenu.Text = "Save Profile Symbology and Layers"
+        Me.SaveProfileSymbologyMenuItem.Name = "SaveProfileSymbology"
+        Me.SaveProfileSymbologyMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SaveProfileSymbologyMenuItem.Text = "Save Profile Symbology and Layers"
         '
         'OpenProjectMenuItem
         '

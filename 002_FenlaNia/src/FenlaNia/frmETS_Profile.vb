@@ -50,7 +50,7 @@ Partial Public Class frmETS_Profile
     Friend WithEvents ShowDataPointsMenu As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents VisExtentButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents AniExtentButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents ExportStatisticsMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SaveProfileSymbologyMenuItem As System.Windows.Forms.ToolStripMenuItem
 
     Public WithEvents cControl As ZalsaZo.chartControl
 #End Region
