@@ -13,7 +13,7 @@ Partial Public Class frmETS_Profile
         InitializeComponent()
         _profileType = sDisplayType
         ' The stepping toolbar belongs to a cross-section; CrossSectionClick shows it.
-        TreeToolStrip.Visible = False
+        AnimationToolStrip.Visible = False
         ConfigureTreeList()
         AddHandler Load, AddressOf SetOwnerWindow
         AddHandler Load, AddressOf ResizeChartPanel

@@ -15,14 +15,14 @@ Partial Class frmETS_Profile
     Friend WithEvents MainToolStrip As System.Windows.Forms.ToolStrip
     Friend WithEvents ZoomInButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ZoomOutButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents PanLeftButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents PanRightButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PanButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ZoomToFullExtentButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ChartContextMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents AddFeatureToLayerMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ContextSeparator As System.Windows.Forms.ToolStripSeparator
-    Friend WithEvents RefreshButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents SaveButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents LoadButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents IdentifyButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LabelButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents RemoveLabelButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents ViewMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ShowCrosshairsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents CrosshairColorMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -37,21 +37,21 @@ Partial Class frmETS_Profile
     Friend WithEvents PanMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolbarSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents SecondaryToolStrip As System.Windows.Forms.ToolStrip
-    Friend WithEvents CopyButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents PasteButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents UndoButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents RedoButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents DeleteButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SpinCounterclockwiseButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents RotateCounterclockwiseButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SpinClockwiseButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents RotateClockwiseButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents StopSpinButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents PrintCurrentViewMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ProfileTreeList As BrightIdeasSoftware.TreeListView
     Friend WithEvents ProfileColumn As BrightIdeasSoftware.OLVColumn
-    Friend WithEvents TreeToolStrip As System.Windows.Forms.ToolStrip
-    Friend WithEvents AddPointButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents RemovePointButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents MoveUpButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents MoveDownButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents SelectAllButton As System.Windows.Forms.ToolStripButton
-    Friend WithEvents ClearButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents AnimationToolStrip As System.Windows.Forms.ToolStrip
+    Friend WithEvents MoveFirstButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents MovePreviousButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PauseAnimationButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents MoveNextButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents MoveLastButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents StopAnimationButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents LoadProfileSymbologyMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents GridMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AxisMenuItem As System.Windows.Forms.ToolStripMenuItem

@@ -45,9 +45,9 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
     ''' <summary>
-    ''' Wired to RefreshButton; that is the button checked below as the active tool.
+    ''' Wired to IdentifyButton; that is the button checked below as the active tool.
     ''' </summary>
-    Private Sub InfoToolClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RefreshButton.Click
+    Private Sub InfoToolClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IdentifyButton.Click
         Try
 
             cControl.Tool = EmbeddedResources.GetDictionaryValue(69623)
@@ -63,7 +63,7 @@ Partial Public Class frmETS_Profile
                 End If
             Next
 
-            RefreshButton.CheckState = CheckState.Checked
+            IdentifyButton.CheckState = CheckState.Checked
             ' The measure text box belongs to the measure tool only.
             MeasureTextBox.Visible = False
 
@@ -103,9 +103,9 @@ Partial Public Class frmETS_Profile
     End Sub
 
     ''' <summary>
-    ''' Wired to SaveButton; that is the button checked below.
+    ''' Wired to LabelButton; that is the button checked below.
     ''' </summary>
-    Private Sub LabelToolClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveButton.Click
+    Private Sub LabelToolClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LabelButton.Click
         Try
 
             cControl.Tool = EmbeddedResources.GetDictionaryValue(69655)
@@ -118,7 +118,7 @@ Partial Public Class frmETS_Profile
                 End If
             Next
 
-            SaveButton.CheckState = CheckState.Checked
+            LabelButton.CheckState = CheckState.Checked
             MeasureTextBox.Visible = False
             msLabelIn = New MemoryStream(ImageResources.cursorLabel)
             cControl.Cursor = New Cursor(msLabelIn)
@@ -132,9 +132,9 @@ Partial Public Class frmETS_Profile
     End Sub
 
     ''' <summary>
-    ''' Wired to LoadButton; that is the button checked below.
+    ''' Wired to RemoveLabelButton; that is the button checked below.
     ''' </summary>
-    Private Sub LabelDeleteToolClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LoadButton.Click
+    Private Sub LabelDeleteToolClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RemoveLabelButton.Click
         Try
 
             cControl.Tool = EmbeddedResources.GetDictionaryValue(69666)
@@ -147,7 +147,7 @@ Partial Public Class frmETS_Profile
                 End If
             Next
 
-            LoadButton.CheckState = CheckState.Checked
+            RemoveLabelButton.CheckState = CheckState.Checked
             MeasureTextBox.Visible = False
             msLabelOut = New MemoryStream(ImageResources.cursorLabelDelete)
             cControl.Cursor = New Cursor(msLabelOut)
@@ -441,7 +441,7 @@ Partial Public Class frmETS_Profile
                 MainMenu.Left = MainMenu.Left - 200
                 MainToolStrip.Left = MainToolStrip.Left - 200
                 SecondaryToolStrip.Left = SecondaryToolStrip.Left - 200
-                TreeToolStrip.Left = TreeToolStrip.Left - 200
+                AnimationToolStrip.Left = AnimationToolStrip.Left - 200
                 ToggleProfileListMenuItem.Text = EmbeddedResources.GetDictionaryValue(95660)
                 _chartVisible = False
             Else
@@ -453,7 +453,7 @@ Partial Public Class frmETS_Profile
                 MainMenu.Left = MainMenu.Left + 200
                 MainToolStrip.Left = MainToolStrip.Left + 200
                 SecondaryToolStrip.Left = SecondaryToolStrip.Left + 200
-                TreeToolStrip.Left = TreeToolStrip.Left + 200
+                AnimationToolStrip.Left = AnimationToolStrip.Left + 200
                 ToggleProfileListMenuItem.Text = EmbeddedResources.GetDictionaryValue(90457)
                 _chartVisible = True
 

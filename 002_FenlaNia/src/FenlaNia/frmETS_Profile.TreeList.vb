@@ -52,29 +52,29 @@ Partial Public Class frmETS_Profile
     End Sub
 
     ''' <summary>
-    ''' Enables the navigation buttons from AppGlobals.ProfileOffset. At 0, remove and add are off;
-    ''' at ProfileLine.Length, move down and select all are off. MoveUpButton ends up disabled on
-    ''' every path.
+    ''' Enables the navigation buttons from AppGlobals.ProfileOffset. At 0, move previous and move
+    ''' first are off; at ProfileLine.Length, move next and move last are off. PauseAnimationButton
+    ''' ends up disabled on every path.
     ''' </summary>
     Private Sub UpdateButtonStates()
         Try
             If AppGlobals.ProfileOffset = 0 Then
-                Me.RemovePointButton.Enabled = False
-                Me.AddPointButton.Enabled = False
-                Me.MoveDownButton.Enabled = True
-                Me.SelectAllButton.Enabled = True
+                Me.MovePreviousButton.Enabled = False
+                Me.MoveFirstButton.Enabled = False
+                Me.MoveNextButton.Enabled = True
+                Me.MoveLastButton.Enabled = True
             ElseIf AppGlobals.ProfileOffset = AppGlobals.ProfileLine.Length Then
-                Me.RemovePointButton.Enabled = True
-                Me.AddPointButton.Enabled = True
-                Me.MoveDownButton.Enabled = False
-                Me.SelectAllButton.Enabled = False
+                Me.MovePreviousButton.Enabled = True
+                Me.MoveFirstButton.Enabled = True
+                Me.MoveNextButton.Enabled = False
+                Me.MoveLastButton.Enabled = False
             Else
-                Me.RemovePointButton.Enabled = True
-                Me.AddPointButton.Enabled = True
-                Me.MoveDownButton.Enabled = True
-                Me.SelectAllButton.Enabled = True
+                Me.MovePreviousButton.Enabled = True
+                Me.MoveFirstButton.Enabled = True
+                Me.MoveNextButton.Enabled = True
+                Me.MoveLastButton.Enabled = True
             End If
-            Me.MoveUpButton.Enabled = False
+            Me.PauseAnimationButton.Enabled = False
         Catch ex As Exception
             LogFile.ET_WriteLogEntry(gApp.Messages("msgError") & ex.Message & ArcGisHelpers.ET_GetVerString(), Me.Name & ".profileNavigate", False)
         End Try

@@ -157,7 +157,7 @@ Partial Public Class frmETS_Profile
                         Call Me.newProfile(pResultLine)
 
                         Call UpdateButtonStates()
-                        Me.TreeToolStrip.Visible = True
+                        Me.AnimationToolStrip.Visible = True
 
                     End If
             End Select
@@ -364,7 +364,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub RotateLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RedoButton.Click
+    Private Sub RotateLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RotateClockwiseButton.Click
 
         Try
 
@@ -385,7 +385,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub RotateRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles PasteButton.Click
+    Private Sub RotateRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RotateCounterclockwiseButton.Click
 
         Try
 
@@ -406,7 +406,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub SpinLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UndoButton.Click
+    Private Sub SpinLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpinClockwiseButton.Click
 
         Try
 
@@ -446,7 +446,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub SpinRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CopyButton.Click
+    Private Sub SpinRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpinCounterclockwiseButton.Click
 
         Try
 
@@ -477,7 +477,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub StopSpinClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DeleteButton.Click
+    Private Sub StopSpinClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopSpinButton.Click
 
         AppGlobals.IsBusy = True
 
@@ -491,7 +491,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub StepForwardClick(sender As Object, e As EventArgs) Handles MoveDownButton.Click
+    Private Sub StepForwardClick(sender As Object, e As EventArgs) Handles MoveNextButton.Click
         Try
             Dim fLen As Double = AppGlobals.ProfileLine.Length
 
@@ -510,7 +510,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub StepBackClick(sender As Object, e As EventArgs) Handles RemovePointButton.Click
+    Private Sub StepBackClick(sender As Object, e As EventArgs) Handles MovePreviousButton.Click
         Try
 
             'Calculate Intervall
@@ -527,21 +527,21 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub PlayForwardClick(sender As Object, e As EventArgs) Handles SelectAllButton.Click
+    Private Sub PlayForwardClick(sender As Object, e As EventArgs) Handles MoveLastButton.Click
 
         Try
 
             Dim fLen As Double = AppGlobals.ProfileLine.Length
             AppGlobals.IsProfileVisible = False
 
-            MoveUpButton.Enabled = True
+            PauseAnimationButton.Enabled = True
 
             ' IsProfileVisible is the stop flag for playback: StopPlaybackClick sets it to True.
             ' The clamp below makes the offset reach fLen exactly, which ends the loop.
             Do Until (AppGlobals.ProfileOffset >= fLen)
 
                 If AppGlobals.IsProfileVisible = True Then
-                    MoveUpButton.Enabled = False
+                    PauseAnimationButton.Enabled = False
 
                     ' Leaves without calling UpdateButtonStates here; StopPlaybackClick calls it
                     ' itself.
@@ -567,16 +567,16 @@ Partial Public Class frmETS_Profile
     End Sub
 
     'Animation Button clicks
-    Private Sub PlayBackClick(sender As Object, e As EventArgs) Handles AddPointButton.Click
+    Private Sub PlayBackClick(sender As Object, e As EventArgs) Handles MoveFirstButton.Click
         Try
 
             AppGlobals.IsProfileVisible = False
-            MoveUpButton.Enabled = True
+            PauseAnimationButton.Enabled = True
 
             Do Until AppGlobals.ProfileOffset <= 0
 
                 If AppGlobals.IsProfileVisible = True Then
-                    MoveUpButton.Enabled = False
+                    PauseAnimationButton.Enabled = False
 
                     Exit Sub
                 End If
@@ -598,7 +598,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub StopPlaybackClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MoveUpButton.Click
+    Private Sub StopPlaybackClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PauseAnimationButton.Click
         Try
             AppGlobals.IsProfileVisible = True
             Call Me.UpdateButtonStates()
@@ -607,7 +607,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub ClearProfileClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearButton.Click
+    Private Sub ClearProfileClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopAnimationButton.Click
 
         Try
 
@@ -618,7 +618,7 @@ Partial Public Class frmETS_Profile
             AppGlobals.ProfileOffset = 0
             AppGlobals.StartDistance = 0
             AppGlobals.EndDistance = 0
-            Me.TreeToolStrip.Visible = False
+            Me.AnimationToolStrip.Visible = False
 
             Call ETS_DeleteGraphicElements("CrosSectionProfile", True, False)
             Call ETS_DeleteGraphicElements("ProfileLine", True, False)

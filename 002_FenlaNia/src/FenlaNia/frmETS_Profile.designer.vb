@@ -48,33 +48,33 @@ Partial Class frmETS_Profile
         Me.MainToolStrip = New System.Windows.Forms.ToolStrip
         Me.ZoomInButton = New System.Windows.Forms.ToolStripButton
         Me.ZoomOutButton = New System.Windows.Forms.ToolStripButton
-        Me.PanLeftButton = New System.Windows.Forms.ToolStripButton
-        Me.PanRightButton = New System.Windows.Forms.ToolStripButton
+        Me.PanButton = New System.Windows.Forms.ToolStripButton
+        Me.ZoomToFullExtentButton = New System.Windows.Forms.ToolStripButton
         Me.ContextSeparator = New System.Windows.Forms.ToolStripSeparator
         Me.ZoomInFixedButton = New System.Windows.Forms.ToolStripButton
         Me.ZoomOutFixedButton = New System.Windows.Forms.ToolStripButton
         Me.SeparatorTwo = New System.Windows.Forms.ToolStripSeparator
-        Me.RefreshButton = New System.Windows.Forms.ToolStripButton
+        Me.IdentifyButton = New System.Windows.Forms.ToolStripButton
         Me.MeasureButton = New System.Windows.Forms.ToolStripButton
         Me.MeasureTextBox = New System.Windows.Forms.ToolStripTextBox
-        Me.SaveButton = New System.Windows.Forms.ToolStripButton
-        Me.LoadButton = New System.Windows.Forms.ToolStripButton
+        Me.LabelButton = New System.Windows.Forms.ToolStripButton
+        Me.RemoveLabelButton = New System.Windows.Forms.ToolStripButton
         Me.ToolbarSeparator = New System.Windows.Forms.ToolStripSeparator
         Me.StatusLabel = New System.Windows.Forms.ToolStripLabel
         Me.SecondaryToolStrip = New System.Windows.Forms.ToolStrip
-        Me.RedoButton = New System.Windows.Forms.ToolStripButton
-        Me.PasteButton = New System.Windows.Forms.ToolStripButton
-        Me.DeleteButton = New System.Windows.Forms.ToolStripButton
-        Me.CopyButton = New System.Windows.Forms.ToolStripButton
-        Me.UndoButton = New System.Windows.Forms.ToolStripButton
+        Me.RotateClockwiseButton = New System.Windows.Forms.ToolStripButton
+        Me.RotateCounterclockwiseButton = New System.Windows.Forms.ToolStripButton
+        Me.StopSpinButton = New System.Windows.Forms.ToolStripButton
+        Me.SpinCounterclockwiseButton = New System.Windows.Forms.ToolStripButton
+        Me.SpinClockwiseButton = New System.Windows.Forms.ToolStripButton
         Me.VisExtentButton = New System.Windows.Forms.ToolStripButton
-        Me.TreeToolStrip = New System.Windows.Forms.ToolStrip
-        Me.AddPointButton = New System.Windows.Forms.ToolStripButton
-        Me.RemovePointButton = New System.Windows.Forms.ToolStripButton
-        Me.MoveUpButton = New System.Windows.Forms.ToolStripButton
-        Me.MoveDownButton = New System.Windows.Forms.ToolStripButton
-        Me.SelectAllButton = New System.Windows.Forms.ToolStripButton
-        Me.ClearButton = New System.Windows.Forms.ToolStripButton
+        Me.AnimationToolStrip = New System.Windows.Forms.ToolStrip
+        Me.MoveFirstButton = New System.Windows.Forms.ToolStripButton
+        Me.MovePreviousButton = New System.Windows.Forms.ToolStripButton
+        Me.PauseAnimationButton = New System.Windows.Forms.ToolStripButton
+        Me.MoveNextButton = New System.Windows.Forms.ToolStripButton
+        Me.MoveLastButton = New System.Windows.Forms.ToolStripButton
+        Me.StopAnimationButton = New System.Windows.Forms.ToolStripButton
         Me.AniExtentButton = New System.Windows.Forms.ToolStripButton
         Me.ExportFileDialog = New System.Windows.Forms.SaveFileDialog
         Me.ProfileTreeList = New BrightIdeasSoftware.TreeListView
@@ -106,7 +106,7 @@ Partial Class frmETS_Profile
         Me.ChartContextMenu.SuspendLayout()
         Me.MainToolStrip.SuspendLayout()
         Me.SecondaryToolStrip.SuspendLayout()
-        Me.TreeToolStrip.SuspendLayout()
+        Me.AnimationToolStrip.SuspendLayout()
         CType(Me.ProfileTreeList, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
@@ -334,7 +334,7 @@ Partial Class frmETS_Profile
         'MainToolStrip
         '
         Me.MainToolStrip.Dock = System.Windows.Forms.DockStyle.None
-        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ZoomInButton, Me.ZoomOutButton, Me.PanLeftButton, Me.PanRightButton, Me.ContextSeparator, Me.ZoomInFixedButton, Me.ZoomOutFixedButton, Me.SeparatorTwo, Me.RefreshButton, Me.MeasureButton, Me.MeasureTextBox, Me.SaveButton, Me.LoadButton, Me.ToolbarSeparator, Me.StatusLabel, Me.SaveFileButton, Me.SaveAsButton})
+        Me.MainToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ZoomInButton, Me.ZoomOutButton, Me.PanButton, Me.ZoomToFullExtentButton, Me.ContextSeparator, Me.ZoomInFixedButton, Me.ZoomOutFixedButton, Me.SeparatorTwo, Me.IdentifyButton, Me.MeasureButton, Me.MeasureTextBox, Me.LabelButton, Me.RemoveLabelButton, Me.ToolbarSeparator, Me.StatusLabel, Me.SaveFileButton, Me.SaveAsButton})
         Me.MainToolStrip.Location = New System.Drawing.Point(392, 0)
         Me.MainToolStrip.Name = "ToolStripMain_blended"
         Me.MainToolStrip.Size = New System.Drawing.Size(350, 25)
@@ -360,24 +360,24 @@ Partial Class frmETS_Profile
         Me.ZoomOutButton.Size = New System.Drawing.Size(23, 22)
         Me.ZoomOutButton.Text = "Zoom Out"
         '
-        'PanLeftButton
+        'PanButton
         '
-        Me.PanLeftButton.CheckOnClick = True
-        Me.PanLeftButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.PanLeftButton.Image = Global.RasterTools.ImageResources.PanTool16
-        Me.PanLeftButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.PanLeftButton.Name = "btnPan"
-        Me.PanLeftButton.Size = New System.Drawing.Size(23, 22)
-        Me.PanLeftButton.Text = "Pan"
+        Me.PanButton.CheckOnClick = True
+        Me.PanButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.PanButton.Image = Global.RasterTools.ImageResources.PanTool16
+        Me.PanButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.PanButton.Name = "btnPan"
+        Me.PanButton.Size = New System.Drawing.Size(23, 22)
+        Me.PanButton.Text = "Pan"
         '
-        'PanRightButton
+        'ZoomToFullExtentButton
         '
-        Me.PanRightButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.PanRightButton.Image = Global.RasterTools.ImageResources.ZoomFullExtent16
-        Me.PanRightButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.PanRightButton.Name = "btnZoomToFullExtent"
-        Me.PanRightButton.Size = New System.Drawing.Size(23, 22)
-        Me.PanRightButton.Text = "Zoom to Full Extent"
+        Me.ZoomToFullExtentButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.ZoomToFullExtentButton.Image = Global.RasterTools.ImageResources.ZoomFullExtent16
+        Me.ZoomToFullExtentButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.ZoomToFullExtentButton.Name = "btnZoomToFullExtent"
+        Me.ZoomToFullExtentButton.Size = New System.Drawing.Size(23, 22)
+        Me.ZoomToFullExtentButton.Text = "Zoom to Full Extent"
         '
         'ContextSeparator
         '
@@ -408,15 +408,15 @@ Partial Class frmETS_Profile
         Me.SeparatorTwo.Name = "ToolStripSeparator9"
         Me.SeparatorTwo.Size = New System.Drawing.Size(6, 25)
         '
-        'RefreshButton
+        'IdentifyButton
         '
-        Me.RefreshButton.CheckOnClick = True
-        Me.RefreshButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.RefreshButton.Image = Global.RasterTools.ImageResources.IdentifyTool16
-        Me.RefreshButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.RefreshButton.Name = "btnIdentify"
-        Me.RefreshButton.Size = New System.Drawing.Size(23, 22)
-        Me.RefreshButton.Text = "Identify"
+        Me.IdentifyButton.CheckOnClick = True
+        Me.IdentifyButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.IdentifyButton.Image = Global.RasterTools.ImageResources.IdentifyTool16
+        Me.IdentifyButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.IdentifyButton.Name = "btnIdentify"
+        Me.IdentifyButton.Size = New System.Drawing.Size(23, 22)
+        Me.IdentifyButton.Text = "Identify"
         '
         'MeasureButton
         '
@@ -434,25 +434,25 @@ Partial Class frmETS_Profile
         Me.MeasureTextBox.TextBoxTextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.MeasureTextBox.Visible = False
         '
-        'SaveButton
+        'LabelButton
         '
-        Me.SaveButton.CheckOnClick = True
-        Me.SaveButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.SaveButton.Image = Global.RasterTools.ImageResources.LabelPoint
-        Me.SaveButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.SaveButton.Name = "btnLabel"
-        Me.SaveButton.Size = New System.Drawing.Size(23, 22)
-        Me.SaveButton.Text = "Label"
+        Me.LabelButton.CheckOnClick = True
+        Me.LabelButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.LabelButton.Image = Global.RasterTools.ImageResources.LabelPoint
+        Me.LabelButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.LabelButton.Name = "btnLabel"
+        Me.LabelButton.Size = New System.Drawing.Size(23, 22)
+        Me.LabelButton.Text = "Label"
         '
-        'LoadButton
+        'RemoveLabelButton
         '
-        Me.LoadButton.CheckOnClick = True
-        Me.LoadButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.LoadButton.Image = Global.RasterTools.ImageResources.RemoveLabel
-        Me.LoadButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.LoadButton.Name = "btnRemoveLabel"
-        Me.LoadButton.Size = New System.Drawing.Size(23, 22)
-        Me.LoadButton.Text = "Remove Label"
+        Me.RemoveLabelButton.CheckOnClick = True
+        Me.RemoveLabelButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.RemoveLabelButton.Image = Global.RasterTools.ImageResources.RemoveLabel
+        Me.RemoveLabelButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.RemoveLabelButton.Name = "btnRemoveLabel"
+        Me.RemoveLabelButton.Size = New System.Drawing.Size(23, 22)
+        Me.RemoveLabelButton.Text = "Remove Label"
         '
         'ToolbarSeparator
         '
@@ -471,57 +471,57 @@ Partial Class frmETS_Profile
         'SecondaryToolStrip
         '
         Me.SecondaryToolStrip.Dock = System.Windows.Forms.DockStyle.None
-        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RedoButton, Me.PasteButton, Me.DeleteButton, Me.CopyButton, Me.UndoButton, Me.VisExtentButton})
+        Me.SecondaryToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RotateClockwiseButton, Me.RotateCounterclockwiseButton, Me.StopSpinButton, Me.SpinCounterclockwiseButton, Me.SpinClockwiseButton, Me.VisExtentButton})
         Me.SecondaryToolStrip.Location = New System.Drawing.Point(742, 0)
         Me.SecondaryToolStrip.Name = "ToolStripMain_3D"
         Me.SecondaryToolStrip.Size = New System.Drawing.Size(150, 25)
         Me.SecondaryToolStrip.TabIndex = 19
         Me.SecondaryToolStrip.Text = "ToolStrip1"
         '
-        'RedoButton
+        'RotateClockwiseButton
         '
-        Me.RedoButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.RedoButton.Image = Global.RasterTools.ImageResources.RotB360
-        Me.RedoButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.RedoButton.Name = "btnRotateCW"
-        Me.RedoButton.Size = New System.Drawing.Size(23, 22)
-        Me.RedoButton.Text = "Rotate clockwise"
+        Me.RotateClockwiseButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.RotateClockwiseButton.Image = Global.RasterTools.ImageResources.RotB360
+        Me.RotateClockwiseButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.RotateClockwiseButton.Name = "btnRotateCW"
+        Me.RotateClockwiseButton.Size = New System.Drawing.Size(23, 22)
+        Me.RotateClockwiseButton.Text = "Rotate clockwise"
         '
-        'PasteButton
+        'RotateCounterclockwiseButton
         '
-        Me.PasteButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.PasteButton.Image = CType(resources.GetObject("btnRotateCCW.Image"), System.Drawing.Image)
-        Me.PasteButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.PasteButton.Name = "btnRotateCCW"
-        Me.PasteButton.Size = New System.Drawing.Size(23, 22)
-        Me.PasteButton.Text = "Rotate counterclockwise"
+        Me.RotateCounterclockwiseButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.RotateCounterclockwiseButton.Image = CType(resources.GetObject("btnRotateCCW.Image"), System.Drawing.Image)
+        Me.RotateCounterclockwiseButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.RotateCounterclockwiseButton.Name = "btnRotateCCW"
+        Me.RotateCounterclockwiseButton.Size = New System.Drawing.Size(23, 22)
+        Me.RotateCounterclockwiseButton.Text = "Rotate counterclockwise"
         '
-        'DeleteButton
+        'StopSpinButton
         '
-        Me.DeleteButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.DeleteButton.Image = Global.RasterTools.ImageResources.imgPause
-        Me.DeleteButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.DeleteButton.Name = "btnTiltForward"
-        Me.DeleteButton.Size = New System.Drawing.Size(23, 22)
-        Me.DeleteButton.Text = "Pause"
+        Me.StopSpinButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.StopSpinButton.Image = Global.RasterTools.ImageResources.imgPause
+        Me.StopSpinButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.StopSpinButton.Name = "btnTiltForward"
+        Me.StopSpinButton.Size = New System.Drawing.Size(23, 22)
+        Me.StopSpinButton.Text = "Pause"
         '
-        'CopyButton
+        'SpinCounterclockwiseButton
         '
-        Me.CopyButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.CopyButton.Image = CType(resources.GetObject("btnTiltBack.Image"), System.Drawing.Image)
-        Me.CopyButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.CopyButton.Name = "btnTiltBack"
-        Me.CopyButton.Size = New System.Drawing.Size(23, 22)
-        Me.CopyButton.Text = "Tilt back"
+        Me.SpinCounterclockwiseButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.SpinCounterclockwiseButton.Image = CType(resources.GetObject("btnTiltBack.Image"), System.Drawing.Image)
+        Me.SpinCounterclockwiseButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.SpinCounterclockwiseButton.Name = "btnTiltBack"
+        Me.SpinCounterclockwiseButton.Size = New System.Drawing.Size(23, 22)
+        Me.SpinCounterclockwiseButton.Text = "Tilt back"
         '
-        'UndoButton
+        'SpinClockwiseButton
         '
-        Me.UndoButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.UndoButton.Image = Global.RasterTools.ImageResources.RotF360
-        Me.UndoButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.UndoButton.Name = "btnRotateFixedCW"
-        Me.UndoButton.Size = New System.Drawing.Size(23, 22)
-        Me.UndoButton.Text = "Rotate fixed clockwise"
+        Me.SpinClockwiseButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.SpinClockwiseButton.Image = Global.RasterTools.ImageResources.RotF360
+        Me.SpinClockwiseButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.SpinClockwiseButton.Name = "btnRotateFixedCW"
+        Me.SpinClockwiseButton.Size = New System.Drawing.Size(23, 22)
+        Me.SpinClockwiseButton.Text = "Rotate fixed clockwise"
         '
         'VisExtentButton
         '
@@ -532,69 +532,69 @@ Partial Class frmETS_Profile
         Me.VisExtentButton.Size = New System.Drawing.Size(23, 22)
         Me.VisExtentButton.Text = "Recalculate Full Extent"
         '
-        'TreeToolStrip
+        'AnimationToolStrip
         '
-        Me.TreeToolStrip.Dock = System.Windows.Forms.DockStyle.None
-        Me.TreeToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.AddPointButton, Me.RemovePointButton, Me.MoveUpButton, Me.MoveDownButton, Me.SelectAllButton, Me.ClearButton, Me.AniExtentButton})
-        Me.TreeToolStrip.Location = New System.Drawing.Point(770, 0)
-        Me.TreeToolStrip.Name = "ToolStripMovie"
-        Me.TreeToolStrip.Size = New System.Drawing.Size(173, 25)
-        Me.TreeToolStrip.TabIndex = 22
-        Me.TreeToolStrip.Text = "ToolStrip1"
+        Me.AnimationToolStrip.Dock = System.Windows.Forms.DockStyle.None
+        Me.AnimationToolStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MoveFirstButton, Me.MovePreviousButton, Me.PauseAnimationButton, Me.MoveNextButton, Me.MoveLastButton, Me.StopAnimationButton, Me.AniExtentButton})
+        Me.AnimationToolStrip.Location = New System.Drawing.Point(770, 0)
+        Me.AnimationToolStrip.Name = "ToolStripMovie"
+        Me.AnimationToolStrip.Size = New System.Drawing.Size(173, 25)
+        Me.AnimationToolStrip.TabIndex = 22
+        Me.AnimationToolStrip.Text = "ToolStrip1"
         '
-        'AddPointButton
+        'MoveFirstButton
         '
-        Me.AddPointButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.AddPointButton.Image = Global.RasterTools.ImageResources.imgMoveFirst
-        Me.AddPointButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.AddPointButton.Name = "btnMoveFirst"
-        Me.AddPointButton.Size = New System.Drawing.Size(23, 22)
-        Me.AddPointButton.Text = "Move first"
+        Me.MoveFirstButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.MoveFirstButton.Image = Global.RasterTools.ImageResources.imgMoveFirst
+        Me.MoveFirstButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.MoveFirstButton.Name = "btnMoveFirst"
+        Me.MoveFirstButton.Size = New System.Drawing.Size(23, 22)
+        Me.MoveFirstButton.Text = "Move first"
         '
-        'RemovePointButton
+        'MovePreviousButton
         '
-        Me.RemovePointButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.RemovePointButton.Image = Global.RasterTools.ImageResources.imgMovePrevious
-        Me.RemovePointButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.RemovePointButton.Name = "btnMovePrevious"
-        Me.RemovePointButton.Size = New System.Drawing.Size(23, 22)
-        Me.RemovePointButton.Text = "Move previous"
+        Me.MovePreviousButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.MovePreviousButton.Image = Global.RasterTools.ImageResources.imgMovePrevious
+        Me.MovePreviousButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.MovePreviousButton.Name = "btnMovePrevious"
+        Me.MovePreviousButton.Size = New System.Drawing.Size(23, 22)
+        Me.MovePreviousButton.Text = "Move previous"
         '
-        'MoveUpButton
+        'PauseAnimationButton
         '
-        Me.MoveUpButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.MoveUpButton.Image = Global.RasterTools.ImageResources.imgPause
-        Me.MoveUpButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.MoveUpButton.Name = "btnPause"
-        Me.MoveUpButton.Size = New System.Drawing.Size(23, 22)
-        Me.MoveUpButton.Text = "Pause"
+        Me.PauseAnimationButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.PauseAnimationButton.Image = Global.RasterTools.ImageResources.imgPause
+        Me.PauseAnimationButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.PauseAnimationButton.Name = "btnPause"
+        Me.PauseAnimationButton.Size = New System.Drawing.Size(23, 22)
+        Me.PauseAnimationButton.Text = "Pause"
         '
-        'MoveDownButton
+        'MoveNextButton
         '
-        Me.MoveDownButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.MoveDownButton.Image = Global.RasterTools.ImageResources.imgMoveNext
-        Me.MoveDownButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.MoveDownButton.Name = "btnMoveNext"
-        Me.MoveDownButton.Size = New System.Drawing.Size(23, 22)
-        Me.MoveDownButton.Text = "Move next"
+        Me.MoveNextButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.MoveNextButton.Image = Global.RasterTools.ImageResources.imgMoveNext
+        Me.MoveNextButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.MoveNextButton.Name = "btnMoveNext"
+        Me.MoveNextButton.Size = New System.Drawing.Size(23, 22)
+        Me.MoveNextButton.Text = "Move next"
         '
-        'SelectAllButton
+        'MoveLastButton
         '
-        Me.SelectAllButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.SelectAllButton.Image = Global.RasterTools.ImageResources.imgMoveLast
-        Me.SelectAllButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.SelectAllButton.Name = "btnMoveLast"
-        Me.SelectAllButton.Size = New System.Drawing.Size(23, 22)
-        Me.SelectAllButton.Text = "Move last"
+        Me.MoveLastButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.MoveLastButton.Image = Global.RasterTools.ImageResources.imgMoveLast
+        Me.MoveLastButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.MoveLastButton.Name = "btnMoveLast"
+        Me.MoveLastButton.Size = New System.Drawing.Size(23, 22)
+        Me.MoveLastButton.Text = "Move last"
         '
-        'ClearButton
+        'StopAnimationButton
         '
-        Me.ClearButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
-        Me.ClearButton.Image = Global.RasterTools.ImageResources.imgStop
-        Me.ClearButton.ImageTransparentColor = System.Drawing.Color.Magenta
-        Me.ClearButton.Name = "btnStop"
-        Me.ClearButton.Size = New System.Drawing.Size(23, 22)
-        Me.ClearButton.Text = "ToolStripButton1"
+        Me.StopAnimationButton.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image
+        Me.StopAnimationButton.Image = Global.RasterTools.ImageResources.imgStop
+        Me.StopAnimationButton.ImageTransparentColor = System.Drawing.Color.Magenta
+        Me.StopAnimationButton.Name = "btnStop"
+        Me.StopAnimationButton.Size = New System.Drawing.Size(23, 22)
+        Me.StopAnimationButton.Text = "ToolStripButton1"
         '
         'AniExtentButton
         '
@@ -798,7 +798,7 @@ Partial Class frmETS_Profile
         Me.Controls.Add(Me.MainMenu)
         Me.Controls.Add(Me.MainToolStrip)
         Me.Controls.Add(Me.SecondaryToolStrip)
-        Me.Controls.Add(Me.TreeToolStrip)
+        Me.Controls.Add(Me.AnimationToolStrip)
         Me.Name = "frmETS_Profile"
         Me.Text = "Enhanced Terrain Surface Profile"
         Me.MainMenu.ResumeLayout(False)
@@ -808,8 +808,8 @@ Partial Class frmETS_Profile
         Me.MainToolStrip.PerformLayout()
         Me.SecondaryToolStrip.ResumeLayout(False)
         Me.SecondaryToolStrip.PerformLayout()
-        Me.TreeToolStrip.ResumeLayout(False)
-        Me.TreeToolStrip.PerformLayout()
+        Me.AnimationToolStrip.ResumeLayout(False)
+        Me.AnimationToolStrip.PerformLayout()
         CType(Me.ProfileTreeList, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()

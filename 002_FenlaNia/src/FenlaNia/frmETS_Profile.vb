@@ -304,7 +304,7 @@ Partial Public Class frmETS_Profile
                 AppGlobals.StartDistance = 0
                 AppGlobals.EndDistance = 0
 
-                TreeToolStrip.Visible = False
+                AnimationToolStrip.Visible = False
                 AppGlobals.ProfileLine = Nothing
                 MapDrawingHelpers.ETS_DeleteGraphicElements(My.Resources.lyrTransectPoint, True, False)
             End If
@@ -514,7 +514,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub ActivatePanTool(ByVal sender As Object, ByVal e As System.EventArgs) Handles PanLeftButton.Click
+    Private Sub ActivatePanTool(ByVal sender As Object, ByVal e As System.EventArgs) Handles PanButton.Click
         Dim Button As ToolStripButton
 
         Try
@@ -525,7 +525,7 @@ Partial Public Class frmETS_Profile
                     Button.CheckState = CheckState.Unchecked
                 End If
             Next
-            PanLeftButton.CheckState = CheckState.Checked
+            PanButton.CheckState = CheckState.Checked
             MeasureTextBox.Visible = False
             cControl.Cursor = Cursors.Hand
         Catch ex As Exception
@@ -537,7 +537,7 @@ Partial Public Class frmETS_Profile
     ''' Restores the full chart extent. The selected tool and the button states are left as they
     ''' are.
     ''' </summary>
-    Private Sub ZoomAllClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles PanRightButton.Click
+    Private Sub ZoomAllClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles ZoomToFullExtentButton.Click
         Try
             cControl.zoomAll()
         Catch ex As Exception
