@@ -151,7 +151,7 @@ Partial Public Class frmETS_Profile
                         ' the new x range.
                         cControl.chartPane = chart
 
-                        ' Set before newProfile runs. ClearProfileClick sets it back to False
+                        ' Set before newProfile runs. StopAnimationClick sets it back to False
                         ' before its own newProfile call.
                         bAnimation = True
                         Call Me.newProfile(pResultLine)
@@ -364,12 +364,12 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub RotateLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RotateClockwiseButton.Click
+    Private Sub RotateClockwiseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RotateClockwiseButton.Click
 
         Try
 
             ' Degrees to radians, with the sign flipped. At 15 degrees this is about -0.2618. The
-            ' left and right handlers differ only in this sign.
+            ' clockwise and counterclockwise handlers differ only in this sign.
             Dim dAngle As Double = AppSettingsModule.Settings.VisRotationAngle * -1 * Math.PI / 180.0
             Dim pPoint As IPoint
             pPoint = _currentPolyline.FromPoint
@@ -385,7 +385,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub RotateRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RotateCounterclockwiseButton.Click
+    Private Sub RotateCounterclockwiseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RotateCounterclockwiseButton.Click
 
         Try
 
@@ -406,7 +406,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub SpinLeftClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpinClockwiseButton.Click
+    Private Sub SpinClockwiseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpinClockwiseButton.Click
 
         Try
 
@@ -446,7 +446,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub SpinRightClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpinCounterclockwiseButton.Click
+    Private Sub SpinCounterclockwiseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SpinCounterclockwiseButton.Click
 
         Try
 
@@ -607,7 +607,7 @@ Partial Public Class frmETS_Profile
         End Try
     End Sub
 
-    Private Sub ClearProfileClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopAnimationButton.Click
+    Private Sub StopAnimationClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StopAnimationButton.Click
 
         Try
 
