@@ -16,7 +16,7 @@ Partial Public Class frmETS_Profile
   ''' Offers only surfaces not yet on the chart, plus the Z entry when the line is Z-aware, then
   ''' adds the chosen profile.
   ''' </summary>
-  Private Sub AddSurfaceProfileClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub AddSurfaceProfileClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles AddSurfaceProfileMenuItem.Click
 
     Try
@@ -106,7 +106,7 @@ Handles AddSurfaceProfileMenuItem.Click
   ''' Builds a profile from a feature layer. Polygon and polyline layers give intersections, point
   ''' layers give points with heights.
   ''' </summary>
-  Private Sub AddLayerProfileClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub AddLayerProfileClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles AddLayerProfileMenuItem.Click
 
     Dim itemName As String
@@ -271,7 +271,7 @@ Handles AddLayerProfileMenuItem.Click
   ''' <summary>
   ''' Only point and polyline layers are offered as targets.
   ''' </summary>
-  Private Sub SaveToLayerClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub SaveToLayerClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles SaveProfileInLayerMenuItem.Click
 
     Try
@@ -308,7 +308,7 @@ Handles SaveProfileInLayerMenuItem.Click
   ''' <summary>
   ''' Saves profile data to a new layer. The dialog gets the surface entries and the current line.
   ''' </summary>
-  Private Sub SaveNewLayerClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub SaveNewLayerClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles SaveProfileAsNewLayerMenuItem.Click
 
     Try
@@ -332,7 +332,7 @@ Handles SaveProfileAsNewLayerMenuItem.Click
   ''' <summary>
   ''' The dialog receives only surface-type entries and the current line.
   ''' </summary>
-  Private Sub ShowSaveDataDialog(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub ShowSaveDataDialog(ByVal sender As Object, ByVal e As EventArgs) _
 Handles ShowProfileDataMenuItem.Click
     Try
       Dim dSave As frmETS_SaveData = New frmETS_SaveData(Me)
@@ -356,7 +356,7 @@ Handles ShowProfileDataMenuItem.Click
   ''' <summary>
   ''' Statistics are offered only for surface-type entries.
   ''' </summary>
-  Private Sub ShowStatsClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub ShowStatsClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles StatisticsMenuItem.Click
     Try
       Dim dStats As frmETS_Stats = New frmETS_Stats(Me)
@@ -381,7 +381,7 @@ Handles StatisticsMenuItem.Click
   ''' Renders the chart pane into a bitmap and saves it in the format given by the chosen file
   ''' extension.
   ''' </summary>
-  Private Sub ExportImageClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub ExportImageClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles ExportChartImageMenuItem.Click
 
     Dim bmp As Bitmap = Nothing
@@ -442,7 +442,7 @@ Handles ExportChartImageMenuItem.Click
     End Try
   End Sub
 
-  Private Sub ShowChartOptionsClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub ShowChartOptionsClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles ProfileSettingsMenu.Click
 
     Try
@@ -471,7 +471,7 @@ Handles ProfileSettingsMenu.Click
     End Try
   End Sub
 
-  Private Sub ShowLosOptionsClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub ShowLosOptionsClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles LosSettingsMenu.Click
 
     Try
@@ -500,7 +500,7 @@ Handles LosSettingsMenu.Click
     End Try
   End Sub
 
-  Private Sub SampleDistanceClick(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub SampleDistanceClick(ByVal sender As Object, ByVal e As EventArgs) _
 Handles SampleDistanceMenuItem.Click
 
     Try
@@ -543,7 +543,7 @@ Handles SampleDistanceMenuItem.Click
   ''' <summary>
   ''' Opens the same save-data dialog as ShowSaveDataDialog, from a different control.
   ''' </summary>
-  Private Sub ShowSaveDataForSurfaces(ByVal a As Object, ByVal b As EventArgs) _
+  Private Sub ShowSaveDataForSurfaces(ByVal sender As Object, ByVal e As EventArgs) _
 Handles ExportSurfaceDataMenuItem.Click
 
     Try

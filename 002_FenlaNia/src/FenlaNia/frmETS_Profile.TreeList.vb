@@ -127,9 +127,9 @@ Partial Public Class frmETS_Profile
     ''' <summary>
     ''' Only rows with an empty pType get an image; typed rows return Nothing.
     ''' </summary>
-    Private Function GetRowImage(ByVal a As Object) As Object
+    Private Function GetRowImage(ByVal model As Object) As Object
         Try
-            Dim lyrObj As ZalsaZo.layerDef = CType(a, ZalsaZo.layerDef)
+            Dim lyrObj As ZalsaZo.layerDef = CType(model, ZalsaZo.layerDef)
             If lyrObj.pType = "" Then
                 Return lyrObj.pImage
             Else
@@ -141,9 +141,9 @@ Partial Public Class frmETS_Profile
         End Try
     End Function
 
-    Private Function GetCheckState(ByVal a As Object) As System.Windows.Forms.CheckState
+    Private Function GetCheckState(ByVal model As Object) As System.Windows.Forms.CheckState
         Try
-            Dim lyrObj As ZalsaZo.layerDef = CType(a, ZalsaZo.layerDef)
+            Dim lyrObj As ZalsaZo.layerDef = CType(model, ZalsaZo.layerDef)
             ' Rows with an empty pType always show as indeterminate. Typed rows read visibility
             ' from ColSymbology keyed by pName, so every typed row needs a symbology entry under
             ' that name, or the catch returns Unchecked.
@@ -165,12 +165,12 @@ Partial Public Class frmETS_Profile
     End Function
 
     ''' <summary>
-    ''' The requested state b is not consulted. Each call flips the symbology's visible flag and
-    ''' returns the state that matches the new value.
+    ''' The requested state newValue is not consulted. Each call flips the symbology's visible flag
+    ''' and returns the state that matches the new value.
     ''' </summary>
-    Private Function PutCheckState(ByVal a As Object, ByVal b As System.Windows.Forms.CheckState) As System.Windows.Forms.CheckState
+    Private Function PutCheckState(ByVal model As Object, ByVal newValue As System.Windows.Forms.CheckState) As System.Windows.Forms.CheckState
         Try
-            Dim lyrObj As ZalsaZo.layerDef = CType(a, ZalsaZo.layerDef)
+            Dim lyrObj As ZalsaZo.layerDef = CType(model, ZalsaZo.layerDef)
             If lyrObj.pType = "" Then
                 Return CheckState.Indeterminate
             Else
@@ -189,9 +189,9 @@ Partial Public Class frmETS_Profile
         End Try
     End Function
 
-    Private Function GetCellToolTip(ByVal a As OLVColumn, ByVal b As Object) As String
+    Private Function GetCellToolTip(ByVal column As OLVColumn, ByVal model As Object) As String
         Try
-            Dim lyrObj As ZalsaZo.layerDef = CType(b, ZalsaZo.layerDef)
+            Dim lyrObj As ZalsaZo.layerDef = CType(model, ZalsaZo.layerDef)
             Dim obj As ZalsaZo.Profile
             ' Profile, pPoint and pInter entries are looked up in ColProfiles by pName, and the
             ' cast must match pType or the tooltip falls back to an empty string.
@@ -216,9 +216,9 @@ Partial Public Class frmETS_Profile
         End Try
     End Function
 
-    Private Function CanExpand(ByVal a As Object) As Boolean
+    Private Function CanExpand(ByVal model As Object) As Boolean
         Try
-            Dim obj As ZalsaZo.layerDef = CType(a, ZalsaZo.layerDef)
+            Dim obj As ZalsaZo.layerDef = CType(model, ZalsaZo.layerDef)
             Select Case obj.pType
                 ' Any row with a non-empty pType is treated as expandable; empty-pType rows never
                 ' expand.
@@ -234,9 +234,9 @@ Partial Public Class frmETS_Profile
 #End Region
 
 #Region "drag drop"
-    Private Sub FormatRow(ByVal spressedKey As Object, ByVal aevent As BrightIdeasSoftware.FormatRowEventArgs) Handles ProfileTreeList.FormatRow
+    Private Sub FormatRow(ByVal sender As Object, ByVal e As BrightIdeasSoftware.FormatRowEventArgs) Handles ProfileTreeList.FormatRow
         Try
-            Dim lyrObj As ZalsaZo.layerDef = CType(aevent.Model, ZalsaZo.layerDef)
+            Dim lyrObj As ZalsaZo.layerDef = CType(e.Model, ZalsaZo.layerDef)
             ' The border is set or cleared only while activeProfile is non-empty. When it is
             ' empty, the decoration a row already has is left unchanged.
             If Me.cControl.activeProfile <> "" Then
@@ -250,9 +250,9 @@ Partial Public Class frmETS_Profile
                     Dim fillBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(System.Drawing.Color.Transparent) ' 2. transparent fill beneath the border
                     myBorderDecoration.FillBrush = fillBrush
                     myBorderDecoration.CornerRounding = 5.0F
-                    aevent.Item.Decoration = myBorderDecoration
+                    e.Item.Decoration = myBorderDecoration
                 Else
-                    aevent.Item.Decoration = Nothing
+                    e.Item.Decoration = Nothing
                 End If
             End If
             If Me.cControl.ColSymbology.Contains(lyrObj.pName) Then
@@ -260,7 +260,7 @@ Partial Public Class frmETS_Profile
                 ' The label-point image is added on top of any border decoration instead of
                 ' replacing it.
                 If lyr.labelPoints Then
-                    aevent.Item.Decorations.Add(New ImageDecoration(ImageResources.LabelPoint, System.Drawing.ContentAlignment.MiddleRight))
+                    e.Item.Decorations.Add(New ImageDecoration(ImageResources.LabelPoint, System.Drawing.ContentAlignment.MiddleRight))
                 End If
             End If
         Catch ex As Exception
