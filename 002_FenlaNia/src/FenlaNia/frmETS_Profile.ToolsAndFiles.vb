@@ -51,15 +51,15 @@ Partial Public Class frmETS_Profile
         Try
 
             cControl.Tool = EmbeddedResources.GetDictionaryValue(69623)
-            Dim msZoomIn As IO.MemoryStream
+            Dim msInfo As IO.MemoryStream
             Dim tItem As Object
             ' Every ToolStripButton in MainToolStrip is unchecked first and this one is checked
             ' after, so exactly one tool appears active; other strip item kinds are skipped by
             ' TryCast.
             For Each tItem In MainToolStrip.Items
-                Dim myMenuItem As ToolStripButton = TryCast(tItem, ToolStripButton)
-                If Not myMenuItem Is Nothing Then
-                    myMenuItem.CheckState = CheckState.Unchecked
+                Dim toolButton As ToolStripButton = TryCast(tItem, ToolStripButton)
+                If Not toolButton Is Nothing Then
+                    toolButton.CheckState = CheckState.Unchecked
                 End If
             Next
 
@@ -68,8 +68,8 @@ Partial Public Class frmETS_Profile
             MeasureTextBox.Visible = False
 
             ' The cursor is built from image bytes in the resources rather than a system cursor.
-            msZoomIn = New MemoryStream(ImageResources.cursorInfo)
-            cControl.Cursor = New Cursor(msZoomIn)
+            msInfo = New MemoryStream(ImageResources.cursorInfo)
+            cControl.Cursor = New Cursor(msInfo)
 
         Catch ex As Exception
             Dim message As String = EmbeddedResources.GetDictionaryValue(3712) & ex.Message & ArcGisHelpers.ET_GetVerString()
@@ -85,9 +85,9 @@ Partial Public Class frmETS_Profile
             Dim tItem As Object
             Dim msMeasureIn As IO.MemoryStream
             For Each tItem In MainToolStrip.Items
-                Dim myMenuItem As ToolStripButton = TryCast(tItem, ToolStripButton)
-                If Not myMenuItem Is Nothing Then
-                    myMenuItem.CheckState = CheckState.Unchecked
+                Dim toolButton As ToolStripButton = TryCast(tItem, ToolStripButton)
+                If Not toolButton Is Nothing Then
+                    toolButton.CheckState = CheckState.Unchecked
                 End If
             Next
 
@@ -112,9 +112,9 @@ Partial Public Class frmETS_Profile
             Dim tItem As Object
             Dim msLabelIn As IO.MemoryStream
             For Each tItem In MainToolStrip.Items
-                Dim myMenuItem As ToolStripButton = TryCast(tItem, ToolStripButton)
-                If Not myMenuItem Is Nothing Then
-                    myMenuItem.CheckState = CheckState.Unchecked
+                Dim toolButton As ToolStripButton = TryCast(tItem, ToolStripButton)
+                If Not toolButton Is Nothing Then
+                    toolButton.CheckState = CheckState.Unchecked
                 End If
             Next
 
@@ -141,9 +141,9 @@ Partial Public Class frmETS_Profile
             Dim tItem As Object
             Dim msLabelOut As IO.MemoryStream
             For Each tItem In MainToolStrip.Items
-                Dim myMenuItem As ToolStripButton = TryCast(tItem, ToolStripButton)
-                If Not myMenuItem Is Nothing Then
-                    myMenuItem.CheckState = CheckState.Unchecked
+                Dim toolButton As ToolStripButton = TryCast(tItem, ToolStripButton)
+                If Not toolButton Is Nothing Then
+                    toolButton.CheckState = CheckState.Unchecked
                 End If
             Next
 
@@ -204,12 +204,12 @@ Partial Public Class frmETS_Profile
                     Next
 
                     If selNames.Count > 0 Then
-                        Dim bDelete As String = String.Empty
-                        bDelete = Join(selNames.ToArray, EmbeddedResources.GetDictionaryValue(6969))
+                        Dim dependantNames As String = String.Empty
+                        dependantNames = Join(selNames.ToArray, EmbeddedResources.GetDictionaryValue(6969))
                         ' From the map (bMap True) dependants are removed without asking; from the
                         ' form the user can cancel here and nothing is touched.
                         If bMap = False Then
-                            Dim result As MsgBoxResult = MsgBox(EmbeddedResources.GetDictionaryValue(94977) & bDelete & EmbeddedResources.GetDictionaryValue(95088), MsgBoxStyle.OkCancel)
+                            Dim result As MsgBoxResult = MsgBox(EmbeddedResources.GetDictionaryValue(94977) & dependantNames & EmbeddedResources.GetDictionaryValue(95088), MsgBoxStyle.OkCancel)
                             If result = MsgBoxResult.Cancel Then
                                 Return False
 

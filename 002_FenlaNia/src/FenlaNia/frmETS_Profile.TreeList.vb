@@ -204,8 +204,8 @@ Partial Public Class frmETS_Profile
                     Dim n As Integer = singlePoint.pointList.Count
                     Return lyrObj.pName & "(Locations : " & n.ToString & ")"
                 Case "inter"
-                    Dim vis As ZalsaZo.pInter = CType(Me.cControl.ColProfiles.Item(lyrObj.pName), ZalsaZo.pInter)
-                    Dim n As Integer = vis.pointList.Count
+                    Dim interProfile As ZalsaZo.pInter = CType(Me.cControl.ColProfiles.Item(lyrObj.pName), ZalsaZo.pInter)
+                    Dim n As Integer = interProfile.pointList.Count
                     Return lyrObj.pName & "(Locations : " & n.ToString & ")"
                 Case Else
                     Return lyrObj.pName
@@ -421,8 +421,8 @@ Partial Public Class frmETS_Profile
 
                 Dim t As Object = lvi.RowObject
 
-                Dim singlePoint As Object = ProfileTreeList.GetParent(t)
-                If Not (TypeOf singlePoint Is ZalsaZo.layerDef) Then
+                Dim parentRow As Object = ProfileTreeList.GetParent(t)
+                If Not (TypeOf parentRow Is ZalsaZo.layerDef) Then
                     'a top level item
                     Dim obj As Object = lvi.RowObject
                     If TypeOf obj Is ZalsaZo.layerDef Then
@@ -445,9 +445,9 @@ Partial Public Class frmETS_Profile
 
             Dim t As Object = lvi.RowObject
             Dim tparent As Object = ProfileTreeList.GetParent(t)
-            Dim b As ZalsaZo.layerDef = TryCast(tparent, ZalsaZo.layerDef)
+            Dim parentLayer As ZalsaZo.layerDef = TryCast(tparent, ZalsaZo.layerDef)
             ' Child rows get no menu, because this exits before e.MenuStrip is set.
-            If b IsNot Nothing Then
+            If parentLayer IsNot Nothing Then
                 'not a top level item
                 Exit Sub
             Else

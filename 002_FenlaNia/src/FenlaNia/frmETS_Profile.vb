@@ -110,12 +110,12 @@ Partial Public Class frmETS_Profile
     ''' </summary>
     Public Sub newProfile(ByVal pPolyline As IPolyline)
         Dim pProfile As Profile
-        Dim ObjectList As Object
+        Dim profileObject As Object
         Dim layer As layerDef
         Dim name As String
         Dim profileCollection As Collection
 
-        Dim pPointCollection As IZAware
+        Dim pZAware As IZAware
         Dim surface As Profile
         Dim pPointProf As Profile
         Dim pointList As List(Of profPoint)
@@ -133,8 +133,8 @@ Partial Public Class frmETS_Profile
         Dim stackedHeight As Integer
         Dim tempMin As Double
         Dim tempMax As Double
-        Dim currentHeight As Double
-        Dim pHeight As Double
+        Dim lowHeight As Double
+        Dim highHeight As Double
         Dim sPoint As sPoint
 
         Try
@@ -147,7 +147,7 @@ Partial Public Class frmETS_Profile
             profileCollection = New Collection
             ' The IZAware cast throws for a geometry without that interface, and the exception is
             ' logged below.
-            pPointCollection = CType(pPolyline, IZAware)
+            pZAware = CType(pPolyline, IZAware)
 
             ' ##############################################
             ' calculate extent profiles
@@ -155,10 +155,10 @@ Partial Public Class frmETS_Profile
             For Each layer In cControl.colNames
 
                 name = layer.pName
-                ObjectList = cControl.ColProfiles.Item(name)
+                profileObject = cControl.ColProfiles.Item(name)
 
-                If TypeOf (ObjectList) Is Profile Then
-                    pProfile = CType(ObjectList, Profile)
+                If TypeOf (profileObject) Is Profile Then
+                    pProfile = CType(profileObject, Profile)
 
                     ' A profile whose type is not the surface-extent type gets an extent profile.
                     ' The surface-extent type gets the default visibility profile instead.
@@ -228,10 +228,10 @@ Partial Public Class frmETS_Profile
             For Each layer In cControl.colNames
 
                 name = layer.pName
-                ObjectList = cControl.ColProfiles.Item(name)
+                profileObject = cControl.ColProfiles.Item(name)
 
-                If TypeOf (ObjectList) Is pInter Then
-                    pInter = CType(ObjectList, pInter)
+                If TypeOf (profileObject) Is pInter Then
+                    pInter = CType(profileObject, pInter)
                     sCol = ProfileGenerator.ET_GetInterfaceProfile(pPolyline, name, pInter.NameField)
                     pInter.pointList = sCol
 
@@ -241,8 +241,8 @@ Partial Public Class frmETS_Profile
                 ' ##############################################
                 ' points
                 ' ##############################################
-                ElseIf TypeOf (ObjectList) Is pPoint Then
-                    linePoint = CType(ObjectList, pPoint)
+                ElseIf TypeOf (profileObject) Is pPoint Then
+                    linePoint = CType(profileObject, pPoint)
                     sPointCol = ProfileGenerator.ET_GetPointsProfile(pPolyline, name, linePoint.Surface, linePoint.NameField, linePoint.Buffer, linePoint.Type, linePoint.elevationType, linePoint.bStacked, linePoint.definitionList)
                     linePoint.pointList = sPointCol
 
@@ -260,15 +260,15 @@ Partial Public Class frmETS_Profile
                             ' (bHeight 120, pHeight 135) and (110, -1000000000) give MinHeight 120
                             ' and MaxHeight 135.
                             If Not sPoint.pHeight = -1000000000 And Not sPoint.bHeight = -1000000000 Then
-                                currentHeight = Math.Min(sPoint.bHeight, sPoint.pHeight)
-                                pHeight = Math.Max(sPoint.bHeight, sPoint.pHeight)
+                                lowHeight = Math.Min(sPoint.bHeight, sPoint.pHeight)
+                                highHeight = Math.Max(sPoint.bHeight, sPoint.pHeight)
 
-                                If currentHeight < tempMin Then
-                                    tempMin = currentHeight
+                                If lowHeight < tempMin Then
+                                    tempMin = lowHeight
                                 End If
 
-                                If pHeight > tempMax Then
-                                    tempMax = pHeight
+                                If highHeight > tempMax Then
+                                    tempMax = highHeight
                                 End If
                             End If
                         Next
