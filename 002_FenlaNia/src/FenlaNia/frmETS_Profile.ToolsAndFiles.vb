@@ -409,11 +409,9 @@ Partial Public Class frmETS_Profile
             Dim myprof As Object = cControl.ColProfiles.Item(1)
             Dim profil As ZalsaZo.Profile = TryCast(myprof, ZalsaZo.Profile)
             If Not profil Is Nothing Then
-                Dim myPr As ZalsaZo.Profile = CType(myprof, ZalsaZo.Profile)
-
                 ' anz runs before the map drawing below, which reads cControl.visCollection.
                 cControl.configChart()
-                cControl.anz(myPr)
+                cControl.anz(profil)
                 cControl.configExtent()
 
                 MapDrawingHelpers.ETS_DrawVisibilityOnMap(_currentPolyline, cControl.visCollection)

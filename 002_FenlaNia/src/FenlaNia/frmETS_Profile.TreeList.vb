@@ -109,7 +109,7 @@ Partial Public Class frmETS_Profile
             Me.ProfileTreeList.DragSource = New BrightIdeasSoftware.SimpleDragSource()
 
             ' Configure the appearance of TreeView lines
-            Dim r As BrightIdeasSoftware.TreeListView.TreeRenderer = CType(Me.ProfileTreeList.TreeColumnRenderer, BrightIdeasSoftware.TreeListView.TreeRenderer)
+            Dim r As BrightIdeasSoftware.TreeListView.TreeRenderer = Me.ProfileTreeList.TreeColumnRenderer
             r.IsShowLines = False
             Me.ProfileTreeList.TreeColumnRenderer = r
 
@@ -375,8 +375,7 @@ Partial Public Class frmETS_Profile
             Dim tobject As Object = pe.Item
             Dim tItem As BrightIdeasSoftware.OLVListItem = TryCast(tobject, BrightIdeasSoftware.OLVListItem)
             If Not tItem Is Nothing Then
-                Dim t As BrightIdeasSoftware.OLVListItem = CType(tobject, BrightIdeasSoftware.OLVListItem)
-                Dim tobject2 As Object = t.RowObject
+                Dim tobject2 As Object = tItem.RowObject
                 Dim tparent As Object = Me.ProfileTreeList.GetParent(tobject2)
                 ' Only top-level rows get a drag source. For child rows the source is cleared
                 ' until the next top-level drag sets a new one.
@@ -454,8 +453,7 @@ Partial Public Class frmETS_Profile
                 Dim tObject As Object = lvi.RowObject
                 Dim slayer As ZalsaZo.layerDef = TryCast(tObject, ZalsaZo.layerDef)
                 If slayer IsNot Nothing Then
-                    Dim slayer2 As ZalsaZo.layerDef = CType(tObject, ZalsaZo.layerDef)
-                    Dim pName As String = slayer2.pName
+                    Dim pName As String = slayer.pName
                     Dim p As Object = cControl.ColProfiles.Item(pName)
                     Dim v As ZalsaZo.Profile = TryCast(p, ZalsaZo.Profile)
                     ' Data points, print preview and page setup are enabled only for Profile
