@@ -456,7 +456,7 @@ Partial Public Class frmETS_Profile
                     Dim pName As String = slayer.pName
                     Dim p As Object = cControl.ColProfiles.Item(pName)
                     Dim v As ZalsaZo.Profile = TryCast(p, ZalsaZo.Profile)
-                    ' Data points, print preview and page setup are enabled only for Profile
+                    ' Data points, zoom in and label points are enabled only for Profile
                     ' entries. The checks reflect that profile's symbol visibility and
                     ' labelPoints.
                     If v IsNot Nothing Then
