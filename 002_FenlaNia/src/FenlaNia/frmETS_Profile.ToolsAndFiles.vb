@@ -33,7 +33,7 @@ Partial Public Class frmETS_Profile
         Try
             ' X and Y get the same factor around the pane's current midpoint, so the view stays
             ' centred; the factor is about 1/1.1, and two clicks give about 0.826.
-            cControl.zeichneAchsen2(cControl.chartPane.midX, cControl.chartPane.midY, 0.9090908765792847, 0.9090908765792847)
+            cControl.zoomAndCentre(cControl.chartPane.midX, cControl.chartPane.midY, 0.9090908765792847, 0.9090908765792847)
             Refresh()
 
         Catch ex As Exception
@@ -409,9 +409,10 @@ Partial Public Class frmETS_Profile
             Dim myprof As Object = cControl.ColProfiles.Item(1)
             Dim profil As ZalsaZo.Profile = TryCast(myprof, ZalsaZo.Profile)
             If Not profil Is Nothing Then
-                ' anz runs before the map drawing below, which reads cControl.visCollection.
+                ' analyzeVisibility runs before the map drawing below, which reads
+                ' cControl.visCollection.
                 cControl.configChart()
-                cControl.anz(profil)
+                cControl.analyzeVisibility(profil)
                 cControl.configExtent()
 
                 MapDrawingHelpers.ETS_DrawVisibilityOnMap(_currentPolyline, cControl.visCollection)

@@ -15,7 +15,7 @@ Public Class chartControl
     Public Property colNames As New List(Of layerDef)
     ' Stations marked by addLabel.
     Public Property ColLabelPoints As New List(Of Double)
-    ' sVisibility segments found by anz.
+    ' sVisibility segments found by analyzeVisibility.
     Public Property visCollection As New Collection
     Public Property controlPane As New BasePane(String.Empty, RectangleF.Empty)
     Public Property xAxis As New AxisX
@@ -173,7 +173,7 @@ Public Class chartControl
     Public Sub analyzeProfile(ByVal pProf As Profile)
         register(pProf.Name, profileType.InterProfile)
         calculateExtent()
-        anz(pProf)
+        analyzeVisibility(pProf)
     End Sub
 
     Public Sub removeProfile(ByVal sName As String)
@@ -208,7 +208,7 @@ Public Class chartControl
     ''' points of one state form a Visible, Invisible or NoData segment (valid neighbours share their
     ''' end point); its breakline runs from the observer to the segment's start.
     ''' </summary>
-    Public Sub anz(ByVal pProf As Profile)
+    Public Sub analyzeVisibility(ByVal pProf As Profile)
         visCollection.Clear()
         If pProf Is Nothing OrElse pProf.pointList Is Nothing Then Return
         Dim lstPts As List(Of profPoint) = ProfileGenerator.ETS_ProfPointsByStation(pProf.pointList)
@@ -381,7 +381,7 @@ Public Class chartControl
     ''' <summary>
     ''' Multiplies the scales by fx and fy and centres the chart point (x, y) in the pane.
     ''' </summary>
-    Public Sub zeichneAchsen2(ByVal dX As Double, ByVal dY As Double, ByVal dFactorX As Double, ByVal dFactorY As Double)
+    Public Sub zoomAndCentre(ByVal dX As Double, ByVal dY As Double, ByVal dFactorX As Double, ByVal dFactorY As Double)
         With m_pane
             .scaleX *= dFactorX
             .scaleY *= dFactorY
@@ -393,7 +393,7 @@ Public Class chartControl
     End Sub
 
     Public Sub zoomAtPoint(ByVal dX As Double, ByVal dY As Double, ByVal dFactorX As Double, ByVal dFactorY As Double)
-        zeichneAchsen2(dX, dY, dFactorX, dFactorY)
+        zoomAndCentre(dX, dY, dFactorX, dFactorY)
     End Sub
 
     Public Sub addLabel(ByVal dStation As Double)
