@@ -322,7 +322,7 @@ Partial Public Class frmETS_Profile
             cControl.chartFill.pGradientMode = StyleParser.getGradientStyle(AppSettingsModule.Settings.ChartFillGradientStyle)
 
             'axis X
-            cControl.xAxis.axizFont = AppSettingsModule.Settings.AxisXFont
+            cControl.xAxis.axisFont = AppSettingsModule.Settings.AxisXFont
             cControl.xAxis.tColor = AppSettingsModule.Settings.AxisXFontColor
             cControl.xAxis.majorTick.color = AppSettingsModule.Settings.XmajorTickColor
             ' Tick lines are always solid; only grid lines take a dash style from the settings.
@@ -346,7 +346,7 @@ Partial Public Class frmETS_Profile
             cControl.xAxis.minorGrid.visible = AppSettingsModule.Settings.XminorGridVisible
 
             'axis Y
-            cControl.yAxis.axizFont = AppSettingsModule.Settings.AxisYFont
+            cControl.yAxis.axisFont = AppSettingsModule.Settings.AxisYFont
             cControl.yAxis.tColor = AppSettingsModule.Settings.AxisYFontColor
             cControl.yAxis.majorTick.color = AppSettingsModule.Settings.YmajorTickColor
             cControl.yAxis.majorTick.style = Drawing.Drawing2D.DashStyle.Solid

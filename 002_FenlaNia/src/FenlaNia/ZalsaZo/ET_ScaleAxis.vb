@@ -10,7 +10,7 @@ Namespace FenlaNia.ZalsaZo
         Public Property minValue As Single
         Public Property maxValue As Single
         Public Property baseValue As Single
-        Public Property axizFont As Font
+        Public Property axisFont As Font
         Public Property tColor As System.Drawing.Color
         Public Property decimals As Integer
         Public Property numLabels As Integer
@@ -43,7 +43,7 @@ Namespace FenlaNia.ZalsaZo
                 ' The label width is measured from the passed maxValue (pane.xMax) in the current
                 ' format, while the range below uses the property Me.maxValue.
                 Dim test As String = maxValue.ToString(format)
-                Dim size As SizeF = g.MeasureString(test, axizFont)
+                Dim size As SizeF = g.MeasureString(test, axisFont)
                 ' Integer division: a 400 px pane with 40 px labels gives 10, halved to 5 labels.
                 numLabels = paneWidth \ size.Width
                 numLabels \= 2 ' double the width for readability
@@ -108,7 +108,7 @@ Namespace FenlaNia.ZalsaZo
                         pos = pane.pxLeft + pane.offsetX + (current * pane.scaleX)
                         If k = 0 Then
                             textBrush = New SolidBrush(tColor)
-                            size = g.MeasureString(current.ToString(format), axizFont)
+                            size = g.MeasureString(current.ToString(format), axisFont)
                             If majorTick.visible Then
                                 Using pPen As Pen = majorTick.GetPen
                                     g.DrawLine(pPen, pos, pane.pxBottom, pos, pane.pxBottom + majorTickLength)
@@ -123,7 +123,7 @@ Namespace FenlaNia.ZalsaZo
                                     End Using
                                 End If
                             End If
-                            g.DrawString(current.ToString(format), axizFont, textBrush, pos - size.Width / 2, pane.pxBottom + majorTickLength)
+                            g.DrawString(current.ToString(format), axisFont, textBrush, pos - size.Width / 2, pane.pxBottom + majorTickLength)
                             textBrush.Dispose()
                         Else
                             If minorTick.visible Then
@@ -218,7 +218,7 @@ Namespace FenlaNia.ZalsaZo
                         pos = pane.pxBottom + pane.offsetY - (current * pane.scaleY)
                         If k = 0 Then
                             textBrush = New SolidBrush(tColor)
-                            size = g.MeasureString(current.ToString(format), axizFont)
+                            size = g.MeasureString(current.ToString(format), axisFont)
                             If majorTick.visible Then
                                 Using pPen As Pen = majorTick.GetPen
                                     g.DrawLine(pPen, pane.pxLeft, pos, pane.pxLeft - majorTickLength, pos)
@@ -233,7 +233,7 @@ Namespace FenlaNia.ZalsaZo
                             End If
                             ' Labels are right-aligned against the tick and centred vertically on
                             ' it.
-                            g.DrawString(current.ToString(format), axizFont, textBrush, pane.pxLeft - majorTickLength - size.Width, pos - size.Height / 2)
+                            g.DrawString(current.ToString(format), axisFont, textBrush, pane.pxLeft - majorTickLength - size.Width, pos - size.Height / 2)
                             textBrush.Dispose()
                         Else
                             If minorTick.visible Then

@@ -43,7 +43,7 @@ Public Class chartControl
             pAxis.minorTick = New BaseLine
             pAxis.majorGrid = New BaseLine
             pAxis.minorGrid = New BaseLine
-            pAxis.axizFont = Font
+            pAxis.axisFont = Font
             pAxis.tColor = Color.Black
             pAxis.majorTickLength = 5
             pAxis.minorTickLength = 3
@@ -86,7 +86,7 @@ Public Class chartControl
         SetFill(controlPane.Fill, pSettings.ControlFillType, pSettings.ControlFillColor, pSettings.ControlFillColor2, pSettings.ControlFillHatchStyle, pSettings.ControlFillGradientStyle)
         SetFill(chartFill, pSettings.ChartFillType, pSettings.ChartFillColor, pSettings.ChartFillColor2, pSettings.ChartFillHatchStyle, pSettings.ChartFillGradientStyle)
         chartLine = MakeLine(pSettings.ChartLineColor, pSettings.ChartLineWidth, True, pSettings.ChartLineStyle)
-        xAxis.axizFont = pSettings.AxisXFont
+        xAxis.axisFont = pSettings.AxisXFont
         xAxis.tColor = pSettings.AxisXFontColor
         xAxis.majorTick = MakeLine(pSettings.XmajorTickColor, pSettings.XmajorTickWidth, pSettings.XmajorTickVisible)
         xAxis.minorTick = MakeLine(pSettings.XminorTickColor, pSettings.XminorTickWidth, pSettings.XminorTickVisible)
@@ -94,7 +94,7 @@ Public Class chartControl
         xAxis.minorGrid = MakeLine(pSettings.XminorGridColor, pSettings.XminorGridWidth, pSettings.XminorGridVisible, pSettings.XminorGridStyle)
         xAxis.majorTickLength = pSettings.XmajorTickLength
         xAxis.minorTickLength = pSettings.XminorTickLength
-        yAxis.axizFont = pSettings.AxisYFont
+        yAxis.axisFont = pSettings.AxisYFont
         yAxis.tColor = pSettings.AxisYFontColor
         yAxis.majorTick = MakeLine(pSettings.YmajorTickColor, pSettings.YmajorTickWidth, pSettings.YmajorTickVisible)
         yAxis.minorTick = MakeLine(pSettings.YminorTickColor, pSettings.YminorTickWidth, pSettings.YminorTickVisible)
@@ -470,7 +470,7 @@ Public Class chartControl
                 m_visSymbology.DrawVisibility(g, obVis, pMatrix)
             Next
         End Using
-        Dim pFont As Font = xAxis.axizFont
+        Dim pFont As Font = xAxis.axisFont
         If pFont Is Nothing Then pFont = Me.Font
         Using pPen As New Pen(Color.DimGray) With {.DashStyle = DashStyle.Dash}
             For Each dStation As Double In ColLabelPoints
