@@ -244,7 +244,7 @@ Public Class Symbol
                 macaPath.Transform(trMatrix)
 
                 Dim ptPoint() As PointF
-                Dim macaCalc As Single, macaLabel As Single
+                Dim macaX As Single, macaY As Single
                 Dim iCount As Integer
                 Dim SName As String
                 ptPoint = macaPath.PathPoints
@@ -252,8 +252,8 @@ Public Class Symbol
                 For iCount = 0 To ptPoint.Length() - 1
                     Dim pType As symbolType = _Type, sngSize As Single = _Size, pFillType As fillType = _Fill.pType
                     Dim pFillColor As Color = _Fill.pColor, pBorderColor As Color = _Border.color, sngBorderWidth As Single = _Border.width
-                    macaCalc = ptPoint(iCount).X
-                    macaLabel = ptPoint(iCount).Y
+                    macaX = ptPoint(iCount).X
+                    macaY = ptPoint(iCount).Y
                     'get description
 
                     SName = symPoints(iCount).Description
@@ -299,7 +299,7 @@ Public Class Symbol
                     If _Size > 0 Then
 
 
-                        g.TranslateTransform(macaCalc, macaLabel)
+                        g.TranslateTransform(macaX, macaY)
                         Dim macaMainPath As GraphicsPath = MakePath(g)
                         Using macaMainPath
                             Dim macaMainPathRect As RectangleF = macaMainPath.GetBounds()
@@ -328,18 +328,18 @@ Public Class Symbol
                             macaTextSizeF = g.MeasureString(SName, labelFont)
                             Dim macaFTmpX, macaFTmpY As Single
                             If macaFormat = 1 Or macaFormat = 4 Or macaFormat = 7 Then
-                                macaFTmpX = macaCalc - _Size - macaTextSizeF.Width 'left
+                                macaFTmpX = macaX - _Size - macaTextSizeF.Width 'left
                             ElseIf macaFormat = 2 Or macaFormat = 5 Or macaFormat = 8 Then
-                                macaFTmpX = macaCalc - macaTextSizeF.Width / 2 ' center
+                                macaFTmpX = macaX - macaTextSizeF.Width / 2 ' center
                             ElseIf macaFormat = 3 Or macaFormat = 6 Or macaFormat = 9 Then
-                                macaFTmpX = macaCalc + _Size ' right
+                                macaFTmpX = macaX + _Size ' right
                             End If
                             If macaFormat = 1 Or macaFormat = 2 Or macaFormat = 3 Then
-                                macaFTmpY = macaLabel - _Size - macaTextSizeF.Height
+                                macaFTmpY = macaY - _Size - macaTextSizeF.Height
                             ElseIf macaFormat = 4 Or macaFormat = 5 Or macaFormat = 6 Then
-                                macaFTmpY = macaLabel - macaTextSizeF.Height / 2
+                                macaFTmpY = macaY - macaTextSizeF.Height / 2
                             ElseIf macaFormat = 7 Or macaFormat = 8 Or macaFormat = 9 Then
-                                macaFTmpY = macaLabel + _Size
+                                macaFTmpY = macaY + _Size
                             End If
                             If labelBackDisplay = True Then
                                 Dim macaNewBrush As Brush = New SolidBrush(_LabelBackground)
@@ -394,7 +394,7 @@ Public Class Symbol
 
             macaPath.Transform(trMatrix)
             Dim ptPoint() As PointF
-            Dim macaCalc As Single, macaLabel As Single
+            Dim macaX As Single, macaY As Single
             ptPoint = macaPath.PathPoints
             macaPath.Dispose()
             ' The marker shape is built once for all points, because nothing in this loop changes
@@ -405,11 +405,11 @@ Public Class Symbol
                 Using macaMainPathBrush As Brush = Me.Fill.MakeBrush(macaMainPathRect)
                     Dim iCount As Integer
                     For iCount = 0 To ptPoint.Length() - 1
-                        macaCalc = ptPoint(iCount).X
-                        macaLabel = ptPoint(iCount).Y
+                        macaX = ptPoint(iCount).X
+                        macaY = ptPoint(iCount).Y
                         Dim macaMatrix As Drawing2D.Matrix
                         macaMatrix = g.Transform()
-                        g.TranslateTransform(macaCalc, macaLabel)
+                        g.TranslateTransform(macaX, macaY)
                         ' With layerSymbol the fill takes symPoint.Color, read as a packed ARGB
                         ' integer, while the border keeps its own colour.
                         If layerSymbol = True Then
@@ -434,18 +434,18 @@ Public Class Symbol
                             macaTextSizeF = g.MeasureString(SName, labelFont)
                             Dim macaFTmpX, macaFTmpY As Single
                             If macaFormat = 1 Or macaFormat = 4 Or macaFormat = 7 Then
-                                macaFTmpX = macaCalc - _Size - macaTextSizeF.Width
+                                macaFTmpX = macaX - _Size - macaTextSizeF.Width
                             ElseIf macaFormat = 2 Or macaFormat = 5 Or macaFormat = 8 Then
-                                macaFTmpX = macaCalc - macaTextSizeF.Width / 2
+                                macaFTmpX = macaX - macaTextSizeF.Width / 2
                             ElseIf macaFormat = 3 Or macaFormat = 6 Or macaFormat = 9 Then
-                                macaFTmpX = macaCalc + _Size
+                                macaFTmpX = macaX + _Size
                             End If
                             If macaFormat = 1 Or macaFormat = 2 Or macaFormat = 3 Then
-                                macaFTmpY = macaLabel - _Size - macaTextSizeF.Height
+                                macaFTmpY = macaY - _Size - macaTextSizeF.Height
                             ElseIf macaFormat = 4 Or macaFormat = 5 Or macaFormat = 6 Then
-                                macaFTmpY = macaLabel - macaTextSizeF.Height / 2
+                                macaFTmpY = macaY - macaTextSizeF.Height / 2
                             ElseIf macaFormat = 7 Or macaFormat = 8 Or macaFormat = 9 Then
-                                macaFTmpY = macaLabel + _Size
+                                macaFTmpY = macaY + _Size
                             End If
                             If labelBackDisplay = True Then
                                 Dim macaNewBrush As Brush = New SolidBrush(_LabelBackground)
@@ -518,16 +518,16 @@ Public Class Symbol
                         Using macaMainPath
                             Dim macaMainPathRect As RectangleF = macaMainPath.GetBounds()
                             Using macaMainPathBrush As Brush = Me.Fill.MakeBrush(macaMainPathRect)
-                                Dim macaCalc As Single, macaLabel, macaBCalc, macaDif As Single
+                                Dim macaX As Single, macaY, macaBottomY, macaDif As Single
                                 Dim labelIndex As Integer
                                 Dim SName As String
                                 For labelIndex = 0 To ptPoint.Length - 1
                                     Dim pType As symbolType = _Type, sngSize As Single = _Size, pFillType As fillType = _Fill.pType
                                     Dim pFillColor As Color = _Fill.pColor, pBorderColor As Color = _Border.color, sngBorderWidth As Single = _Border.width
-                                    macaCalc = ptPoint(labelIndex).X
-                                    macaLabel = ptPoint(labelIndex).Y
-                                    macaBCalc = ptbPoint(labelIndex).Y
-                                    macaDif = Math.Abs(macaBCalc - macaLabel)
+                                    macaX = ptPoint(labelIndex).X
+                                    macaY = ptPoint(labelIndex).Y
+                                    macaBottomY = ptbPoint(labelIndex).Y
+                                    macaDif = Math.Abs(macaBottomY - macaY)
                                     SName = symPoints(labelIndex).Description
                                     ' Where the upper and lower surfaces fall on the same screen
                                     ' row the label is skipped. The exception is an upper height
@@ -573,26 +573,26 @@ setLabel:
                                         ' Here labelPosition is compared whole, not by its last
                                         ' digit, so only the values 1 to 9 match a branch.
                                         If labelPosition = 1 Or labelPosition = 4 Or labelPosition = 7 Then
-                                            macaTmpX = macaCalc - _Size - TextSizeF.Width
+                                            macaTmpX = macaX - _Size - TextSizeF.Width
                                         ElseIf labelPosition = 2 Or labelPosition = 5 Or labelPosition = 8 Then
-                                            macaTmpX = macaCalc - TextSizeF.Width / 2
+                                            macaTmpX = macaX - TextSizeF.Width / 2
                                         ElseIf labelPosition = 3 Or labelPosition = 6 Or labelPosition = 9 Then
-                                            macaTmpX = macaCalc + _Size
+                                            macaTmpX = macaX + _Size
                                         End If
 
                                         ' The top row ends the text at the upper surface and the
                                         ' bottom row starts it at the lower surface, with no size
                                         ' offset.
                                         If labelPosition = 1 Or labelPosition = 2 Or labelPosition = 3 Then
-                                            macaTmpY = macaLabel - TextSizeF.Height
+                                            macaTmpY = macaY - TextSizeF.Height
                                         ElseIf labelPosition = 4 Or labelPosition = 5 Or labelPosition = 6 Then
                                             ' The middle row centres the text in the gap between
                                             ' the two surfaces. With the top at y 40 and the
                                             ' bottom at y 100 the gap is 60, so text 12 high
                                             ' starts at 40 + 30 - 6 = 64.
-                                            macaTmpY = macaLabel + macaDif / 2 - TextSizeF.Height / 2
+                                            macaTmpY = macaY + macaDif / 2 - TextSizeF.Height / 2
                                         ElseIf labelPosition = 7 Or labelPosition = 8 Or labelPosition = 9 Then
-                                            macaTmpY = macaBCalc
+                                            macaTmpY = macaBottomY
                                         End If
 
                                         If labelBackDisplay = True Then
@@ -679,45 +679,45 @@ endloop:
                         Using macaMainPath
                             Dim macaMainPathRect As RectangleF = macaMainPath.GetBounds()
                             Using macaMainPathBrush As Brush = Me.Fill.MakeBrush(macaMainPathRect)
-                                Dim macaCalc As Single, macaLabel As Single
+                                Dim macaX As Single, macaY As Single
                                 Dim labelIndex As Integer
                                 Dim SName As String
-                                Dim macaCal2, macaLabel2 As Single
+                                Dim macaLabelX, macaLabelY As Single
                                 For labelIndex = 0 To ptPoint.Length - 1
-                                    macaCalc = ptPoint(labelIndex).X
-                                    macaLabel = ptPoint(labelIndex).Y
+                                    macaX = ptPoint(labelIndex).X
+                                    macaY = ptPoint(labelIndex).Y
                                     SName = symPoints(labelIndex).Description
-                                    macaCal2 = ptPoint(labelIndex).X
-                                    macaLabel2 = ptPoint(labelIndex).Y
+                                    macaLabelX = ptPoint(labelIndex).X
+                                    macaLabelY = ptPoint(labelIndex).Y
                                     lp = labelPosition Mod 10
                                     Dim macaTextSizeF As Drawing.SizeF = g.MeasureString(SName, labelFont)
                                     If lp = 1 Or lp = 4 Or lp = 7 Then
-                                        macaCal2 = macaCalc - _Size - macaTextSizeF.Width
+                                        macaLabelX = macaX - _Size - macaTextSizeF.Width
                                     ElseIf lp = 2 Or lp = 5 Or lp = 8 Then
-                                        macaCal2 = macaCalc - macaTextSizeF.Width / 2
+                                        macaLabelX = macaX - macaTextSizeF.Width / 2
                                     ElseIf lp = 3 Or lp = 6 Or lp = 9 Then
-                                        macaCal2 = macaCalc + _Size
+                                        macaLabelX = macaX + _Size
                                     End If
 
                                     If lp = 1 Or lp = 2 Or lp = 3 Then
-                                        macaLabel2 = macaLabel - macaTextSizeF.Height
+                                        macaLabelY = macaY - macaTextSizeF.Height
                                     ElseIf lp = 4 Or lp = 5 Or lp = 6 Then
                                         ' For line labels the middle row offsets by half the
                                         ' symbol size, since there is no second surface.
-                                        macaLabel2 = macaLabel + _Size / 2 - macaTextSizeF.Height / 2
+                                        macaLabelY = macaY + _Size / 2 - macaTextSizeF.Height / 2
                                     ElseIf lp = 7 Or lp = 8 Or lp = 9 Then
-                                        macaLabel2 = macaLabel
+                                        macaLabelY = macaY
                                     End If
                                     If labelBackDisplay = True Then
                                         Dim macaNewBrush As Brush = New SolidBrush(_LabelBackground)
                                         Dim macaNewPen As Pen = New Pen(_LabelBorder)
-                                        g.FillRectangle(macaNewBrush, macaCal2, macaLabel2, macaTextSizeF.Width, macaTextSizeF.Height)
-                                        g.DrawRectangle(macaNewPen, macaCal2, macaLabel2, macaTextSizeF.Width, macaTextSizeF.Height)
+                                        g.FillRectangle(macaNewBrush, macaLabelX, macaLabelY, macaTextSizeF.Width, macaTextSizeF.Height)
+                                        g.DrawRectangle(macaNewPen, macaLabelX, macaLabelY, macaTextSizeF.Width, macaTextSizeF.Height)
                                         macaNewBrush.Dispose()
                                         macaNewPen.Dispose()
                                     End If
                                     Dim macaBrush As Brush = New SolidBrush(_LabelColor)
-                                    g.DrawString(SName, labelFont, macaBrush, macaCal2, macaLabel2)
+                                    g.DrawString(SName, labelFont, macaBrush, macaLabelX, macaLabelY)
                                     macaBrush.Dispose()
                                 Next labelIndex
 
