@@ -52,11 +52,11 @@ Public Class Fill
     ''' </summary>
     Protected _transparency As Integer = 0
 
-    Private Sub SetColorBlend(ByVal a As ColorBlend, ByVal b As Single)
+    Private Sub SetColorBlend(ByVal blend As ColorBlend, ByVal angle As Single)
         Dim c As Brush
         Dim r As New Rectangle(0, 0, 100, 100)
-        c = New LinearGradientBrush(r, Color.Red, Color.White, b)
-        CType(c, LinearGradientBrush).InterpolationColors = a
+        c = New LinearGradientBrush(r, Color.Red, Color.White, angle)
+        CType(c, LinearGradientBrush).InterpolationColors = blend
     End Sub
 
     Public Property pColor() As Color
