@@ -65,7 +65,7 @@ Partial Class frmETS_Profile
     Friend WithEvents CleanUpAxisToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents EditSymbologyMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents OpenProjectMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ProfileToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SurfaceStatisticsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents RemoveProfileMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents SaveAsButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents SaveFileButton As System.Windows.Forms.ToolStripButton

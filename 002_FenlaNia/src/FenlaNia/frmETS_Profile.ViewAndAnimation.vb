@@ -15,7 +15,7 @@ Namespace FenlaNia
 Partial Public Class frmETS_Profile
     Inherits System.Windows.Forms.Form
 
-    Private Sub ShowStatsClick2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProfileToolStripMenuItem1.Click
+    Private Sub ShowSurfaceStatsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SurfaceStatisticsMenuItem.Click
 
         Try
 

@@ -89,7 +89,7 @@ Partial Class frmETS_Profile
         Me.ExportSurfaceDataMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ExportChartImageMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.StatisticsMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.ProfileToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem
+        Me.SurfaceStatisticsMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.SampleDistanceMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.AddLabelToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.CleanUpAxisToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
@@ -122,7 +122,7 @@ Partial Class frmETS_Profile
         '
         'FileMenuItem
         '
-        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToggleProfileListMenuItem, Me.ProfileSeparator, Me.UpdateTableMenuItem, Me.SaveProfileMenuItem, Me.ExportToTxtMenuItem, Me.SeparatorFour2, Me.PrintCurrentViewMenuItem, Me.SaveCurrentLayersMenuItem, Me.SeparatorFive2, Me.LoadProfileSymbologyMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.SaveProfileSymbologyMenuItem, Me.OpenProjectMenuItem, Me.AddSurfaceProfileMenuItem, Me.AddLayerProfileMenuItem, Me.SaveProfileInLayerMenuItem, Me.SaveProfileAsNewLayerMenuItem, Me.ShowProfileDataMenuItem, Me.ExportSurfaceDataMenuItem, Me.ExportChartImageMenuItem, Me.StatisticsMenuItem, Me.ProfileToolStripMenuItem1, Me.ExitMenuItem})
+        Me.FileMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToggleProfileListMenuItem, Me.ProfileSeparator, Me.UpdateTableMenuItem, Me.SaveProfileMenuItem, Me.ExportToTxtMenuItem, Me.SeparatorFour2, Me.PrintCurrentViewMenuItem, Me.SaveCurrentLayersMenuItem, Me.SeparatorFive2, Me.LoadProfileSymbologyMenuItem, Me.GridMenuItem, Me.AxisMenuItem, Me.SaveProfileSymbologyMenuItem, Me.OpenProjectMenuItem, Me.AddSurfaceProfileMenuItem, Me.AddLayerProfileMenuItem, Me.SaveProfileInLayerMenuItem, Me.SaveProfileAsNewLayerMenuItem, Me.ShowProfileDataMenuItem, Me.ExportSurfaceDataMenuItem, Me.ExportChartImageMenuItem, Me.StatisticsMenuItem, Me.SurfaceStatisticsMenuItem, Me.ExitMenuItem})
         Me.FileMenuItem.Name = "FileToolStripMenuItem"
         Me.FileMenuItem.Size = New System.Drawing.Size(35, 20)
         Me.FileMenuItem.Text = "File"
@@ -706,11 +706,11 @@ Partial Class frmETS_Profile
         Me.StatisticsMenuItem.Size = New System.Drawing.Size(259, 22)
         Me.StatisticsMenuItem.Text = "Statistics..."
         '
-        'ProfileToolStripMenuItem1
+        'SurfaceStatisticsMenuItem
         '
-        Me.ProfileToolStripMenuItem1.Name = "ProfileToolStripMenuItem1"
-        Me.ProfileToolStripMenuItem1.Size = New System.Drawing.Size(259, 22)
-        Me.ProfileToolStripMenuItem1.Text = "Surface Statistics..."
+        Me.SurfaceStatisticsMenuItem.Name = "ProfileToolStripMenuItem1"
+        Me.SurfaceStatisticsMenuItem.Size = New System.Drawing.Size(259, 22)
+        Me.SurfaceStatisticsMenuItem.Text = "Surface Statistics..."
         '
         'SampleDistanceMenuItem
         '
