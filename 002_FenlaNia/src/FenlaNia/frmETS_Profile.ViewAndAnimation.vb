@@ -57,7 +57,7 @@ Partial Public Class frmETS_Profile
 
     End Sub
 
-    Private Sub RefreshChartClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CleanUpAxisToolStripMenuItem.Click
+    Private Sub CleanUpAxisClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CleanUpAxisToolStripMenuItem.Click
         Try
             Me.cControl.cleanUpAxis()
         Catch ex As Exception
