@@ -37,13 +37,13 @@ Partial Module CurveFitting
         Return dValue
     End Function
 
-    Public Function ET_SHDB(ByVal dX As Double) As Double
+    Public Function ET_Sinh(ByVal dX As Double) As Double
         Return Math.Sinh(dX)
     End Function
 
     ' Second derivatives ti(0..nPts-1) of the tension spline with tension ts through the nPts points Pi, on the
     ' uniform parameter step 1 / (nPts - 1) that ET_T_Spline uses; both ends are natural (0).
-    Public Function ET_SC(ByVal Pi() As Point2D, ByVal nPts As Integer, ByVal ts As Double) As Point2D()
+    Public Function ET_TensionSecondDerivatives(ByVal Pi() As Point2D, ByVal nPts As Integer, ByVal ts As Double) As Point2D()
         Dim iLast As Integer = nPts - 1
         Dim ti(iLast) As Point2D
         For j As Integer = 0 To iLast
@@ -51,8 +51,8 @@ Partial Module CurveFitting
         Next
         If iLast < 2 Then Return ti
         Dim dH As Double = 1.0 / iLast
-        Dim dAlpha As Double = 1 / dH - ts / ET_SHDB(ts * dH)
-        Dim dBeta As Double = ts * Math.Cosh(ts * dH) / ET_SHDB(ts * dH) - 1 / dH
+        Dim dAlpha As Double = 1 / dH - ts / ET_Sinh(ts * dH)
+        Dim dBeta As Double = ts * Math.Cosh(ts * dH) / ET_Sinh(ts * dH) - 1 / dH
         Dim dA(iLast - 1), dB(iLast - 1), dC(iLast - 1) As Double
         Dim pF(iLast - 1), pS(iLast - 1) As Point2D
         For j As Integer = 1 To iLast - 1

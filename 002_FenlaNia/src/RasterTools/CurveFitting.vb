@@ -128,12 +128,12 @@ Module CurveFitting
             '
             ts = CDbl(VZ)   'spline.order
             ' ti must hold n1 + 1 points, because ti(j) is read for j up to n1.
-            ti = ET_SC(Pi, n1 + 1, ts)   'Tension Zwischenwerte
+            ti = ET_TensionSecondDerivatives(Pi, n1 + 1, ts)   'Tension Zwischenwerte
             '
             Pc(0) = Pi(0)   'Anfangspunkt
             '
             hh = 1.0 / n1  'Intervalllänge Pi
-            k1 = ET_SHDB(ts * hh)
+            k1 = ET_Sinh(ts * hh)
             ' ts must be nonzero, because k0 divides by it twice.
             k0 = 1.0 / ts / ts
             '
@@ -153,10 +153,10 @@ Module CurveFitting
                 dt0 = g - t0
                 p = New Point2D
                 'Funktion
-                p.X = ti(j - 1).X * k0 * ET_SHDB(ts * dt1) / k1 + (Pi(j - 1).X - ti(j - 1).X * k0) * dt1 / hh
-                p.X = p.X + ti(j).X * k0 * ET_SHDB(ts * dt0) / k1 + (Pi(j).X - ti(j).X * k0) * dt0 / hh
-                p.Y = ti(j - 1).Y * k0 * ET_SHDB(ts * dt1) / k1 + (Pi(j - 1).Y - ti(j - 1).Y * k0) * dt1 / hh
-                p.Y = p.Y + ti(j).Y * k0 * ET_SHDB(ts * dt0) / k1 + (Pi(j).Y - ti(j).Y * k0) * dt0 / hh
+                p.X = ti(j - 1).X * k0 * ET_Sinh(ts * dt1) / k1 + (Pi(j - 1).X - ti(j - 1).X * k0) * dt1 / hh
+                p.X = p.X + ti(j).X * k0 * ET_Sinh(ts * dt0) / k1 + (Pi(j).X - ti(j).X * k0) * dt0 / hh
+                p.Y = ti(j - 1).Y * k0 * ET_Sinh(ts * dt1) / k1 + (Pi(j - 1).Y - ti(j - 1).Y * k0) * dt1 / hh
+                p.Y = p.Y + ti(j).Y * k0 * ET_Sinh(ts * dt0) / k1 + (Pi(j).Y - ti(j).Y * k0) * dt0 / hh
                 Pc(n) = p
                 '
             Next n

@@ -373,7 +373,7 @@ Partial Module FieldConverter
 
     ' Field names of an existing dBASE table of sOutFName, keyed by the index of the matching
     ' attribute field in pFields; bOverwrite tells whether such names were found.
-    Friend Function gn(ByVal sOutFName As String, ByVal pFields As IFields, ByRef bOverwrite As Boolean) As Dictionary(Of Integer, String)
+    Friend Function ExistingDbfFieldNames(ByVal sOutFName As String, ByVal pFields As IFields, ByRef bOverwrite As Boolean) As Dictionary(Of Integer, String)
         Dim dicNames As New Dictionary(Of Integer, String)
         bOverwrite = False
         Try

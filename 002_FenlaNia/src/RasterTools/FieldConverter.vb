@@ -29,7 +29,7 @@ Module FieldConverter
         Try
             'Nutzt die Dictionary um die Feldnamen aus der Dbase-Tabelle zu übernehmen
             'Dazu wird aufgrund des Feldindexes die Zuordnung zur GP-Tabelle hergestellt
-            Dim dicFieldsDbf As Dictionary(Of Integer, String) = gn(sOutFName, pFields, bOverwriteGPValues)
+            Dim dicFieldsDbf As Dictionary(Of Integer, String) = ExistingDbfFieldNames(sOutFName, pFields, bOverwriteGPValues)
 
             Dim newFields As IFields = New Fields
             Dim newFieldsEdit As IFieldsEdit = newFields
@@ -99,7 +99,7 @@ Module FieldConverter
         Try
             'Nutzt die Dictionary um die Feldnamen aus der Dbase-Tabelle zu übernehmen
             'Dazu wird aufgrund des Feldindexes die Zuordnung zur GP-Tabelle hergestellt
-            Dim dicFieldsDbf As Dictionary(Of Integer, String) = gn(sOutFName, pFields, bOverwriteGPValues)
+            Dim dicFieldsDbf As Dictionary(Of Integer, String) = ExistingDbfFieldNames(sOutFName, pFields, bOverwriteGPValues)
 
             Dim newFields As IFields = New Fields
             Dim newFieldsEdit As IFieldsEdit = newFields
