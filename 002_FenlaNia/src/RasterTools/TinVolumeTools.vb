@@ -793,36 +793,36 @@ next_feature:
         'return volume of small pyramid
         Try
 
-            Dim dd, d1, d2, Ri, arab22 As Double
+            Dim dZHigh, d1, d2, dZLow, dBaseArea As Double
             Dim pAr1, pAr2 As IPoint
-            Dim rc As Double
+            Dim dZMid As Double
 
-            ' Ri, rc and dd are the z values of the lowest, middle and highest vertex. The caller
+            ' dZLow, dZMid and dZHigh are the z values of the lowest, middle and highest vertex. The caller
             ' must pass the points in that order and with the level strictly between the lowest
             ' and the highest.
-            Ri = pMin.Z
-            rc = pMid.Z
-            dd = pMax.Z
-            d1 = Abs(dLevel - Ri)
-            d2 = Abs(dLevel - dd)
+            dZLow = pMin.Z
+            dZMid = pMid.Z
+            dZHigh = pMax.Z
+            d1 = Abs(dLevel - dZLow)
+            d2 = Abs(dLevel - dZHigh)
 
             ' When the middle vertex is above the level, the lone vertex below is pMin. Otherwise
             ' the lone vertex above is pMax. The pyramid is built at that vertex.
-            If rc > dLevel Then
+            If dZMid > dLevel Then
                 pAr1 = ET_GetIP(pMin, pMid, dLevel, True)
                 pAr2 = ET_GetIP(pMin, pMax, dLevel, True)
-                arab22 = GeometryTools.ET_area(pMin, pAr1, pAr2, False)
+                dBaseArea = GeometryTools.ET_area(pMin, pAr1, pAr2, False)
 
                 ' This is the volume of a pyramid, base area times height divided by 3. The height
                 ' d1 is the vertical gap between the lone vertex and the level. Example: base 3
                 ' and gap 2 give 2.
-                ET_VolSmallPyr = arab22 * d1 / 3
+                ET_VolSmallPyr = dBaseArea * d1 / 3
             Else
                 pAr1 = ET_GetIP(pMax, pMid, dLevel, True)
                 pAr2 = ET_GetIP(pMax, pMin, dLevel, True)
-                arab22 = GeometryTools.ET_area(pMax, pAr1, pAr2, False)
+                dBaseArea = GeometryTools.ET_area(pMax, pAr1, pAr2, False)
 
-                ET_VolSmallPyr = arab22 * d2 / 3
+                ET_VolSmallPyr = dBaseArea * d2 / 3
             End If
         Catch ex As Exception
             ' On any failure the pyramid counts as 0, so ET_GetVolume carries on without it.
@@ -1995,8 +1995,8 @@ next_feature0:
             Dim dxh, dyh, dzh As Double
             Dim dxN, dyN As Double
             Dim dNX, dNY, dNZ As Double
-            ' ang is pi. All angles here are degrees, converted with ang/180.
-            Dim ang As Double = 4 * Atan(1)
+            ' dPI is pi. All angles here are degrees, converted with dPI/180.
+            Dim dPI As Double = 4 * Atan(1)
             pA = pTri
             dArea = pA.Area
             pC = pTri
@@ -2051,7 +2051,7 @@ next_feature0:
                 nStep = 224
                 ' With a downward normal this is the slope angle. Example: dAlphaZ = -0.7071 gives
                 ' 90 - 45 = 45 degrees.
-                dSlopeT = 90 + dyN * 180 / ang
+                dSlopeT = 90 + dyN * 180 / dPI
                 nStep = 225
                 If dSlopeT = 0 Then
                     dAlphaXY = -1
@@ -2064,8 +2064,8 @@ next_feature0:
 
             ' hillSl and hillAz are only read. They are combined with the slope and azimuth into
             ' dHill.
-            dxhill = Cos(hillSl * ang / 180) * Sin(dSlopeT * ang / 180) * Cos((dAlphaXY - hillAz) * ang / 180)
-            dyhill = Sin(hillSl * ang / 180) * Cos(dSlopeT * ang / 180)
+            dxhill = Cos(hillSl * dPI / 180) * Sin(dSlopeT * dPI / 180) * Cos((dAlphaXY - hillAz) * dPI / 180)
+            dyhill = Sin(hillSl * dPI / 180) * Cos(dSlopeT * dPI / 180)
             dHillT = dxhill + dyhill
 
             Dim dZminT As Double, dZMaxT As Double
