@@ -880,7 +880,7 @@ Partial Module GeometryTools
             dPI = 4.0 * Math.Atan(1.0)
             ' This only rejects Nothing. A Nothing or empty segment returns 0, the same as a flat
             ' line.
-            If TryCast(pSegment, ISegment) Is Nothing Then Return 0.0
+            If pSegment Is Nothing Then Return 0.0
             If pSegment.IsEmpty = True Then Return 0.0
             Dim pStart As IPoint
             Dim pEnd As IPoint

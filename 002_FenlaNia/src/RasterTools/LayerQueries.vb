@@ -275,7 +275,7 @@ Partial Module LayerQueries
             pEnumLayer.Reset()
             pFeatureLayer = pEnumLayer.Next
             Do While Not pFeatureLayer Is Nothing
-                Dim pTestLayer As IFeatureLayer = TryCast(pFeatureLayer, IFeatureLayer)
+                Dim pTestLayer As IFeatureLayer = pFeatureLayer
                 If pTestLayer IsNot Nothing Then
                     If pFeatureLayer.Name = etLayName Then
                         pFeatureReturn = pFeatureLayer
@@ -811,7 +811,7 @@ Partial Module LayerQueries
             Do While Not pFeatureLayer Is Nothing
                 'MapLayer is valid
                 If pFeatureLayer.Valid Then
-                    Dim pTestLayer As IFeatureLayer = TryCast(pFeatureLayer, IFeatureLayer)
+                    Dim pTestLayer As IFeatureLayer = pFeatureLayer
                     If pTestLayer IsNot Nothing Then
                         Dim pFClass As IFeatureClass
                         pFClass = pFeatureLayer.FeatureClass
@@ -1174,7 +1174,7 @@ next_pFeatureLayer:
             Do While Not pFeatureLayer Is Nothing
                 'MapLayer is valid
                 If pFeatureLayer.Valid Then
-                    Dim pTestLayer As IFeatureLayer = TryCast(pFeatureLayer, IFeatureLayer)
+                    Dim pTestLayer As IFeatureLayer = pFeatureLayer
                     If pTestLayer IsNot Nothing Then
                         ' With bVis set, hidden layers are rejected before the coordinate system
                         ' test, so they never count toward lInvalidCount.

@@ -1513,7 +1513,7 @@ next_feature2:
             ' When appending, the result goes to a temporary class in c_sP_TempGDB. Otherwise
             ' sOutFName is used as given.
             If sStatus = c_sP_AppendToLayer Then sOutWS = FieldConverter.ET_GetTempFC(c_sP_TempGDB, sOutFName) Else sOutWS = sOutFName
-            pFC = CatalogModule.ET_SelectByLocationWithinFCs(pEdgesFC, pInFC, sOutWS, c_sF_None, dFuzz, CStr(c_sMsgIPTriangleLines))
+            pFC = CatalogModule.ET_SelectByLocationWithinFCs(pEdgesFC, pInFC, sOutWS, c_sF_None, dFuzz, c_sMsgIPTriangleLines)
 
             Return pFC
         Catch ex As Exception
