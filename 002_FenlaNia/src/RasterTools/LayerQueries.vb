@@ -275,8 +275,7 @@ Partial Module LayerQueries
             pEnumLayer.Reset()
             pFeatureLayer = pEnumLayer.Next
             Do While Not pFeatureLayer Is Nothing
-                Dim pTestLayer As IFeatureLayer = pFeatureLayer
-                If pTestLayer IsNot Nothing Then
+                If pFeatureLayer IsNot Nothing Then
                     If pFeatureLayer.Name = etLayName Then
                         pFeatureReturn = pFeatureLayer
                         ' Finally still runs on this early exit.
@@ -811,8 +810,7 @@ Partial Module LayerQueries
             Do While Not pFeatureLayer Is Nothing
                 'MapLayer is valid
                 If pFeatureLayer.Valid Then
-                    Dim pTestLayer As IFeatureLayer = pFeatureLayer
-                    If pTestLayer IsNot Nothing Then
+                    If pFeatureLayer IsNot Nothing Then
                         Dim pFClass As IFeatureClass
                         pFClass = pFeatureLayer.FeatureClass
 
@@ -1174,8 +1172,7 @@ next_pFeatureLayer:
             Do While Not pFeatureLayer Is Nothing
                 'MapLayer is valid
                 If pFeatureLayer.Valid Then
-                    Dim pTestLayer As IFeatureLayer = pFeatureLayer
-                    If pTestLayer IsNot Nothing Then
+                    If pFeatureLayer IsNot Nothing Then
                         ' With bVis set, hidden layers are rejected before the coordinate system
                         ' test, so they never count toward lInvalidCount.
                         If bVis Then
