@@ -464,7 +464,7 @@ Module ProfileGenerator
             ' The selection is cleared first so only the elements selected by this polygon are
             ' enumerated below, where they are read back as edges.
             pTinSel2.ClearSelection(ESRI.ArcGIS.Geodatabase.esriTinElementType.esriTinEdge)
-            pTinSel2.SelectByArea(ESRI.ArcGIS.Geodatabase.esriTinElementType.esriTinEdge, pPolygon, True, True, CType(0, ESRI.ArcGIS.Geodatabase.esriTinSelectionType))
+            pTinSel2.SelectByArea(ESRI.ArcGIS.Geodatabase.esriTinElementType.esriTinEdge, pPolygon, True, True, ESRI.ArcGIS.Geodatabase.esriTinSelectionType.esriTinSelectionNew)
 
             pStepProgressor.Position = 4
             pStepProgressor.Step()
