@@ -101,7 +101,7 @@ Namespace RasterTools
                 sTitle = "Splitting lines"
                 ' sOutType decides, during attribute copy, whether nulls are replaced through
                 ' ET_FixNullValues or only editable fields are copied.
-                sOutType = WorkspaceTypeResolver.ET_TurnSeparator(sOutFName)
+                sOutType = WorkspaceTypeResolver.ET_PathKindToken(sOutFName)
 
                 '*********************************************************************************
                 'Check Input Layer
@@ -201,7 +201,7 @@ Namespace RasterTools
                     ' The point output is optional. When it cannot be created, or lacks its
                     ' fields, bSplitPoints stays False and the lines are still produced. The
                     ' caller sees the point class through the ByRef pPointFC.
-                    sPointType = WorkspaceTypeResolver.ET_TurnSeparator(sPointFN)
+                    sPointType = WorkspaceTypeResolver.ET_PathKindToken(sPointFN)
                     If sPointType = EmbeddedResources.GetString(2614) Then
                         pPointFC = FieldConverter.ET_CreateFeatureClassShp(sPointFN, EmbeddedResources.GetString(56796), _
                                                        EmbeddedResources.GetString(3047), pFLSRef, _
@@ -813,7 +813,7 @@ skipFeature:
                     pTargetPFC = pTargetFC
                 End If
 
-                sOutType = WorkspaceTypeResolver.ET_TurnSeparator(sOutFName)
+                sOutType = WorkspaceTypeResolver.ET_PathKindToken(sOutFName)
 
                 '***************************************************
                 '1.- For every observer and target create a straight line
@@ -1108,7 +1108,7 @@ skipFeature:
                     pTargetPFC = pTargetFC
                 End If
 
-                sOutType = WorkspaceTypeResolver.ET_TurnSeparator(sOutFName)
+                sOutType = WorkspaceTypeResolver.ET_PathKindToken(sOutFName)
 
                 '***************************************************
                 '1.- For every observer and target create a straight line
@@ -1596,7 +1596,7 @@ skipFeature:
             Try
 
                 'Initialize some stuff
-                sOutType = WorkspaceTypeResolver.ET_TurnSeparator(sOutFName)
+                sOutType = WorkspaceTypeResolver.ET_PathKindToken(sOutFName)
 
                 '---> Check if the Input FC has the selected field or is empty
                 bFieldOK = True
@@ -2125,7 +2125,7 @@ skipFeature:
                 Dim sAddInfo As String
 
                 '---> Initializations <-------------------------------------
-                Dim sOutType As String = WorkspaceTypeResolver.ET_TurnSeparator(sOutFName)
+                Dim sOutType As String = WorkspaceTypeResolver.ET_PathKindToken(sOutFName)
 
                 'Create the temporary file name
                 Dim sTmpFSN As String = FieldConverter.ET_CreateGUIDName(EmbeddedResources.GetString(2614), sOutFName)
@@ -2204,7 +2204,7 @@ skipFeature:
                 Dim pTinFC As IFeatureClass
                 Dim sAddInfo As String
 
-                Dim sOutType As String = WorkspaceTypeResolver.ET_TurnSeparator(sOutFName)
+                Dim sOutType As String = WorkspaceTypeResolver.ET_PathKindToken(sOutFName)
 
                 'Init temp files
                 Dim sTmpFCName As String = FieldConverter.ET_CreateGUIDName(EmbeddedResources.GetString(2614), sOutFName)
@@ -2284,7 +2284,7 @@ skipFeature:
                 Dim sAddInfo As String, sDesc As String
 
                 '---> Initializations <------------------------------------
-                Dim sOutType As String = WorkspaceTypeResolver.ET_TurnSeparator(sOutFName)
+                Dim sOutType As String = WorkspaceTypeResolver.ET_PathKindToken(sOutFName)
                 Dim sTmpFN As String = FieldConverter.ET_CreateGUIDName(EmbeddedResources.GetString(2614), sOutFName)
 
                 'Get the spatial reference
@@ -2381,7 +2381,7 @@ skipFeature:
                 Dim sAddInfo As String, sDesc As String
 
                 '---> Initializations <-------------------------------------
-                Dim sOutType As String = WorkspaceTypeResolver.ET_TurnSeparator(sOutFName)
+                Dim sOutType As String = WorkspaceTypeResolver.ET_PathKindToken(sOutFName)
                 Dim sTmpFN As String = FieldConverter.ET_CreateGUIDName(EmbeddedResources.GetString(2614), sOutFName)
 
                 'Get the spatial reference

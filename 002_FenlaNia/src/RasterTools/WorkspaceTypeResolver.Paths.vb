@@ -658,7 +658,7 @@ Partial Module WorkspaceTypeResolver
     Public Function st(ByVal sPath As String) As String
         Return GetWorkspaceType(sPath)
     End Function
-    Public Function ET_TurnSeparator(ByVal sPath As String) As String
+    Public Function ET_PathKindToken(ByVal sPath As String) As String
         Return GetWorkspaceType(sPath)
     End Function
     Public Function ET_SplitGDBFCName(ByVal sPath As String) As String
