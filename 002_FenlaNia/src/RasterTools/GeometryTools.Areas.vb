@@ -18,7 +18,7 @@ Namespace RasterTools
         End Function
 
         ' A point inside the polygon (ET_GetLabelPoint2).
-        Public Function ET_GetAreaOfPolygonMID(ByVal pPolygon As IPolygon4) As IPoint
+        Public Function ET_GetPointInPolygon(ByVal pPolygon As IPolygon4) As IPoint
             Return ET_GetLabelPoint2(pPolygon)
         End Function
 

@@ -536,7 +536,7 @@ next_feature:
             pInPolygon4 = pInPolygon
             ' The cut-level test is made at a single interior point of the polygon, not over its
             ' whole area.
-            pPtM = GeometryTools.ET_GetAreaOfPolygonMID(pInPolygon4)
+            pPtM = GeometryTools.ET_GetPointInPolygon(pInPolygon4)
             Dim pSpsRel As ISpatialFilter
             pSpsRel = New SpatialFilter
             With pSpsRel
