@@ -601,7 +601,7 @@ next_feature:
             Dim hi As Double
             Dim dx, dy, dz1, dz2 As Double
             Dim Ra, Rb, Rc, x4 As Double
-            Dim arable, arab1 As Double
+            Dim dSurfVol, dPrismVol As Double
             Dim dArea2, dArea1 As Double
             Dim dP1Z, dP2Z, dP3Z As Double
 
@@ -614,52 +614,52 @@ next_feature:
             Ra = dLevel - dP1Z
             Rb = dLevel - dP2Z
             Rc = dLevel - dP3Z
-            ' The vertices are sorted by z into dMin, dMid and dMax, so each case below needs only
+            ' The vertices are sorted by z into pMin, pMid and pMax, so each case below needs only
             ' one layout. On equal z values the earlier point in the If order wins, and each point
             ' takes exactly one role.
-            Dim dMin As IPoint, dMinZ As Double, dMax As IPoint, dMaxZ As Double, dMid As IPoint, dMidZ As Double
+            Dim pMin As IPoint, dMinZ As Double, pMax As IPoint, dMaxZ As Double, pMid As IPoint, dMidZ As Double
             Dim pIPm1 As IPoint, pIPm2 As IPoint
             If dP1Z <= dP2Z And dP1Z <= dP3Z Then
                 dMinZ = dP1Z
-                dMin = pPoint1
+                pMin = pPoint1
                 If dP2Z >= dP3Z Then
                     dMaxZ = dP2Z
                     dMidZ = dP3Z
-                    dMax = pPoint2
-                    dMid = pPoint3
+                    pMax = pPoint2
+                    pMid = pPoint3
                 Else
                     dMaxZ = dP3Z
                     dMidZ = dP2Z
-                    dMax = pPoint3
-                    dMid = pPoint2
+                    pMax = pPoint3
+                    pMid = pPoint2
                 End If
             ElseIf dP2Z <= dP1Z And dP2Z <= dP3Z Then
                 dMinZ = dP2Z
-                dMin = pPoint2
+                pMin = pPoint2
                 If dP1Z >= dP3Z Then
                     dMaxZ = dP1Z
                     dMidZ = dP3Z
-                    dMax = pPoint1
-                    dMid = pPoint3
+                    pMax = pPoint1
+                    pMid = pPoint3
                 Else
                     dMaxZ = dP3Z
                     dMidZ = dP1Z
-                    dMax = pPoint3
-                    dMid = pPoint1
+                    pMax = pPoint3
+                    pMid = pPoint1
                 End If
             Else
                 dMinZ = dP3Z
-                dMin = pPoint3
+                pMin = pPoint3
                 If dP1Z >= dP2Z Then
                     dMaxZ = dP1Z
                     dMidZ = dP2Z
-                    dMax = pPoint1
-                    dMid = pPoint2
+                    pMax = pPoint1
+                    pMid = pPoint2
                 Else
                     dMaxZ = dP2Z
                     dMidZ = dP1Z
-                    dMax = pPoint2
-                    dMid = pPoint1
+                    pMax = pPoint2
+                    pMid = pPoint1
                 End If
             End If
             ' The four cases are exclusive and tested in this order. All three z values are equal
@@ -674,101 +674,101 @@ next_feature:
                 dFlatArea = dTriArea
             ElseIf dMinZ >= dLevel Then
                 'whole triangle above the level
-                dx = dMax.X - dMid.X
-                dy = dMax.Y - dMid.Y
+                dx = pMax.X - pMid.X
+                dy = pMax.Y - pMid.Y
                 If dMaxZ = dLevel And dMidZ = dLevel Then
                     V = (dTriArea * (dMinZ - dLevel)) / 3
                     dVolBelow = 0
                     dVolAbove = V
                 Else
                     dz1 = Sqrt(dx * dx + dy * dy)
-                    dz2 = ET_PointLineZDistance(dMin, dMax, dMid, False)
-                    ' dz1 is the plan length of the dMid-dMax edge and dz2 is the plan distance of
-                    ' dMin from that line, so dz1·dz2/2 is the plan area of the triangle. arable
+                    dz2 = ET_PointLineZDistance(pMin, pMax, pMid, False)
+                    ' dz1 is the plan length of the pMid-pMax edge and dz2 is the plan distance of
+                    ' pMin from that line, so dz1·dz2/2 is the plan area of the triangle. dSurfVol
                     ' is therefore the plan area times the mean rise of the three vertices above
-                    ' dMin. Example: plan area 6 with rises 0, 1 and 2 gives 6·3/3 = 6.
-                    arable = dz1 * (Abs(dMinZ - dMaxZ) + Abs(dMinZ - dMidZ)) * dz2 / 6 'calc arable
-                    ' This is the prism between the level and the lowest vertex. Adding arable
+                    ' pMin. Example: plan area 6 with rises 0, 1 and 2 gives 6·3/3 = 6.
+                    dSurfVol = dz1 * (Abs(dMinZ - dMaxZ) + Abs(dMinZ - dMidZ)) * dz2 / 6 'calc dSurfVol
+                    ' This is the prism between the level and the lowest vertex. Adding dSurfVol
                     ' gives the plan area times (mean vertex z - level). Example: z 11, 12 and 13
                     ' over level 10 on plan area 6 gives 6 + 6 = 12 = 6·(12 - 10).
-                    arab1 = Abs(dTriArea * (dMinZ - dLevel))
-                    V = arab1 + arable
+                    dPrismVol = Abs(dTriArea * (dMinZ - dLevel))
+                    V = dPrismVol + dSurfVol
                     dVolBelow = 0
                     dVolAbove = V
                 End If
                 dABelow = 0
-                dAAbove = GeometryTools.ET_area(dMin, dMax, dMid, True)
+                dAAbove = GeometryTools.ET_area(pMin, pMax, pMid, True)
 
             ElseIf dMaxZ <= dLevel Then
                 'whole triangle below the level
-                dx = dMin.X - dMid.X
-                dy = dMin.Y - dMid.Y
+                dx = pMin.X - pMid.X
+                dy = pMin.Y - pMid.Y
                 If dMinZ = dLevel And dMidZ = dLevel Then
                     V = (dTriArea * (dMaxZ - dLevel)) / 3
                     dVolBelow = Abs(V)
                     dVolAbove = 0
                 Else
                     dz1 = Sqrt(dx * dx + dy * dy)
-                    dz2 = ET_PointLineZDistance(dMax, dMin, dMid, False)
-                    arable = dz1 * (Abs(dMaxZ - dMinZ) + Abs(dMaxZ - dMidZ)) * dz2 / 6 'calc arable
-                    arab1 = Abs(dTriArea * (dMaxZ - dLevel))
-                    V = arab1 + arable
+                    dz2 = ET_PointLineZDistance(pMax, pMin, pMid, False)
+                    dSurfVol = dz1 * (Abs(dMaxZ - dMinZ) + Abs(dMaxZ - dMidZ)) * dz2 / 6 'calc dSurfVol
+                    dPrismVol = Abs(dTriArea * (dMaxZ - dLevel))
+                    V = dPrismVol + dSurfVol
                     dVolBelow = Abs(V)
                     dVolAbove = 0
                 End If
 
-                dABelow = GeometryTools.ET_area(dMin, dMax, dMid, True)
+                dABelow = GeometryTools.ET_area(pMin, pMax, pMid, True)
                 dAAbove = 0
             Else
                 'triangle intersected by level -> boundary lines
                 hi = Abs(dLevel - dMinZ)
-                dx = dMax.X - dMid.X
-                dy = dMax.Y - dMid.Y
+                dx = pMax.X - pMid.X
+                dy = pMax.Y - pMid.Y
                 dz1 = Sqrt(dx * dx + dy * dy)
-                dz2 = ET_PointLineZDistance(dMin, dMax, dMid, False)
-                arable = dz1 * (Abs(dMinZ - dMaxZ) + Abs(dMinZ - dMidZ)) * dz2 / 6 'calc arable
-                arab1 = Abs(dTriArea * (dMinZ - dLevel))
+                dz2 = ET_PointLineZDistance(pMin, pMax, pMid, False)
+                dSurfVol = dz1 * (Abs(dMinZ - dMaxZ) + Abs(dMinZ - dMidZ)) * dz2 / 6 'calc dSurfVol
+                dPrismVol = Abs(dTriArea * (dMinZ - dLevel))
                 ' x4 is the corner pyramid cut off by the level around the single vertex on the
-                ' far side of the level. It is dMin when dMidZ is above the level, otherwise dMax.
-                x4 = ET_VolSmallPyr(dMin, dMax, dMid, dLevel)
+                ' far side of the level. It is pMin when dMidZ is above the level, otherwise pMax.
+                x4 = ET_VolSmallPyr(pMin, pMax, pMid, dLevel)
                 If dMidZ > dLevel Then
-                    ' Only dMin lies below the level here. arable - arab1 is the volume between
+                    ' Only pMin lies below the level here. dSurfVol - dPrismVol is the volume between
                     ' the surface and the level with sign (above minus below). Adding back the
                     ' corner pyramid x4, which is all of the part below, leaves the part above.
-                    ' Example: plan area 6, z 9, 12 and 15, level 10 gives arab1 = 6·1 = 6 and
-                    ' arable = 6·(6+3)/3 = 18, so the net volume is 12 and above is 12 + x4.
-                    V = arable - arab1 + x4
+                    ' Example: plan area 6, z 9, 12 and 15, level 10 gives dPrismVol = 6·1 = 6 and
+                    ' dSurfVol = 6·(6+3)/3 = 18, so the net volume is 12 and above is 12 + x4.
+                    V = dSurfVol - dPrismVol + x4
                     dVolBelow = Abs(x4)
                     dVolAbove = Abs(V)
 
-                    pIPm1 = ET_GetIP(dMin, dMid, dLevel, True)
-                    pIPm2 = ET_GetIP(dMin, dMax, dLevel, True)
-                    ' The part on dMin's side is the triangle dMin-pIPm1-pIPm2. The rest is a
-                    ' quadrilateral, split into the triangles dMid-pIPm1-pIPm2 and
-                    ' dMax-dMid-pIPm2.
-                    dABelow = GeometryTools.ET_area(dMin, pIPm1, pIPm2, True)
-                    dArea2 = GeometryTools.ET_area(dMid, pIPm1, pIPm2, True)
-                    dArea1 = GeometryTools.ET_area(dMax, dMid, pIPm2, True)
+                    pIPm1 = ET_GetIP(pMin, pMid, dLevel, True)
+                    pIPm2 = ET_GetIP(pMin, pMax, dLevel, True)
+                    ' The part on pMin's side is the triangle pMin-pIPm1-pIPm2. The rest is a
+                    ' quadrilateral, split into the triangles pMid-pIPm1-pIPm2 and
+                    ' pMax-pMid-pIPm2.
+                    dABelow = GeometryTools.ET_area(pMin, pIPm1, pIPm2, True)
+                    dArea2 = GeometryTools.ET_area(pMid, pIPm1, pIPm2, True)
+                    dArea1 = GeometryTools.ET_area(pMax, pMid, pIPm2, True)
                     dAAbove = dArea2 + dArea1
                 Else
                     If dMidZ = dLevel Then
                         dVolAbove = Abs(x4)
-                        ' Only dMax lies above the level here. arab1 - arable is the prism from
-                        ' dMin up to the level minus the surface volume above dMin, which is below
+                        ' Only pMax lies above the level here. dPrismVol - dSurfVol is the prism from
+                        ' pMin up to the level minus the surface volume above pMin, which is below
                         ' minus above. Adding the top pyramid x4, which is all of the part above,
                         ' leaves the part below. Both branches of this If compute the same values.
-                        dVolBelow = Abs(arab1 - arable + x4)
+                        dVolBelow = Abs(dPrismVol - dSurfVol + x4)
                     Else
                         dVolAbove = Abs(x4)
-                        dVolBelow = Abs(arab1 - arable + x4)
+                        dVolBelow = Abs(dPrismVol - dSurfVol + x4)
                     End If
-                    ' This mirrors the branch above. The cut triangle sits at dMax, and the
-                    ' quadrilateral toward dMin is split into two triangles.
-                    pIPm1 = ET_GetIP(dMid, dMax, dLevel, True)
-                    pIPm2 = ET_GetIP(dMin, dMax, dLevel, True)
-                    dAAbove = GeometryTools.ET_area(dMax, pIPm1, pIPm2, True)
-                    dArea2 = GeometryTools.ET_area(dMid, pIPm1, pIPm2, True)
-                    dArea1 = GeometryTools.ET_area(dMin, dMid, pIPm2, True)
+                    ' This mirrors the branch above. The cut triangle sits at pMax, and the
+                    ' quadrilateral toward pMin is split into two triangles.
+                    pIPm1 = ET_GetIP(pMid, pMax, dLevel, True)
+                    pIPm2 = ET_GetIP(pMin, pMax, dLevel, True)
+                    dAAbove = GeometryTools.ET_area(pMax, pIPm1, pIPm2, True)
+                    dArea2 = GeometryTools.ET_area(pMid, pIPm1, pIPm2, True)
+                    dArea1 = GeometryTools.ET_area(pMin, pMid, pIPm2, True)
                     dABelow = dArea2 + dArea1
                 End If
             End If
