@@ -33,9 +33,9 @@ Namespace RasterTools
         ' Field names.
         Public Const ETC_OBJECTID As String = "OBJECTID", ETC_OrigFIDSurface As String = "ORIG_FID", ET_OIDFieldName As String = "SLOPED"
         Public Const ETDimsField As String = "DIMS", ETLengthField As String = "LENGTH", ETMinElev As String = "MIN_ELEV", ETMaxElev As String = "MAX_ELEV", ETArea As String = "AREA"
-        Public Const cNodeField1 As String = "SLOPE", cNodeField2 As String = "BEARING", cNodeField3 As String = "LENGTH", cNodeField4 As String = "ASPECT"
-        Public Const cNodeField16 As String = "ZMIN", cNodeField17 As String = "ZMAX", cNodeField18 As String = "ZMEAN", cNodeField20 As String = "SLOPE_PCT"
-        Public Const cNodeField21 As String = "ASPECT", cNodeField22 As String = "ASP_DIR", cNodeField23 As String = "AREA3D", cNodeField24 As String = "HILLSHADE"
+        Public Const cSlopeField As String = "SLOPE", cBearingField As String = "BEARING", cLengthField As String = "LENGTH", cAspectField As String = "ASPECT"
+        Public Const cZMinField As String = "ZMIN", cZMaxField As String = "ZMAX", cZMeanField As String = "ZMEAN", cSlopePctField As String = "SLOPE_PCT"
+        Public Const cTriAspectField As String = "ASPECT", cAspectDirField As String = "ASP_DIR", cArea3DField As String = "AREA3D", cHillshadeField As String = "HILLSHADE"
         ' Tokens read from parameter and field texts.
         Public Const ETMeanField As String = "MEAN", ETField As String = "FIELD", cNoneValue As String = "<None>", cETM_UnitZero As String = "<Zero>", cZValue As String = "<Z Value>"
         Public Const ET_Percent As String = "PERCENT", ET_Degrees As String = "DEGREES", falseSource As String = "false"

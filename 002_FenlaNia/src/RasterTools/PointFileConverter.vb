@@ -790,17 +790,17 @@ LExit:
                 End Select
                 If pFClass Is Nothing Then Return Nothing
 
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField1, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField2, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField3, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField4, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cSlopeField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cBearingField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cLengthField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cAspectField, cDoubleType, 16, 5, "0", 0)
                 ' Width 10 fits the longest edge label, BREAKLINE, which has 9 characters.
                 WorkspaceTypeResolver.ET_AddField(pFClass, "PType", cTextType, 10, 0, "0", 0)
 
-                fldInd_nSlope = pFClass.FindField(cNodeField1)
-                fldInd_bearAng = pFClass.FindField(cNodeField2)
-                fldInd_eLength = pFClass.FindField(cNodeField3)
-                fldInd_eAspect = pFClass.FindField(cNodeField4)
+                fldInd_nSlope = pFClass.FindField(cSlopeField)
+                fldInd_bearAng = pFClass.FindField(cBearingField)
+                fldInd_eLength = pFClass.FindField(cLengthField)
+                fldInd_eAspect = pFClass.FindField(cAspectField)
                 fldInd_aType = pFClass.FindField("PType")
 
                 iStepVal = ArcGisHelpers.ET_GetStep(fCount)
@@ -936,10 +936,10 @@ lineExit:
         ''' <returns>A Polygon feature class</returns>
         Public Function ETM_CreatePolygonZTin(ByRef inSref As ISpatialReference, ByVal sOutFName As String, ByVal triFileName As String, _
             ByVal hillAz As Double, ByVal hillSl As Double, ByVal sTit As String, ByVal etGo As String) As IFeatureClass
-            Dim triVal1 As Double
-            Dim triVal2 As Double
-            Dim triVal3 As Double
-            Dim triVal4 As Double
+            Dim dZMin As Double
+            Dim dZMax As Double
+            Dim dZMean As Double
+            Dim dArea3D As Double
             Dim slope As Double
             Dim aspect As Double
             Dim pFCursor As IFeatureCursor = Nothing
@@ -961,14 +961,14 @@ lineExit:
             Dim pProgDialog2 As IProgressDialog2 = Nothing
             Dim stepPro As IStepProgressor = Nothing
             Dim pTrackCancel As ITrackCancel = Nothing
-            Dim fldIndVal1 As Integer
-            Dim fldIndVal2 As Integer
-            Dim fldIndVal3 As Integer
+            Dim fldIndZMin As Integer
+            Dim fldIndZMax As Integer
+            Dim fldIndZMean As Integer
             Dim fldIndSlope As Integer
             Dim fldIndSlopePct As Integer
             Dim fldIndAspect As Integer
             Dim fldIndAspectDir As Integer
-            Dim fldIndVal4 As Integer
+            Dim fldIndArea3D As Integer
             Dim fldIndHillshade As Integer
 
             Dim maxEl As Single
@@ -1028,25 +1028,25 @@ lineExit:
 
                 If pFClass Is Nothing Then Return Nothing
 
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField16, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField17, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField18, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField1, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField20, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField21, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField22, cTextType, 4, 0, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField23, cDoubleType, 16, 5, "0", 0)
-                WorkspaceTypeResolver.ET_AddField(pFClass, cNodeField24, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cZMinField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cZMaxField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cZMeanField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cSlopeField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cSlopePctField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cTriAspectField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cAspectDirField, cTextType, 4, 0, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cArea3DField, cDoubleType, 16, 5, "0", 0)
+                WorkspaceTypeResolver.ET_AddField(pFClass, cHillshadeField, cDoubleType, 16, 5, "0", 0)
 
-                fldIndVal1 = pFClass.FindField(cNodeField16)
-                fldIndVal2 = pFClass.FindField(cNodeField17)
-                fldIndVal3 = pFClass.FindField(cNodeField18)
-                fldIndSlope = pFClass.FindField(cNodeField1)
-                fldIndSlopePct = pFClass.FindField(cNodeField20)
-                fldIndAspect = pFClass.FindField(cNodeField21)
-                fldIndAspectDir = pFClass.FindField(cNodeField22)
-                fldIndVal4 = pFClass.FindField(cNodeField23)
-                fldIndHillshade = pFClass.FindField(cNodeField24)
+                fldIndZMin = pFClass.FindField(cZMinField)
+                fldIndZMax = pFClass.FindField(cZMaxField)
+                fldIndZMean = pFClass.FindField(cZMeanField)
+                fldIndSlope = pFClass.FindField(cSlopeField)
+                fldIndSlopePct = pFClass.FindField(cSlopePctField)
+                fldIndAspect = pFClass.FindField(cTriAspectField)
+                fldIndAspectDir = pFClass.FindField(cAspectDirField)
+                fldIndArea3D = pFClass.FindField(cArea3DField)
+                fldIndHillshade = pFClass.FindField(cHillshadeField)
 
                 Dim iStep As Integer
                 iStep = ArcGisHelpers.ET_GetStep(iFeatureCount)
@@ -1111,18 +1111,18 @@ lineExit:
                     pFeatBuff.Shape = CType(ptc, IGeometry)
 
                     ' Slope and aspect are treated as degrees below; both pass through PI / 180.
-                    bCalc = CalculateSlopeAspect(cntStruc, triVal1, triVal2, triVal3, slope, aspect, triVal4)
+                    bCalc = CalculateSlopeAspect(cntStruc, dZMin, dZMax, dZMean, slope, aspect, dArea3D)
 
-                    pFeatBuff.Value(fldIndVal1) = triVal1
-                    pFeatBuff.Value(fldIndVal2) = triVal2
-                    pFeatBuff.Value(fldIndVal3) = triVal3
+                    pFeatBuff.Value(fldIndZMin) = dZMin
+                    pFeatBuff.Value(fldIndZMax) = dZMax
+                    pFeatBuff.Value(fldIndZMean) = dZMean
                     pFeatBuff.Value(fldIndSlope) = slope
                     ' Percent slope from the slope in degrees, rounded to two places. A slope of
                     ' 45 gives 100 and 30 gives 57.74. Slopes close to 90 give very large values.
                     pFeatBuff.Value(fldIndSlopePct) = System.Math.Round(System.Math.Tan(slope * Math.PI / 180) * 100, 2)
                     pFeatBuff.Value(fldIndAspect) = aspect
                     pFeatBuff.Value(fldIndAspectDir) = GetAspectDirection(aspect)
-                    pFeatBuff.Value(fldIndVal4) = triVal4
+                    pFeatBuff.Value(fldIndArea3D) = dArea3D
                     ' Hillshade from hillAz and hillSl in degrees, with hillSl in the place of the
                     ' sun altitude: cos(hillSl)·sin(slope)·cos(aspect − hillAz) +
                     ' sin(hillSl)·cos(slope). The value runs from −1 to 1 and is not scaled to
