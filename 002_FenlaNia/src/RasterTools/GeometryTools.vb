@@ -368,7 +368,7 @@ Partial Module GeometryTools
     ''' <returns>IPoint: Can be Nothing.</returns>
     Public Function ET_GetLabelPoint2(ByVal pPolygon As IPolygon, Optional ByVal bCenter As Boolean = False) As IPoint
         Dim pGoodPoint As IPoint
-        Dim p6 As Integer
+        Dim nStep As Integer
         Try
             pGoodPoint = Nothing
 
@@ -389,9 +389,9 @@ Partial Module GeometryTools
             Dim pPoly4 As IPolygon4
             pPoly4 = pZAware
 
-            ' p6 records the last stage reached. The catch block appends it to the log message to
+            ' nStep records the last stage reached. The catch block appends it to the log message to
             ' show where the failure happened.
-            p6 = 1
+            nStep = 1
             If pPoly4.IsEmpty = True Then Return Nothing
             Dim pArea As IArea
             pArea = pPoly4
@@ -409,7 +409,7 @@ Partial Module GeometryTools
 
             pPoly4.SimplifyEx(True, True, True)
 
-            p6 = 2
+            nStep = 2
             Dim pEnv As IEnvelope
             pEnv = pPoly4.Envelope
 
@@ -420,7 +420,7 @@ Partial Module GeometryTools
             Dim pPline As IPolyline
             pPline = pTopoOp.Boundary
 
-            p6 = 4
+            nStep = 4
             Dim pProx As IProximityOperator
             pProx = pPline
 
@@ -437,32 +437,32 @@ Partial Module GeometryTools
             Dim dLMax As Double
             Dim dDistLast As Double = 0
             Dim pMaxLine As ILine = Nothing
-            p6 = 414
+            nStep = 414
             ' A zero-height envelope gives a zero step, so dY equals dYMax and the loop never
             ' runs. The area label point is then used.
             While dY < dYMax
                 ptLL.Y = dY
                 ptLR.Y = dY
-                p6 = 415
+                nStep = 415
                 Dim pSeg As ILine
                 pSeg = New Line
                 pSeg.PutCoords(ptLL, ptLR)
                 Dim pSC As ISegmentCollection
                 pSC = New Polyline
 
-                p6 = 416
+                nStep = 416
 
                 pSC.AddSegment(pSeg)
-                p6 = 417
+                nStep = 417
 
                 Dim pSLine As IPolyline
                 ' A Nothing result skips this scan line.
                 pSLine = ET_GetIntersection_Polyline(pTopoOp, pSC)
                 If pSLine IsNot Nothing Then
-                    p6 = 4171
+                    nStep = 4171
                     Dim pSegs As ISegmentCollection
                     pSegs = pSLine
-                    p6 = 418
+                    nStep = 418
                     dLMax = 0
                     Dim i As Integer
                     For i = 0 To pSegs.SegmentCount - 1
@@ -470,7 +470,7 @@ Partial Module GeometryTools
                         Dim pSR As ISegment
                         pSR = pSegs.Segment(i)
                         dLLen = pSR.Length
-                        p6 = 5
+                        nStep = 5
                         ' On each scan line, only the longest intersected segment is considered.
                         If dLMax < dLLen Then
                             dLMax = dLLen
@@ -481,7 +481,7 @@ Partial Module GeometryTools
                         If dLMax > 0 Then
                             Dim pMid As IPoint
                             pMid = New Point
-                            p6 = 51
+                            nStep = 51
                             pMaxLine.QueryPoint(esriSegmentExtension.esriNoExtension, 0.5, True, pMid)
                             Dim dDist As Double
                             dDist = pProx.ReturnDistance(pMid)
@@ -494,16 +494,16 @@ Partial Module GeometryTools
                         End If
                     End If
                 End If
-                p6 = 419
+                nStep = 419
                 dY += dYInc
             End While
             ' This fallback applies when no scan line produced a candidate, for example in the
             ' zero-height case.
             If pGoodPoint Is Nothing Then pGoodPoint = pArea.LabelPoint
-            p6 = 52
+            nStep = 52
             Return pGoodPoint
         Catch
-            LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString, EmbeddedResources.GetText(125476) & p6, False)
+            LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString, EmbeddedResources.GetText(125476) & nStep, False)
             Return Nothing
         End Try
 
