@@ -31,13 +31,13 @@ Namespace RasterTools
         ' Output area units of ET_ConvertAreaUnits, named after the square metres each holds.
         Private Const cSQMETERS As String = "Square Meters"
         Private Const cSQKILOMETERS As String = "Square Kilometers"
-        Private Const cFT_SF As String = "Hectares"
+        Private Const cHECTARES As String = "Hectares"
         Private Const cSQFEET As String = "Square Feet"
-        Private Const cB_SF As String = "Square Miles"
+        Private Const cSQMILES As String = "Square Miles"
         Private Const cACRES As String = "Acres"
-        Private Const cMELB As String = "Square Yards"
-        Private Const cHECT As String = "Decares"
-        Private Const cHGON As String = "Ares"
+        Private Const cSQYARDS As String = "Square Yards"
+        Private Const cDECARES As String = "Decares"
+        Private Const cARES As String = "Ares"
 
         ' Version of this assembly, as shown by ET_GetVerString.
         Private Function ET_GetAutorVersion() As String

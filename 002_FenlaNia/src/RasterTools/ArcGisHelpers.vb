@@ -1083,19 +1083,19 @@ Namespace RasterTools
                             dConvert = 1
                         Case cSQKILOMETERS
                             dConvert = 1000000
-                        Case cFT_SF
+                        Case cHECTARES
                             dConvert = 10000
                         Case cSQFEET
                             dConvert = 0.09290304
-                        Case cB_SF
+                        Case cSQMILES
                             dConvert = 2589988
                         Case cACRES
                             dConvert = 4046.856
-                        Case cMELB
+                        Case cSQYARDS
                             dConvert = 0.8361274
-                        Case cHECT
+                        Case cDECARES
                             dConvert = 1000
-                        Case cHGON
+                        Case cARES
                             dConvert = 100
                         ' An unrecognised output unit returns 1 rather than raising, the same
                         ' value as for Nothing or geographic inputs, so callers cannot tell these
