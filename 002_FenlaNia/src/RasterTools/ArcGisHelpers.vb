@@ -1068,15 +1068,15 @@ Namespace RasterTools
 
                 Dim pPCS As IProjectedCoordinateSystem
                 Dim pLinearUnit As ILinearUnit
-                Dim p2 As Double
+                Dim dMetersPerUnit As Double
                 Dim pFactor As Double = 1
                 Dim pResult As Double
 
                 If TypeOf inSref Is IProjectedCoordinateSystem Then
                     pPCS = CType(inSref, IProjectedCoordinateSystem)
                     pLinearUnit = pPCS.CoordinateUnit
-                    p2 = pLinearUnit.MetersPerUnit
-                    pFactor = p2 ^ 2
+                    dMetersPerUnit = pLinearUnit.MetersPerUnit
+                    pFactor = dMetersPerUnit ^ 2
 
                     Select Case sUnitOut
                         Case cSQMETERS
