@@ -46,7 +46,7 @@ Namespace RasterTools
         ' Graphic element names of the line-of-sight markers and the profile window's observer display.
         Public Const c_sLSTmColl As String = "LineOfSightStart", c_sLSEtrM As String = "LineOfSightEnd", c_sETDisplayTypeObserver As String = "Orientation Profile"
         ' Separators and prefixes of log entries and messages.
-        Public Const cTabs As String = vbTab, cstSpace As String = " ", cstNone As String = "<All>", cETofMsg As String = " of ", cETofMsg2 As String = " features"
+        Public Const cTabs As String = vbTab, cstSpace As String = " ", cstNone As String = "<All>", cETofMsg As String = " of ", cETFeaturesMsg As String = " features"
         Public Const cCompletedTriangle As String = " triangles", ETExceptionString As String = " Error: ", cstError As String = "Error: ", ERR_MESSAGE As String = "Error: "
         Public Const cstSr10 As String = ".btnExport_Click", cstSr11 As String = ".SurfaceComboBox_SelectedIndexChanged", cstSr12 As String = ".SaveData"
 

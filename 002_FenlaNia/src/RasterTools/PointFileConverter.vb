@@ -222,7 +222,7 @@ Namespace RasterTools
                                     bRSuccess = False
                                     GoTo lineExit
                                 End If
-                                stepPro.Message = featureCnt & cETofMsg & iCount & cETofMsg2
+                                stepPro.Message = featureCnt & cETofMsg & iCount & cETFeaturesMsg
                                 stepPro.Position = featureCnt
                             End If
 
@@ -308,7 +308,7 @@ Namespace RasterTools
                                     bRSuccess = False
                                     GoTo lineExit
                                 End If
-                                stepPro.Message = featureCnt & cETofMsg & iCount & cETofMsg2
+                                stepPro.Message = featureCnt & cETofMsg & iCount & cETFeaturesMsg
                                 stepPro.Position = featureCnt
                             End If
 
@@ -394,7 +394,7 @@ Namespace RasterTools
                                     bRSuccess = False
                                     GoTo lineExit
                                 End If
-                                stepPro.Message = featureCnt & cETofMsg & iCount & cETofMsg2
+                                stepPro.Message = featureCnt & cETofMsg & iCount & cETFeaturesMsg
                                 stepPro.Position = featureCnt
                             End If
 
@@ -465,7 +465,7 @@ Namespace RasterTools
                                     bRSuccess = False
                                     GoTo lineExit
                                 End If
-                                stepPro.Message = featureCnt & cETofMsg & iCount & cETofMsg2
+                                stepPro.Message = featureCnt & cETofMsg & iCount & cETFeaturesMsg
                                 stepPro.Position = featureCnt
                             End If
 
@@ -638,7 +638,7 @@ lineExit:
                 While counter < fLengt
                     If iLineCnt Mod iStepVal = 0 Then
                         If pTrackCancel.Continue = False Then GoTo LExit
-                        stepPro.Message = iLineCnt & cETofMsg & fCount & cETofMsg2
+                        stepPro.Message = iLineCnt & cETofMsg & fCount & cETFeaturesMsg
                         stepPro.Position = iLineCnt
                     End If
 
@@ -816,7 +816,7 @@ LExit:
                 While counter < fLengt
                     If iLineCnt Mod iStepVal = 0 Then
                         If pTrackCancel.Continue = False Then Exit While
-                        stepPro.Message = iLineCnt & cETofMsg & fCount & cETofMsg2
+                        stepPro.Message = iLineCnt & cETofMsg & fCount & cETFeaturesMsg
                         stepPro.Position = iLineCnt
                     End If
                     ' Tested before the read, so the limited version inserts 301 edges.
