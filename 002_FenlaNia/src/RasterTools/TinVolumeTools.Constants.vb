@@ -12,7 +12,7 @@ Namespace ETClasses
         Friend Const c_sDef_Temp_Line As String = "TempLine"
         Friend Const c_sDef_Temp_TIN As String = "TempTIN"
         ' Shape types of the temporary classes.
-        Friend Const c_sF_Dim As String = "Polyline"
+        Friend Const c_sF_Polyline As String = "Polyline"
         Friend Const c_sF_Polygon As String = "Polygon"
         Friend Const c_sDef_Temp_Point_Feat As String = "Point"
         Friend Const c_sF_None As String = ""

@@ -218,7 +218,7 @@ NextShape:
             Dim pBoundPgExtent As IEnvelope
             pBoundPgExtent = pGeoDS.Extent
 
-            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Dim, pSpatRef, c_sP_AppendToLayer, False, False)
+            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Polyline, pSpatRef, c_sP_AppendToLayer, False, False)
             If pOutFC Is Nothing Then
                 Return Nothing
             End If
@@ -1130,7 +1130,7 @@ next_feature:
             nStep0 = 14
             nStep0 = 90
             WorkspaceTypeResolver.ET_DelFC(pOutFC)
-            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Dim, pSpatRef, c_sP_AppendToLayer, True, False)
+            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Polyline, pSpatRef, c_sP_AppendToLayer, True, False)
             If pOutFC Is Nothing Then Return Nothing
 
             pTP0 = pInPolygon
@@ -1365,7 +1365,7 @@ next_feature0:
             nProgStep = ArcGisHelpers.ET_GetStep(nCount)
             If Not bSilent Then bCont = ArcGisHelpers.ET_setProgDlg(pProgDlg, pStepPro, pTrackCancel, nCount, nProgStep, sTit, sAux, True)
             nCountEdges = 1
-            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Dim, pSpatRef, sStatus, bZ, False)
+            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Polyline, pSpatRef, sStatus, bZ, False)
             If pOutFC Is Nothing Then
                 Return Nothing
             End If
@@ -1623,7 +1623,7 @@ next_feature2:
             ' The cursor is released before pFeatureCur0 is reused for the next searches.
             ArcGisHelpers.ET_ReleaseObject(pFeatureCur0)
 
-            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Dim, pSpatRef, c_sP_AppendToLayer, True, False)
+            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Polyline, pSpatRef, c_sP_AppendToLayer, True, False)
             If pOutFC Is Nothing Then
                 Return Nothing
             End If
@@ -1838,7 +1838,7 @@ next_feature0:
 
             nStep0 = 90
             WorkspaceTypeResolver.ET_DelFC(pOutFC)
-            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Dim, pSpatRef, c_sP_AppendToLayer, True, False)
+            pOutFC = FieldConverter.ET_FCExists(sOutFName, c_sDef_Temp_Line, c_sF_Polyline, pSpatRef, c_sP_AppendToLayer, True, False)
             If pOutFC Is Nothing Then
                 Return Nothing
             End If
