@@ -68,7 +68,7 @@ Namespace RasterTools
         Public Const CF_TE_TIN_TO_RASTER As String = "ETSCore.EsriTinToRaster", CF_TE_SLOPE_FROM_ESRI_TIN As String = "ETSCore.SlopeFromEsriTin", CF_TE_SLOPE_FROM_POLYGONZ_TIN As String = "ETSCore.SlopeFromPolygonZTin"
         Public Const CF_TE_ASPECT_FROM_ESRI_TIN As String = "ETSCore.AspectFromEsriTin", CF_TE_ASPECT_FROM_POLYGONZ_TIN As String = "ETSCore.AspectFromPolygonZTin"
         Public Const CF_TE_CONTOUR_FOR_ESRI_TIN As String = "ETSCore.InterpolateContoursEsriTin", CF_TE_CONTOUR_FOR_POLYGONZ_TIN As String = "ETSCore.InterpolateContoursPolygonZTin"
-        Public Const cMODULE As String = "PointFileConverter", cETErrorMsg As String = "ETM_WritePointCoords", cETM_Node As String = "ETM_CreateNodes", cETM_Edge As String = "ETM_CreateEdges", cETM_Polygon As String = "ETM_CreatePolygonZTin"
+        Public Const cMODULE As String = "PointFileConverter", cETM_PointCoords As String = "ETM_WritePointCoords", cETM_Node As String = "ETM_CreateNodes", cETM_Edge As String = "ETM_CreateEdges", cETM_Polygon As String = "ETM_CreatePolygonZTin"
         Public Const ETC_OUTPUT_LAYER_Label As String = "Intersection"
 
         ' Geoprocessing parameter names and display names.

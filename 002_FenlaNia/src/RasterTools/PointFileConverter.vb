@@ -178,7 +178,7 @@ Namespace RasterTools
                     ' file of that name is left as it was.
                     fldIndex = pInFeatureClass.FindField(elfN)
                     If fldIndex < 0 Then
-                        LogFile.ET_WriteLogEntry(cFieldNotFound, cETErrorMsg, False)
+                        LogFile.ET_WriteLogEntry(cFieldNotFound, cETM_PointCoords, False)
                         Return 0
                     End If
                 End If
@@ -520,14 +520,14 @@ lineExit:
                 binWriter.Close()
 
                 If bRSuccess = False Then
-                    LogFile.ET_WriteLogEntry("Unable to create Nodes file ", cETErrorMsg, False)
+                    LogFile.ET_WriteLogEntry("Unable to create Nodes file ", cETM_PointCoords, False)
                     Return -1
                 End If
                 'return pointcount
                 Return totalP
 
             Catch ex As Exception
-                LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString, cETErrorMsg, False)
+                LogFile.ET_WriteLogEntry(Err.Description & ArcGisHelpers.ET_GetVerString, cETM_PointCoords, False)
                 Return -99
             Finally
                 If binWriter IsNot Nothing Then binWriter.Close()
