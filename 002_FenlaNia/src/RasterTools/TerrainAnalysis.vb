@@ -741,7 +741,7 @@ skipFeature:
 
         ''' <summary>
         ''' Builds one sight line per observer-target pair, samples each on the TIN, and tests each
-        ''' with ETS_Pont2PointVis. It writes one point per distinct target XY with the number of
+        ''' with ETS_Point2PointVis. It writes one point per distinct target XY with the number of
         ''' observers that see it. Returns Nothing on failure or cancel.
         ''' </summary>
         Public Function ET_VisibilityEsriTin(pInTin As ITin, _
@@ -903,7 +903,7 @@ skipFeature:
                     dOffA = CDbl(pInFeature.Value(lOffAField))
                     dOffB = CDbl(pInFeature.Value(lOffBField))
                     lOID = CInt(pInFeature.Value(lOIDField))
-                    bVis = ETS_Pont2PointVis(pFLSRef, pLine, dOffA, dOffB, bCurv, dRefraction, dRadio)
+                    bVis = ETS_Point2PointVis(pFLSRef, pLine, dOffA, dOffB, bCurv, dRefraction, dRadio)
                     ' A blocked line still adds its key with 0. Every target therefore gets an
                     ' entry, and a target no observer sees is written with count 0.
                     If bVis Then
@@ -1184,7 +1184,7 @@ skipFeature:
                     dOffA = CDbl(pInFeature.Value(lOffAField))
                     dOffB = CDbl(pInFeature.Value(lOffBField))
                     lOID = CInt(pInFeature.Value(lOIDField))
-                    bVis = ETS_Pont2PointVis(pFLSRef, pLine, dOffA, dOffB, bCurv, dRefraction, dRadio)
+                    bVis = ETS_Point2PointVis(pFLSRef, pLine, dOffA, dOffB, bCurv, dRefraction, dRadio)
                     If bVis Then
                         lIdx = 1
                     Else
@@ -1308,7 +1308,7 @@ skipFeature:
         ''' line, measured as a slope from the eye. Any exception is logged and reported as not
         ''' visible.
         ''' </summary>
-        Public Function ETS_Pont2PointVis(pSRef As ISpatialReference2, _
+        Public Function ETS_Point2PointVis(pSRef As ISpatialReference2, _
                                             pPl As IPolyline, _
                                             dOffsetA As Double, _
                                             dOffsetB As Double, _
