@@ -234,9 +234,7 @@ Partial Module GeometryTools
     ''' <param name="pRing">IRing: Return the count of interior rings for this polygon.</param>
     Public Function ET_InteriorRingsCount(ByVal pPolygon As IPolygon, ByVal pRing As IRing) As Integer
         Try
-            Dim intc As Integer
-            intc = pPolygon.InteriorRingCount(pRing)
-            Return intc
+            Return pPolygon.InteriorRingCount(pRing)
         Catch
             ' An error returns 0, which cannot be told apart from a ring without holes.
             Return 0
