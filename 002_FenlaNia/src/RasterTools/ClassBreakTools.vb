@@ -155,30 +155,30 @@ Namespace RasterTools
         Public Function ET_GetSlopeCode(ByVal breakDic As Dictionary(Of Double, String), ByVal dSl As Double, ByVal bPer As Boolean) As String
             Dim dOldClass As Double
             Dim ddClassKey As Double
-            Dim ClassName As Long
+            Dim lClassNumber As Long
 
             Dim sSlopeCode As String = ""
             Try
-                Dim p As Double
-                p = 4 * Math.Atan(1)
+                Dim dPI As Double
+                dPI = 4 * Math.Atan(1)
 
                 Dim dSlp As Double
 
                 ' With bPer the input is taken as degrees and converted to percent. For example,
                 ' 10° gives 17.63 and 45° gives 100.
                 If bPer = True Then
-                    dSlp = Math.Round(Math.Tan((dSl * p) / (180)) * 100, 2)
+                    dSlp = Math.Round(Math.Tan((dSl * dPI) / (180)) * 100, 2)
                 Else
                     dSlp = dSl
                 End If
 
-                ClassName = 0
+                lClassNumber = 0
 
                 ' The first class covers 0 up to and including the first key; each later class
                 ' covers (previous key, key]. With the default degree breaks, a slope of 2 gets
                 ' key 3.
                 For Each ddClassKey In breakDic.Keys
-                    If ClassName = 0 Then
+                    If lClassNumber = 0 Then
                         If dSlp >= 0 And dSlp <= ddClassKey Then
                             sSlopeCode = breakDic(ddClassKey)
                             Exit For
@@ -189,7 +189,7 @@ Namespace RasterTools
                             Exit For
                         End If
                     End If
-                    ClassName = ClassName + 1
+                    lClassNumber = lClassNumber + 1
                     dOldClass = ddClassKey
                     ' Keeps the latest label, so a slope above every key, or below 0, gets the
                     ' last class.
