@@ -175,7 +175,7 @@ Partial Module LogWriter
     Public Sub setProgressStep(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
         GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub bh(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+    Public Sub GetProgressBarSteps(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
         GetProgressSteps(iUnits, iMax, iStep)
     End Sub
 #End Region

@@ -45,7 +45,7 @@ Module ViewshedAnalysis
 
             If Not frmProg Is Nothing Then
 
-                LogWriter.bh(100, lProg, lStep)
+                LogWriter.GetProgressBarSteps(100, lProg, lStep)
 
                 frmProg.initStep(EmbeddedResources.fa(7423), EmbeddedResources.fa(7188), 0, lProg, lStep)
                 frmProg.Show()
