@@ -95,7 +95,7 @@ Public Module gCommon
             '1) Create output raster
             oRasterA = New clsRaster()
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.bProjCS())
+                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.AddHalfCellAtLowEdges())
             ' Only this creation failure writes its own log entry in this function. The other
             ' 1000099 exits return without logging.
             If bRet = False Then
@@ -240,7 +240,7 @@ Public Module gCommon
             '1) Create output raster
             oRasterA = New clsRaster()
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.bProjCS())
+                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 giContoursToRaster = 1000099
                 Exit Try
@@ -358,7 +358,7 @@ Public Module gCommon
             '1) Create output raster
             oRasterA = New clsRaster()
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.bProjCS())
+                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 giDensityRaster = 1000099
                 Exit Try
@@ -472,7 +472,7 @@ Public Module gCommon
             '1) Create output raster
             oRasterA = New clsRaster()
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.bProjCS())
+                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 InverseDistanceWeightedRaster = 1000099
                 Exit Try
@@ -2810,7 +2810,7 @@ Public Module gCommon
             '1) Create output raster
             oRasterA = New clsRaster()
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.bProjCS())
+                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 giEucledeanDistance = 1000099
                 Exit Try
@@ -2922,7 +2922,7 @@ Public Module gCommon
             '1) Create output raster
             oRasterA = New clsRaster()
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.bProjCS())
+                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 giEucledeanDirection = 1000099
                 Exit Try
@@ -3046,7 +3046,7 @@ Public Module gCommon
             '1) Create output raster
             oRasterA = New clsRaster()
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.bProjCS())
+                                            1, dCellSize, noDataValue, laDataType, oExtent, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 giEucledeanAllocation = 1000099
                 Exit Try
@@ -3392,7 +3392,7 @@ Public Module gCommon
             oRasterA = New clsRaster()
             ' Nothing is passed directly as the extent, so there is no custom-extent option here.
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellsize, noDataValue, laDataType, Nothing, LogWriter.bProjCS())
+                                            1, dCellsize, noDataValue, laDataType, Nothing, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 giCostDistSource = 1000099
                 Exit Try
@@ -3507,7 +3507,7 @@ Public Module gCommon
             oRasterA = New clsRaster()
             ' Nothing as extent lets createFromLayer decide the output bounds from the layer.
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellsize, noDataValue, laDataType, Nothing, LogWriter.bProjCS())
+                                            1, dCellsize, noDataValue, laDataType, Nothing, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 giCostAllocSource = 1000099
                 Exit Try
@@ -3620,7 +3620,7 @@ Public Module gCommon
             End If
             oRasterA = New clsRaster()
             bRet = oRasterA.createFromLayer(sRasterOut, oLayerA.hLayer, _
-                                            1, dCellsize, noDataValue, laDataType, Nothing, LogWriter.bProjCS())
+                                            1, dCellsize, noDataValue, laDataType, Nothing, LogWriter.AddHalfCellAtLowEdges())
             If bRet = False Then
                 giWeightedVoronoi = 1000099
                 Exit Try

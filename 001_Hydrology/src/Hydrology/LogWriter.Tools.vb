@@ -131,7 +131,7 @@ Partial Module LogWriter
     ''' Whether new rasters made from point layers get half a cell added at their low edges, so
     ''' points on the layer's extent fall on cell centres.
     ''' </summary>
-    Public Function bProjCS() As Boolean
+    Public Function AddHalfCellAtLowEdges() As Boolean
         Return True
     End Function
 #End Region

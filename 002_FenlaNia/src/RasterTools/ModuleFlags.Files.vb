@@ -100,7 +100,7 @@ Partial Friend Module ModuleFlags
     End Function
 
     ' Over the features of oLayer, or over oExtent when given (createFromLayer); the layer's low edges move out by
-    ' half a cell, as LogWriter.bProjCS() asks of gi*.
+    ' half a cell, as LogWriter.AddHalfCellAtLowEdges() asks of gi*.
     Private Function NewRasterFromLayer(ByVal sFile As String, ByVal oLayer As clsLayer, ByVal oExtent As clsExtent, ByVal dCell As Double, _
                                         ByVal eType As DataType, ByVal dNoData As Double) As clsRaster
         If oExtent Is Nothing Then
