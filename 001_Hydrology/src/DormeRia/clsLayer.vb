@@ -133,11 +133,11 @@ Public Class clsLayer
             ' "D:\data\roads.shp" gives "roads".
             _hLayer = _hDS.CreateLayer(layName, oSRS, newGeometryType, Nothing)
             _layerName = _hLayer.GetName
-            Dim fffn As FeatureDefn = inLayer.hLayer.GetLayerDefn
-            Dim fieldCnt As Integer = fffn.GetFieldCount
+            Dim inLayerDefn As FeatureDefn = inLayer.hLayer.GetLayerDefn
+            Dim fieldCnt As Integer = inLayerDefn.GetFieldCount
             Dim fieldDefn As FieldDefn
             For i As Integer = 0 To fieldCnt - 1
-                fieldDefn = fffn.GetFieldDefn(i)
+                fieldDefn = inLayerDefn.GetFieldDefn(i)
                 ' Only field definitions are copied, not features. The 0 asks OGR for an exact
                 ' field rather than an approximation.
                 _hLayer.CreateField(fieldDefn, 0)
@@ -175,11 +175,11 @@ Public Class clsLayer
             Dim layName As String = Path.GetFileNameWithoutExtension(sLayerName)
             _hLayer = _hDS.CreateLayer(layName, oSRS, newGeometryType, Nothing)
             _layerName = _hLayer.GetName
-            Dim fffn As FeatureDefn = inLayer.hLayer.GetLayerDefn
-            Dim fieldCnt As Integer = fffn.GetFieldCount
+            Dim inLayerDefn As FeatureDefn = inLayer.hLayer.GetLayerDefn
+            Dim fieldCnt As Integer = inLayerDefn.GetFieldCount
             Dim fieldDefn As FieldDefn
             For i As Integer = 0 To fieldCnt - 1
-                fieldDefn = fffn.GetFieldDefn(i)
+                fieldDefn = inLayerDefn.GetFieldDefn(i)
                 Dim fieldRet As Integer = _hLayer.CreateField(fieldDefn, 0)
             Next
             _featDef = _hLayer.GetLayerDefn
@@ -286,8 +286,8 @@ Public Class clsLayer
     Public Function addField(ByVal fieldName As String, ByVal fldType As FieldType) As Boolean
         Try
             Dim fd As New FieldDefn(fieldName, fldType)
-            Dim fdf As FeatureDefn = _hLayer.GetLayerDefn()
-            Dim iField As Integer = fdf.GetFieldIndex(fieldName)
+            Dim layerDefn As FeatureDefn = _hLayer.GetLayerDefn()
+            Dim iField As Integer = layerDefn.GetFieldIndex(fieldName)
             ' A field of the same name is left untouched and False is returned, so duplicates are
             ' never created.
             If iField >= 0 Then

@@ -846,7 +846,7 @@ AGAIN:
             ' The file is opened before the Try, so a failure to create it reaches the caller as
             ' an exception, not a return code. Once it is open, Finally closes it on every exit. A
             ' cancel leaves a file holding fewer polygons than the count written first.
-            Dim bnr As BinaryWriter = New BinaryWriter(File.Open(outFileName, FileMode.Create))
+            Dim binWriter As BinaryWriter = New BinaryWriter(File.Open(outFileName, FileMode.Create))
 
             Dim tPath As New List(Of clsTopPnt)
             Dim pRing As New List(Of clsTopPnt)
@@ -871,7 +871,7 @@ AGAIN:
 
                 ' The count is written before any polygon and matches the loop below, which writes
                 ' one block per ring with orientation -1.
-                bnr.Write(nPolys)
+                binWriter.Write(nPolys)
 
                 If Not frmProg Is Nothing Then bProg = True
 
@@ -1056,11 +1056,11 @@ AGAIN:
                         pRing.Add(New clsTopPnt(dZero, dZero, iMinusOne))
 
                         'write the external ring followed by its inner rings
-                        bnr.Write(pRing.Count)
+                        binWriter.Write(pRing.Count)
                         For k As Integer = 0 To pRing.Count - 1
-                            bnr.Write(pRing(k).x)
-                            bnr.Write(pRing(k).y)
-                            bnr.Write(pRing(k).pType)
+                            binWriter.Write(pRing(k).x)
+                            binWriter.Write(pRing(k).y)
+                            binWriter.Write(pRing(k).pType)
                         Next
 
                         pProg += 1
@@ -1078,7 +1078,7 @@ AGAIN:
                 LogWriter.ETR_WriteLogEntry(ex.Message, EmbeddedResources.ZFN(22180), False)
                 Return 1000099
             Finally
-                bnr.Close()
+                binWriter.Close()
             End Try
 
         End Function
