@@ -174,7 +174,7 @@ Partial Module RasterConversions
                                     Return False
                                 End If
                                 'Set a new lock point position
-                                lProgCounter = CInt(lPercent \ iStep) * iStep
+                                lProgCounter = (lPercent \ iStep) * iStep
                                 frmProg.updateProgress("", lProgCounter.ToString & ETR_Construct(7400), lProgCounter)
                             End If
                         End If
@@ -211,7 +211,7 @@ Partial Module RasterConversions
                                     Return False
                                 End If
                                 'Set a new lock point position
-                                lProgCounter = CInt(lPercent \ iStep) * iStep
+                                lProgCounter = (lPercent \ iStep) * iStep
                                 frmProg.updateProgress("", lProgCounter.ToString & ETR_Construct(7400), lProgCounter)
                             End If
                         End If
@@ -247,7 +247,7 @@ Partial Module RasterConversions
                                     Return False
                                 End If
                                 'Set a new lock point position
-                                lProgCounter = CInt(lPercent \ iStep) * iStep
+                                lProgCounter = (lPercent \ iStep) * iStep
                                 frmProg.updateProgress("", lProgCounter.ToString & ETR_Construct(7400), lProgCounter)
                             End If
                         End If
@@ -286,7 +286,7 @@ Partial Module RasterConversions
                                     Return False
                                 End If
                                 'Set a new lock point position
-                                lProgCounter = CInt(lPercent \ iStep) * iStep
+                                lProgCounter = (lPercent \ iStep) * iStep
                                 frmProg.updateProgress("", lProgCounter.ToString & ETR_Construct(7400), lProgCounter)
                             End If
                         End If
@@ -373,7 +373,7 @@ Partial Module RasterConversions
                                     Return False
                                 End If
                                 'Set a new lock point position
-                                lProgCounter = CInt(lPercent \ iStep) * iStep
+                                lProgCounter = (lPercent \ iStep) * iStep
                                 frmProg.updateProgress("", lProgCounter.ToString & ETR_Construct(7400), lProgCounter)
                             End If
                         End If
@@ -414,7 +414,7 @@ Partial Module RasterConversions
                                     Return False
                                 End If
                                 'Set a new lock point position
-                                lProgCounter = CInt(lPercent \ iStep) * iStep
+                                lProgCounter = (lPercent \ iStep) * iStep
                                 frmProg.updateProgress("", lProgCounter.ToString & ETR_Construct(7400), lProgCounter)
                             End If
                         End If
@@ -452,7 +452,7 @@ Partial Module RasterConversions
                                     Return False
                                 End If
                                 'Set a new lock point position
-                                lProgCounter = CInt(lPercent \ iStep) * iStep
+                                lProgCounter = (lPercent \ iStep) * iStep
                                 frmProg.updateProgress("", lProgCounter.ToString & ETR_Construct(7400), lProgCounter)
                             End If
                         End If
@@ -492,7 +492,7 @@ Partial Module RasterConversions
                                     Return False
                                 End If
                                 'Set a new lock point position
-                                lProgCounter = CInt(lPercent \ iStep) * iStep
+                                lProgCounter = (lPercent \ iStep) * iStep
                                 frmProg.updateProgress("", lProgCounter.ToString & ETR_Construct(7400), lProgCounter)
                             End If
                         End If

@@ -75,7 +75,7 @@ Module RasterOperations
                     If iProgress - iProg >= iStep Then
                         ' This snaps down to a multiple of iStep. For example, with iStep 5, 13 %
                         ' is shown as 10 %.
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -115,8 +115,8 @@ UseSlow:
             ' numX 4000 gives 1048 rows. If numX is above 4194304 this is 0, and the next line
             ' throws DivideByZeroException. That exception is logged and the function returns
             ' False.
-            nLinesAtTime = CInt(4194304 \ numX)
-            numTimes = CInt(numY \ nLinesAtTime)
+            nLinesAtTime = 4194304 \ numX
+            numTimes = numY \ nLinesAtTime
             lastVal = 0
 
             ' k runs from 0 to numTimes inclusive, so numTimes + 1 blocks are processed. The last
@@ -131,7 +131,7 @@ UseSlow:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -247,7 +247,7 @@ FinishUp:
                 If Not frmProg Is Nothing Then
                     iProgress = CInt(lastVal * 100 \ numY)
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -278,8 +278,8 @@ UseSlow:
             Dim offSet As Integer
             Dim kk As Integer, k As Integer
 
-            nLinesAtTime = CInt(4194304 \ numX)
-            numTimes = CInt(numY \ nLinesAtTime)
+            nLinesAtTime = 4194304 \ numX
+            numTimes = numY \ nLinesAtTime
             lastVal = 0
 
             For k = 0 To numTimes
@@ -290,7 +290,7 @@ UseSlow:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -393,7 +393,7 @@ FinishUp:
                 If Not frmProg Is Nothing Then
                     iProgress = CInt(lastVal * 100 \ numY)
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -424,8 +424,8 @@ UseSlow:
             Dim offSet As Integer
             Dim kk As Integer, k As Integer
 
-            nLinesAtTime = CInt(4194304 \ numX)
-            numTimes = CInt(numY \ nLinesAtTime)
+            nLinesAtTime = 4194304 \ numX
+            numTimes = numY \ nLinesAtTime
             lastVal = 0
 
             For k = 0 To numTimes
@@ -436,7 +436,7 @@ UseSlow:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -537,7 +537,7 @@ FinishUp:
                 If Not frmProg Is Nothing Then
                     iProgress = CInt(lastVal * 100 \ numY)
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -567,8 +567,8 @@ UseSlow:
             Dim offSet As Integer
             Dim kk As Integer, k As Integer
 
-            nLinesAtTime = CInt(4194304 \ numX)
-            numTimes = CInt(numY \ nLinesAtTime)
+            nLinesAtTime = 4194304 \ numX
+            numTimes = numY \ nLinesAtTime
             lastVal = 0
 
             For k = 0 To numTimes
@@ -579,7 +579,7 @@ UseSlow:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -689,7 +689,7 @@ FinishUp:
                     If Not frmProg Is Nothing Then
                         iProgress = CInt(lastVal * 100 \ numY)
                         If iProgress - iProg >= iStep Then
-                            iProg = CInt(iProgress \ iStep) * iStep
+                            iProg = (iProgress \ iStep) * iStep
                             frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                         End If
                     End If
@@ -780,7 +780,7 @@ FinishUp:
                 If Not frmProg Is Nothing Then
                     iProgress = CInt(lastVal * 100 \ numY)
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -812,8 +812,8 @@ UseSlow:
             Dim offSet As Integer
             Dim kk As Integer, k As Integer
 
-            nLinesAtTime = CInt(4194304 \ numX)
-            numTimes = CInt(numY \ nLinesAtTime)
+            nLinesAtTime = 4194304 \ numX
+            numTimes = numY \ nLinesAtTime
             lastVal = 0
 
             For k = 0 To numTimes
@@ -824,7 +824,7 @@ UseSlow:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -927,7 +927,7 @@ FinishUp:
                 If Not frmProg Is Nothing Then
                     iProgress = CInt(lastVal * 100 \ numY)
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -966,8 +966,8 @@ UseSlow:
             Dim offSet As Integer
             Dim kk As Integer, k As Integer
 
-            nLinesAtTime = CInt(4194304 \ numX)
-            numTimes = CInt(numY \ nLinesAtTime)
+            nLinesAtTime = 4194304 \ numX
+            numTimes = numY \ nLinesAtTime
 
             ' The halo width is the filter radius: 1 row for 3x3 and 2 for 5x5. This lets a 5x5
             ' window at a block edge see both real rows beyond it.
@@ -986,7 +986,7 @@ UseSlow:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -1090,7 +1090,7 @@ FinishUp:
             Dim setNeighbor As List(Of clsXY) = RasterFileTools.ETR_GetKernel(iFilterSize, sNeighborhoodType)
             ' The kernel radius, used as the halo height; for example, iFilterSize 7 gives 3 rows
             ' above and below.
-            Dim kernelOffset As Integer = CInt(iFilterSize \ 2)
+            Dim kernelOffset As Integer = iFilterSize \ 2
 
             ' statistics
             bRes = RasterCellOps.defStats(sStatsType)
@@ -1118,7 +1118,7 @@ FinishUp:
                 If Not frmProg Is Nothing Then
                     iProgress = CInt(lastVal * 100 \ numY)
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -1148,8 +1148,8 @@ UseSlow:
             Dim offSet As Integer
             Dim kk As Integer
 
-            nLinesAtTime = CInt(4194304 \ numX)
-            numTimes = CInt(numY \ nLinesAtTime)
+            nLinesAtTime = 4194304 \ numX
+            numTimes = numY \ nLinesAtTime
 
             lastVal = 0
             For k = 0 To numTimes
@@ -1160,7 +1160,7 @@ UseSlow:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -1271,7 +1271,7 @@ FinishUp:
             Dim noData As Double = inRaster.bandList(0).noDataValue
             Dim noDataOut As Integer = 0
             aXY = RasterFileTools.ETR_GetKernel(iFilterSize, sKernelType)
-            Dim Offset As Integer = CInt(iFilterSize \ 2)
+            Dim Offset As Integer = iFilterSize \ 2
             Dim pointFX As Double
             Dim pointFY As Double
             Dim iFid As Integer
@@ -1352,7 +1352,7 @@ FinishUp:
                     If Not frmProg Is Nothing Then
                         iProgress = CInt(curFeat * 100 \ numFeatures)
                         If iProgress - iProg >= iStep Then
-                            iProg = CInt(iProgress \ iStep) * iStep
+                            iProg = (iProgress \ iStep) * iStep
                             frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                         End If
                     End If
@@ -1457,7 +1457,7 @@ UseSlow:
                         If Not frmProg Is Nothing Then
                             iProgress = CInt(curFeat * 100 \ numFeatures)
                             If iProgress - iProg >= iStep Then
-                                iProg = CInt(iProgress \ iStep) * iStep
+                                iProg = (iProgress \ iStep) * iStep
                                 frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                             End If
                         End If
@@ -1521,7 +1521,7 @@ UseSlow:
                     If Not frmProg Is Nothing Then
                         iProgress = CInt(curFeat * 100 \ numFeatures)
                         If iProgress - iProg >= iStep Then
-                            iProg = CInt(iProgress \ iStep) * iStep
+                            iProg = (iProgress \ iStep) * iStep
                             frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                         End If
                     End If
@@ -1696,7 +1696,7 @@ FinishUp:
                     If Not frmProg Is Nothing Then
                         iProgress = CInt(curFeat * 100 \ numFeat)
                         If iProgress - iProg >= iStep Then
-                            iProg = CInt(iProgress \ iStep) * iStep
+                            iProg = (iProgress \ iStep) * iStep
                             frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                         End If
                     End If
@@ -1752,7 +1752,7 @@ UseSlow:
                     If Not frmProg Is Nothing Then
                         iProgress = CInt(curFeat * 100 \ numFeat)
                         If iProgress - iProg >= iStep Then
-                            iProg = CInt(iProgress \ iStep) * iStep
+                            iProg = (iProgress \ iStep) * iStep
                             frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                         End If
                     End If
@@ -1930,7 +1930,7 @@ FinishUp:
                         If Not frmProg Is Nothing Then
                             iProgress = CInt(rowCount * 100 \ inData.Length)
                             If iProgress - iProg >= iStep Then
-                                iProg = CInt(iProgress \ iStep) * iStep
+                                iProg = (iProgress \ iStep) * iStep
                                 frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                             End If
                         End If
@@ -1959,7 +1959,7 @@ FinishUp:
                     If Not frmProg Is Nothing Then
                         iProgress = CInt(lastVal * 100 \ numY)
                         If iProgress - iProg >= iStep Then
-                            iProg = CInt(iProgress \ iStep) * iStep
+                            iProg = (iProgress \ iStep) * iStep
                             frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                         End If
                     End If
@@ -2350,8 +2350,8 @@ CleanUp:
             Dim numY As Integer = inRaster.sizeY
             ' Per-cell totals need no neighbours, so the blocks here have no halo rows. Each block
             ' holds about 4194304 cells.
-            Dim blockSize As Integer = CInt(4194304 \ numX)
-            Dim numTimes As Integer = CInt(numY \ blockSize)
+            Dim blockSize As Integer = 4194304 \ numX
+            Dim numTimes As Integer = numY \ blockSize
 
             Dim rBand As OSGeo.GDAL.Band = inRaster.bandList(0).band
             Dim rBandDif As OSGeo.GDAL.Band = difRaster.bandList(0).band
@@ -2389,7 +2389,7 @@ CleanUp:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -2506,8 +2506,8 @@ CleanUp:
 
             Dim numX As Integer = finalRaster.sizeX
             Dim numY As Integer = finalRaster.sizeY
-            Dim blockSize As Integer = CInt(4194304 \ numX)
-            Dim numTimes As Integer = CInt(numY \ blockSize)
+            Dim blockSize As Integer = 4194304 \ numX
+            Dim numTimes As Integer = numY \ blockSize
 
             hband1 = aboveRaster.bandList(0).band
             hband2 = belowRaster.bandList(0).band
@@ -2521,7 +2521,7 @@ CleanUp:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
@@ -2647,7 +2647,7 @@ CleanUp:
                     If Not frmProg Is Nothing Then
                         iProgress = CInt(lastVal * 100 \ numY)
                         If iProgress - iProg2 >= iStep Then
-                            iProg2 = CInt(iProgress \ iStep) * iStep
+                            iProg2 = (iProgress \ iStep) * iStep
                             frmProg.updateProgress("", iProg2.ToString() & " %", iProg2)
                         End If
                     End If
@@ -2667,8 +2667,8 @@ CleanUp:
                 bRes = outRaster.WriteShortBlock(inData)
 
             Else
-                Dim blockSize As Integer = CInt(4194304 \ numX)
-                Dim numTimes As Integer = CInt(numY \ blockSize)
+                Dim blockSize As Integer = 4194304 \ numX
+                Dim numTimes As Integer = numY \ blockSize
                 Dim k As Integer, minJ As Integer, rowCount As Integer
                 Dim lastVal As Long = 0
 
@@ -2680,7 +2680,7 @@ CleanUp:
                             iProgress = CInt(lastVal * 100 \ numTimes)
                         End If
                         If iProgress - iProg2 >= iStep Then
-                            iProg2 = CInt(iProgress \ iStep) * iStep
+                            iProg2 = (iProgress \ iStep) * iStep
                             frmProg.updateProgress("", iProg2.ToString() & " %", iProg2)
                         End If
                     End If
@@ -2833,8 +2833,8 @@ CleanUp:
             Dim noDataOut As Double = -3.4028234663852886E+38
             bRes = difRast.createFromRaster(sRasterPath, inRaster, 1, noDataOut, dataType)
 
-            Dim blockSize As Integer = CInt(4194304 \ numX)
-            Dim numTimes As Integer = CInt(numY \ blockSize)
+            Dim blockSize As Integer = 4194304 \ numX
+            Dim numTimes As Integer = numY \ blockSize
 
             Dim readBegin As Integer
             Dim rowCount As Integer
@@ -2848,11 +2848,11 @@ CleanUp:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
-                readBegin = CInt(k * blockSize)
+                readBegin = k * blockSize
                 rowCount = blockSize
                 If readBegin + rowCount > numY Then
                     rowCount = numY - readBegin
@@ -2939,8 +2939,8 @@ CleanUp:
             noDataOut = -3.4028234663852886E+38
             bRes = difRast.createFromRaster(sRasterPath, inRaster, 1, noDataOut, dataType)
 
-            Dim blockSize As Integer = CInt(4194304 \ numX)
-            Dim numTimes As Integer = CInt(numY \ blockSize)
+            Dim blockSize As Integer = 4194304 \ numX
+            Dim numTimes As Integer = numY \ blockSize
             Dim i As Integer
             Dim j As Integer, k As Integer
             Dim rowCount As Integer
@@ -2954,11 +2954,11 @@ CleanUp:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
-                readBegin = CInt(k * blockSize)
+                readBegin = k * blockSize
                 rowCount = blockSize
                 If readBegin + rowCount > numY Then
                     rowCount = numY - readBegin
@@ -3037,8 +3037,8 @@ CleanUp:
             Dim noData3 As Double = divRaster.bandList(0).noDataValue
             ' The result uses inRaster's own noData, since it is written into the same raster.
             Dim noDataOut As Double = noData
-            Dim blockSize As Integer = CInt(4194304 \ numX)
-            numTimes = CInt(numY \ blockSize)
+            Dim blockSize As Integer = 4194304 \ numX
+            numTimes = numY \ blockSize
 
             Dim lastVal As Long = 0
             For nx = 0 To numTimes
@@ -3049,11 +3049,11 @@ CleanUp:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
-                readBegin = CInt(nx * blockSize)
+                readBegin = nx * blockSize
                 rowCount = blockSize
                 If readBegin + rowCount > numY Then
                     rowCount = numY - readBegin
@@ -3134,8 +3134,8 @@ CleanUp:
             hBand = inRaster.bandList(0).band
             Dim noDataVal As Double = inRaster.bandList(0).noDataValue
 
-            Dim blockSize As Integer = CInt(4194304 \ numX)
-            Dim numTimes As Integer = CInt(numY \ blockSize)
+            Dim blockSize As Integer = 4194304 \ numX
+            Dim numTimes As Integer = numY \ blockSize
             Dim lastVal As Long = 0
             Dim i As Integer, k As Integer
             For k = 0 To numTimes
@@ -3146,12 +3146,12 @@ CleanUp:
                         iProgress = CInt(lastVal * 100 \ numTimes)
                     End If
                     If iProgress - iProg >= iStep Then
-                        iProg = CInt(iProgress \ iStep) * iStep
+                        iProg = (iProgress \ iStep) * iStep
                         frmProg.updateProgress("", iProg.ToString() & " %", iProg)
                     End If
                 End If
                 ' rowCount holds the first row of this block and offSet its height in rows.
-                rowCount = CInt(k * blockSize)
+                rowCount = k * blockSize
                 offSet = blockSize
                 If rowCount + offSet > numY Then : offSet = numY - rowCount : End If
 
