@@ -1494,7 +1494,7 @@ Public Class clsRaster
 
                         For i = 0 To _sizeX - 1
 
-                            singleArray(i) = CSng(dValue)
+                            singleArray(i) = dValue
 
                         Next
 

@@ -66,7 +66,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
             If bDegrees = True Then
                 valueFlag = (180 / Math.PI)
@@ -182,7 +182,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
 
             valueFlag = (180 / Math.PI)
@@ -302,7 +302,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
             'establish conversion factors between degrees and radians
             valueFlag = (180 / Math.PI)
@@ -437,7 +437,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
             'if the current value is NoData, then all outputs are also NoData 
             'and don't run the function
@@ -592,7 +592,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            centerVal = CSng(inData(valueIndex))
+            centerVal = inData(valueIndex)
             If centerVal = CSng(inNodata) Then
                 Return outNoData
             Else
@@ -611,7 +611,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'otherwise, get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
 
                             If curVal <> CSng(inNodata) Then
                                 valueArray(neighborLevelIndex) = curVal
@@ -749,7 +749,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            tCellVal = CSng(inData(valueIndex))
+            tCellVal = inData(valueIndex)
 
             'if the current value is NoData, then all outputs are also NoData 
             'and don't run the function
@@ -765,7 +765,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'otherwise, get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
 
                             If curVal = CSng(inNodata) Then
                                 valueArray(neighborLevelIndex) = 0
@@ -925,7 +925,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            tCellVal = CSng(inData(valueIndex))
+            tCellVal = inData(valueIndex)
 
             'if the current value is NoData, then all outputs are also NoData 
             'and don't run the function
@@ -943,7 +943,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'otherwise, get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
 
                             If curVal = CSng(inNodata) Then
                                 valueArray(neighborLevelIndex) = 0
@@ -1000,7 +1000,7 @@ Partial Module RasterCellOps
         Try
             'get value of the cell
             valueIndex = x + y * blockW
-            curNeighborVal = CSng(inData(valueIndex))
+            curNeighborVal = inData(valueIndex)
 
             If curNeighborVal <> CSng(inNodata) Then
                 zVal = curNeighborVal
@@ -1013,7 +1013,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curNeighborVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curNeighborVal = inData(curNeighborX + curNeighborY * blockW)
 
                             If curNeighborVal <> CSng(inNodata) Then
                                 valueArrayListFloat.Add(curNeighborVal)
@@ -1080,7 +1080,7 @@ Partial Module RasterCellOps
                 For j = lineRange1 To lineRange2
                     'get value of the cell
                     valueIndex = j + index_y * blockW
-                    curNeighborVal = CSng(inData(valueIndex))
+                    curNeighborVal = inData(valueIndex)
 
                     If curNeighborVal <> CSng(inNodata) Then
                         valueArray.Add(curNeighborVal)
@@ -1256,7 +1256,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
 
             'if the current value is NoData, then all outputs are also NoData 
@@ -1272,7 +1272,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 retVal += curVal
                             End If
@@ -1307,7 +1307,7 @@ Partial Module RasterCellOps
             retVal = Double.MaxValue
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
 
             'if the current value is NoData, then all outputs are also NoData 
@@ -1323,7 +1323,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 retVal = Math.Min(retVal, curVal)
                             End If
@@ -1358,7 +1358,7 @@ Partial Module RasterCellOps
             retVal = Double.MinValue
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
 
             'if the current value is NoData, then all outputs are also NoData 
@@ -1374,7 +1374,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 retVal = Math.Max(retVal, curVal)
                             End If
@@ -1408,7 +1408,7 @@ Partial Module RasterCellOps
         Try
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
 
             'if the current value is NoData, then all outputs are also NoData 
@@ -1424,7 +1424,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 retVal += curVal
                                 cnt += 1
@@ -1464,7 +1464,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
 
             'if the current value is NoData, then all outputs are also NoData 
@@ -1480,7 +1480,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 minVal = Math.Min(minVal, curVal)
                                 maxVal = Math.Max(maxVal, curVal)
@@ -1523,7 +1523,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
 
             'if the current value is NoData, then all outputs are also NoData 
@@ -1539,7 +1539,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 valueArrayList.Add(curVal)
                             End If
@@ -1576,7 +1576,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
 
             'if the current value is NoData, then all outputs are also NoData 
@@ -1592,7 +1592,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 valueArrayList.Add(curVal)
                             End If
@@ -1629,7 +1629,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
             If curVal <> CSng(inNodata) Then
                 'get neighborhood of values
@@ -1641,7 +1641,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 valueArrayListFloat.Add(curVal)
                             End If
@@ -1679,7 +1679,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
             If curVal <> CSng(inNodata) Then
                 'get neighborhood of values
@@ -1691,7 +1691,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 valueArrayListFloat.Add(curVal)
                             End If
@@ -1727,7 +1727,7 @@ Partial Module RasterCellOps
 
             'get value of the cell
             valueIndex = x + y * blockW
-            curVal = CSng(inData(valueIndex))
+            curVal = inData(valueIndex)
 
             If curVal <> CSng(inNodata) Then
                 'get neighborhood of values
@@ -1739,7 +1739,7 @@ Partial Module RasterCellOps
                     If curNeighborX >= 0 And curNeighborX <= (blockW - 1) Then
                         If curNeighborY >= 0 And curNeighborY <= (blockH - 1) Then
                             'get data value and use it in the calculations
-                            curVal = CSng(inData(curNeighborX + curNeighborY * blockW))
+                            curVal = inData(curNeighborX + curNeighborY * blockW)
                             If curVal <> CSng(inNodata) Then
                                 valueArrayListFloat.Add(curVal)
                             End If

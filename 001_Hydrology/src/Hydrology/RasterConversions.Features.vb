@@ -848,7 +848,7 @@ Partial Module RasterConversions
                 If bDistance = True Then    'binary
                     rasterValue(position1) = 1
                 Else
-                    rasterValue(position1) = CSng(z)
+                    rasterValue(position1) = z
                 End If
                 pointValues(iStep) = 0
             Next

@@ -855,7 +855,7 @@ UseSlow:
                     For i = 0 To numX - 1
                         iDepth = RasterCellOps.ETR_CellMajority(i, j + offSet, inData, numX, countRows, cellSize, noData, noDataOut)
                         iPos = i + j * numX
-                        outData(iPos) = CSng(iDepth)
+                        outData(iPos) = iDepth
                     Next
                 Next
                 bRes = outRaster.writeBlock(0, minJ, numX, blockSize, outData)
@@ -2977,10 +2977,10 @@ CleanUp:
                         ' A cell is noData in the output if it is noData in either input.
                         If obsVal <> noData And frebVal <> noData2 Then
                             If op = "Add" Then
-                                outData(iPos) = CSng(inData(iPos) + inData2(iPos))
+                                outData(iPos) = inData(iPos) + inData2(iPos)
                             Else
                                 If op = "Minus" Then
-                                    outData(iPos) = CSng(inData(iPos) - inData2(iPos))
+                                    outData(iPos) = inData(iPos) - inData2(iPos)
                                 End If
                             End If
                         Else
@@ -3073,10 +3073,10 @@ CleanUp:
                                 If divVal = 0 Then
                                     Continue For
                                 End If
-                                inData(iPos) = CSng(obsVal / divVal)
+                                inData(iPos) = obsVal / divVal
                             Else
                                 If op = "Product" Then
-                                    inData(iPos) = CSng(obsVal * divVal)
+                                    inData(iPos) = obsVal * divVal
                                 End If
                             End If
                         Else
