@@ -184,7 +184,7 @@ Partial Module ContourGenerator
         Dim geomMulti As Geometry = Nothing
         Dim myFeature As Feature
         Dim hDefn As FeatureDefn
-        Dim mknFeature As KeyValuePair(Of Double, Geometry)
+        Dim levelLine As KeyValuePair(Of Double, Geometry)
         ' Keyed on the Double level, so segments merge into one multi-line only when their levels
         ' compare equal, giving one feature per level.
         Dim dicLines As Dictionary(Of Double, Geometry)
@@ -230,17 +230,17 @@ Partial Module ContourGenerator
             ' now enumerate through the collection
             ' and add each MULTILINESTRING as a new feature
             ' Then add the interval level value
-            For Each mknFeature In dicLines
+            For Each levelLine In dicLines
                 myFeature = New Feature(hDefn)
 
-                geomMulti = mknFeature.Value
+                geomMulti = levelLine.Value
 
                 ' SetGeometry does not take ownership, which is why geomMulti is disposed
                 ' separately below.
                 iRes = myFeature.SetGeometry(geomMulti)
 
                 If iFieldNum >= 0 Then
-                    myFeature.SetField(iFieldNum, mknFeature.Key)
+                    myFeature.SetField(iFieldNum, levelLine.Key)
                 End If
 
                 iRes = outLayer.hLayer.CreateFeature(myFeature)

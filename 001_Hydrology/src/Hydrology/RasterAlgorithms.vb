@@ -2082,7 +2082,7 @@ Partial Friend Module RasterAlgorithms
         Dim pFeat2 As Feature
         Dim pPt As Geometry
         Dim MPart As Integer
-        Dim pPt2p As Geometry
+        Dim pRing As Geometry
         Dim iHit4P As OSGeo.OGR.wkbGeometryType
         Dim MultiPointFound As OSGeo.OGR.Geometry
         Dim GeoPType As OSGeo.OGR.wkbGeometryType
@@ -2163,10 +2163,10 @@ Partial Friend Module RasterAlgorithms
                             If pointCtP > 1 Then
                                 Dim inP As Integer
                                 For inP = 0 To pointCtP - 1
-                                    pPt2p = pGeom1.GetGeometryRef(inP)
-                                    iHit4P = pPt2p.GetGeometryType
+                                    pRing = pGeom1.GetGeometryRef(inP)
+                                    iHit4P = pRing.GetGeometryType
                                     If iHit4P = wkbGeometryType.wkbLineString Or NGeoPType = wkbGeometryType.wkbLineString25D Then
-                                        pPt = GeometryTo3D(pPt2p, inTin, bVertex)
+                                        pPt = GeometryTo3D(pRing, inTin, bVertex)
                                         MultiPointFound.AddGeometry(pPt)
                                     End If
                                 Next

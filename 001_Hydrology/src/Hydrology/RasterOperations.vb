@@ -1254,7 +1254,7 @@ FinishUp:
         Dim iMax As Integer
         Dim iStep As Integer = 1
         Dim iProg As Integer = 0
-        Dim asgn As Boolean = False
+        Dim bFieldAdded As Boolean = False
 
         Try
             If frmProg IsNot Nothing Then
@@ -1314,19 +1314,19 @@ FinishUp:
 
             ' Field names are the prefix plus a fixed suffix; for example, prefix DEM gives
             ' DEM_VALUE, DEM_COUNT and so on.
-            asgn = outLayer.addField(sValue, FieldType.OFTReal)
-            asgn = outLayer.addField(sCount, FieldType.OFTInteger)
-            asgn = outLayer.addField(sSum, FieldType.OFTReal)
-            asgn = outLayer.addField(sMin, FieldType.OFTReal)
-            asgn = outLayer.addField(sMax, FieldType.OFTReal)
-            asgn = outLayer.addField(sRange, FieldType.OFTReal)
-            asgn = outLayer.addField(sMean, FieldType.OFTReal)
-            asgn = outLayer.addField(sMedian, FieldType.OFTReal)
-            asgn = outLayer.addField(sStd, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sValue, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sCount, FieldType.OFTInteger)
+            bFieldAdded = outLayer.addField(sSum, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sMin, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sMax, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sRange, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sMean, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sMedian, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sStd, FieldType.OFTReal)
             If onVals Then
-                asgn = outLayer.addField(sMajor, FieldType.OFTInteger)
-                asgn = outLayer.addField(sMinor, FieldType.OFTInteger)
-                asgn = outLayer.addField(sVarity, FieldType.OFTInteger)
+                bFieldAdded = outLayer.addField(sMajor, FieldType.OFTInteger)
+                bFieldAdded = outLayer.addField(sMinor, FieldType.OFTInteger)
+                bFieldAdded = outLayer.addField(sVarity, FieldType.OFTInteger)
             End If
 
             Dim pointDefn As FeatureDefn = outLayer.hLayer.GetLayerDefn
@@ -1613,7 +1613,7 @@ FinishUp:
         Dim iMax As Integer
         Dim iStep As Integer = 1
         Dim iProg As Integer = 0
-        Dim asgn As Boolean = False
+        Dim bFieldAdded As Boolean = False
 
         Try
             If frmProg IsNot Nothing Then
@@ -1660,18 +1660,18 @@ FinishUp:
 
             outLayer.hLayer.ResetReading()
 
-            asgn = outLayer.addField(sCount, FieldType.OFTInteger)
-            asgn = outLayer.addField(sSum, FieldType.OFTReal)
-            asgn = outLayer.addField(sMin, FieldType.OFTReal)
-            asgn = outLayer.addField(sMax, FieldType.OFTReal)
-            asgn = outLayer.addField(sRange, FieldType.OFTReal)
-            asgn = outLayer.addField(sMean, FieldType.OFTReal)
-            asgn = outLayer.addField(sMedian, FieldType.OFTReal)
-            asgn = outLayer.addField(sStd, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sCount, FieldType.OFTInteger)
+            bFieldAdded = outLayer.addField(sSum, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sMin, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sMax, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sRange, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sMean, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sMedian, FieldType.OFTReal)
+            bFieldAdded = outLayer.addField(sStd, FieldType.OFTReal)
             If onVals Then
-                asgn = outLayer.addField(sMajor, FieldType.OFTInteger)
-                asgn = outLayer.addField(sMinor, FieldType.OFTInteger)
-                asgn = outLayer.addField(sVarity, FieldType.OFTInteger)
+                bFieldAdded = outLayer.addField(sMajor, FieldType.OFTInteger)
+                bFieldAdded = outLayer.addField(sMinor, FieldType.OFTInteger)
+                bFieldAdded = outLayer.addField(sVarity, FieldType.OFTInteger)
             End If
 
             Dim outExt As clsExtent = inRaster.getExtent
@@ -2911,7 +2911,7 @@ CleanUp:
         Dim numX As Integer
         Dim numY As Integer
         Dim obsVal As Single
-        Dim frebVal As Single
+        Dim subtractVal As Single
         Dim difRast As New clsRaster
         Dim inData(0) As Single, inData2(0) As Single, outData(0) As Single
         Dim iPos As Integer
@@ -2973,9 +2973,9 @@ CleanUp:
                 For j = 0 To rowCount - 1
                     For i = 0 To numX - 1
                         iPos = i + j * numX
-                        obsVal = inData(iPos) : frebVal = inData2(iPos)
+                        obsVal = inData(iPos) : subtractVal = inData2(iPos)
                         ' A cell is noData in the output if it is noData in either input.
-                        If obsVal <> noData And frebVal <> noData2 Then
+                        If obsVal <> noData And subtractVal <> noData2 Then
                             If op = "Add" Then
                                 outData(iPos) = inData(iPos) + inData2(iPos)
                             Else
