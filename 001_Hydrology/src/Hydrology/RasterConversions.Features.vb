@@ -1787,7 +1787,7 @@ Partial Module RasterConversions
     Public Function ETR_ContoursToRaster(ByRef inLayer As clsLayer, ByRef outRaster As clsRaster, _
             ByVal bThick As Boolean, ByRef frmProg As frmRun) As Boolean
         Dim bSuccess As Boolean
-        Dim pRasters(0) As SamplePoint
+        Dim pLineCells(0) As SamplePoint
         ' All intermediate rasters are declared before Try so that the Finally block can close and
         ' delete whichever were created, also on early returns and exceptions. A raster added to
         ' this method needs the same treatment.
@@ -1811,15 +1811,15 @@ Partial Module RasterConversions
             '***** Test for input layer type (if not line, exit)
             If inLayer.geometryType = wkbGeometryType.wkbLineString Or _
                            inLayer.geometryType = wkbGeometryType.wkbLineString25D Then
-                pRasters = ETR_PolylinesToCells(inLayer.hLayer, outRaster, inLayer.valueField, True, frmProg)
-                If pRasters Is Nothing Then
+                pLineCells = ETR_PolylinesToCells(inLayer.hLayer, outRaster, inLayer.valueField, True, frmProg)
+                If pLineCells Is Nothing Then
                     ETR_WriteLogEntry(ETR_Construct(10443), ETR_Construct(11817), False)
                     Return False
-                ElseIf pRasters.Length = 0 Then
+                ElseIf pLineCells.Length = 0 Then
                     ETR_WriteLogEntry(ETR_Construct(10443), ETR_Construct(11817), False)
                     Return False
                 End If
-                bSuccess = outRaster.RasterizePoints(pRasters, False, False, frmProg)
+                bSuccess = outRaster.RasterizePoints(pLineCells, False, False, frmProg)
                 ' Statistics are computed before ETR_CheckContours reads outRaster.
                 outRaster.ComputeStats()
             Else
@@ -1851,7 +1851,7 @@ Partial Module RasterConversions
             Dim fNoDataL As Single = Single.MinValue
             pCellCL = New clsRaster
             bSuccess = pCellCL.createFromRaster(spRasterCL, outRaster, 1, fNoDataL, iDataTypeL)
-            bSuccess = ETR_LinesToRasters(pRasters, pCellVL, pCellCL, frmProg)
+            bSuccess = ETR_LinesToRasters(pLineCells, pCellVL, pCellCL, frmProg)
 
             If Not frmProg Is Nothing Then
                 frmProg.initOne(ETR_Construct(11883), ETR_Construct(7423), 0, 11, 1, 3)
@@ -1875,11 +1875,11 @@ Partial Module RasterConversions
             bSuccess = pCostRast.createFromRaster(spRasterCS, outRaster, 1, fNoDataF, iDataTypeF)
             bSuccess = pCostRast.ApplyMaskFrom(outRaster, 0.0F)
 
-            Dim pOutRasters() As SamplePoint
-            pOutRasters = ETR_IMC(pCellCL, pCostRast, frmProg)
-            If pOutRasters Is Nothing Then
+            Dim pMidCells() As SamplePoint
+            pMidCells = ETR_IMC(pCellCL, pCostRast, frmProg)
+            If pMidCells Is Nothing Then
                 Return False
-            ElseIf pOutRasters.Length = 0 Then
+            ElseIf pMidCells.Length = 0 Then
                 Return False
             End If
             '****************************************************
@@ -1908,8 +1908,8 @@ Partial Module RasterConversions
 
             '******************************************
             '*** Create accum and allocation grids
-            bSuccess = pAccumRast.RasterizePoints(pOutRasters, False, True, frmProg)
-            bSuccess = pEucDir.RasterizePoints(pOutRasters, False, False, frmProg)
+            bSuccess = pAccumRast.RasterizePoints(pMidCells, False, True, frmProg)
+            bSuccess = pEucDir.RasterizePoints(pMidCells, False, False, frmProg)
 
             '*** Create incremental value raster
             If Not frmProg Is Nothing Then
@@ -1918,7 +1918,7 @@ Partial Module RasterConversions
 
             ' The cell array has been burned into both grids, so it is cut to one element and the
             ' large array can be released for the remaining stages.
-            ReDim pOutRasters(0)
+            ReDim pMidCells(0)
             bSuccess = ETR_CostDASource(pAccumRast, pEucDir, pCostRast, frmProg)
             If bSuccess = False Then
                 Return False
