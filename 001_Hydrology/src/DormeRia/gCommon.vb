@@ -3240,7 +3240,7 @@ Public Module gCommon
         Dim oRasterCost As clsRaster
         Dim oRasterA As clsRaster
         Dim laDataType As DataType
-        Dim sMax As Integer
+        Dim iMaxValue As Integer
         Dim bButtonValue As Boolean
 
         Try
@@ -3269,14 +3269,14 @@ Public Module gCommon
             'INPUT READ
             '1) Read layer
             oLayerA = New clsLayer(sLayerIn, sValueField, String.Empty)
-            sMax = oLayerA.getMaxFieldValue(sValueField)
+            iMaxValue = oLayerA.getMaxFieldValue(sValueField)
 
             oRasterCost = New clsRaster(sCostRaster)
 
             oRasterA = New clsRaster()
             ' The largest value-field value picks the output type. 32766 gives Int16, while 32767
             ' (Int16.MaxValue) or more gives Int32. Only the maximum is consulted.
-            If sMax >= Int16.MaxValue Then
+            If iMaxValue >= Int16.MaxValue Then
                 laDataType = DataType.GDT_Int32
                 noDataValue = Int32.MinValue
             Else
@@ -3461,7 +3461,7 @@ Public Module gCommon
         Dim bRet As Boolean
         Dim noDataValue As Double
         Dim oLayerA As clsLayer
-        Dim bMax As Integer
+        Dim iMaxValue As Integer
         Dim oRasterA As clsRaster
         Dim laDataType As DataType
 
@@ -3493,11 +3493,11 @@ Public Module gCommon
             'INPUT READ
             '1) Read layer
             oLayerA = New clsLayer(sLayerIn, sValueField, String.Empty)
-            bMax = oLayerA.getMaxFieldValue(sValueField)
+            iMaxValue = oLayerA.getMaxFieldValue(sValueField)
 
             ' Same boundary as giCostAllocRaster. A maximum below 32767 gives Int16 with nodata
             ' -32768, and anything else gives Int32.
-            If bMax < Int16.MaxValue Then
+            If iMaxValue < Int16.MaxValue Then
                 laDataType = DataType.GDT_Int16
                 noDataValue = Int16.MinValue
             Else
@@ -3575,7 +3575,7 @@ Public Module gCommon
         Dim bRet As Boolean
         Dim noDataValue As Double
         Dim oLayerA As clsLayer
-        Dim bMax As Integer
+        Dim iMaxValue As Integer
         Dim oRasterA As clsRaster
         Dim laDataType As DataType
 
@@ -3607,11 +3607,11 @@ Public Module gCommon
             'INPUT READ
             '1) Read layer
             oLayerA = New clsLayer(sLayerIn, sValueField, String.Empty)
-            bMax = oLayerA.getMaxFieldValue(sValueField)
+            iMaxValue = oLayerA.getMaxFieldValue(sValueField)
 
             ' Same Int16/Int32 choice as the allocation functions, driven by the largest
             ' sValueField value.
-            If bMax < Int16.MaxValue Then
+            If iMaxValue < Int16.MaxValue Then
                 laDataType = DataType.GDT_Int16
                 noDataValue = Int16.MinValue
             Else
