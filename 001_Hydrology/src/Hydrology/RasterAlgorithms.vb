@@ -2083,7 +2083,7 @@ Partial Friend Module RasterAlgorithms
         Dim pPt As Geometry
         Dim MPart As Integer
         Dim pRing As Geometry
-        Dim iHit4P As OSGeo.OGR.wkbGeometryType
+        Dim ringType As OSGeo.OGR.wkbGeometryType
         Dim MultiPointFound As OSGeo.OGR.Geometry
         Dim GeoPType As OSGeo.OGR.wkbGeometryType
         Dim NGeoPType As OSGeo.OGR.wkbGeometryType
@@ -2159,13 +2159,13 @@ Partial Friend Module RasterAlgorithms
                         NGeoPType = pGeom1.GetGeometryType
                         If NGeoPType = wkbGeometryType.wkbPolygon Or NGeoPType = wkbGeometryType.wkbPolygon25D Then
 
-                            Dim pointCtP As Integer = pGeom1.GetGeometryCount
-                            If pointCtP > 1 Then
+                            Dim ringCount As Integer = pGeom1.GetGeometryCount
+                            If ringCount > 1 Then
                                 Dim inP As Integer
-                                For inP = 0 To pointCtP - 1
+                                For inP = 0 To ringCount - 1
                                     pRing = pGeom1.GetGeometryRef(inP)
-                                    iHit4P = pRing.GetGeometryType
-                                    If iHit4P = wkbGeometryType.wkbLineString Or NGeoPType = wkbGeometryType.wkbLineString25D Then
+                                    ringType = pRing.GetGeometryType
+                                    If ringType = wkbGeometryType.wkbLineString Or NGeoPType = wkbGeometryType.wkbLineString25D Then
                                         pPt = GeometryTo3D(pRing, inTin, bVertex)
                                         MultiPointFound.AddGeometry(pPt)
                                     End If

@@ -350,11 +350,11 @@ Module ViewshedAnalysis
                             capDist = Math.Sqrt(capDist) * dGridSpacing
 
                             ' and its angle from the x axis
-                            Dim tmpSngl As Double
-                            tmpSngl = Math.Atan2(vDist, hDist)
+                            Dim dAngle As Double
+                            dAngle = Math.Atan2(vDist, hDist)
                             ' Maps Atan2's range (-pi, pi] to [0, 2pi), so the angles order around
                             ' a full circle.
-                            If tmpSngl < 0 Then tmpSngl = tmpSngl + (2 * Math.PI)
+                            If dAngle < 0 Then dAngle = dAngle + (2 * Math.PI)
 
                             ' slope at centre of this cell
                             Dim finalAngle As Double
@@ -367,14 +367,14 @@ Module ViewshedAnalysis
                             ' assign tmp horizon point for this point
                             If r = 1 Then
                                 ' can't go into the start cell
-                                Dim tmpHP As New DormeRia.clsHorPoint(pnt.x, pnt.y, cellHeight, finalAngle, tmpSngl)
+                                Dim tmpHP As New DormeRia.clsHorPoint(pnt.x, pnt.y, cellHeight, finalAngle, dAngle)
                                 hpList.Add(tmpHP)
                             Else
                                 ' Find if we hit a horizon point
                                 Dim foundHit As Boolean = False
                                 Dim currHP As DormeRia.clsHorPoint = firstHP
                                 Do
-                                    If tmpSngl < currHP.nextP.angle Then
+                                    If dAngle < currHP.nextP.angle Then
                                         ' found it (or just missed it)
                                         currHP = currHP.nextP
                                     Else
