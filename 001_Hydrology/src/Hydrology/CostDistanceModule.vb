@@ -83,21 +83,21 @@ Namespace Hydrology
                 ' True means both full grids are in memory; any False along the way leads to the
                 ' block-by-block branch.
                 If (bSuccess = True) Then
-                    ' Each geometry test also accepts a second, literal type code, and both lead
+                    ' Each geometry test also accepts the 2.5D type code, and both lead
                     ' to the same branch. Keep the pairs together when editing these tests.
-                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = -2147483647) Then
+                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         pD1 = VectorRasterizer.ETR_PointsToCells(inLayer.hLayer, outRaster, inLayer.valueField, frmProg)
                         ' A null or empty result leaves the grids unseeded. The solve below still
                         ' runs and spreads only values that outRaster already held.
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
                             bSuccess = ETR_CostDistGrid(pD1, soiBand, Nothing, soiTemp, iWidth, dNodataCost)
                         End If
-                    ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = -2147483646) Then
+                    ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = wkbGeometryType.wkbLineString25D) Then
                         pD1 = VectorRasterizer.ETR_PolylinesToCells(inLayer.hLayer, outRaster, inLayer.valueField, False, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
                             bSuccess = ETR_CostDistGrid(pD1, soiBand, Nothing, soiTemp, iWidth, dNodataCost)
                         End If
-                    ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = -2147483645) Then
+                    ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = wkbGeometryType.wkbPolygon25D) Then
                         pD2 = VectorRasterizer.ETR_PolygonsToRanges(inLayer.hLayer, outRaster, inLayer.valueField, frmProg)
                         If (pD2.Count > 0) Then
                             bSuccess = ETR_CostDistPRanges(pD2, soiBand, soiTemp, iWidth, dNodataCost, True)
@@ -121,19 +121,19 @@ Namespace Hydrology
                     ReDim soiBand(0)
                     ReDim soiTemp(0)
 
-                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = -2147483647) Then
+                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         pD1 = VectorRasterizer.ETR_PointsToCells(inLayer.hLayer, outRaster, inLayer.valueField, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
                             ' Sources are seeded straight into outRaster on disk. Nothing takes
                             ' the place where the allocation entry point passes allocRaster.
                             bSuccess = ETR_CostDistSources(pD1, outRaster, Nothing, costRaster)
                         End If
-                    ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = -2147483646) Then
+                    ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = wkbGeometryType.wkbLineString25D) Then
                         pD1 = VectorRasterizer.ETR_PolylinesToCells(inLayer.hLayer, outRaster, inLayer.valueField, False, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
                             bSuccess = ETR_CostDistSources(pD1, outRaster, Nothing, costRaster)
                         End If
-                    ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = -2147483645) Then
+                    ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = wkbGeometryType.wkbPolygon25D) Then
                         pD2 = VectorRasterizer.ETR_PolygonsToRanges(inLayer.hLayer, outRaster, inLayer.valueField, frmProg)
                         If (pD2.Count > 0) Then
                             bSuccess = ETR_CostDistSPRanges(pD2, outRaster, Nothing, costRaster)
@@ -947,19 +947,19 @@ Namespace Hydrology
                 ' work to the disk branch.
                 If (bSuccess = True) Then
                     'source-based cost allocation...
-                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = -2147483647) Then
+                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         pD1 = VectorRasterizer.ETR_PointsToCells(inLayer.hLayer, allocRaster, inLayer.valueField, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
                             bSuccess = ETR_CostDistGrid(pD1, soiWeight, iAllocTemp, soiBand, iWidth, dNodataCost)
                         End If
 
-                    ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = -2147483646) Then
+                    ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = wkbGeometryType.wkbLineString25D) Then
                         pD1 = VectorRasterizer.ETR_PolylinesToCells(inLayer.hLayer, allocRaster, inLayer.valueField, False, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
                             bSuccess = ETR_CostDistGrid(pD1, soiWeight, iAllocTemp, soiBand, iWidth, dNodataCost)
                         End If
 
-                    ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = -2147483645) Then
+                    ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = wkbGeometryType.wkbPolygon25D) Then
                         pD2 = VectorRasterizer.ETR_PolygonsToRanges(inLayer.hLayer, allocRaster, inLayer.valueField, frmProg)
                         If (pD2.Count > 0) Then
                             bSuccess = ETR_CostDistPRanges(pD2, soiWeight, soiBand, iWidth, dNodataCost, True)
@@ -1002,19 +1002,19 @@ Namespace Hydrology
                     ' so its strips line up cell for cell with the cost strips.
                     bSuccess = tmpRaster.createFromRaster(strFName2, costRaster, 1, sNodata, dtRaster)
 
-                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = -2147483647) Then
+                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         pD1 = VectorRasterizer.ETR_PointsToCells(inLayer.hLayer, tmpRaster, inLayer.valueField, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
                             ' allocRaster goes in the slot where the distance-only entry point
                             ' passes Nothing.
                             bSuccess = ETR_CostDistSources(pD1, tmpRaster, allocRaster, costRaster)
                         End If
-                    ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = -2147483646) Then
+                    ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = wkbGeometryType.wkbLineString25D) Then
                         pD1 = VectorRasterizer.ETR_PolylinesToCells(inLayer.hLayer, tmpRaster, inLayer.valueField, False, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
                             bSuccess = ETR_CostDistSources(pD1, tmpRaster, allocRaster, costRaster)
                         End If
-                    ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = -2147483645) Then
+                    ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = wkbGeometryType.wkbPolygon25D) Then
                         pD2 = VectorRasterizer.ETR_PolygonsToRanges(inLayer.hLayer, tmpRaster, inLayer.valueField, frmProg)
                         If (pD2.Count > 0) Then
                             bSuccess = ETR_CostDistSPRanges(pD2, tmpRaster, allocRaster, costRaster)
@@ -1741,7 +1741,7 @@ Namespace Hydrology
                 If (bSuccess = True) Then
                     ' Only the point branch exists here; lines and polygons end in the error
                     ' branch.
-                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = -2147483647) Then
+                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         ' String.Empty goes in the first field slot and the layer's value field in
                         ' the second. The allocation entry point passes the value field first and
                         ' the weight field second.
@@ -1788,7 +1788,7 @@ Namespace Hydrology
                     ' cost for the disk branch. outRaster itself holds the distances.
                     bSuccess = tmpRaster.createFromRasterEmpty(strFName2, outRaster)
 
-                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = -2147483647) Then
+                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         ' Points are placed against outRaster's grid, which the temporary raster
                         ' shares.
                         tmpXYZ = VectorRasterizer.ETR_PointsToCellsW(inLayer.hLayer, outRaster, String.Empty, inLayer.valueField)
@@ -2466,7 +2466,7 @@ Namespace Hydrology
 
                 If (bSuccess = True) Then
                     'source-based cost allocation...
-                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = -2147483647) Then
+                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         ' The value field and weight field are both passed, so each point supplies
                         ' an allocation value and a weight.
                         tmpXYZ = VectorRasterizer.ETR_PointsToCellsW(inLayer.hLayer, allocRaster, inLayer.valueField, sWeightField)
@@ -2520,7 +2520,7 @@ Namespace Hydrology
                     ' reads its no-data value back from this raster's band.
                     bSuccess = tmpRaster.createFromRaster(strFName3, allocRaster, dtRaster1)
 
-                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = -2147483647) Then
+                    If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         ' Points are placed against allocRaster's grid, which both temporary
                         ' rasters share.
                         tmpXYZ = VectorRasterizer.ETR_PointsToCellsW(inLayer.hLayer, allocRaster, inLayer.valueField, sWeightField)
