@@ -15,7 +15,7 @@ Public Class clsLayer
     Protected _hLayer As Layer = Nothing
     Protected _featDef As FeatureDefn = Nothing
     Protected _layerName As String = String.Empty
-    Protected _geometryType As wkbGeometryType = 0
+    Protected _geometryType As wkbGeometryType = wkbGeometryType.wkbUnknown
     Protected _valueField As String = String.Empty
 #End Region
 #Region "constructors"
@@ -206,9 +206,9 @@ Public Class clsLayer
     End Function
 
     Public Function getDataType(ByVal sValueField As String) As DataType
-        ' 0 is GDT_Unknown. It stays the result for an empty name, a polygon layer with the Z
+        ' GDT_Unknown stays the result for an empty name, a polygon layer with the Z
         ' field, any field type other than integer or real, and any exception.
-        Dim ret As DataType = 0
+        Dim ret As DataType = DataType.GDT_Unknown
         Try
             _valueField = sValueField
             If sValueField = String.Empty Then
@@ -250,7 +250,7 @@ Public Class clsLayer
 
                     ' Both tests are strict, so Int16 is chosen only for values from -32767 to
                     ' 32766. For example, a max of 32767 or a min of -32768 gives Int32.
-                    If maxVal < 32767 And minVal > -32768 Then
+                    If maxVal < Int16.MaxValue And minVal > Int16.MinValue Then
                         ret = DataType.GDT_Int16
                     Else
                         ret = DataType.GDT_Int32
