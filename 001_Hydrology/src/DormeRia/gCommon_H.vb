@@ -529,9 +529,9 @@ Public Module gCommon_H
             Dim bGeo As Boolean = False
             Dim extExtent As clsExtent = rInP.getExtent
 
-            ' -3.4028234663852886E+38 is the lowest finite Single, which matches the GDT_Float32
+            ' Single.MinValue is the lowest finite Single, which matches the GDT_Float32
             ' band type.
-            If (rOutP.createFromRaster(sRasterOut, rInP, 1, -3.4028234663852886E+38, _
+            If (rOutP.createFromRaster(sRasterOut, rInP, 1, Single.MinValue, _
                     DataType.GDT_Float32) = False) Then Return 1000099
 
             '*********************************
@@ -650,7 +650,7 @@ Public Module gCommon_H
             Dim extExtent As clsExtent = rInP.getExtent
 
             ' The value is the lowest finite Single, matching GDT_Float32, as in giFlowAccD8.
-            If (rOutP.createFromRaster(sRasterOut, rInP, 1, -3.4028234663852886E+38, _
+            If (rOutP.createFromRaster(sRasterOut, rInP, 1, Single.MinValue, _
                     DataType.GDT_Float32) = False) Then Return 1000099
 
             '*********************************

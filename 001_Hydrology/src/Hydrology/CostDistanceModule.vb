@@ -905,11 +905,11 @@ Namespace Hydrology
                 'Get the dimensions for everything
                 iWidth = allocRaster.sizeX
                 iHeight = allocRaster.sizeY
-                ' -3.4028234663852886E+38 is the lowest Single value widened to Double, so Single
+                ' Single.MinValue is the lowest Single value widened to Double, so Single
                 ' cells filled with it compare equal to dNodata. It matches sNodata, used for the
                 ' temporary raster in the disk branch, so unreached cells look the same in both
                 ' branches.
-                dNodata = -3.4028234663852886E+38
+                dNodata = Single.MinValue
                 dNodataAlloc = allocRaster.bandList.Item(0).noDataValue
                 dNodataCost = costRaster.bandList.Item(0).noDataValue
                 cSize = allocRaster.cellSize
@@ -1714,9 +1714,9 @@ Namespace Hydrology
             Try
                 'Initialize maxcost to the largest value possible
                 If (dMaxCost = 0) Then
-                    ' A dMaxCost of 0 means no limit. 3.4028234663852886E+38 is the largest Single
+                    ' A dMaxCost of 0 means no limit. Single.MaxValue is the largest Single
                     ' value, so every finite distance below it passes the range tests.
-                    dMaxCost = 3.4028234663852886E+38
+                    dMaxCost = Single.MaxValue
                 End If
 
                 'Initialize some variables for processing
@@ -2430,7 +2430,7 @@ Namespace Hydrology
                 'Initialize maximum cost if it is not set
                 If (dMaxCost = 0) Then
                     ' As in ETR_CostDistanceSource, 0 is replaced by the largest Single value.
-                    dMaxCost = 3.4028234663852886E+38
+                    dMaxCost = Single.MaxValue
                 End If
 
                 'Get the dimensions for everything
@@ -2439,11 +2439,11 @@ Namespace Hydrology
                 cSize = allocRaster.cellSize
                 ' Distance cells start at the lowest Single value, which also marks them as
                 ' unreached for the solver.
-                dNodata = -3.4028234663852886E+38
+                dNodata = Single.MinValue
                 dNodataAlloc = allocRaster.bandList.Item(0).noDataValue
                 ' The same lowest Single value is handed to the seeding helper as its no-data
                 ' value.
-                dNodataCost = -3.4028234663852886E+38
+                dNodataCost = Single.MinValue
                 lyrType = inLayer.geometryType
 
                 'Make the redimensions

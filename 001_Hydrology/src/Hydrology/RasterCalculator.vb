@@ -102,7 +102,7 @@ Module RasterCalculator
         iDataTypeX = OSGeo.GDAL.DataType.GDT_Float32
         ' The output no-data value is the lowest finite Single (-Single.MaxValue). It is exactly
         ' representable as Single, so it is stored unchanged in the Float32 output scanline.
-        fDefaultValue = -3.4028234663852886E+38
+        fDefaultValue = Single.MinValue
 
         pMuParserVariableA = New muParser.ParserVariable
         pMuParserVariableB = New muParser.ParserVariable

@@ -2233,7 +2233,7 @@ CleanUp:
             ' noData is the lowest value of the field's type. For any type other than Float32,
             ' Int16 or Int32 it stays at its initial 0.
             If dt1 = DataType.GDT_Float32 Then
-                noData = -3.4028234663852886E+38
+                noData = Single.MinValue
             ElseIf dt1 = DataType.GDT_Int16 Then
                 noData = -32768
             ElseIf dt1 = DataType.GDT_Int32 Then
@@ -2830,7 +2830,7 @@ CleanUp:
             ' The output is always Float32, with the lowest Float32 value as noData, whatever the
             ' input type.
             Dim dataType As OSGeo.GDAL.DataType = OSGeo.GDAL.DataType.GDT_Float32
-            Dim noDataOut As Double = -3.4028234663852886E+38
+            Dim noDataOut As Double = Single.MinValue
             bRes = difRast.createFromRaster(sRasterPath, inRaster, 1, noDataOut, dataType)
 
             Dim blockSize As Integer = 4194304 \ numX
@@ -2936,7 +2936,7 @@ CleanUp:
             ' creation treats that value as noData.
             dataType = OSGeo.GDAL.DataType.GDT_Float32
             Dim noDataOut As Double
-            noDataOut = -3.4028234663852886E+38
+            noDataOut = Single.MinValue
             bRes = difRast.createFromRaster(sRasterPath, inRaster, 1, noDataOut, dataType)
 
             Dim blockSize As Integer = 4194304 \ numX
