@@ -314,9 +314,9 @@ Public Module gCommon_H
             Dim bGeo As Boolean = False
             Dim extExtent As clsExtent = rInP.getExtent
 
-            ' -2147483648.0 is Integer.MinValue, the lowest value a GDT_Int32 band can hold. If
+            ' Integer.MinValue is the lowest value a GDT_Int32 band can hold. If
             ' the data type changes, this value must be changed to fit the new type.
-            If (rOutP.createFromRaster(sRasterOut, rInP, 1, -2147483648.0, _
+            If (rOutP.createFromRaster(sRasterOut, rInP, 1, Integer.MinValue, _
                                         DataType.GDT_Int32) = False) Then Return 1000099
 
             '*********************************
@@ -902,7 +902,7 @@ Public Module gCommon_H
             Dim extExtent As clsExtent = rInP.getExtent
 
             ' Integer.MinValue fits the GDT_Int32 output type.
-            If (rStream.createFromRaster(sRasterOut, rInP, 1, -2147483648.0, _
+            If (rStream.createFromRaster(sRasterOut, rInP, 1, Integer.MinValue, _
                         DataType.GDT_Int32) = False) Then Return 1000099
 
             '*********************************
@@ -1011,7 +1011,7 @@ Public Module gCommon_H
 
             ' The output is modelled on the stream raster, not the direction raster. Both inputs
             ' are passed to the routine as they are.
-            If (rOutP.createFromRaster(sRasterOut, rStreamP, 1, -2147483648.0, _
+            If (rOutP.createFromRaster(sRasterOut, rStreamP, 1, Integer.MinValue, _
                                     DataType.GDT_Int32) = False) Then Return 1000099
 
             '*********************************
@@ -1119,7 +1119,7 @@ Public Module gCommon_H
 
             ' bOK here holds the result of creating the output. The routine's own result is kept
             ' separately in iErr.
-            Dim bOK As Boolean = rOutP.createFromRaster(sRasterOut, rStreamP, 1, -2147483648.0, _
+            Dim bOK As Boolean = rOutP.createFromRaster(sRasterOut, rStreamP, 1, Integer.MinValue, _
                         DataType.GDT_Int32)
 
             If (bOK = False) Then Return 1000099
@@ -1477,7 +1477,7 @@ Public Module gCommon_H
             Dim bGeo As Boolean = False
 
             ' The catchment raster uses Integer.MinValue, which fits the GDT_Int32 output type.
-            If (rCatchmentP.createFromRaster(sRasterOut, rPointerP, 1, -2147483648.0, _
+            If (rCatchmentP.createFromRaster(sRasterOut, rPointerP, 1, Integer.MinValue, _
                     DataType.GDT_Int32) = False) Then Return 1000099
 
             '*********************************
@@ -1609,7 +1609,7 @@ Public Module gCommon_H
                 rCatchmentP = New clsRaster
                 Dim bGeo As Boolean = False
 
-                bOK = rCatchmentP.createFromRaster(sWatershedRaster, rInP, 1, -2147483648.0, _
+                bOK = rCatchmentP.createFromRaster(sWatershedRaster, rInP, 1, Integer.MinValue, _
                         DataType.GDT_Int32)
 
                 If (bOK = False) Then Return 1000099
@@ -1761,7 +1761,7 @@ Public Module gCommon_H
             Dim extExtent As clsExtent = rLinkP.getExtent
 
             ' The output is modelled on sRasterIn and uses Integer.MinValue to fit GDT_Int32.
-            If (rCatchmentP.createFromRaster(sRasterOut, rLinkP, 1, -2147483648.0, _
+            If (rCatchmentP.createFromRaster(sRasterOut, rLinkP, 1, Integer.MinValue, _
                 DataType.GDT_Int32) = False) Then Return 1000099
 
             '*********************************
@@ -1871,7 +1871,7 @@ Public Module gCommon_H
 
             ' The trace raster is modelled on the direction raster and uses Integer.MinValue to
             ' fit GDT_Int32.
-            If (rTraceP.createFromRaster(sRasterOut, rDirP, 1, -2147483648.0, _
+            If (rTraceP.createFromRaster(sRasterOut, rDirP, 1, Integer.MinValue, _
                     DataType.GDT_Int32) = False) Then Return 1000099
 
             '*********************************

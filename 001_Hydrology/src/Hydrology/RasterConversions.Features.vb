@@ -1870,7 +1870,7 @@ Partial Module RasterConversions
             ' Int16 rasters use -32768, the type's minimum, as NoData; the float rasters use
             ' Single.MinValue.
             Dim iDataTypeF As DataType = DataType.GDT_Int16
-            Dim fNoDataF As Single = -32768.0F
+            Dim fNoDataF As Single = Int16.MinValue
             pCostRast = New clsRaster
             bSuccess = pCostRast.createFromRaster(spRasterCS, outRaster, 1, fNoDataF, iDataTypeF)
             bSuccess = pCostRast.ApplyMaskFrom(outRaster, 0.0F)
@@ -1982,7 +1982,7 @@ Partial Module RasterConversions
             Dim sRasterAL As String = ETR_GetTempRasterName(ETR_Construct(4208), String.Empty)
             Dim spRasterAL As String = sWDir & ETR_Construct(4235) & sRasterAL
             Dim iDataTypeAL As DataType = DataType.GDT_Int16
-            Dim fNoDataAL As Single = -32768.0F
+            Dim fNoDataAL As Single = Int16.MinValue
             pEucAlloc = New clsRaster
             bSuccess = pEucAlloc.createFromRaster(spRasterAL, outRaster, 1, fNoDataAL, iDataTypeAL)
             bSuccess = ETR_CreateHoleRasters(pCostLayer, pSlope, pCostGrid, pDirGrid, pEucAlloc, frmProg)

@@ -2084,7 +2084,7 @@ doneSlow:
             outRaster = New clsRaster
             ' The zone output is Int16 with noData -32768, matching what ETR_DefineRegions writes.
             bType = DataType.GDT_Int16
-            vMin = -32768.0#
+            vMin = Int16.MinValue
 
             sTempFile = RasterFileTools.ETR_GetTempRasterName("va", "")
             sTempPath = tempPath & "\" & sTempFile
@@ -2217,7 +2217,7 @@ CleanUp:
             Dim vMin As Double
             ' The output zones are Int16 with noData -32768, matching ETR_DefineRegions.
             bType = DataType.GDT_Int16
-            vMin = -32768.0#
+            vMin = Int16.MinValue
             ' get the difference between the two
             Dim tempPath As String = GetTempDirectory()
             sTempFile = RasterFileTools.ETR_GetTempRasterName("va", "")
@@ -2235,9 +2235,9 @@ CleanUp:
             If dt1 = DataType.GDT_Float32 Then
                 noData = Single.MinValue
             ElseIf dt1 = DataType.GDT_Int16 Then
-                noData = -32768
+                noData = Int16.MinValue
             ElseIf dt1 = DataType.GDT_Int32 Then
-                noData = -2147483648.0#
+                noData = Integer.MinValue
             End If
             ' The sample raster copies inRaster's size and cell layout, so ETR_RasterMath can
             ' subtract them cell by cell.
@@ -2612,7 +2612,7 @@ CleanUp:
             ' The output type is Int16 with noData -32768. Zone numbers are therefore limited to
             ' 1..32767.
             Dim bType As DataType = DataType.GDT_Int16
-            Dim vMin As Double = -32768.0
+            Dim vMin As Double = Int16.MinValue
             Dim bVals As Boolean = False
 
             ' create output raster
