@@ -22,7 +22,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giNoFlowAreas(sRasterIn As String, sRasterOut As String, _
                                         bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         ' Exceptions from any step are caught below and logged with a timestamp. They are reported
@@ -33,13 +33,13 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 ' The form exists only when bP is True. Every later progress call tests fRunP for
                 ' Nothing, so the work runs the same with or without it.
                 fRunP = New frmRun
-                ' y and z come back from ETR_FormScreenPosition and become the form's Left and
+                ' iLeft and iTop come back from ETR_FormScreenPosition and become the form's Left and
                 ' Top.
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_NoFlowAreas"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -166,7 +166,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giFillDepressions(sRasterIn As String, sRasterOut As String, _
                             bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -175,9 +175,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_FillDepressions"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -281,7 +281,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giFlowDirD8(sRasterIn As String, sRasterOut As String, _
                             bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -290,9 +290,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_FlowDirD8"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -389,7 +389,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giFlowDirDinf(sRasterIn As String, sRasterOut As String, _
                             bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -398,9 +398,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_FlowDirDinf"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -496,7 +496,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giFlowAccD8(sRasterIn As String, sRasterOut As String, _
                             bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -505,9 +505,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_FlowAccD8"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -605,7 +605,7 @@ Public Module gCommon_H
     Public Function giFlowAccDinf(sRasterIn As String, sRasterOut As String, _
                             iThreshhold As Integer, sRasterD8 As String, _
                             bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -614,9 +614,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_FlowAccDinf"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -729,7 +729,7 @@ Public Module gCommon_H
     ''' here is deleted in the Finally block, even after an exception.
     ''' </summary>
     Public Function giExtractOutlets(sRasterIn As String, sLayerOut As String, bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunPsg As frmRun = Nothing
         Dim rTemp As clsRaster = Nothing
 
@@ -739,9 +739,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunPsg = New frmRun
-                fRunPsg.Left = y : fRunPsg.Top = z
+                fRunPsg.Left = iLeft : fRunPsg.Top = iTop
                 fRunPsg.titleText = "ETR_ExtractOutlets"
                 fRunPsg.initStep("Program Start", "", 0, 2, 1)
                 fRunPsg.Show()
@@ -868,7 +868,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giCreateStreamRaster(sRasterIn As String, sRasterOut As String, _
                                             dThreshhold As Double, bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -877,9 +877,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_CreateStreamRaster"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -975,7 +975,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giStrahlerStreamOrder(streamRasterIn As String, dirRasterIn As String, _
                     sRasterOut As String, bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -984,9 +984,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_StrahlerStreamOrder"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -1083,7 +1083,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giStreamLink(streamRasterIn As String, dirRasterIn As String, _
                     sRasterOut As String, bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -1092,9 +1092,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_StreamLink"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -1207,7 +1207,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giStreamRasterToFeatures(streamRasterIn As String, dirRasterIn As String, _
                         sStreamOut As String, sNodeOut As String, bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -1216,9 +1216,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_StreamRasterToFeatures"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -1321,7 +1321,7 @@ Public Module gCommon_H
                                         sLayerOut As String, sOption As String, _
                                         dDistance As Double, _
                                         bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -1330,9 +1330,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_SnapPourPoints"
                 fRunP.initStep("Program Initialise", "", 0, 2, 1)
                 fRunP.Show()
@@ -1439,7 +1439,7 @@ Public Module gCommon_H
     Public Function giWatershed(sRasterIn As String, sRasterOut As String, _
                                         sOutletFeature As String, sOutletFieldName As String, _
                                         bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
         Dim iRet As Integer
         Dim vInletsP As clsLayer = Nothing
@@ -1449,10 +1449,10 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
 
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_Watershed"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -1556,7 +1556,7 @@ Public Module gCommon_H
                                       sOutStream As String, sOption As String, dThreshhold As Double, _
                                       sOutNode As String, sWatershedRaster As String, _
                                       bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
         Dim iRet As Integer
         Dim vOutNodesP As clsLayer
@@ -1568,10 +1568,10 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
 
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_StreamsAndWatershed"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -1727,7 +1727,7 @@ Public Module gCommon_H
     Public Function giPointWatershed(sRasterIn As String, sRasterOut As String, _
                                           xCoor As Double, yCoor As Double, _
                                         bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -1736,9 +1736,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_PointWatershed"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
@@ -1836,7 +1836,7 @@ Public Module gCommon_H
     ''' </summary>
     Public Function giFlowTrace(sRasterIn As String, sRasterOut As String, xCoor As Double, yCoor As Double, _
                                             bP As Boolean, hW As Integer) As Integer
-        Dim y As Integer, z As Integer
+        Dim iLeft As Integer, iTop As Integer
         Dim fRunP As frmRun = Nothing
 
         Try
@@ -1845,9 +1845,9 @@ Public Module gCommon_H
 
             If (bP = True) Then
                 'set the position of the form
-                LogWriter.ETR_FormScreenPosition(hW, y, z)
+                LogWriter.ETR_FormScreenPosition(hW, iLeft, iTop)
                 fRunP = New frmRun
-                fRunP.Left = y : fRunP.Top = z
+                fRunP.Left = iLeft : fRunP.Top = iTop
                 fRunP.titleText = "ETR_FlowTrace"
                 fRunP.initStep("Program Start", "", 0, 2, 1)
                 fRunP.Show()
