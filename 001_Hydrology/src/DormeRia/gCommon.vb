@@ -38,7 +38,7 @@ Public Module gCommon
 
                 ' x and y are filled by the call with the screen position to use for the window
                 ' relative to hW.
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -207,7 +207,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -323,7 +323,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -439,7 +439,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -553,7 +553,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -664,7 +664,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -772,7 +772,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -878,7 +878,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -981,7 +981,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
 
                 hFileName = New frmRun
                 hFileName.Left = x
@@ -1106,7 +1106,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -1221,7 +1221,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -1324,7 +1324,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -1422,7 +1422,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -1520,7 +1520,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -1624,7 +1624,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -1729,7 +1729,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -1835,7 +1835,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -1939,7 +1939,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -2030,7 +2030,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -2147,7 +2147,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -2282,7 +2282,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -2400,7 +2400,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -2507,7 +2507,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -2648,7 +2648,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -2777,7 +2777,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -2891,7 +2891,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3003,7 +3003,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3127,7 +3127,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3249,7 +3249,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3364,7 +3364,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3473,7 +3473,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3587,7 +3587,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3700,7 +3700,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3794,7 +3794,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -3912,7 +3912,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -4039,7 +4039,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y
@@ -4148,7 +4148,7 @@ Public Module gCommon
                 Dim x As Integer
                 Dim y As Integer
 
-                Call LogWriter.getFormSymbolicLocation(hW, x, y)
+                Call LogWriter.GetCentredFormPosition(hW, x, y)
                 hFileName = New frmRun
                 hFileName.Left = x
                 hFileName.Top = y

@@ -108,7 +108,7 @@ Partial Module LogWriter
     ''' The top-left corner for a progress window centred on window hW (0 for the desktop). Where
     ''' the window rectangle cannot be read, the primary screen's working area is used.
     ''' </summary>
-    Public Sub getFormSymbolicLocation(ByVal hW As Integer, ByRef iX As Integer, ByRef iY As Integer)
+    Public Sub GetCentredFormPosition(ByVal hW As Integer, ByRef iX As Integer, ByRef iY As Integer)
         Dim pRect As RECT
         Try
             If hW = 0 Then hW = GetDesktopWindow()
@@ -124,7 +124,7 @@ Partial Module LogWriter
         iY = (pRect.Top + pRect.Bottom) \ 2 - 50
     End Sub
     Public Sub ETR_FormScreenPosition(ByVal hW As Integer, ByRef iX As Integer, ByRef iY As Integer)
-        getFormSymbolicLocation(hW, iX, iY)
+        GetCentredFormPosition(hW, iX, iY)
     End Sub
 
     ''' <summary>
