@@ -47,7 +47,7 @@ Friend Module DinfFlow
 
             If frmProg IsNot Nothing Then
                 ' i only carries a value to initStep here and is reused later as the tile index.
-                Call ETR_OptimalBlockSize(100, i, reportingMultiplier)
+                Call ETR_GetReportingSteps(100, i, reportingMultiplier)
                 frmProg.initStep("Direction (Dinf)", "Calculating...", 0, i, reportingMultiplier)
                 frmProg.Show()
                 Application.DoEvents()
@@ -413,7 +413,7 @@ dbNextBlock:
             Dim result As Boolean
 
             If frmProg IsNot Nothing Then
-                Call ETR_OptimalBlockSize(100, i, reportingMultiplier)
+                Call ETR_GetReportingSteps(100, i, reportingMultiplier)
                 frmProg.initStep("Flow Accumulation (Dinf)", "Calculating...", 0, i, reportingMultiplier)
                 frmProg.Show()
                 Application.DoEvents()
@@ -969,7 +969,7 @@ dbNextBlock:
             Dim result As Boolean
 
             If frmProg IsNot Nothing Then
-                Call ETR_OptimalBlockSize(100, i, reportingMultiplier)
+                Call ETR_GetReportingSteps(100, i, reportingMultiplier)
                 frmProg.initStep("Flow Accumulation (Dinf)", "Calculating...", 0, i, reportingMultiplier)
                 frmProg.Show()
                 Application.DoEvents()

@@ -91,7 +91,7 @@ Partial Module LogWriter
     Public Function ETR_GetTemp() As String
         Return GetTempFolder()
     End Function
-    Public Function ETR_GetModuleDir() As String
+    Public Function ETR_GetWorkDir() As String
         Return GetTempFolder()
     End Function
 
@@ -157,7 +157,7 @@ Partial Module LogWriter
     Public Sub ETR_PercentCalc(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
         GetProgressSteps(iUnits, iMax, iStep)
     End Sub
-    Public Sub ETR_OptimalBlockSize(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
+    Public Sub ETR_GetReportingSteps(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)
         GetProgressSteps(iUnits, iMax, iStep)
     End Sub
     Public Sub ETR_SetStep(ByVal iUnits As Integer, ByRef iMax As Integer, ByRef iStep As Integer)

@@ -679,7 +679,7 @@ Partial Module RasterConversions
             End If
 
             '   Retrieve raster directory
-            Dim spWorkDir As String = ETR_GetModuleDir()
+            Dim spWorkDir As String = ETR_GetWorkDir()
             '   Define temp rasters for density calculation
             Dim sRasterName As String = ETR_GetTempRasterName(ETR_Construct(4208), String.Empty)
             Dim spRasterLoc As String = spWorkDir & ETR_Construct(4235) & sRasterName
@@ -1332,7 +1332,7 @@ Partial Module RasterConversions
             '***** setup to read input cell block
             '***** setup output raster and prepare output buffer
 
-            pMaskTemp = ETR_GetModuleDir()
+            pMaskTemp = ETR_GetWorkDir()
             pMaskTempName = ETR_GetTempRasterName(ETR_Construct(4208), "")
             pMaskTemp = pMaskTemp & ETR_Construct(4235) & pMaskTempName
 
@@ -1540,7 +1540,7 @@ Partial Module RasterConversions
             '***** setup to read input cell block
             '***** setup output raster and prepare output buffer
 
-            pMaskTemp = ETR_GetModuleDir()
+            pMaskTemp = ETR_GetWorkDir()
             pMaskTempName = ETR_GetTempRasterName(ETR_Construct(4208), "")
             pMaskTemp = pMaskTemp & ETR_Construct(4235) & pMaskTempName
 
@@ -1835,7 +1835,7 @@ Partial Module RasterConversions
                 frmProg.initOne(ETR_Construct(11858), ETR_Construct(7423), 0, 11, 1, 2)
             End If
 
-            Dim sWDir As String = ETR_GetModuleDir()
+            Dim sWDir As String = ETR_GetWorkDir()
 
             '***** Generate rasters for an average value in the area and height in each cell
             Dim sRasterCD As String = ETR_GetTempRasterName(ETR_Construct(4208), String.Empty)
