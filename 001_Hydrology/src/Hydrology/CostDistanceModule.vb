@@ -152,7 +152,7 @@ Namespace Hydrology
 
             Catch excep As Exception
                 ' Exceptions are logged, not rethrown, so callers only see False.
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Cost Distance Raster Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Cost Distance Raster Error", False)
                 Return False
             End Try
 
@@ -459,7 +459,7 @@ Namespace Hydrology
                 ETR_CostDistanceR = True
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Cost Distance Grid Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Cost Distance Grid Error", False)
                 Return False
             End Try
 
@@ -864,7 +864,7 @@ Namespace Hydrology
                 ETR_CostDistanceRInc = True
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Cost Distance Incremental Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Cost Distance Incremental Error", False)
                 Return False
             End Try
 
@@ -1030,7 +1030,7 @@ Namespace Hydrology
                 ETR_CostAllocationRaster = bSuccess
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Cost Allocation Raster Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Cost Allocation Raster Error", False)
                 Return False
             End Try
 
@@ -1288,7 +1288,7 @@ Namespace Hydrology
                 ETR_CostAllocR = True
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Cost Allocation Grid Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Cost Allocation Grid Error", False)
                 Return False
             End Try
 
@@ -1676,7 +1676,7 @@ Namespace Hydrology
                 ETR_CostAllocRInc = True
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Cost Allocation Incremental Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Cost Allocation Incremental Error", False)
                 Return False
             End Try
 
@@ -1753,7 +1753,7 @@ Namespace Hydrology
                         End If
                     Else
                         'Error, point based source raster
-                        strMsg = "Error: " & LogWriter.WriteErrorLog()
+                        strMsg = "Error: " & LogWriter.GetErrorStackText()
                         strTitle = "Cost Distance Calculation Error"
                         bCancel = False
                         Call LogWriter.ETR_WriteLogEntry(strMsg, strTitle, bCancel)
@@ -1798,7 +1798,7 @@ Namespace Hydrology
                         End If
                     Else
                         'Error, point based source raster
-                        strMsg = "Error: " & LogWriter.WriteErrorLog()
+                        strMsg = "Error: " & LogWriter.GetErrorStackText()
                         strTitle = "Cost Distance Calculation Error"
                         bCancel = False
                         Call LogWriter.ETR_WriteLogEntry(strMsg, strTitle, bCancel)
@@ -1816,7 +1816,7 @@ Namespace Hydrology
                 ETR_CostDistanceSource = bSuccess
 
             Catch excep As Exception
-                strMsg = excep.Message & LogWriter.WriteErrorLog()
+                strMsg = excep.Message & LogWriter.GetErrorStackText()
                 strTitle = "Cost Distance Calculation Error"
                 bCancel = False
                 Call LogWriter.ETR_WriteLogEntry(strMsg, strTitle, bCancel)
@@ -2042,7 +2042,7 @@ Namespace Hydrology
                 ETR_CostDistanceS = True
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Source Cost Distance Grid Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Source Cost Distance Grid Error", False)
                 Return False
             End Try
         End Function
@@ -2390,7 +2390,7 @@ Namespace Hydrology
                 ETR_CostDistanceSInc = True
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Source Cost Distance Incremental Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Source Cost Distance Incremental Error", False)
                 Return False
             End Try
         End Function
@@ -2475,7 +2475,7 @@ Namespace Hydrology
                         End If
                     Else
                         'Error, point based source raster
-                        strMsg = "Error: " & LogWriter.WriteErrorLog()
+                        strMsg = "Error: " & LogWriter.GetErrorStackText()
                         strTitle = "Cost Allocation Calculation Error"
                         bCancel = False
                         Call LogWriter.ETR_WriteLogEntry(strMsg, strTitle, bCancel)
@@ -2529,7 +2529,7 @@ Namespace Hydrology
                         End If
                     Else
                         'Error, point based source raster
-                        strMsg = "Error: " & LogWriter.WriteErrorLog()
+                        strMsg = "Error: " & LogWriter.GetErrorStackText()
                         strTitle = "Cost Allocation Calculation Error"
                         bCancel = False
                         Call LogWriter.ETR_WriteLogEntry(strMsg, strTitle, bCancel)
@@ -2543,7 +2543,7 @@ Namespace Hydrology
                 ETR_CostAllocationSource = bSuccess
 
             Catch excep As Exception
-                strMsg = excep.Message & LogWriter.WriteErrorLog()
+                strMsg = excep.Message & LogWriter.GetErrorStackText()
                 strTitle = "Cost Allocation Calculation Error"
                 bCancel = False
                 Call LogWriter.ETR_WriteLogEntry(strMsg, strTitle, bCancel)
@@ -2778,7 +2778,7 @@ Namespace Hydrology
                 ETR_CostAllocS = True
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Source Cost Allocation Grid Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Source Cost Allocation Grid Error", False)
                 Return False
             End Try
         End Function
@@ -3157,7 +3157,7 @@ Namespace Hydrology
                 ETR_CostAllocSInc = True
 
             Catch excep As Exception
-                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteErrorLog(), "Source Cost Allocation Incremental Error", False)
+                LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetErrorStackText(), "Source Cost Allocation Incremental Error", False)
                 Return False
             End Try
 

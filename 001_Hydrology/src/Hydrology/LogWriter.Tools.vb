@@ -29,10 +29,10 @@ Partial Module LogWriter
     Public Function NewLineText() As String
         Return GetStringFromStackTrace()
     End Function
-    Public Function WriteErrorLog() As String
+    Public Function GetErrorStackText() As String
         Return GetStringFromStackTrace()
     End Function
-    Public Function WriteStackTrace() As String
+    Public Function GetCallerStackTrace() As String
         Return GetStringFromStackTrace()
     End Function
     Public Function getGenericErrorMessage() As String

@@ -210,7 +210,7 @@ Err_RedimNoFlowAreas:
 
             ETR_NoFlowAreas = lNumberOfNoFlowAreas
         Catch excep As Exception
-            Dim bLogged As Boolean = LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteStackTrace(), EmbeddedResources.GetString(14800), False)
+            Dim bLogged As Boolean = LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetCallerStackTrace(), EmbeddedResources.GetString(14800), False)
             ETR_NoFlowAreas = -1
         End Try
     End Function
@@ -439,7 +439,7 @@ Err_RedimInitElevation:
 
             ETR_InitElevation = bSuccess
         Catch excep As Exception
-            LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteStackTrace(), EmbeddedResources.GetString(14831), False)
+            LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetCallerStackTrace(), EmbeddedResources.GetString(14831), False)
             ETR_InitElevation = False
         End Try
     End Function
@@ -1953,7 +1953,7 @@ Err_RedimInitElevation:
             'verify results
             ETR_FillDepressions = bSuccess
         Catch excep As Exception
-            Dim bLogged As Boolean = LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.WriteStackTrace(), EmbeddedResources.GetString(14866), False)
+            Dim bLogged As Boolean = LogWriter.ETR_WriteLogEntry(excep.Message & LogWriter.GetCallerStackTrace(), EmbeddedResources.GetString(14866), False)
             ETR_FillDepressions = False
         End Try
     End Function
