@@ -390,7 +390,7 @@ Jump:
     ''' iHeight grid, ordered by their angle from the x axis (0 to 2 pi). Empty when the ring lies
     ''' wholly off the grid.
     ''' </summary>
-    Public Function ds(ByVal iX As Integer, ByVal iY As Integer, ByVal iWidth As Integer, ByVal iHeight As Integer, ByVal iRadius As Integer) As List(Of clsXY)
+    Public Function GetSquareRingCells(ByVal iX As Integer, ByVal iY As Integer, ByVal iWidth As Integer, ByVal iHeight As Integer, ByVal iRadius As Integer) As List(Of clsXY)
         Dim pRing As New List(Of clsXY)
         For iDY As Integer = -iRadius To iRadius
             For iDX As Integer = -iRadius To iRadius

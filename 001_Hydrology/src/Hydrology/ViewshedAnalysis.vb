@@ -325,13 +325,13 @@ Module ViewshedAnalysis
 
                     ' now to trace the square ring by ring (but not including ring 0 (start cell))
                     For r = 1 To maxSight
-                        Dim tmpGrps As List(Of DormeRia.clsXY)
-                        tmpGrps = RasterFileTools.ds(inCell.x, inCell.y, iWidth, iHeight, r)
-                        If tmpGrps Is Nothing Then Exit For
-                        If tmpGrps.Count = 0 Then Exit For
+                        Dim ringCells As List(Of DormeRia.clsXY)
+                        ringCells = RasterFileTools.GetSquareRingCells(inCell.x, inCell.y, iWidth, iHeight, r)
+                        If ringCells Is Nothing Then Exit For
+                        If ringCells.Count = 0 Then Exit For
 
                         ' for each cell on the current 'ring'
-                        For Each pnt As DormeRia.clsXY In tmpGrps
+                        For Each pnt As DormeRia.clsXY In ringCells
 
                             ' get additional info about this cell
                             Dim cellIndex As Integer
