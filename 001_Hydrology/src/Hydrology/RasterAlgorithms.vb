@@ -12,21 +12,21 @@ Imports DormeRia
 Namespace Hydrology
 Partial Friend Module RasterAlgorithms
     'work vars used to walk through the image
-    Private dw() As Integer = New Integer() {1, 1, 0, -1, -1, -1, 0, 1, 1, 1}
+    Private colOffset() As Integer = New Integer() {1, 1, 0, -1, -1, -1, 0, 1, 1, 1}
     ''' <summary>
-    ''' dw and dx are paired offsets: entry k is the neighbour at column + dw(k), row + dx(k).
-    ''' Entries 0 to 7 run clockwise from east (0 east, 2 south, 4 west, 6 north, odd entries
-    ''' diagonal). Entries 8 and 9 repeat 0 and 1, so 6 to 9 is one contiguous window for the
-    ''' spreading loops.
+    ''' colOffset and rowOffset are paired offsets: entry k is the neighbour at column +
+    ''' colOffset(k), row + rowOffset(k). Entries 0 to 7 run clockwise from east (0 east, 2 south,
+    ''' 4 west, 6 north, odd entries diagonal). Entries 8 and 9 repeat 0 and 1, so 6 to 9 is one
+    ''' contiguous window for the spreading loops.
     ''' </summary>
-    Private dx() As Integer = New Integer() {0, 1, 1, 1, 0, -1, -1, -1, 0, 1}
-    Private dy As Double = Math.Sqrt(2)
+    Private rowOffset() As Integer = New Integer() {0, 1, 1, 1, 0, -1, -1, -1, 0, 1}
+    Private diagonalLength As Double = Math.Sqrt(2)
     ''' <summary>
-    ''' dz(k) is the step length in cells to neighbour k. It is 1 where only one of dw(k) and dx(k)
-    ''' is non-zero and Sqrt(2) on diagonals, so it must stay aligned with dw and dx entry for
-    ''' entry.
+    ''' stepLength(k) is the step length in cells to neighbour k. It is 1 where only one of
+    ''' colOffset(k) and rowOffset(k) is non-zero and Sqrt(2) on diagonals, so it must stay aligned
+    ''' with colOffset and rowOffset entry for entry.
     ''' </summary>
-    Private dz() As Double = {1, dy, 1, dy, 1, dy, 1, dy, 1, dy}
+    Private stepLength() As Double = {1, diagonalLength, 1, diagonalLength, 1, diagonalLength, 1, diagonalLength, 1, diagonalLength}
 
     ''' <summary>
     ''' Walks the border of distRaster clockwise: top row left to right, right column downwards,
@@ -1028,8 +1028,8 @@ Partial Friend Module RasterAlgorithms
                                 'use the current cell distance and allocation
                                 'to get the minimum cost distance
                                 For UBound = 0 To 3
-                                    x = LBound + dw(UBound)
-                                    x1 = iCur + dx(UBound)
+                                    x = LBound + colOffset(UBound)
+                                    x1 = iCur + rowOffset(UBound)
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             'calculate the actual neighbor at the local
@@ -1042,7 +1042,7 @@ Partial Friend Module RasterAlgorithms
                                                 ' cellSize * Sqrt(2). From 30 with cellSize 10, a
                                                 ' side neighbour gets 40 and a diagonal one about
                                                 ' 44.14.
-                                                varDist = CSng(curDist + (dz(UBound) * cellSize))
+                                                varDist = CSng(curDist + (stepLength(UBound) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1104,13 +1104,13 @@ Partial Friend Module RasterAlgorithms
 
                             If curDist <> CSng(pNoData) Then
                                 For UBound = 4 To 7
-                                    x = LBound + dw(UBound)
-                                    x1 = iCur + dx(UBound)
+                                    x = LBound + colOffset(UBound)
+                                    x1 = iCur + rowOffset(UBound)
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             y1 = x + (x1 * nXSize)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (dz(UBound) * cellSize))
+                                                varDist = CSng(curDist + (stepLength(UBound) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1165,21 +1165,21 @@ Partial Friend Module RasterAlgorithms
                     For iCur = inLoop - 1 To 0 Step -1
                         For LBound = 0 To nYSize - 1
                             ' A column chunk is a block inLoop columns wide, so a cell sits at
-                            ' iCur + row * inLoop. dw and dx keep their meaning with iCur as the
-                            ' column.
+                            ' iCur + row * inLoop. colOffset and rowOffset keep their meaning with
+                            ' iCur as the column.
                             index = iCur + (LBound * inLoop)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
                             If curDist <> CSng(pNoData) Then
                                 For UBound = 2 To 5
-                                    x = iCur + dw(UBound)
-                                    x1 = LBound + dx(UBound)
+                                    x = iCur + colOffset(UBound)
+                                    x1 = LBound + rowOffset(UBound)
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (dz(UBound) * cellSize))
+                                                varDist = CSng(curDist + (stepLength(UBound) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1238,13 +1238,13 @@ Partial Friend Module RasterAlgorithms
 
                             If curDist <> CSng(pNoData) Then
                                 For UBound = 6 To 9
-                                    x = iCur + dw(UBound)
-                                    x1 = LBound + dx(UBound)
+                                    x = iCur + colOffset(UBound)
+                                    x1 = LBound + rowOffset(UBound)
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (dz(UBound) * cellSize))
+                                                varDist = CSng(curDist + (stepLength(UBound) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1377,8 +1377,8 @@ Partial Friend Module RasterAlgorithms
                                 'use the current cell distance and cost
                                 'to get the minimum cost distance
                                 For UBound = 0 To 3
-                                    x = LBound + dw(UBound)
-                                    x1 = iCur + dx(UBound)
+                                    x = LBound + colOffset(UBound)
+                                    x1 = iCur + rowOffset(UBound)
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             'calculate the actual neighbor at the local
@@ -1388,7 +1388,7 @@ Partial Friend Module RasterAlgorithms
                                                 ' Example: from -2, with a carried value of -0.5 and
                                                 ' cellSize 10, a diagonal step gives -2 + (-0.5 *
                                                 ' 1.4142 * 10), about -9.07.
-                                                varDist = CSng(curDist + (funcVal * dz(UBound) * cellSize))
+                                                varDist = CSng(curDist + (funcVal * stepLength(UBound) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1449,13 +1449,13 @@ Partial Friend Module RasterAlgorithms
 
                             If curDist <> CSng(pNoData) Then
                                 For UBound = 4 To 7
-                                    x = LBound + dw(UBound)
-                                    x1 = iCur + dx(UBound)
+                                    x = LBound + colOffset(UBound)
+                                    x1 = iCur + rowOffset(UBound)
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             y1 = x + (x1 * nXSize)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (funcVal * dz(UBound) * cellSize))
+                                                varDist = CSng(curDist + (funcVal * stepLength(UBound) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1518,13 +1518,13 @@ Partial Friend Module RasterAlgorithms
 
                             If curDist <> CSng(pNoData) Then
                                 For UBound = 2 To 5
-                                    x = iCur + dw(UBound)
-                                    x1 = LBound + dx(UBound)
+                                    x = iCur + colOffset(UBound)
+                                    x1 = LBound + rowOffset(UBound)
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (funcVal * dz(UBound) * cellSize))
+                                                varDist = CSng(curDist + (funcVal * stepLength(UBound) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1585,13 +1585,13 @@ Partial Friend Module RasterAlgorithms
 
                             If curDist <> CSng(pNoData) Then
                                 For UBound = 6 To 9
-                                    x = iCur + dw(UBound)
-                                    x1 = LBound + dx(UBound)
+                                    x = iCur + colOffset(UBound)
+                                    x1 = LBound + rowOffset(UBound)
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (funcVal * dz(UBound) * cellSize))
+                                                varDist = CSng(curDist + (funcVal * stepLength(UBound) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
