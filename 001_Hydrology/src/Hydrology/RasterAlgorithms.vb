@@ -713,7 +713,7 @@ Partial Friend Module RasterAlgorithms
     Public Function ETR_FixSmallNodata(ByRef inRaster As clsRaster, ByRef frmProg As frmRun) As Boolean
         ' Fills a nodata cell with the mean of its data neighbours when at least 7 of its 8
         ' neighbours hold data. Border cells have at most 5 neighbours, so they are never filled.
-        Dim UBound As Integer, sNodata As Double
+        Dim numRows As Integer, sNodata As Double
         Dim thisVal As Double
         Dim i As Integer, j As Integer, lTest As Boolean, lChanged As Boolean
         Dim iMove(7) As Integer
@@ -764,20 +764,20 @@ Partial Friend Module RasterAlgorithms
             End If
 
             columns = inRaster.sizeX
-            UBound = inRaster.sizeY
+            numRows = inRaster.sizeY
             sNodata = inRaster.bandList.Item(0).noDataValue
 
             'go through data raster by row
             'first make sure that the one next to it is just not by chance nodata
-            lTest = RasterFileTools.ETR_RedimSingle(AttrTable, columns, UBound)
+            lTest = RasterFileTools.ETR_RedimSingle(AttrTable, columns, numRows)
             lChanged = False
             If lTest = True Then
-                lTest = inRaster.readBlock(0, 0, columns, UBound, AttrTable)
+                lTest = inRaster.readBlock(0, 0, columns, numRows, AttrTable)
 
                 iCount = 0
-                For i = 0 To UBound - 1
+                For i = 0 To numRows - 1
                     If Not frmProg Is Nothing Then
-                        iPct = CInt(iCount * 100 \ UBound)
+                        iPct = CInt(iCount * 100 \ numRows)
                         If iPct - h >= lasti Then
                             h = (iPct \ lasti) * lasti
                             frmProg.updateProgress("", h.ToString & " % Completed", h)
@@ -797,7 +797,7 @@ Partial Friend Module RasterAlgorithms
 
                                 If iX >= 0 And iX <= columns - 1 Then
                                     'proceed
-                                    If iY >= 0 And iY <= UBound - 1 Then
+                                    If iY >= 0 And iY <= numRows - 1 Then
                                         'proceed
                                         inX = iX + (iY * columns)
                                         thisVal = AttrTable(inX)
@@ -833,7 +833,7 @@ Partial Friend Module RasterAlgorithms
                 AttrTable = New Single(0) {}
                 chunkSize = 4194304 \ columns
                 ' chunkLoops has no + 1 here; the loop runs 0 To chunkLoops inclusive instead.
-                chunkLoops = UBound \ chunkSize
+                chunkLoops = numRows \ chunkSize
                 kCount = 0
 
                 For kX = 0 To chunkLoops
@@ -858,8 +858,8 @@ Partial Friend Module RasterAlgorithms
                     Else
                         j1 = 1
                     End If
-                    If jY + jX > UBound Then
-                        jX = UBound - jY
+                    If jY + jX > numRows Then
+                        jX = numRows - jY
                         j2 = 0
                     Else
                         j2 = 1
@@ -936,7 +936,7 @@ Partial Friend Module RasterAlgorithms
         ReDim distAMax(0), costAMax(0), maskAMax(0)
         Dim i As Integer, x As Integer, lTest As Boolean
         Dim funcVal As Single, curDist As Single
-        Dim LBound As Integer, UBound As Integer, iCur As Integer
+        Dim iPosInLine As Integer, iNbr As Integer, iCur As Integer
         Dim y1 As Integer, x1 As Integer, varDist As Single
         Dim pNoData As Double, aNoData As Double, cNoData As Double, cellSize As Double
         Dim nXSize As Integer, nYSize As Integer
@@ -1014,9 +1014,9 @@ Partial Friend Module RasterAlgorithms
 
                     For iCur = 0 To inLoop - 1
 
-                        For LBound = 0 To nXSize - 1
+                        For iPosInLine = 0 To nXSize - 1
 
-                            index = LBound + (iCur * nXSize)
+                            index = iPosInLine + (iCur * nXSize)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
@@ -1027,9 +1027,9 @@ Partial Friend Module RasterAlgorithms
 
                                 'use the current cell distance and allocation
                                 'to get the minimum cost distance
-                                For UBound = 0 To 3
-                                    x = LBound + colOffset(UBound)
-                                    x1 = iCur + rowOffset(UBound)
+                                For iNbr = 0 To 3
+                                    x = iPosInLine + colOffset(iNbr)
+                                    x1 = iCur + rowOffset(iNbr)
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             'calculate the actual neighbor at the local
@@ -1042,7 +1042,7 @@ Partial Friend Module RasterAlgorithms
                                                 ' cellSize * Sqrt(2). From 30 with cellSize 10, a
                                                 ' side neighbour gets 40 and a diagonal one about
                                                 ' 44.14.
-                                                varDist = CSng(curDist + (stepLength(UBound) * cellSize))
+                                                varDist = CSng(curDist + (stepLength(iNbr) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1058,9 +1058,9 @@ Partial Friend Module RasterAlgorithms
                                             End If
                                         End If
                                     End If
-                                Next UBound
+                                Next iNbr
                             End If
-                        Next LBound
+                        Next iPosInLine
                     Next iCur
 
                     lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, costAMax)
@@ -1097,20 +1097,20 @@ Partial Friend Module RasterAlgorithms
 
                     For iCur = inLoop - 1 To 0 Step -1
 
-                        For LBound = nXSize - 1 To 0 Step -1
-                            index = LBound + (iCur * nXSize)
+                        For iPosInLine = nXSize - 1 To 0 Step -1
+                            index = iPosInLine + (iCur * nXSize)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
                             If curDist <> CSng(pNoData) Then
-                                For UBound = 4 To 7
-                                    x = LBound + colOffset(UBound)
-                                    x1 = iCur + rowOffset(UBound)
+                                For iNbr = 4 To 7
+                                    x = iPosInLine + colOffset(iNbr)
+                                    x1 = iCur + rowOffset(iNbr)
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             y1 = x + (x1 * nXSize)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (stepLength(UBound) * cellSize))
+                                                varDist = CSng(curDist + (stepLength(iNbr) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1126,9 +1126,9 @@ Partial Friend Module RasterAlgorithms
                                             End If
                                         End If
                                     End If
-                                Next UBound
+                                Next iNbr
                             End If
-                        Next LBound
+                        Next iPosInLine
                     Next iCur
 
                     lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, costAMax)
@@ -1163,23 +1163,23 @@ Partial Friend Module RasterAlgorithms
                     lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskAMax)
 
                     For iCur = inLoop - 1 To 0 Step -1
-                        For LBound = 0 To nYSize - 1
+                        For iPosInLine = 0 To nYSize - 1
                             ' A column chunk is a block inLoop columns wide, so a cell sits at
                             ' iCur + row * inLoop. colOffset and rowOffset keep their meaning with
                             ' iCur as the column.
-                            index = iCur + (LBound * inLoop)
+                            index = iCur + (iPosInLine * inLoop)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
                             If curDist <> CSng(pNoData) Then
-                                For UBound = 2 To 5
-                                    x = iCur + colOffset(UBound)
-                                    x1 = LBound + rowOffset(UBound)
+                                For iNbr = 2 To 5
+                                    x = iCur + colOffset(iNbr)
+                                    x1 = iPosInLine + rowOffset(iNbr)
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (stepLength(UBound) * cellSize))
+                                                varDist = CSng(curDist + (stepLength(iNbr) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1195,9 +1195,9 @@ Partial Friend Module RasterAlgorithms
                                             End If
                                         End If
                                     End If
-                                Next UBound
+                                Next iNbr
                             End If
-                        Next LBound
+                        Next iPosInLine
                     Next iCur
 
                     lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, costAMax)
@@ -1231,20 +1231,20 @@ Partial Friend Module RasterAlgorithms
                     lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskAMax)
 
                     For iCur = 0 To inLoop - 1
-                        For LBound = nYSize - 1 To 0 Step -1
-                            index = iCur + (LBound * inLoop)
+                        For iPosInLine = nYSize - 1 To 0 Step -1
+                            index = iCur + (iPosInLine * inLoop)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
                             If curDist <> CSng(pNoData) Then
-                                For UBound = 6 To 9
-                                    x = iCur + colOffset(UBound)
-                                    x1 = LBound + rowOffset(UBound)
+                                For iNbr = 6 To 9
+                                    x = iCur + colOffset(iNbr)
+                                    x1 = iPosInLine + rowOffset(iNbr)
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (stepLength(UBound) * cellSize))
+                                                varDist = CSng(curDist + (stepLength(iNbr) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1260,9 +1260,9 @@ Partial Friend Module RasterAlgorithms
                                             End If
                                         End If
                                     End If
-                                Next UBound
+                                Next iNbr
                             End If
-                        Next LBound
+                        Next iPosInLine
                     Next iCur
 
                     lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, costAMax)
@@ -1297,7 +1297,7 @@ Partial Friend Module RasterAlgorithms
         ReDim distAMax(0), costAMax(0), maskAMax(0)
         Dim i As Integer, x As Integer, lTest As Boolean
         Dim funcVal As Single, curDist As Single
-        Dim LBound As Integer, UBound As Integer, iCur As Integer
+        Dim iPosInLine As Integer, iNbr As Integer, iCur As Integer
         Dim y1 As Integer, x1 As Integer, varDist As Single
         Dim pNoData As Double, aNoData As Double, cNoData As Double, cellSize As Double
         Dim nXSize As Integer, nYSize As Integer
@@ -1367,8 +1367,8 @@ Partial Friend Module RasterAlgorithms
 
                     For iCur = 0 To inLoop - 1
 
-                        For LBound = 0 To nXSize - 1
-                            index = LBound + (iCur * nXSize)
+                        For iPosInLine = 0 To nXSize - 1
+                            index = iPosInLine + (iCur * nXSize)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
@@ -1376,9 +1376,9 @@ Partial Friend Module RasterAlgorithms
 
                                 'use the current cell distance and cost
                                 'to get the minimum cost distance
-                                For UBound = 0 To 3
-                                    x = LBound + colOffset(UBound)
-                                    x1 = iCur + rowOffset(UBound)
+                                For iNbr = 0 To 3
+                                    x = iPosInLine + colOffset(iNbr)
+                                    x1 = iCur + rowOffset(iNbr)
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             'calculate the actual neighbor at the local
@@ -1388,7 +1388,7 @@ Partial Friend Module RasterAlgorithms
                                                 ' Example: from -2, with a carried value of -0.5 and
                                                 ' cellSize 10, a diagonal step gives -2 + (-0.5 *
                                                 ' 1.4142 * 10), about -9.07.
-                                                varDist = CSng(curDist + (funcVal * stepLength(UBound) * cellSize))
+                                                varDist = CSng(curDist + (funcVal * stepLength(iNbr) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1404,9 +1404,9 @@ Partial Friend Module RasterAlgorithms
                                             End If
                                         End If
                                     End If
-                                Next UBound
+                                Next iNbr
                             End If
-                        Next LBound
+                        Next iPosInLine
                     Next iCur
 
                     lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, costAMax)
@@ -1442,20 +1442,20 @@ Partial Friend Module RasterAlgorithms
 
                     For iCur = inLoop - 1 To 0 Step -1
 
-                        For LBound = nXSize - 1 To 0 Step -1
-                            index = LBound + (iCur * nXSize)
+                        For iPosInLine = nXSize - 1 To 0 Step -1
+                            index = iPosInLine + (iCur * nXSize)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
                             If curDist <> CSng(pNoData) Then
-                                For UBound = 4 To 7
-                                    x = LBound + colOffset(UBound)
-                                    x1 = iCur + rowOffset(UBound)
+                                For iNbr = 4 To 7
+                                    x = iPosInLine + colOffset(iNbr)
+                                    x1 = iCur + rowOffset(iNbr)
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             y1 = x + (x1 * nXSize)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (funcVal * stepLength(UBound) * cellSize))
+                                                varDist = CSng(curDist + (funcVal * stepLength(iNbr) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1471,9 +1471,9 @@ Partial Friend Module RasterAlgorithms
                                             End If
                                         End If
                                     End If
-                                Next UBound
+                                Next iNbr
                             End If
-                        Next LBound
+                        Next iPosInLine
                     Next iCur
 
                     lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, costAMax)
@@ -1511,20 +1511,20 @@ Partial Friend Module RasterAlgorithms
 
                     For iCur = inLoop - 1 To 0 Step -1
 
-                        For LBound = 0 To nYSize - 1
-                            index = iCur + (LBound * inLoop)
+                        For iPosInLine = 0 To nYSize - 1
+                            index = iCur + (iPosInLine * inLoop)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
                             If curDist <> CSng(pNoData) Then
-                                For UBound = 2 To 5
-                                    x = iCur + colOffset(UBound)
-                                    x1 = LBound + rowOffset(UBound)
+                                For iNbr = 2 To 5
+                                    x = iCur + colOffset(iNbr)
+                                    x1 = iPosInLine + rowOffset(iNbr)
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (funcVal * stepLength(UBound) * cellSize))
+                                                varDist = CSng(curDist + (funcVal * stepLength(iNbr) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1540,10 +1540,10 @@ Partial Friend Module RasterAlgorithms
                                             End If
                                         End If
                                     End If
-                                Next UBound
+                                Next iNbr
 
                             End If
-                        Next LBound
+                        Next iPosInLine
                     Next iCur
 
                     lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, costAMax)
@@ -1578,20 +1578,20 @@ Partial Friend Module RasterAlgorithms
                     lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskAMax)
 
                     For iCur = 0 To inLoop - 1
-                        For LBound = nYSize - 1 To 0 Step -1
-                            index = iCur + (LBound * inLoop)
+                        For iPosInLine = nYSize - 1 To 0 Step -1
+                            index = iCur + (iPosInLine * inLoop)
                             curDist = costAMax(index)
                             funcVal = distAMax(index)
 
                             If curDist <> CSng(pNoData) Then
-                                For UBound = 6 To 9
-                                    x = iCur + colOffset(UBound)
-                                    x1 = LBound + rowOffset(UBound)
+                                For iNbr = 6 To 9
+                                    x = iCur + colOffset(iNbr)
+                                    x1 = iPosInLine + rowOffset(iNbr)
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
                                             If maskAMax(y1) <> cNoData Then
-                                                varDist = CSng(curDist + (funcVal * stepLength(UBound) * cellSize))
+                                                varDist = CSng(curDist + (funcVal * stepLength(iNbr) * cellSize))
 
                                                 If costAMax(y1) = pNoData Then
                                                     costAMax(y1) = varDist
@@ -1607,9 +1607,9 @@ Partial Friend Module RasterAlgorithms
                                             End If
                                         End If
                                     End If
-                                Next UBound
+                                Next iNbr
                             End If
-                        Next LBound
+                        Next iPosInLine
                     Next iCur
 
                     lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, costAMax)
@@ -1638,7 +1638,7 @@ Partial Friend Module RasterAlgorithms
         Dim contLine() As Single, alloc1() As Single, dist1() As Single
         Dim alloc2() As Single, dist2() As Single, MathAttr() As Single
         ReDim contLine(0), alloc1(0), dist1(0), alloc2(0), dist2(0), MathAttr(0)
-        Dim LBound As Integer, UBound As Integer, x As Integer
+        Dim iCol As Integer, iRow As Integer, x As Integer
         Dim iStep As Integer, iCur As Integer, iPct As Integer
         Dim sNodata As Double, test1 As Long
         Dim outRaster As New clsRaster, lTest As Boolean
@@ -1679,7 +1679,7 @@ Partial Friend Module RasterAlgorithms
             lHold = RasterFileTools.ETR_RedimSingle(MathAttr, nXSize, 1)
 
             i = 0
-            For UBound = 0 To nYSize - 1
+            For iRow = 0 To nYSize - 1
                 If Not frmProg Is Nothing Then
                     iPct = CInt(i * 100 \ nYSize)
                     If iPct - iCur >= iStep Then
@@ -1688,35 +1688,35 @@ Partial Friend Module RasterAlgorithms
                     End If
                 End If
 
-                lTest = contRaster.readBlock(0, UBound, nXSize, 1, contLine)
-                test1 = alloc1Raster.readBlock(0, UBound, nXSize, 1, alloc1)
-                test1 = dist1Raster.readBlock(0, UBound, nXSize, 1, dist1)
-                test1 = alloc2Raster.readBlock(0, UBound, nXSize, 1, alloc2)
-                test1 = dist2Raster.readBlock(0, UBound, nXSize, 1, dist2)
+                lTest = contRaster.readBlock(0, iRow, nXSize, 1, contLine)
+                test1 = alloc1Raster.readBlock(0, iRow, nXSize, 1, alloc1)
+                test1 = dist1Raster.readBlock(0, iRow, nXSize, 1, dist1)
+                test1 = alloc2Raster.readBlock(0, iRow, nXSize, 1, alloc2)
+                test1 = dist2Raster.readBlock(0, iRow, nXSize, 1, dist2)
 
-                For LBound = 0 To nXSize - 1
-                    If contLine(LBound) = sNodata Then
+                For iCol = 0 To nXSize - 1
+                    If contLine(iCol) = sNodata Then
                         ' Where the contour is nodata, contRaster's own nodata value is copied
                         ' rather than outNoData.
-                        MathAttr(LBound) = contLine(LBound)
+                        MathAttr(iCol) = contLine(iCol)
                     Else
                         ' Any nodata among the four inputs gives outNoData.
-                        If alloc2(LBound) = a2NoData Or dist2(LBound) = d2NoData Or alloc1(LBound) = a1NoData Or dist1(LBound) = d1NoData Then
-                            MathAttr(LBound) = CSng(outNoData)
+                        If alloc2(iCol) = a2NoData Or dist2(iCol) = d2NoData Or alloc1(iCol) = a1NoData Or dist1(iCol) = d1NoData Then
+                            MathAttr(iCol) = CSng(outNoData)
                         Else
                             'each allocation is weighted by the distance to the other one
-                            alloc1Ct = alloc2(LBound) * dist1(LBound)
-                            alloc2Ct = alloc1(LBound) * dist2(LBound)
-                            dist1Ct = dist1(LBound) + dist2(LBound)
+                            alloc1Ct = alloc2(iCol) * dist1(iCol)
+                            alloc2Ct = alloc1(iCol) * dist2(iCol)
+                            dist1Ct = dist1(iCol) + dist2(iCol)
                             nVal = (alloc1Ct + alloc2Ct) / dist1Ct
-                            MathAttr(LBound) = nVal
+                            MathAttr(iCol) = nVal
                         End If
                     End If
-                Next LBound
+                Next iCol
 
-                lHold = outRaster.writeBlock(0, UBound, nXSize, 1, MathAttr)
+                lHold = outRaster.writeBlock(0, iRow, nXSize, 1, MathAttr)
                 i = i + 1
-            Next UBound
+            Next iRow
 
             outRaster.ComputeStats()
             Return outRaster
@@ -1738,7 +1738,7 @@ Partial Friend Module RasterAlgorithms
         Dim contLine() As Single, baseLine() As Single
         Dim holeLine() As Single, MathAttr() As Single
         ReDim contLine(0), baseLine(0), holeLine(0), MathAttr(0)
-        Dim LBound As Integer, UBound As Integer, x As Integer
+        Dim iPercent As Integer, iCol As Integer, x As Integer
         Dim iStep As Integer, iCur As Integer
         Dim iRow As Integer, nextVal As Single
         Dim baseReturn As Double, outRaster As New clsRaster, lTest As Boolean
@@ -1774,9 +1774,9 @@ Partial Friend Module RasterAlgorithms
             c = 0
             For iRow = 0 To nYSize - 1
                 If Not frmProg Is Nothing Then
-                    LBound = CInt(c * 100 \ nYSize)
-                    If LBound - iCur >= iStep Then
-                        iCur = (LBound \ iStep) * iStep
+                    iPercent = CInt(c * 100 \ nYSize)
+                    If iPercent - iCur >= iStep Then
+                        iCur = (iPercent \ iStep) * iStep
                         frmProg.updateProgress("", iCur.ToString & " % Completed", iCur)
                     End If
                 End If
@@ -1784,25 +1784,25 @@ Partial Friend Module RasterAlgorithms
                 lTest = surfRaster.readBlock(0, iRow, nXSize, 1, contLine)
                 test1 = baseRaster.readBlock(0, iRow, nXSize, 1, baseLine)
                 test1 = holeRaster.readBlock(0, iRow, nXSize, 1, holeLine)
-                For UBound = 0 To nXSize - 1
-                    If contLine(UBound) = surfaceNodata Then
+                For iCol = 0 To nXSize - 1
+                    If contLine(iCol) = surfaceNodata Then
                         ' Where the surface is nodata, surfRaster's own nodata value is copied
                         ' rather than outNoData.
-                        MathAttr(UBound) = contLine(UBound)
+                        MathAttr(iCol) = contLine(iCol)
                     Else
-                        If baseLine(UBound) = baseReturn Then
-                            MathAttr(UBound) = CSng(outNoData)
+                        If baseLine(iCol) = baseReturn Then
+                            MathAttr(iCol) = CSng(outNoData)
                         Else
-                            nextVal = baseLine(UBound)
+                            nextVal = baseLine(iCol)
                             ' A nodata hole cell adds nothing: base 250 with hole -3.5 gives
                             ' 246.5, and with a nodata hole it stays 250.
-                            If holeLine(UBound) <> holeNoDataatio Then
-                                nextVal = nextVal + holeLine(UBound)
+                            If holeLine(iCol) <> holeNoDataatio Then
+                                nextVal = nextVal + holeLine(iCol)
                             End If
-                            MathAttr(UBound) = nextVal
+                            MathAttr(iCol) = nextVal
                         End If
                     End If
-                Next UBound
+                Next iCol
 
                 lHold = outRaster.writeBlock(0, iRow, nXSize, 1, MathAttr)
 
@@ -2201,7 +2201,7 @@ Partial Friend Module RasterAlgorithms
         Dim lTest As Boolean
         Dim valList As New List(Of clsTPoint)
         Dim thisList As List(Of clsTPoint)
-        Dim iCur As Integer, LBound As Integer, UBound As Integer, iDone As Integer
+        Dim iCur As Integer, iRow As Integer, iStep As Integer, iDone As Integer
         Dim locCol As Integer
         Dim AttrTable() As Single
         ReDim AttrTable(0)
@@ -2209,13 +2209,13 @@ Partial Friend Module RasterAlgorithms
         Dim cellsize As Double, nodata As Double
         Dim maxX As Integer, maxY As Integer
         Dim counting As Long
-        UBound = 1
+        iStep = 1
         iDone = 0
         Try
 
             If Not frmProg Is Nothing Then
-                Call LogWriter.SetMaxMinProgBar(100, iCur, UBound)
-                frmProg.initStep("Creating Diagonal Debug", "Verifying Continuous Contours", 0, iCur, UBound)
+                Call LogWriter.SetMaxMinProgBar(100, iCur, iStep)
+                frmProg.initStep("Creating Diagonal Debug", "Verifying Continuous Contours", 0, iCur, iStep)
                 frmProg.Show()
                 Application.DoEvents()
             End If
@@ -2230,19 +2230,19 @@ Partial Friend Module RasterAlgorithms
             ReDim AttrTable(maxX - 1)
 
             counting = 0
-            For LBound = 0 To maxY - 1
+            For iRow = 0 To maxY - 1
                 If Not frmProg Is Nothing Then
                     x = CInt(counting * 100 \ maxY)
-                    If x - iDone >= UBound Then
-                        iDone = (x \ UBound) * UBound
+                    If x - iDone >= iStep Then
+                        iDone = (x \ iStep) * iStep
                         frmProg.updateProgress("", iDone.ToString & " % Completed", iDone)
                     End If
                 End If
 
-                lTest = outRaster.readBlock(0, LBound, maxX, 1, AttrTable)
+                lTest = outRaster.readBlock(0, iRow, maxX, 1, AttrTable)
                 valList.Clear()
                 ' this should span the whole grid that we need to read
-                yVal = outRaster.yMax - (cellsize * (LBound + 0.5))
+                yVal = outRaster.yMax - (cellsize * (iRow + 0.5))
                 For locCol = 0 To maxX - 1
                     xVal = outRaster.xMin + (cellsize * (locCol + 0.5))
                     valList.Add(New clsTPoint(xVal, yVal, 0))
@@ -2255,9 +2255,9 @@ Partial Friend Module RasterAlgorithms
                     ' column i reads item i.
                     AttrTable(i) = thisList.Item(i).z
                 Next i
-                lTest = outRaster.writeBlock(0, LBound, maxX, 1, AttrTable)
+                lTest = outRaster.writeBlock(0, iRow, maxX, 1, AttrTable)
                 counting += 1
-            Next LBound
+            Next iRow
 
 
             Return lTest
