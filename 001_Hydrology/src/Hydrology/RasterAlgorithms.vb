@@ -931,9 +931,9 @@ Partial Friend Module RasterAlgorithms
     ''' when an exception is caught and logged.
     ''' </summary>
     Public Function ETR_CostDASource(ByRef distRaster As clsRaster, ByRef allocRaster As clsRaster, ByRef maskRaster As clsRaster, ByRef frmProg As frmRun) As Boolean
-        Dim distAMax() As Single, costAMax() As Single
-        Dim maskAMax() As Int16
-        ReDim distAMax(0), costAMax(0), maskAMax(0)
+        Dim allocBuf() As Single, distBuf() As Single
+        Dim maskBuf() As Int16
+        ReDim allocBuf(0), distBuf(0), maskBuf(0)
         Dim i As Integer, x As Integer, lTest As Boolean
         Dim funcVal As Single, curDist As Single
         Dim iPosInLine As Integer, iNbr As Integer, iCur As Integer
@@ -998,27 +998,26 @@ Partial Friend Module RasterAlgorithms
 
                     ' Buffers are dropped and collected before each allocation, so only one
                     ' chunk's arrays stay alive.
-                    distAMax = New Single(0) {}
-                    costAMax = New Single(0) {}
-                    maskAMax = New Int16(0) {}
+                    allocBuf = New Single(0) {}
+                    distBuf = New Single(0) {}
+                    maskBuf = New Int16(0) {}
                     GC.Collect()
-                    ReDim distAMax(nXSize * inLoop - 1)
-                    ReDim costAMax(nXSize * inLoop - 1)
-                    ReDim maskAMax(nXSize * inLoop - 1)
+                    ReDim allocBuf(nXSize * inLoop - 1)
+                    ReDim distBuf(nXSize * inLoop - 1)
+                    ReDim maskBuf(nXSize * inLoop - 1)
 
-                    ' The names are crossed: distAMax carries allocRaster values and costAMax
-                    ' carries distRaster values. They are written back the same way round.
-                    lTest = allocRaster.readBlock(0, inX, nXSize, inLoop, distAMax)
-                    lTest = distRaster.readBlock(0, inX, nXSize, inLoop, costAMax)
-                    lTest = maskRaster.readBlock(0, inX, nXSize, inLoop, maskAMax)
+                    ' allocBuf and distBuf are written back to the rasters they were read from.
+                    lTest = allocRaster.readBlock(0, inX, nXSize, inLoop, allocBuf)
+                    lTest = distRaster.readBlock(0, inX, nXSize, inLoop, distBuf)
+                    lTest = maskRaster.readBlock(0, inX, nXSize, inLoop, maskBuf)
 
                     For iCur = 0 To inLoop - 1
 
                         For iPosInLine = 0 To nXSize - 1
 
                             index = iPosInLine + (iCur * nXSize)
-                            curDist = costAMax(index)
-                            funcVal = distAMax(index)
+                            curDist = distBuf(index)
+                            funcVal = allocBuf(index)
 
                             ' A cell reached earlier in this sweep becomes a source as soon as the
                             ' scan gets to it, which is what lets one sweep carry a value across a
@@ -1037,21 +1036,21 @@ Partial Friend Module RasterAlgorithms
                                             y1 = x + (x1 * nXSize)
                                             ' A neighbour whose mask value equals the mask nodata
                                             ' is never written, so the spread stops at the mask.
-                                            If maskAMax(y1) <> cNoData Then
+                                            If maskBuf(y1) <> cNoData Then
                                                 ' Straight steps add one cell size and diagonal ones
                                                 ' cellSize * Sqrt(2). From 30 with cellSize 10, a
                                                 ' side neighbour gets 40 and a diagonal one about
                                                 ' 44.14.
                                                 varDist = CSng(curDist + (stepLength(iNbr) * cellSize))
 
-                                                If costAMax(y1) = pNoData Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                If distBuf(y1) = pNoData Then
+                                                    distBuf(y1) = varDist
+                                                    allocBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
-                                                ElseIf varDist < costAMax(y1) Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                ElseIf varDist < distBuf(y1) Then
+                                                    distBuf(y1) = varDist
+                                                    allocBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
                                                 End If
@@ -1063,8 +1062,8 @@ Partial Friend Module RasterAlgorithms
                         Next iPosInLine
                     Next iCur
 
-                    lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, costAMax)
-                    lTest = allocRaster.writeBlock(0, inX, nXSize, inLoop, distAMax)
+                    lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, distBuf)
+                    lTest = allocRaster.writeBlock(0, inX, nXSize, inLoop, allocBuf)
 
                 Next m
 
@@ -1083,24 +1082,24 @@ Partial Friend Module RasterAlgorithms
                         inLoop = nYSize - inX
                     End If
 
-                    distAMax = New Single(0) {}
-                    costAMax = New Single(0) {}
-                    maskAMax = New Int16(0) {}
+                    allocBuf = New Single(0) {}
+                    distBuf = New Single(0) {}
+                    maskBuf = New Int16(0) {}
                     GC.Collect()
-                    ReDim costAMax(nXSize * inLoop - 1)
-                    ReDim distAMax(nXSize * inLoop - 1)
-                    ReDim maskAMax(nXSize * inLoop - 1)
+                    ReDim distBuf(nXSize * inLoop - 1)
+                    ReDim allocBuf(nXSize * inLoop - 1)
+                    ReDim maskBuf(nXSize * inLoop - 1)
 
-                    lTest = distRaster.readBlock(0, inX, nXSize, inLoop, costAMax)
-                    lTest = allocRaster.readBlock(0, inX, nXSize, inLoop, distAMax)
-                    lTest = maskRaster.readBlock(0, inX, nXSize, inLoop, maskAMax)
+                    lTest = distRaster.readBlock(0, inX, nXSize, inLoop, distBuf)
+                    lTest = allocRaster.readBlock(0, inX, nXSize, inLoop, allocBuf)
+                    lTest = maskRaster.readBlock(0, inX, nXSize, inLoop, maskBuf)
 
                     For iCur = inLoop - 1 To 0 Step -1
 
                         For iPosInLine = nXSize - 1 To 0 Step -1
                             index = iPosInLine + (iCur * nXSize)
-                            curDist = costAMax(index)
-                            funcVal = distAMax(index)
+                            curDist = distBuf(index)
+                            funcVal = allocBuf(index)
 
                             If curDist <> CSng(pNoData) Then
                                 For iNbr = 4 To 7
@@ -1109,17 +1108,17 @@ Partial Friend Module RasterAlgorithms
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             y1 = x + (x1 * nXSize)
-                                            If maskAMax(y1) <> cNoData Then
+                                            If maskBuf(y1) <> cNoData Then
                                                 varDist = CSng(curDist + (stepLength(iNbr) * cellSize))
 
-                                                If costAMax(y1) = pNoData Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                If distBuf(y1) = pNoData Then
+                                                    distBuf(y1) = varDist
+                                                    allocBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
-                                                ElseIf varDist < costAMax(y1) Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                ElseIf varDist < distBuf(y1) Then
+                                                    distBuf(y1) = varDist
+                                                    allocBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
                                                 End If
@@ -1131,8 +1130,8 @@ Partial Friend Module RasterAlgorithms
                         Next iPosInLine
                     Next iCur
 
-                    lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, costAMax)
-                    lTest = allocRaster.writeBlock(0, inX, nXSize, inLoop, distAMax)
+                    lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, distBuf)
+                    lTest = allocRaster.writeBlock(0, inX, nXSize, inLoop, allocBuf)
                 Next m
 
                 'now the column chunks, from the right edge going left
@@ -1150,17 +1149,17 @@ Partial Friend Module RasterAlgorithms
                         inLoop = nXSize - inX
                     End If
 
-                    distAMax = New Single(0) {}
-                    costAMax = New Single(0) {}
-                    maskAMax = New Int16(0) {}
+                    allocBuf = New Single(0) {}
+                    distBuf = New Single(0) {}
+                    maskBuf = New Int16(0) {}
                     GC.Collect()
-                    ReDim costAMax(nYSize * inLoop - 1)
-                    ReDim distAMax(nYSize * inLoop - 1)
-                    ReDim maskAMax(nYSize * inLoop - 1)
+                    ReDim distBuf(nYSize * inLoop - 1)
+                    ReDim allocBuf(nYSize * inLoop - 1)
+                    ReDim maskBuf(nYSize * inLoop - 1)
 
-                    lTest = distRaster.readBlock(inX, 0, inLoop, nYSize, costAMax)
-                    lTest = allocRaster.readBlock(inX, 0, inLoop, nYSize, distAMax)
-                    lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskAMax)
+                    lTest = distRaster.readBlock(inX, 0, inLoop, nYSize, distBuf)
+                    lTest = allocRaster.readBlock(inX, 0, inLoop, nYSize, allocBuf)
+                    lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskBuf)
 
                     For iCur = inLoop - 1 To 0 Step -1
                         For iPosInLine = 0 To nYSize - 1
@@ -1168,8 +1167,8 @@ Partial Friend Module RasterAlgorithms
                             ' iCur + row * inLoop. colOffset and rowOffset keep their meaning with
                             ' iCur as the column.
                             index = iCur + (iPosInLine * inLoop)
-                            curDist = costAMax(index)
-                            funcVal = distAMax(index)
+                            curDist = distBuf(index)
+                            funcVal = allocBuf(index)
 
                             If curDist <> CSng(pNoData) Then
                                 For iNbr = 2 To 5
@@ -1178,17 +1177,17 @@ Partial Friend Module RasterAlgorithms
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
-                                            If maskAMax(y1) <> cNoData Then
+                                            If maskBuf(y1) <> cNoData Then
                                                 varDist = CSng(curDist + (stepLength(iNbr) * cellSize))
 
-                                                If costAMax(y1) = pNoData Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                If distBuf(y1) = pNoData Then
+                                                    distBuf(y1) = varDist
+                                                    allocBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
-                                                ElseIf varDist < costAMax(y1) Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                ElseIf varDist < distBuf(y1) Then
+                                                    distBuf(y1) = varDist
+                                                    allocBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
                                                 End If
@@ -1200,8 +1199,8 @@ Partial Friend Module RasterAlgorithms
                         Next iPosInLine
                     Next iCur
 
-                    lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, costAMax)
-                    lTest = allocRaster.writeBlock(inX, 0, inLoop, nYSize, distAMax)
+                    lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, distBuf)
+                    lTest = allocRaster.writeBlock(inX, 0, inLoop, nYSize, allocBuf)
                 Next m
 
                 'now the column chunks, from the left edge going right
@@ -1218,23 +1217,23 @@ Partial Friend Module RasterAlgorithms
                         inLoop = nXSize - inX
                     End If
 
-                    distAMax = New Single(0) {}
-                    costAMax = New Single(0) {}
-                    maskAMax = New Int16(0) {}
+                    allocBuf = New Single(0) {}
+                    distBuf = New Single(0) {}
+                    maskBuf = New Int16(0) {}
                     GC.Collect()
-                    ReDim costAMax(nYSize * inLoop - 1)
-                    ReDim distAMax(nYSize * inLoop - 1)
-                    ReDim maskAMax(nYSize * inLoop - 1)
+                    ReDim distBuf(nYSize * inLoop - 1)
+                    ReDim allocBuf(nYSize * inLoop - 1)
+                    ReDim maskBuf(nYSize * inLoop - 1)
 
-                    lTest = distRaster.readBlock(inX, 0, inLoop, nYSize, costAMax)
-                    lTest = allocRaster.readBlock(inX, 0, inLoop, nYSize, distAMax)
-                    lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskAMax)
+                    lTest = distRaster.readBlock(inX, 0, inLoop, nYSize, distBuf)
+                    lTest = allocRaster.readBlock(inX, 0, inLoop, nYSize, allocBuf)
+                    lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskBuf)
 
                     For iCur = 0 To inLoop - 1
                         For iPosInLine = nYSize - 1 To 0 Step -1
                             index = iCur + (iPosInLine * inLoop)
-                            curDist = costAMax(index)
-                            funcVal = distAMax(index)
+                            curDist = distBuf(index)
+                            funcVal = allocBuf(index)
 
                             If curDist <> CSng(pNoData) Then
                                 For iNbr = 6 To 9
@@ -1243,17 +1242,17 @@ Partial Friend Module RasterAlgorithms
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
-                                            If maskAMax(y1) <> cNoData Then
+                                            If maskBuf(y1) <> cNoData Then
                                                 varDist = CSng(curDist + (stepLength(iNbr) * cellSize))
 
-                                                If costAMax(y1) = pNoData Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                If distBuf(y1) = pNoData Then
+                                                    distBuf(y1) = varDist
+                                                    allocBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
-                                                ElseIf varDist < costAMax(y1) Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                ElseIf varDist < distBuf(y1) Then
+                                                    distBuf(y1) = varDist
+                                                    allocBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
                                                 End If
@@ -1265,16 +1264,16 @@ Partial Friend Module RasterAlgorithms
                         Next iPosInLine
                     Next iCur
 
-                    lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, costAMax)
-                    lTest = allocRaster.writeBlock(inX, 0, inLoop, nYSize, distAMax)
+                    lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, distBuf)
+                    lTest = allocRaster.writeBlock(inX, 0, inLoop, nYSize, allocBuf)
                 Next m
 
             Loop Until MoveThere = False
 
 
-            distAMax = New Single(0) {}
-            costAMax = New Single(0) {}
-            maskAMax = New Int16(0) {}
+            allocBuf = New Single(0) {}
+            distBuf = New Single(0) {}
+            maskBuf = New Int16(0) {}
             GC.Collect()
             Return True
 
@@ -1292,9 +1291,9 @@ Partial Friend Module RasterAlgorithms
     ''' source's rate.
     ''' </summary>
     Public Function ETR_CostDSource(ByRef distRaster As clsRaster, ByRef costRaster As clsRaster, ByRef maskRaster As clsRaster, ByRef frmProg As frmRun) As Boolean
-        Dim distAMax() As Single, costAMax() As Single
-        Dim maskAMax() As Int16
-        ReDim distAMax(0), costAMax(0), maskAMax(0)
+        Dim costBuf() As Single, distBuf() As Single
+        Dim maskBuf() As Int16
+        ReDim costBuf(0), distBuf(0), maskBuf(0)
         Dim i As Integer, x As Integer, lTest As Boolean
         Dim funcVal As Single, curDist As Single
         Dim iPosInLine As Integer, iNbr As Integer, iCur As Integer
@@ -1352,25 +1351,25 @@ Partial Friend Module RasterAlgorithms
                         inLoop = nYSize - inX
                     End If
 
-                    distAMax = New Single(0) {}
-                    costAMax = New Single(0) {}
-                    maskAMax = New Int16(0) {}
+                    costBuf = New Single(0) {}
+                    distBuf = New Single(0) {}
+                    maskBuf = New Int16(0) {}
                     GC.Collect()
-                    ReDim distAMax(nXSize * inLoop - 1)
-                    ReDim costAMax(nXSize * inLoop - 1)
-                    ReDim maskAMax(nXSize * inLoop - 1)
+                    ReDim costBuf(nXSize * inLoop - 1)
+                    ReDim distBuf(nXSize * inLoop - 1)
+                    ReDim maskBuf(nXSize * inLoop - 1)
 
-                    ' distAMax carries costRaster values and costAMax carries distRaster values.
-                    lTest = costRaster.readBlock(0, inX, nXSize, inLoop, distAMax)
-                    lTest = distRaster.readBlock(0, inX, nXSize, inLoop, costAMax)
-                    lTest = maskRaster.readBlock(0, inX, nXSize, inLoop, maskAMax)
+                    ' costBuf carries costRaster values and distBuf carries distRaster values.
+                    lTest = costRaster.readBlock(0, inX, nXSize, inLoop, costBuf)
+                    lTest = distRaster.readBlock(0, inX, nXSize, inLoop, distBuf)
+                    lTest = maskRaster.readBlock(0, inX, nXSize, inLoop, maskBuf)
 
                     For iCur = 0 To inLoop - 1
 
                         For iPosInLine = 0 To nXSize - 1
                             index = iPosInLine + (iCur * nXSize)
-                            curDist = costAMax(index)
-                            funcVal = distAMax(index)
+                            curDist = distBuf(index)
+                            funcVal = costBuf(index)
 
                             If curDist <> CSng(pNoData) Then
 
@@ -1384,20 +1383,20 @@ Partial Friend Module RasterAlgorithms
                                             'calculate the actual neighbor at the local
                                             'index, ie location +/- dx, dy
                                             y1 = x + (x1 * nXSize)
-                                            If maskAMax(y1) <> cNoData Then
+                                            If maskBuf(y1) <> cNoData Then
                                                 ' Example: from -2, with a carried value of -0.5 and
                                                 ' cellSize 10, a diagonal step gives -2 + (-0.5 *
                                                 ' 1.4142 * 10), about -9.07.
                                                 varDist = CSng(curDist + (funcVal * stepLength(iNbr) * cellSize))
 
-                                                If costAMax(y1) = pNoData Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                If distBuf(y1) = pNoData Then
+                                                    distBuf(y1) = varDist
+                                                    costBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
-                                                ElseIf Math.Abs(varDist) < Math.Abs(costAMax(y1)) Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                ElseIf Math.Abs(varDist) < Math.Abs(distBuf(y1)) Then
+                                                    distBuf(y1) = varDist
+                                                    costBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
                                                 End If
@@ -1409,8 +1408,8 @@ Partial Friend Module RasterAlgorithms
                         Next iPosInLine
                     Next iCur
 
-                    lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, costAMax)
-                    lTest = costRaster.writeBlock(0, inX, nXSize, inLoop, distAMax)
+                    lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, distBuf)
+                    lTest = costRaster.writeBlock(0, inX, nXSize, inLoop, costBuf)
                 Next m
 
                 'now for the other diagonals
@@ -1428,24 +1427,24 @@ Partial Friend Module RasterAlgorithms
                         inLoop = nYSize - inX
                     End If
 
-                    distAMax = New Single(0) {}
-                    costAMax = New Single(0) {}
-                    maskAMax = New Int16(0) {}
+                    costBuf = New Single(0) {}
+                    distBuf = New Single(0) {}
+                    maskBuf = New Int16(0) {}
                     GC.Collect()
-                    ReDim costAMax(nXSize * inLoop - 1)
-                    ReDim distAMax(nXSize * inLoop - 1)
-                    ReDim maskAMax(nXSize * inLoop - 1)
+                    ReDim distBuf(nXSize * inLoop - 1)
+                    ReDim costBuf(nXSize * inLoop - 1)
+                    ReDim maskBuf(nXSize * inLoop - 1)
 
-                    lTest = distRaster.readBlock(0, inX, nXSize, inLoop, costAMax)
-                    lTest = costRaster.readBlock(0, inX, nXSize, inLoop, distAMax)
-                    lTest = maskRaster.readBlock(0, inX, nXSize, inLoop, maskAMax)
+                    lTest = distRaster.readBlock(0, inX, nXSize, inLoop, distBuf)
+                    lTest = costRaster.readBlock(0, inX, nXSize, inLoop, costBuf)
+                    lTest = maskRaster.readBlock(0, inX, nXSize, inLoop, maskBuf)
 
                     For iCur = inLoop - 1 To 0 Step -1
 
                         For iPosInLine = nXSize - 1 To 0 Step -1
                             index = iPosInLine + (iCur * nXSize)
-                            curDist = costAMax(index)
-                            funcVal = distAMax(index)
+                            curDist = distBuf(index)
+                            funcVal = costBuf(index)
 
                             If curDist <> CSng(pNoData) Then
                                 For iNbr = 4 To 7
@@ -1454,17 +1453,17 @@ Partial Friend Module RasterAlgorithms
                                     If x >= 0 And x <= nXSize - 1 Then
                                         If x1 >= 0 And x1 <= inLoop - 1 Then
                                             y1 = x + (x1 * nXSize)
-                                            If maskAMax(y1) <> cNoData Then
+                                            If maskBuf(y1) <> cNoData Then
                                                 varDist = CSng(curDist + (funcVal * stepLength(iNbr) * cellSize))
 
-                                                If costAMax(y1) = pNoData Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                If distBuf(y1) = pNoData Then
+                                                    distBuf(y1) = varDist
+                                                    costBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
-                                                ElseIf Math.Abs(varDist) < Math.Abs(costAMax(y1)) Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                ElseIf Math.Abs(varDist) < Math.Abs(distBuf(y1)) Then
+                                                    distBuf(y1) = varDist
+                                                    costBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
                                                 End If
@@ -1476,8 +1475,8 @@ Partial Friend Module RasterAlgorithms
                         Next iPosInLine
                     Next iCur
 
-                    lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, costAMax)
-                    lTest = costRaster.writeBlock(0, inX, nXSize, inLoop, distAMax)
+                    lTest = distRaster.writeBlock(0, inX, nXSize, inLoop, distBuf)
+                    lTest = costRaster.writeBlock(0, inX, nXSize, inLoop, costBuf)
                 Next m
 
                 'Next part
@@ -1497,24 +1496,24 @@ Partial Friend Module RasterAlgorithms
                         inLoop = nXSize - inX
                     End If
 
-                    distAMax = New Single(0) {}
-                    costAMax = New Single(0) {}
-                    maskAMax = New Int16(0) {}
+                    costBuf = New Single(0) {}
+                    distBuf = New Single(0) {}
+                    maskBuf = New Int16(0) {}
                     GC.Collect()
-                    ReDim costAMax(nYSize * inLoop - 1)
-                    ReDim distAMax(nYSize * inLoop - 1)
-                    ReDim maskAMax(nYSize * inLoop - 1)
+                    ReDim distBuf(nYSize * inLoop - 1)
+                    ReDim costBuf(nYSize * inLoop - 1)
+                    ReDim maskBuf(nYSize * inLoop - 1)
 
-                    lTest = distRaster.readBlock(inX, 0, inLoop, nYSize, costAMax)
-                    lTest = costRaster.readBlock(inX, 0, inLoop, nYSize, distAMax)
-                    lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskAMax)
+                    lTest = distRaster.readBlock(inX, 0, inLoop, nYSize, distBuf)
+                    lTest = costRaster.readBlock(inX, 0, inLoop, nYSize, costBuf)
+                    lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskBuf)
 
                     For iCur = inLoop - 1 To 0 Step -1
 
                         For iPosInLine = 0 To nYSize - 1
                             index = iCur + (iPosInLine * inLoop)
-                            curDist = costAMax(index)
-                            funcVal = distAMax(index)
+                            curDist = distBuf(index)
+                            funcVal = costBuf(index)
 
                             If curDist <> CSng(pNoData) Then
                                 For iNbr = 2 To 5
@@ -1523,17 +1522,17 @@ Partial Friend Module RasterAlgorithms
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
-                                            If maskAMax(y1) <> cNoData Then
+                                            If maskBuf(y1) <> cNoData Then
                                                 varDist = CSng(curDist + (funcVal * stepLength(iNbr) * cellSize))
 
-                                                If costAMax(y1) = pNoData Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                If distBuf(y1) = pNoData Then
+                                                    distBuf(y1) = varDist
+                                                    costBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
-                                                ElseIf Math.Abs(varDist) < Math.Abs(costAMax(y1)) Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                ElseIf Math.Abs(varDist) < Math.Abs(distBuf(y1)) Then
+                                                    distBuf(y1) = varDist
+                                                    costBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
                                                 End If
@@ -1546,8 +1545,8 @@ Partial Friend Module RasterAlgorithms
                         Next iPosInLine
                     Next iCur
 
-                    lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, costAMax)
-                    lTest = costRaster.writeBlock(inX, 0, inLoop, nYSize, distAMax)
+                    lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, distBuf)
+                    lTest = costRaster.writeBlock(inX, 0, inLoop, nYSize, costBuf)
                 Next m
 
 
@@ -1565,23 +1564,23 @@ Partial Friend Module RasterAlgorithms
                         inLoop = nXSize - inX
                     End If
 
-                    distAMax = New Single(0) {}
-                    costAMax = New Single(0) {}
-                    maskAMax = New Int16(0) {}
+                    costBuf = New Single(0) {}
+                    distBuf = New Single(0) {}
+                    maskBuf = New Int16(0) {}
                     GC.Collect()
-                    ReDim costAMax(nYSize * inLoop - 1)
-                    ReDim distAMax(nYSize * inLoop - 1)
-                    ReDim maskAMax(nYSize * inLoop - 1)
+                    ReDim distBuf(nYSize * inLoop - 1)
+                    ReDim costBuf(nYSize * inLoop - 1)
+                    ReDim maskBuf(nYSize * inLoop - 1)
 
-                    lTest = distRaster.readBlock(inX, 0, inLoop, nYSize, costAMax)
-                    lTest = costRaster.readBlock(inX, 0, inLoop, nYSize, distAMax)
-                    lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskAMax)
+                    lTest = distRaster.readBlock(inX, 0, inLoop, nYSize, distBuf)
+                    lTest = costRaster.readBlock(inX, 0, inLoop, nYSize, costBuf)
+                    lTest = maskRaster.readBlock(inX, 0, inLoop, nYSize, maskBuf)
 
                     For iCur = 0 To inLoop - 1
                         For iPosInLine = nYSize - 1 To 0 Step -1
                             index = iCur + (iPosInLine * inLoop)
-                            curDist = costAMax(index)
-                            funcVal = distAMax(index)
+                            curDist = distBuf(index)
+                            funcVal = costBuf(index)
 
                             If curDist <> CSng(pNoData) Then
                                 For iNbr = 6 To 9
@@ -1590,17 +1589,17 @@ Partial Friend Module RasterAlgorithms
                                     If x >= 0 And x <= inLoop - 1 Then
                                         If x1 >= 0 And x1 <= nYSize - 1 Then
                                             y1 = x + (x1 * inLoop)
-                                            If maskAMax(y1) <> cNoData Then
+                                            If maskBuf(y1) <> cNoData Then
                                                 varDist = CSng(curDist + (funcVal * stepLength(iNbr) * cellSize))
 
-                                                If costAMax(y1) = pNoData Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                If distBuf(y1) = pNoData Then
+                                                    distBuf(y1) = varDist
+                                                    costBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
-                                                ElseIf Math.Abs(varDist) < Math.Abs(costAMax(y1)) Then
-                                                    costAMax(y1) = varDist
-                                                    distAMax(y1) = funcVal
+                                                ElseIf Math.Abs(varDist) < Math.Abs(distBuf(y1)) Then
+                                                    distBuf(y1) = varDist
+                                                    costBuf(y1) = funcVal
                                                     MoveThere = True
                                                     count0 += 1
                                                 End If
@@ -1612,14 +1611,14 @@ Partial Friend Module RasterAlgorithms
                         Next iPosInLine
                     Next iCur
 
-                    lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, costAMax)
-                    lTest = costRaster.writeBlock(inX, 0, inLoop, nYSize, distAMax)
+                    lTest = distRaster.writeBlock(inX, 0, inLoop, nYSize, distBuf)
+                    lTest = costRaster.writeBlock(inX, 0, inLoop, nYSize, costBuf)
                 Next m
             Loop Until MoveThere = False
 
-            distAMax = New Single(0) {}
-            costAMax = New Single(0) {}
-            maskAMax = New Int16(0) {}
+            costBuf = New Single(0) {}
+            distBuf = New Single(0) {}
+            maskBuf = New Int16(0) {}
             GC.Collect()
             Return True
 
