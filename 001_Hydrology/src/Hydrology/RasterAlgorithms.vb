@@ -40,10 +40,10 @@ Partial Friend Module RasterAlgorithms
         '
         Dim i As Integer
         Dim lTest As Boolean, lTest1 As Boolean
-        Dim lastLine() As Single, currLine() As Single
-        ReDim lastLine(0), currLine(0)
-        Dim iGetLast As Integer, m As Integer
-        Dim lLBound As Integer
+        Dim distLine() As Single, allocLine() As Single
+        ReDim distLine(0), allocLine(0)
+        Dim iGetLast As Integer, nCols As Integer
+        Dim nRows As Integer
         Dim oList As System.Collections.Generic.List(Of clsXYcon)
         oList = New System.Collections.Generic.List(Of clsXYcon)
 
@@ -59,39 +59,39 @@ Partial Friend Module RasterAlgorithms
         lTest1 = False
         Try
 
-            ' m is the column count and lLBound the row count. allocRaster and maskRaster are read
+            ' nCols is the column count and nRows the row count. allocRaster and maskRaster are read
             ' and written with these sizes, so all three rasters must share the grid.
-            m = distRaster.sizeX
-            lLBound = distRaster.sizeY
+            nCols = distRaster.sizeX
+            nRows = distRaster.sizeY
             Dim cellsize As Double = distRaster.cellSize
 
-            lTest = RasterFileTools.ETR_RedimSingle(lastLine, m, 1)
-            lTest = RasterFileTools.ETR_RedimSingle(currLine, m, 1)
-            ' lastLine holds distRaster values and currLine allocRaster values for whichever
+            lTest = RasterFileTools.ETR_RedimSingle(distLine, nCols, 1)
+            lTest = RasterFileTools.ETR_RedimSingle(allocLine, nCols, 1)
+            ' distLine holds distRaster values and allocLine allocRaster values for whichever
             ' border side is being walked.
-            lTest = distRaster.readBlock(0, 0, m, 1, lastLine)
-            lTest = allocRaster.readBlock(0, 0, m, 1, currLine)
+            lTest = distRaster.readBlock(0, 0, nCols, 1, distLine)
+            lTest = allocRaster.readBlock(0, 0, nCols, 1, allocLine)
 
             'assume that the first point is a REJECTED node
-            If lastLine(1) < lastLine(0) Then
+            If distLine(1) < distLine(0) Then
                 ' iGetLast is the trend of the distance along the walk: -1 falling, 1 rising, 0
                 ' flat. It and startPoint are never reset between sides, so a trend or a pending
                 ' flat run carries round each corner.
                 iGetLast = -1
-            ElseIf lastLine(1) > lastLine(0) Then
+            ElseIf distLine(1) > distLine(0) Then
                 iGetLast = 1
             Else
                 iGetLast = 0
                 ' A flat start opens a pending run at the corner cell with type 10, as if the walk
                 ' had arrived falling.
-                startPoint = New clsXYcon(0, 0, lastLine(0), currLine(0), 10)
+                startPoint = New clsXYcon(0, 0, distLine(0), allocLine(0), 10)
             End If
 
             'start checking for edge condition
-            For i = 1 To m - 2
-                ' Each side compares cell i with the one before it, for i up to m - 2. The last
+            For i = 1 To nCols - 2
+                ' Each side compares cell i with the one before it, for i up to nCols - 2. The last
                 ' cell of a side is left to the next side, whose walk starts at that corner.
-                If lastLine(i) < lastLine(i - 1) Then
+                If distLine(i) < distLine(i - 1) Then
                     Select Case iGetLast
                         Case 1
                             iGetLast = -1
@@ -102,12 +102,12 @@ Partial Friend Module RasterAlgorithms
                             iGetLast = -1
                     End Select
                     'now add another clsXYcon NODE as an END to any EDGE found
-                ElseIf lastLine(i) > lastLine(i - 1) Then
+                ElseIf distLine(i) > distLine(i - 1) Then
                     Select Case iGetLast
                         Case -1
                             ' Falling then rising makes the previous cell a local minimum of
                             ' distance, recorded as an edge node of type 1.
-                            oList.Add(New clsXYcon(i - 1, 0, lastLine(i - 1), currLine(i - 1), 1))
+                            oList.Add(New clsXYcon(i - 1, 0, distLine(i - 1), allocLine(i - 1), 1))
                             iGetLast = 1
                         Case 0
                             If Not startPoint Is Nothing Then
@@ -115,23 +115,23 @@ Partial Friend Module RasterAlgorithms
                                 ' trough. Both its start (type 10) and its last cell (type 11) are
                                 ' kept as a pair.
                                 oList.Add(startPoint)
-                                oList.Add(New clsXYcon(i - 1, 0, lastLine(i - 1), currLine(i - 1), 11))
+                                oList.Add(New clsXYcon(i - 1, 0, distLine(i - 1), allocLine(i - 1), 11))
                                 startPoint = Nothing
                             End If
                             iGetLast = 1
                     End Select
-                ElseIf lastLine(i) = lastLine(i - 1) Then
+                ElseIf distLine(i) = distLine(i - 1) Then
                     Select Case iGetLast
                         Case -1
                             'don't make it the NODE just yet, we don't know if it will be an EDGE candidate or not
-                            startPoint = New clsXYcon(i - 1, 0, lastLine(i - 1), currLine(i - 1), 10)
+                            startPoint = New clsXYcon(i - 1, 0, distLine(i - 1), allocLine(i - 1), 10)
                             iGetLast = 0
                         Case 1
                             iGetLast = 0
                     End Select
                 End If
                 'kill the startPoint node if values do not match
-                If currLine(i) <> currLine(i - 1) Then
+                If allocLine(i) <> allocLine(i - 1) Then
                     ' A pending run only stands while the allocation value is unchanged. Any
                     ' change in allocRaster along the run drops it.
                     If Not startPoint Is Nothing Then
@@ -141,13 +141,13 @@ Partial Friend Module RasterAlgorithms
             Next i
 
             'now check the last column
-            lTest = RasterFileTools.ETR_RedimSingle(lastLine, 1, lLBound)
-            lTest = RasterFileTools.ETR_RedimSingle(currLine, 1, lLBound)
-            ' On the right column x stays m - 1 and i is the row.
-            lTest = distRaster.readBlock(m - 1, 0, 1, lLBound, lastLine)
-            lTest = allocRaster.readBlock(m - 1, 0, 1, lLBound, currLine)
-            For i = 1 To lLBound - 2
-                If lastLine(i) < lastLine(i - 1) Then
+            lTest = RasterFileTools.ETR_RedimSingle(distLine, 1, nRows)
+            lTest = RasterFileTools.ETR_RedimSingle(allocLine, 1, nRows)
+            ' On the right column x stays nCols - 1 and i is the row.
+            lTest = distRaster.readBlock(nCols - 1, 0, 1, nRows, distLine)
+            lTest = allocRaster.readBlock(nCols - 1, 0, 1, nRows, allocLine)
+            For i = 1 To nRows - 2
+                If distLine(i) < distLine(i - 1) Then
                     Select Case iGetLast
                         Case 1
                             iGetLast = -1
@@ -158,46 +158,46 @@ Partial Friend Module RasterAlgorithms
                             iGetLast = -1
                     End Select
                     'now add another clsXYcon NODE as an END to any EDGE found
-                ElseIf lastLine(i) > lastLine(i - 1) Then
+                ElseIf distLine(i) > distLine(i - 1) Then
                     Select Case iGetLast
                         Case -1
-                            oList.Add(New clsXYcon(m - 1, i - 1, lastLine(i - 1), currLine(i - 1), 1))
+                            oList.Add(New clsXYcon(nCols - 1, i - 1, distLine(i - 1), allocLine(i - 1), 1))
                             iGetLast = 1
                         Case 0
                             If Not startPoint Is Nothing Then
                                 oList.Add(startPoint)
-                                oList.Add(New clsXYcon(m - 1, i - 1, lastLine(i - 1), currLine(i - 1), 11))
+                                oList.Add(New clsXYcon(nCols - 1, i - 1, distLine(i - 1), allocLine(i - 1), 11))
                                 startPoint = Nothing
                             End If
                             iGetLast = 1
                     End Select
-                ElseIf lastLine(i) = lastLine(i - 1) Then
+                ElseIf distLine(i) = distLine(i - 1) Then
                     Select Case iGetLast
                         Case -1
                             'don't make it the NODE just yet, we don't know if it will be an EDGE candidate or not
-                            startPoint = New clsXYcon(m - 1, i - 1, lastLine(i - 1), currLine(i - 1), 10)
+                            startPoint = New clsXYcon(nCols - 1, i - 1, distLine(i - 1), allocLine(i - 1), 10)
                             iGetLast = 0
                         Case 1
                             iGetLast = 0
                     End Select
                 End If
                 'kill the startPoint node if values do not match
-                If currLine(i) <> currLine(i - 1) Then
+                If allocLine(i) <> allocLine(i - 1) Then
                     If Not startPoint Is Nothing Then
                         startPoint = Nothing
                     End If
                 End If
             Next i
 
-            lTest = RasterFileTools.ETR_RedimSingle(lastLine, m, 1)
-            lTest = RasterFileTools.ETR_RedimSingle(currLine, m, 1)
-            lTest = distRaster.readBlock(0, lLBound - 1, m, 1, lastLine)
-            lTest = allocRaster.readBlock(0, lLBound - 1, m, 1, currLine)
+            lTest = RasterFileTools.ETR_RedimSingle(distLine, nCols, 1)
+            lTest = RasterFileTools.ETR_RedimSingle(allocLine, nCols, 1)
+            lTest = distRaster.readBlock(0, nRows - 1, nCols, 1, distLine)
+            lTest = allocRaster.readBlock(0, nRows - 1, nCols, 1, allocLine)
             'the last row is walked backwards, comparing each value with the one after it
-            For i = m - 2 To 1 Step -1
-                ' The walk goes right to left here, so lastLine(i) is compared with lastLine(i +
+            For i = nCols - 2 To 1 Step -1
+                ' The walk goes right to left here, so distLine(i) is compared with distLine(i +
                 ' 1). Node coordinates use i + 1, the earlier cell in walk order.
-                If lastLine(i) < lastLine(i + 1) Then
+                If distLine(i) < distLine(i + 1) Then
                     Select Case iGetLast
                         Case 1
                             iGetLast = -1
@@ -208,50 +208,50 @@ Partial Friend Module RasterAlgorithms
                             iGetLast = -1
                     End Select
                     'now add another clsXYcon NODE as an END to any EDGE found
-                ElseIf lastLine(i) > lastLine(i + 1) Then
+                ElseIf distLine(i) > distLine(i + 1) Then
                     Select Case iGetLast
                         Case -1
-                            oList.Add(New clsXYcon(i + 1, lLBound - 1, lastLine(i + 1), currLine(i + 1), 1))
+                            oList.Add(New clsXYcon(i + 1, nRows - 1, distLine(i + 1), allocLine(i + 1), 1))
                             iGetLast = 1
                         Case 0
                             If Not startPoint Is Nothing Then
                                 oList.Add(startPoint)
-                                oList.Add(New clsXYcon(i + 1, lLBound - 1, lastLine(i + 1), currLine(i + 1), 11))
+                                oList.Add(New clsXYcon(i + 1, nRows - 1, distLine(i + 1), allocLine(i + 1), 11))
                                 startPoint = Nothing
                             End If
                             iGetLast = 1
                     End Select
-                ElseIf lastLine(i) = lastLine(i + 1) Then
+                ElseIf distLine(i) = distLine(i + 1) Then
                     Select Case iGetLast
                         Case -1
                             'don't make it the NODE just yet, we don't know if it will be an EDGE candidate or not
-                            startPoint = New clsXYcon(i + 1, lLBound - 1, lastLine(i + 1), currLine(i + 1), 10)
+                            startPoint = New clsXYcon(i + 1, nRows - 1, distLine(i + 1), allocLine(i + 1), 10)
                             iGetLast = 0
                         Case 1
                             iGetLast = 0
                     End Select
                 End If
                 'kill the startPoint node if values do not match
-                If currLine(i) <> currLine(i + 1) Then
+                If allocLine(i) <> allocLine(i + 1) Then
                     If Not startPoint Is Nothing Then
                         startPoint = Nothing
                     End If
                 End If
             Next i
 
-            lTest = RasterFileTools.ETR_RedimSingle(lastLine, 1, lLBound)
-            lTest = RasterFileTools.ETR_RedimSingle(currLine, 1, lLBound)
+            lTest = RasterFileTools.ETR_RedimSingle(distLine, 1, nRows)
+            lTest = RasterFileTools.ETR_RedimSingle(allocLine, 1, nRows)
             ' The bottom-left corner is always added as a type -4 node. The final loop ignores
             ' type -4, so it only takes part in duplicate removal, where it can still displace a
             ' node that projects to the same cell.
-            lTest = distRaster.readBlock(0, 0, 1, lLBound, lastLine)
-            lTest = allocRaster.readBlock(0, 0, 1, lLBound, currLine)
+            lTest = distRaster.readBlock(0, 0, 1, nRows, distLine)
+            lTest = allocRaster.readBlock(0, 0, 1, nRows, allocLine)
             'first of the last row, the last one is just considered an EDGE, able to key off the last node from the above block
-            oList.Add(New clsXYcon(0, lLBound - 1, lastLine(lLBound - 1), currLine(lLBound - 1), -4))
+            oList.Add(New clsXYcon(0, nRows - 1, distLine(nRows - 1), allocLine(nRows - 1), -4))
             'now move along any NODES in between as EDGES or CONCAVES but not on to NODES
             'and roll back the last NODE encountered
-            For i = lLBound - 2 To 1 Step -1
-                If lastLine(i) < lastLine(i + 1) Then
+            For i = nRows - 2 To 1 Step -1
+                If distLine(i) < distLine(i + 1) Then
                     Select Case iGetLast
                         Case 1
                             iGetLast = -1
@@ -261,30 +261,30 @@ Partial Friend Module RasterAlgorithms
                             End If
                             iGetLast = -1
                     End Select
-                ElseIf lastLine(i) > lastLine(i + 1) Then
+                ElseIf distLine(i) > distLine(i + 1) Then
                     Select Case iGetLast
                         Case -1
-                            oList.Add(New clsXYcon(0, i + 1, lastLine(i + 1), currLine(i + 1), 1))
+                            oList.Add(New clsXYcon(0, i + 1, distLine(i + 1), allocLine(i + 1), 1))
                             iGetLast = 1
                         Case 0
                             If Not startPoint Is Nothing Then
                                 oList.Add(startPoint)
-                                oList.Add(New clsXYcon(0, i + 1, lastLine(i + 1), currLine(i + 1), 11))
+                                oList.Add(New clsXYcon(0, i + 1, distLine(i + 1), allocLine(i + 1), 11))
                                 startPoint = Nothing
                             End If
                             iGetLast = 1
                     End Select
-                ElseIf lastLine(i) = lastLine(i + 1) Then
+                ElseIf distLine(i) = distLine(i + 1) Then
                     If iGetLast = -1 Then
                         'don't make it the NODE just yet, we don't know if it will be an EDGE candidate or not
-                        startPoint = New clsXYcon(0, i + 1, lastLine(i + 1), currLine(i + 1), 10)
+                        startPoint = New clsXYcon(0, i + 1, distLine(i + 1), allocLine(i + 1), 10)
                         iGetLast = 0
                     ElseIf iGetLast = 1 Then
                         iGetLast = 0
                     End If
                 End If
                 'kill the startPoint node if values do not match
-                If currLine(i) <> currLine(i + 1) Then
+                If allocLine(i) <> allocLine(i + 1) Then
                     If Not startPoint Is Nothing Then
                         startPoint = Nothing
                     End If
@@ -296,20 +296,20 @@ Partial Friend Module RasterAlgorithms
             oDict = New Dictionary(Of Integer, Integer)
             ' Each node is projected inward by its distance in whole cells, CInt(d / cellsize),
             ' which rounds halves to even. For example, a top-row node at x = 5 with d = 30 and
-            ' cellsize 10 maps to row 3, index 5 + 3 * m. Nodes landing on the same cell compete:
+            ' cellsize 10 maps to row 3, index 5 + 3 * nCols. Nodes landing on the same cell compete:
             ' the smaller d survives, on a tie the later node wins, and the loser is tagged -9.
             For t = 0 To oList.Count - 1
                 Dim oTmp1 As clsXYcon = oList.Item(t)
                 If oTmp1.y = 0 Then
-                    index = oTmp1.x + (CInt(oTmp1.d / cellsize) * m)
-                ElseIf oTmp1.y = lLBound - 1 Then
-                    ' Bottom-row nodes project upward, to row lLBound - CInt(d / cellsize).
-                    index = oTmp1.x + ((lLBound - CInt(oTmp1.d / cellsize)) * m)
+                    index = oTmp1.x + (CInt(oTmp1.d / cellsize) * nCols)
+                ElseIf oTmp1.y = nRows - 1 Then
+                    ' Bottom-row nodes project upward, to row nRows - CInt(d / cellsize).
+                    index = oTmp1.x + ((nRows - CInt(oTmp1.d / cellsize)) * nCols)
                 Else
-                    If oTmp1.x = m - 1 Then
-                        index = (oTmp1.x - CInt(oTmp1.d / cellsize)) + (oTmp1.y * m)
+                    If oTmp1.x = nCols - 1 Then
+                        index = (oTmp1.x - CInt(oTmp1.d / cellsize)) + (oTmp1.y * nCols)
                     ElseIf oTmp1.x = 0 Then
-                        index = (oTmp1.x + CInt(oTmp1.d / cellsize)) + (oTmp1.y * m)
+                        index = (oTmp1.x + CInt(oTmp1.d / cellsize)) + (oTmp1.y * nCols)
                     End If
                 End If
 
