@@ -48,8 +48,8 @@ Namespace Hydrology
             '*****************************************************
 
             Dim bSuccess As Boolean
-            Dim soiBand(0) As Single
-            Dim soiTemp(0) As Single
+            Dim gridDistance(0) As Single
+            Dim gridCost(0) As Single
             Dim lyrType As wkbGeometryType
             Dim dNodata, dNodataCost As Double
             Dim iWidth, iHeight As Integer
@@ -66,16 +66,15 @@ Namespace Hydrology
 
                 ' The full-grid arrays are tried first. If either sizing call returns False, or
                 ' the read below returns False, the work goes to the disk-based branch instead.
-                bSuccess = RasterFileTools.ETR_RedimSingle(soiBand, iWidth, iHeight)
+                bSuccess = RasterFileTools.ETR_RedimSingle(gridDistance, iWidth, iHeight)
                 If (bSuccess = True) Then
-                    bSuccess = RasterFileTools.ETR_RedimSingle(soiTemp, iWidth, iHeight)
+                    bSuccess = RasterFileTools.ETR_RedimSingle(gridCost, iWidth, iHeight)
                     If (bSuccess = True) Then
-                        ' soiTemp holds the cost grid and soiBand the distance grid.
-                        bSuccess = costRaster.readBlock(0, 0, iWidth, iHeight, soiTemp)
+                        bSuccess = costRaster.readBlock(0, 0, iWidth, iHeight, gridCost)
                         ' The distance grid is read only when the cost read succeeded, so the
                         ' branch below follows the first read that fails.
                         If (bSuccess = True) Then
-                            bSuccess = outRaster.readBlock(0, 0, iWidth, iHeight, soiBand)
+                            bSuccess = outRaster.readBlock(0, 0, iWidth, iHeight, gridDistance)
                         End If
                     End If
                 End If
@@ -90,36 +89,36 @@ Namespace Hydrology
                         ' A null or empty result leaves the grids unseeded. The solve below still
                         ' runs and spreads only values that outRaster already held.
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
-                            bSuccess = ETR_CostDistGrid(pD1, soiBand, Nothing, soiTemp, iWidth, dNodataCost)
+                            bSuccess = ETR_CostDistGrid(pD1, gridDistance, Nothing, gridCost, iWidth, dNodataCost)
                         End If
                     ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = wkbGeometryType.wkbLineString25D) Then
                         pD1 = VectorRasterizer.ETR_PolylinesToCells(inLayer.hLayer, outRaster, inLayer.valueField, False, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
-                            bSuccess = ETR_CostDistGrid(pD1, soiBand, Nothing, soiTemp, iWidth, dNodataCost)
+                            bSuccess = ETR_CostDistGrid(pD1, gridDistance, Nothing, gridCost, iWidth, dNodataCost)
                         End If
                     ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = wkbGeometryType.wkbPolygon25D) Then
                         pD2 = VectorRasterizer.ETR_PolygonsToRanges(inLayer.hLayer, outRaster, inLayer.valueField, frmProg)
                         If (pD2.Count > 0) Then
-                            bSuccess = ETR_CostDistPRanges(pD2, soiBand, soiTemp, iWidth, dNodataCost, True)
+                            bSuccess = ETR_CostDistPRanges(pD2, gridDistance, gridCost, iWidth, dNodataCost, True)
                         End If
                     End If
 
                     ' The solve runs even when the layer type matched none of the three branches
                     ' or gave no sources. Its result replaces any seeding result.
-                    bSuccess = ETR_CostDistanceR(soiBand, soiTemp, dNodata, dNodataCost, iWidth, iHeight, _
+                    bSuccess = ETR_CostDistanceR(gridDistance, gridCost, dNodata, dNodataCost, iWidth, iHeight, _
                                                  outRaster.cellSize, dMaxCost, frmProg)
                     If (bSuccess = True) Then
                         ' The cost grid is released before the write, so only the distance grid is
                         ' held while writing.
-                        soiTemp = Nothing
-                        bSuccess = outRaster.WriteFloatBlock(soiBand)
+                        gridCost = Nothing
+                        bSuccess = outRaster.WriteFloatBlock(gridDistance)
                     End If
 
                 Else
                     ' Shrinking both arrays to one element drops any full-size grid already
                     ' allocated before the disk branch starts.
-                    ReDim soiBand(0)
-                    ReDim soiTemp(0)
+                    ReDim gridDistance(0)
+                    ReDim gridCost(0)
 
                     If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         pD1 = VectorRasterizer.ETR_PointsToCells(inLayer.hLayer, outRaster, inLayer.valueField, frmProg)
@@ -888,8 +887,8 @@ Namespace Hydrology
             ' the allocation grid and receive the result. The distance grid is working data only
             ' and is not written out by the in-memory branch. costRaster must match allocRaster in
             ' size and layout.
-            Dim soiBand(0) As Single
-            Dim soiWeight(0) As Single
+            Dim gridCost(0) As Single
+            Dim gridDistance(0) As Single
             Dim iAllocTemp(0) As Integer
             Dim iWidth, iHeight As Integer
             Dim dNodata, dNodataAlloc, dNodataCost, cSize As Double
@@ -919,14 +918,14 @@ Namespace Hydrology
                 lyrType = inLayer.geometryType
 
                 'Make the redimensions
-                bSuccess = RasterFileTools.ETR_RedimSingle(soiWeight, iWidth, iHeight)
+                bSuccess = RasterFileTools.ETR_RedimSingle(gridDistance, iWidth, iHeight)
                 If (bSuccess = True) Then
-                    bSuccess = RasterFileTools.ETR_RedimSingle(soiBand, iWidth, iHeight)
+                    bSuccess = RasterFileTools.ETR_RedimSingle(gridCost, iWidth, iHeight)
                     If (bSuccess = True) Then
                         bSuccess = RasterFileTools.ETR_RedimInteger(iAllocTemp, iWidth, iHeight)
                         If (bSuccess = True) Then
                             'Read the cost and allocation rasters
-                            bSuccess = costRaster.readBlock(0, 0, iWidth, iHeight, soiBand)
+                            bSuccess = costRaster.readBlock(0, 0, iWidth, iHeight, gridCost)
                             ' The allocation grid is read, and the distance grid is then filled
                             ' with dNodata, so no cell has a distance until the seeding helper
                             ' writes one. The branch follows the first of these calls that
@@ -937,7 +936,7 @@ Namespace Hydrology
 
                             'Initialize the distance raster
                             If (bSuccess = True) Then
-                                bSuccess = RasterFileTools.ETR_InitSingle(soiWeight, dNodata)
+                                bSuccess = RasterFileTools.ETR_InitSingle(gridDistance, dNodata)
                             End If
                         End If
                     End If
@@ -950,42 +949,42 @@ Namespace Hydrology
                     If (lyrType = wkbGeometryType.wkbPoint) Or (lyrType = wkbGeometryType.wkbPoint25D) Then
                         pD1 = VectorRasterizer.ETR_PointsToCells(inLayer.hLayer, allocRaster, inLayer.valueField, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
-                            bSuccess = ETR_CostDistGrid(pD1, soiWeight, iAllocTemp, soiBand, iWidth, dNodataCost)
+                            bSuccess = ETR_CostDistGrid(pD1, gridDistance, iAllocTemp, gridCost, iWidth, dNodataCost)
                         End If
 
                     ElseIf (lyrType = wkbGeometryType.wkbLineString) Or (lyrType = wkbGeometryType.wkbLineString25D) Then
                         pD1 = VectorRasterizer.ETR_PolylinesToCells(inLayer.hLayer, allocRaster, inLayer.valueField, False, frmProg)
                         If Not (pD1 Is Nothing) AndAlso (pD1.Length > 0) Then
-                            bSuccess = ETR_CostDistGrid(pD1, soiWeight, iAllocTemp, soiBand, iWidth, dNodataCost)
+                            bSuccess = ETR_CostDistGrid(pD1, gridDistance, iAllocTemp, gridCost, iWidth, dNodataCost)
                         End If
 
                     ElseIf (lyrType = wkbGeometryType.wkbPolygon) Or (lyrType = wkbGeometryType.wkbPolygon25D) Then
                         pD2 = VectorRasterizer.ETR_PolygonsToRanges(inLayer.hLayer, allocRaster, inLayer.valueField, frmProg)
                         If (pD2.Count > 0) Then
-                            bSuccess = ETR_CostDistPRanges(pD2, soiWeight, soiBand, iWidth, dNodataCost, True)
+                            bSuccess = ETR_CostDistPRanges(pD2, gridDistance, gridCost, iWidth, dNodataCost, True)
                         End If
                     End If
 
                     'Run cost allocation distance algorithm
-                    bSuccess = ETR_CostAllocR(soiWeight, soiBand, iAllocTemp, dNodata, dNodataCost, iWidth, iHeight, _
+                    bSuccess = ETR_CostAllocR(gridDistance, gridCost, iAllocTemp, dNodata, dNodataCost, iWidth, iHeight, _
                                               cSize, dMaxCost, frmProg)
 
                     'Did it succeed
                     If (bSuccess = True) Then
                         'Release memory
-                        soiBand = Nothing
+                        gridCost = Nothing
                         ' The distance grid is dropped here; only the allocation grid is written.
-                        soiWeight = Nothing
+                        gridDistance = Nothing
 
                         'Write changes to its disk
                         bSuccess = allocRaster.WriteIntBlock(iAllocTemp)
                     End If
                 Else
                     'Use a temporary distance raster and calculate the allocation incrementally
-                    ReDim soiWeight(0)
+                    ReDim gridDistance(0)
                     ' Drops any full-size grid already allocated before the temporary raster is
                     ' created.
-                    ReDim soiBand(0)
+                    ReDim gridCost(0)
 
                     strPath = LogWriter.ETR_TempFolderPath()
                     strFName = RasterFileTools.ETR_GetTempRasterName("IDT", String.Empty)
@@ -1698,8 +1697,8 @@ Namespace Hydrology
             ' nothing blocks a path and only dMaxCost limits spreading. Only point layers are
             ' accepted; any other type logs an error and returns False. outRaster's contents are
             ' the starting distances.
-            Dim soiBand(0) As Single
-            Dim soiDist(0) As Single
+            Dim gridDistance(0) As Single
+            Dim gridCost(0) As Single
             Dim iWidth, iHeight As Integer
             Dim dNodata As Double
             Dim lyrType As wkbGeometryType
@@ -1726,14 +1725,13 @@ Namespace Hydrology
                 lyrType = inLayer.geometryType
 
                 'Make the redimensions
-                bSuccess = RasterFileTools.ETR_RedimSingle(soiBand, iWidth, iHeight)
+                bSuccess = RasterFileTools.ETR_RedimSingle(gridDistance, iWidth, iHeight)
                 If (bSuccess = True) Then
-                    ' soiDist is passed below as gridCost and holds the cost carried from each
-                    ' source.
-                    bSuccess = RasterFileTools.ETR_RedimSingle(soiDist, iWidth, iHeight)
+                    ' gridCost holds the cost carried from each source.
+                    bSuccess = RasterFileTools.ETR_RedimSingle(gridCost, iWidth, iHeight)
                     If (bSuccess = True) Then
                         'Read the existing source layer
-                        bSuccess = outRaster.readBlock(0, 0, iWidth, iHeight, soiBand)
+                        bSuccess = outRaster.readBlock(0, 0, iWidth, iHeight, gridDistance)
                     End If
                 End If
 
@@ -1749,7 +1747,7 @@ Namespace Hydrology
                         If Not (tmpXYZ Is Nothing) AndAlso (tmpXYZ.Length > 0) Then
                             ' This entry point has no allocation grid.
                             iAllocTemp = Nothing
-                            bSuccess = ETR_CostDistGridT(tmpXYZ, soiBand, iAllocTemp, soiDist, iWidth, dNodata)
+                            bSuccess = ETR_CostDistGridT(tmpXYZ, gridDistance, iAllocTemp, gridCost, iWidth, dNodata)
                         End If
                     Else
                         'Error, point based source raster
@@ -1761,22 +1759,22 @@ Namespace Hydrology
                     End If
 
                     'Run cost-distance algorithm
-                    bSuccess = ETR_CostDistanceS(soiBand, soiDist, dNodata, iWidth, iHeight, outRaster.cellSize, dMaxCost, frmProg)
+                    bSuccess = ETR_CostDistanceS(gridDistance, gridCost, dNodata, iWidth, iHeight, outRaster.cellSize, dMaxCost, frmProg)
 
                     'Did it succeed
                     If (bSuccess = True) Then
                         ' Only the distance grid is written; the carried cost grid is dropped.
-                        soiDist = Nothing
+                        gridCost = Nothing
 
                         'Write changes to its disk
-                        bSuccess = outRaster.WriteFloatBlock(soiBand)
+                        bSuccess = outRaster.WriteFloatBlock(gridDistance)
                     End If
                 Else
                     'If it doesn't exist, create a copy of the output raster and calculate the incremental source
-                    ReDim soiBand(0)
+                    ReDim gridDistance(0)
                     ' Drops any full-size grid already allocated before the temporary raster is
                     ' created.
-                    ReDim soiDist(0)
+                    ReDim gridCost(0)
 
                     strPath = LogWriter.ETR_TempFolderPath()
                     strFName = RasterFileTools.ETR_GetTempRasterName("IDT", "")
@@ -2409,8 +2407,8 @@ Namespace Hydrology
             '*****************************************************
 
             Dim bSuccess As Boolean
-            Dim soiBand(0) As Single
-            Dim soiWeight(0) As Single
+            Dim gridCost(0) As Single
+            Dim gridDistance(0) As Single
             Dim iAllocTemp(0) As Integer
             Dim iWidth, iHeight As Integer
             Dim dNodata, dNodataAlloc, cSize As Double
@@ -2447,9 +2445,9 @@ Namespace Hydrology
                 lyrType = inLayer.geometryType
 
                 'Make the redimensions
-                bSuccess = RasterFileTools.ETR_RedimSingle(soiWeight, iWidth, iHeight)
+                bSuccess = RasterFileTools.ETR_RedimSingle(gridDistance, iWidth, iHeight)
                 If (bSuccess = True) Then
-                    bSuccess = RasterFileTools.ETR_RedimSingle(soiBand, iWidth, iHeight)
+                    bSuccess = RasterFileTools.ETR_RedimSingle(gridCost, iWidth, iHeight)
                     If (bSuccess = True) Then
                         bSuccess = RasterFileTools.ETR_RedimInteger(iAllocTemp, iWidth, iHeight)
                         If (bSuccess = True) Then
@@ -2458,7 +2456,7 @@ Namespace Hydrology
 
                             'Initialize the distance raster
                             If (bSuccess = True) Then
-                                bSuccess = RasterFileTools.ETR_InitSingle(soiWeight, dNodata)
+                                bSuccess = RasterFileTools.ETR_InitSingle(gridDistance, dNodata)
                             End If
                         End If
                     End If
@@ -2471,7 +2469,7 @@ Namespace Hydrology
                         ' an allocation value and a weight.
                         tmpXYZ = VectorRasterizer.ETR_PointsToCellsW(inLayer.hLayer, allocRaster, inLayer.valueField, sWeightField)
                         If Not (tmpXYZ Is Nothing) AndAlso (tmpXYZ.Length > 0) Then
-                            bSuccess = ETR_CostDistGridT(tmpXYZ, soiWeight, iAllocTemp, soiBand, iWidth, dNodataCost)
+                            bSuccess = ETR_CostDistGridT(tmpXYZ, gridDistance, iAllocTemp, gridCost, iWidth, dNodataCost)
                         End If
                     Else
                         'Error, point based source raster
@@ -2483,22 +2481,22 @@ Namespace Hydrology
                     End If
 
                     'Run cost allocation distance algorithm
-                    bSuccess = ETR_CostAllocS(iAllocTemp, soiWeight, soiBand, dNodata, iWidth, iHeight, _
+                    bSuccess = ETR_CostAllocS(iAllocTemp, gridDistance, gridCost, dNodata, iWidth, iHeight, _
                                               cSize, dMaxCost, frmProg)
 
                     'Did it succeed
                     If (bSuccess = True) Then
                         'Release memory
-                        soiBand = Nothing
-                        soiWeight = Nothing
+                        gridCost = Nothing
+                        gridDistance = Nothing
 
                         'Write changes to its disk
                         bSuccess = allocRaster.WriteIntBlock(iAllocTemp)
                     End If
                 Else
                     'If it doesn't exist, create temporary rasters and calculate the incremental source
-                    ReDim soiWeight(0)
-                    ReDim soiBand(0)
+                    ReDim gridDistance(0)
+                    ReDim gridCost(0)
                     ReDim iAllocTemp(0)
 
                     'Create the temporary rasters
