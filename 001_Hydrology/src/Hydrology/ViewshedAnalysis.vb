@@ -684,23 +684,23 @@ Module ViewshedAnalysis
     ''' drop, and dRadio scales the radius. On an exception it logs and returns 0.
     ''' </summary>
     Public Function EarthCurv2(ByVal dDist As Double, ByVal MetersPerUnit As Double, Optional ByVal dRefraction As Double = 0, Optional ByVal dRadio As Double = 1) As Double
-        ' 'earth' radius
-        Dim sngR As Double
+        ' twice the 'earth' radius, the 2R below
+        Dim dTwiceRadius As Double
 
         ' compensation value
-        Dim sngZ As Double
+        Dim dDrop As Double
 
         Try
             ' A zero MetersPerUnit or dRadio gives infinity or NaN rather than reaching the Catch,
             ' because Double division does not throw.
-            sngR = 6370000 * 2 * MetersPerUnit
-            sngR = sngR * dRadio
+            dTwiceRadius = 6370000 * 2 * MetersPerUnit
+            dTwiceRadius = dTwiceRadius * dRadio
 
             ' Drop = (1 - k) * d^2 / (2R). For d = 1000, k = 0.13 and both multipliers at 1: 0.87
             ' * 1,000,000 / 12,740,000 = 0.068.
-            sngZ = (1 - dRefraction) * dDist * dDist / sngR
+            dDrop = (1 - dRefraction) * dDist * dDist / dTwiceRadius
 
-            EarthCurv2 = sngZ
+            EarthCurv2 = dDrop
         Catch ex As Exception
             LogWriter.ETR_WriteLogEntry(ex.Message, EmbeddedResources.fa(15578), False)
             EarthCurv2 = 0
