@@ -743,7 +743,7 @@ FinishUp:
         Dim inData(0) As Single
         Dim outData(0) As Single
         Dim iPos As Integer
-        Dim iDepth As Single
+        Dim fMajority As Single
         Dim iMax As Integer
         Dim iStep As Integer = 1
         Dim iProg As Integer = 0
@@ -786,9 +786,9 @@ FinishUp:
                 End If
 
                 For i = 0 To numX - 1
-                    iDepth = RasterCellOps.ETR_CellMajority(i, j, inData, numX, numY, cellSize, noData, noDataOut)
+                    fMajority = RasterCellOps.ETR_CellMajority(i, j, inData, numX, numY, cellSize, noData, noDataOut)
                     iPos = i + j * numX
-                    outData(iPos) = iDepth
+                    outData(iPos) = fMajority
                 Next
                 lastVal = lastVal + 1
             Next
@@ -853,9 +853,9 @@ UseSlow:
 
                 For j = 0 To blockSize - 1
                     For i = 0 To numX - 1
-                        iDepth = RasterCellOps.ETR_CellMajority(i, j + offSet, inData, numX, countRows, cellSize, noData, noDataOut)
+                        fMajority = RasterCellOps.ETR_CellMajority(i, j + offSet, inData, numX, countRows, cellSize, noData, noDataOut)
                         iPos = i + j * numX
-                        outData(iPos) = iDepth
+                        outData(iPos) = fMajority
                     Next
                 Next
                 bRes = outRaster.writeBlock(0, minJ, numX, blockSize, outData)
