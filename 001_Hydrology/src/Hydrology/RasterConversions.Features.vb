@@ -1876,7 +1876,7 @@ Partial Module RasterConversions
             bSuccess = pCostRast.ApplyMaskFrom(outRaster, 0.0F)
 
             Dim pMidCells() As SamplePoint
-            pMidCells = ETR_IMC(pCellCL, pCostRast, frmProg)
+            pMidCells = ETR_MidContourCells(pCellCL, pCostRast, frmProg)
             If pMidCells Is Nothing Then
                 Return False
             ElseIf pMidCells.Length = 0 Then

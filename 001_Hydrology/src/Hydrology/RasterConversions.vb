@@ -133,7 +133,7 @@ Partial Module RasterConversions
     ''' neighbour of another allocation value in allocRaster. Each gets the mean of its own and that
     ''' neighbour's value, the height half way between the two contours.
     ''' </summary>
-    Public Function ETR_IMC(ByRef allocRaster As clsRaster, ByRef maskRaster As clsRaster, ByRef frmProg As frmRun) As SamplePoint()
+    Public Function ETR_MidContourCells(ByRef allocRaster As clsRaster, ByRef maskRaster As clsRaster, ByRef frmProg As frmRun) As SamplePoint()
         Dim nX As Integer = allocRaster.sizeX, nY As Integer = allocRaster.sizeY
         Dim fAlloc(nX * nY - 1) As Single, fMask(nX * nY - 1) As Single
         If Not allocRaster.readBlock(0, 0, nX, nY, fAlloc) Or Not maskRaster.readBlock(0, 0, nX, nY, fMask) Then Return Nothing
