@@ -271,15 +271,15 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
 
                     If cMap.ContainsKey(currMapLayer) Then
                         Dim currLayerSource As String = m.Value
-                        Dim mVal As String = cMap(currMapLayer)
+                        Dim mapLayerSource As String = cMap(currMapLayer)
                         ' An unchanged source leaves the profile alone.
-                        If mVal = currLayerSource Then
+                        If mapLayerSource = currLayerSource Then
                             Continue For
                         Else
                             ' Same name with a different source means the layer now points at
                             ' other data, so its profile is dropped.
-                            Dim ck1 As Boolean = AppGlobals.ProfileForm.removeProfile(currMapLayer, True)
-                            If ck1 = True Then AppGlobals.ProfileForm.Activate()
+                            Dim bRemoved As Boolean = AppGlobals.ProfileForm.removeProfile(currMapLayer, True)
+                            If bRemoved = True Then AppGlobals.ProfileForm.Activate()
                             ' The label sits at the end of the loop body, so this simply moves on
                             ' to the next profile.
                             GoTo 100
@@ -291,92 +291,92 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
                             ' The first map layer with the same source supplies the new name. If
                             ' several layers share that source, dictionary order decides which one
                             ' is used.
-                            Dim ck1 As String = String.Empty
+                            Dim newLayerName As String = String.Empty
                             For Each nItems As KeyValuePair(Of String, String) In cMap
                                 If nItems.Value = m.Value Then
-                                    ck1 = nItems.Key
+                                    newLayerName = nItems.Key
                                     Exit For
                                 End If
                             Next
-                            If ck1 <> String.Empty Then
+                            If newLayerName <> String.Empty Then
                                 ' The item is looked up by its old name, which is still its key in
                                 ' ColProfiles.
-                                Dim resultTab As Object = AppGlobals.ProfileForm.cControl.ColProfiles.Item(m.Key)
-                                Dim CptProf As Profile
-                                Dim CpnProf As layerDef
-                                Dim cProf As profileSymbology
-                                If TypeOf (resultTab) Is Profile Then
-                                    CptProf = CType(resultTab, Profile)
-                                    CptProf.Name = ck1
+                                Dim profileItem As Object = AppGlobals.ProfileForm.cControl.ColProfiles.Item(m.Key)
+                                Dim renamedProfile As Profile
+                                Dim nameEntry As layerDef
+                                Dim symbology As profileSymbology
+                                If TypeOf (profileItem) Is Profile Then
+                                    renamedProfile = CType(profileItem, Profile)
+                                    renamedProfile.Name = newLayerName
                                     'Need to delete old profile from collection and add new-
                                     AppGlobals.ProfileForm.cControl.ColProfiles.Remove(m.Key)
                                     ' Setting Name does not change the collection key, so the item
                                     ' is removed and added again under the new name.
-                                    AppGlobals.ProfileForm.cControl.ColProfiles.Add(CptProf, CptProf.Name)
+                                    AppGlobals.ProfileForm.cControl.ColProfiles.Add(renamedProfile, renamedProfile.Name)
                                     ' colNames entries and ColSymbology keys also carry the layer
                                     ' name and must follow the rename; otherwise lookups by the
                                     ' new name would not find them.
-                                    For Each CpnProf In AppGlobals.ProfileForm.cControl.colNames
-                                        If CpnProf.pName = m.Key Then
-                                            CpnProf.pName = ck1
+                                    For Each nameEntry In AppGlobals.ProfileForm.cControl.colNames
+                                        If nameEntry.pName = m.Key Then
+                                            nameEntry.pName = newLayerName
                                         End If
                                     Next
                                     If AppGlobals.ProfileForm.cControl.ColSymbology.Contains(m.Key) = True Then
-                                        cProf = CType(AppGlobals.ProfileForm.cControl.ColSymbology(m.Key), profileSymbology)
-                                        cProf.Name = ck1
+                                        symbology = CType(AppGlobals.ProfileForm.cControl.ColSymbology(m.Key), profileSymbology)
+                                        symbology.Name = newLayerName
                                         AppGlobals.ProfileForm.cControl.ColSymbology.Remove(m.Key)
-                                        AppGlobals.ProfileForm.cControl.ColSymbology.Add(cProf, cProf.Name)
+                                        AppGlobals.ProfileForm.cControl.ColSymbology.Add(symbology, symbology.Name)
                                     End If
                                     ' Interpolated and point profiles record their surface by
                                     ' layer name. Only this Profile branch repoints them to the
                                     ' new name.
                                     For Each cObject In AppGlobals.ProfileForm.cControl.ColProfiles
                                         If TypeOf cObject Is pInter Then
-                                            Dim pInProf As pInter = CType(cObject, pInter)
-                                            If pInProf.Surface = m.Key Then pInProf.Surface = ck1
+                                            Dim interProfile As pInter = CType(cObject, pInter)
+                                            If interProfile.Surface = m.Key Then interProfile.Surface = newLayerName
                                         ElseIf TypeOf cObject Is pPoint Then
-                                            Dim pPProf As pPoint = CType(cObject, pPoint)
-                                            If pPProf.Surface = m.Key Then pPProf.Surface = ck1
+                                            Dim pointProfile As pPoint = CType(cObject, pPoint)
+                                            If pointProfile.Surface = m.Key Then pointProfile.Surface = newLayerName
                                         End If
                                     Next
                                     AppGlobals.ProfileForm.Activate()
-                                ElseIf TypeOf resultTab Is pInter Then
+                                ElseIf TypeOf profileItem Is pInter Then
                                     ' Same re-keying as the Profile branch, without the surface
                                     ' update.
-                                    Dim pProf As pInter = TryCast(resultTab, pInter)
-                                    pProf.Name = ck1
+                                    Dim pProf As pInter = TryCast(profileItem, pInter)
+                                    pProf.Name = newLayerName
                                     'Need to delete old profile from collection and add new-
                                     AppGlobals.ProfileForm.cControl.ColProfiles.Remove(m.Key)
                                     AppGlobals.ProfileForm.cControl.ColProfiles.Add(pProf, pProf.Name)
                                     For Each cNames As layerDef In AppGlobals.ProfileForm.cControl.colNames
                                         If cNames.pName = m.Key Then
-                                            cNames.pName = ck1
+                                            cNames.pName = newLayerName
                                         End If
                                     Next
                                     If AppGlobals.ProfileForm.cControl.ColSymbology.Contains(m.Key) = True Then
-                                        cProf = CType(AppGlobals.ProfileForm.cControl.ColSymbology(m.Key), profileSymbology)
-                                        cProf.Name = ck1
+                                        symbology = CType(AppGlobals.ProfileForm.cControl.ColSymbology(m.Key), profileSymbology)
+                                        symbology.Name = newLayerName
                                         AppGlobals.ProfileForm.cControl.ColSymbology.Remove(m.Key)
-                                        AppGlobals.ProfileForm.cControl.ColSymbology.Add(cProf, cProf.Name)
+                                        AppGlobals.ProfileForm.cControl.ColSymbology.Add(symbology, symbology.Name)
                                     End If
                                     AppGlobals.ProfileForm.Activate()
 
-                                ElseIf TypeOf (resultTab) Is pPoint Then
-                                    Dim pProf As pPoint = TryCast(resultTab, pPoint)
-                                    pProf.Name = ck1
+                                ElseIf TypeOf (profileItem) Is pPoint Then
+                                    Dim pProf As pPoint = TryCast(profileItem, pPoint)
+                                    pProf.Name = newLayerName
                                     'Need to delete old profile from collection and add new-
                                     AppGlobals.ProfileForm.cControl.ColProfiles.Remove(m.Key)
                                     AppGlobals.ProfileForm.cControl.ColProfiles.Add(pProf, pProf.Name)
                                     For Each cNames As layerDef In AppGlobals.ProfileForm.cControl.colNames
                                         If cNames.pName = m.Key Then
-                                            cNames.pName = ck1
+                                            cNames.pName = newLayerName
                                         End If
                                     Next
                                     If AppGlobals.ProfileForm.cControl.ColSymbology.Contains(m.Key) = True Then
-                                        cProf = CType(AppGlobals.ProfileForm.cControl.ColSymbology(m.Key), profileSymbology)
-                                        cProf.Name = ck1
+                                        symbology = CType(AppGlobals.ProfileForm.cControl.ColSymbology(m.Key), profileSymbology)
+                                        symbology.Name = newLayerName
                                         AppGlobals.ProfileForm.cControl.ColSymbology.Remove(m.Key)
-                                        AppGlobals.ProfileForm.cControl.ColSymbology.Add(cProf, cProf.Name)
+                                        AppGlobals.ProfileForm.cControl.ColSymbology.Add(symbology, symbology.Name)
                                     End If
                                     AppGlobals.ProfileForm.Activate()
                                 End If
@@ -385,8 +385,8 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
                         Else
                             ' No map layer has this source any more, so the profile is removed.
                             ' Activate refreshes the form only when a removal actually happened.
-                            Dim ck1 As Boolean = AppGlobals.ProfileForm.removeProfile(m.Key, True)
-                            If ck1 = True Then AppGlobals.ProfileForm.Activate()
+                            Dim bRemoved As Boolean = AppGlobals.ProfileForm.removeProfile(m.Key, True)
+                            If bRemoved = True Then AppGlobals.ProfileForm.Activate()
                         End If
 
                     End If
@@ -423,12 +423,12 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
             If TypeOf (Artifact) Is ILayer Then
                 If AppGlobals.ProfileForm IsNot Nothing AndAlso AppGlobals.ProfileForm.IsDisposed = False Then
 
-                    Dim ck1 As Boolean
-                    Dim resultTab As ILayer = CType(Artifact, ILayer)
-                    ck1 = AppGlobals.ProfileForm.removeProfile(resultTab.Name, True)
+                    Dim bRemoved As Boolean
+                    Dim deletedLayer As ILayer = CType(Artifact, ILayer)
+                    bRemoved = AppGlobals.ProfileForm.removeProfile(deletedLayer.Name, True)
 
 
-                    If ck1 = True Then AppGlobals.ProfileForm.Activate()
+                    If bRemoved = True Then AppGlobals.ProfileForm.Activate()
                 End If
             End If
 
