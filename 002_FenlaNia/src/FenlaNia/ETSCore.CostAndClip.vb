@@ -53,15 +53,15 @@ Partial Public Class ETSCore
 
             Dim sOutputWorkSpace As String = String.Empty
             Dim sOutputRaster As String = String.Empty
-            Dim sFileName As String = String.Empty
-            Dim bRF As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
 
-            ' bRF is set True when the output name is rejected. The original sOutRaster, not the
-            ' split-out workspace, raster or file name, is what gets passed to the tool.
-            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFileName, bRF, True)
+            ' bExists is set True when the output raster already exists. The original sOutRaster, not the
+            ' split-out workspace, raster name or format, is what gets passed to the tool.
+            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFormat, bExists, True)
             ' A rejected name skips the tool and leaves pNewRaster as Nothing. The call then falls
             ' through to the failure log below with sResult set to "ET_InValidateRasterName".
-            If bRF Then
+            If bExists Then
                 sResult = "ET_InValidateRasterName"
             Else
                 pNewRaster = ModuleFlags.ET_CostAllocationSource(inFeatureClass, sOutRaster, sIDField, sWeightField, _
@@ -130,11 +130,11 @@ Partial Public Class ETSCore
 
             Dim sOutputWorkSpace As String = String.Empty
             Dim sOutputRaster As String = String.Empty
-            Dim sFileName As String = String.Empty
-            Dim bRF As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
 
-            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFileName, bRF, True)
-            If bRF Then
+            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFormat, bExists, True)
+            If bExists Then
                 sResult = "ET_InValidateRasterName"
             Else
                 ' dCutOff defaults to 0 and is passed through as given, with no range check here.
@@ -200,11 +200,11 @@ Partial Public Class ETSCore
 
             Dim sOutputWorkSpace As String = String.Empty
             Dim sOutputRaster As String = String.Empty
-            Dim sFileName As String = String.Empty
-            Dim bRF As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
 
-            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFileName, bRF, True)
-            If bRF Then
+            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFormat, bExists, True)
+            If bExists Then
                 sResult = "ET_InValidateRasterName"
             Else
                 pNewRaster = ModuleFlags.ET_CostAllocationRaster(inFeatureClass, costRasterDataset, sOutRaster, sIDField, dCutOff, sResult)
@@ -267,11 +267,11 @@ Partial Public Class ETSCore
 
             Dim sOutputWorkSpace As String = String.Empty
             Dim sOutputRaster As String = String.Empty
-            Dim sFileName As String = String.Empty
-            Dim bRF As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
 
-            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFileName, bRF, True)
-            If bRF Then
+            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFormat, bExists, True)
+            If bExists Then
                 sResult = "ET_InValidateRasterName"
             Else
                 pNewRaster = ModuleFlags.ET_CostDistanceRaster(inFeatureClass, costRasterDataset, sOutRaster, dCutOff, sResult)
@@ -326,11 +326,11 @@ Partial Public Class ETSCore
 
             Dim sOutputWorkSpace As String = String.Empty
             Dim sOutputRaster As String = String.Empty
-            Dim sFileName As String = String.Empty
-            Dim bRF As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
 
-            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFileName, bRF, True)
-            If bRF Then
+            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFormat, bExists, True)
+            If bExists Then
                 sResult = "ET_InValidateRasterName"
             Else
                 pNewRaster = ModuleFlags.ET_ClipRasterWithEnvelope(inRasterDataset, sOutRaster, pExtent, sResult)
@@ -394,11 +394,11 @@ Partial Public Class ETSCore
 
             Dim sOutputWorkSpace As String = String.Empty
             Dim sOutputRaster As String = String.Empty
-            Dim sFileName As String = String.Empty
-            Dim bRF As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
 
-            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFileName, bRF, True)
-            If bRF Then
+            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFormat, bExists, True)
+            If bExists Then
                 sResult = "ET_InValidateRasterName"
             Else
                 ' The tool takes the feature class first and the raster second, which is the
@@ -462,11 +462,11 @@ Partial Public Class ETSCore
 
             Dim sOutputWorkSpace As String = String.Empty
             Dim sOutputRaster As String = String.Empty
-            Dim sFileName As String = String.Empty
-            Dim bRF As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
 
-            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFileName, bRF, True)
-            If bRF Then
+            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFormat, bExists, True)
+            If bExists Then
                 sResult = "ET_InValidateRasterName"
             Else
                 pNewRaster = ModuleFlags.ET_EraseRasterWithPolygons(inFeatureClass, inRasterDataset, sOutRaster, sResult)
@@ -533,11 +533,11 @@ Partial Public Class ETSCore
 
             Dim sOutputWorkSpace As String = String.Empty
             Dim sOutputRaster As String = String.Empty
-            Dim sFileName As String = String.Empty
-            Dim bRF As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
 
-            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFileName, bRF, True)
-            If bRF Then
+            Dim aValidOutputRaster As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutputWorkSpace, sOutputRaster, sFormat, bExists, True)
+            If bExists Then
                 sResult = "ET_InValidateRasterName"
             Else
                 ' The tool receives the side length, not the cell count.

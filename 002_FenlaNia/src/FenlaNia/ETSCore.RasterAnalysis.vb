@@ -66,14 +66,14 @@ Partial Public Class ETSCore
             'Check output raster
             Dim sWorkspace As String = String.Empty
             Dim sFileName As String = String.Empty
-            Dim sDataset As String = String.Empty
-            Dim bValid As Boolean = False
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
             ' The workspace, file and dataset names are filled through ByRef arguments. Only
-            ' bValid decides what happens next; the returned message is not read here.
-            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-            ' The task runs only when bValid comes back False. True sets the error text and leaves
+            ' bExists decides what happens next; the returned message is not read here.
+            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+            ' The task runs only when bExists comes back False. True sets the error text and leaves
             ' the output Nothing, so the Nothing branch below logs it.
-            If bValid = True Then
+            If bExists = True Then
                 sErrorMessage = EmbeddedResources.GetString(147667)
             Else
                 ' Nothing is passed for the second raster and dLevel is passed as the level, which
@@ -163,12 +163,12 @@ Partial Public Class ETSCore
         'Check output raster
         Dim sWorkspace As String = String.Empty
         Dim sFileName As String = String.Empty
-        Dim sDataset As String = String.Empty
-        Dim bValid As Boolean = False
-        ' Only bValid is read after this call. The output strings and the returned message are
+        Dim sFormat As String = String.Empty
+        Dim bExists As Boolean = False
+        ' Only bExists is read after this call. The output strings and the returned message are
         ' unused here.
-        Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-        If bValid = True Then
+        Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+        If bExists = True Then
             sErrorMessage = EmbeddedResources.GetString(147667)
         Else
             ' The second raster is passed in the slot VolumeOfRaster leaves as Nothing, and the
@@ -240,10 +240,10 @@ Partial Public Class ETSCore
             'Check output raster
             Dim sWorkspace As String = String.Empty
             Dim sFileName As String = String.Empty
-            Dim sDataset As String = String.Empty
-            Dim bValid As Boolean = False
-            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-            If bValid = True Then
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+            If bExists = True Then
                 sErrorMessage = EmbeddedResources.GetString(147667)
             Else
                 ' The option resource picks the curvature kind inside the shared call. Here it
@@ -306,10 +306,10 @@ Partial Public Class ETSCore
             'Check output raster
             Dim sWorkspace As String = String.Empty
             Dim sFileName As String = String.Empty
-            Dim sDataset As String = String.Empty
-            Dim bValid As Boolean = False
-            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-            If bValid = True Then
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+            If bExists = True Then
                 sErrorMessage = EmbeddedResources.GetString(147667)
             Else
                 ' Only this option resource differs from PlanCurvature and GeneralCurvature.
@@ -371,10 +371,10 @@ Partial Public Class ETSCore
             'Check output raster
             Dim sWorkspace As String = String.Empty
             Dim sFileName As String = String.Empty
-            Dim sDataset As String = String.Empty
-            Dim bValid As Boolean = False
-            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-            If bValid = True Then
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+            If bExists = True Then
                 sErrorMessage = EmbeddedResources.GetString(147667)
             Else
                 ' Only this option resource differs from PlanCurvature and ProfileCurvature.
@@ -441,10 +441,10 @@ Partial Public Class ETSCore
             'Check output raster
             Dim sWorkspace As String = String.Empty
             Dim sFileName As String = String.Empty
-            Dim sDataset As String = String.Empty
-            Dim bValid As Boolean = False
-            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-            If bValid = True Then
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+            If bExists = True Then
                 sErrorMessage = EmbeddedResources.GetString(147667)
             Else
                 ' The error text is filled by this call when it returns Nothing, and the failure
@@ -508,10 +508,10 @@ Partial Public Class ETSCore
             'Check output raster
             Dim sWorkspace As String = String.Empty
             Dim sFileName As String = String.Empty
-            Dim sDataset As String = String.Empty
-            Dim bValid As Boolean = False
-            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-            If bValid = True Then
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+            If bExists = True Then
                 sErrorMessage = EmbeddedResources.GetString(147667)
             Else
                 ' As with distance, the cell size goes through unchecked.
@@ -577,10 +577,10 @@ Partial Public Class ETSCore
             'Check output raster
             Dim sWorkspace As String = String.Empty
             Dim sFileName As String = String.Empty
-            Dim sDataset As String = String.Empty
-            Dim bValid As Boolean = False
-            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-            If bValid = True Then
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+            If bExists = True Then
                 sErrorMessage = EmbeddedResources.GetString(147667)
             Else
                 ' The callee takes the cell size before the ID field, the reverse of this method's
@@ -655,10 +655,10 @@ Partial Public Class ETSCore
             'Check output raster
             Dim sWorkspace As String = String.Empty
             Dim sFileName As String = String.Empty
-            Dim sDataset As String = String.Empty
-            Dim bValid As Boolean = False
-            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sDataset, bValid, True)
-            If bValid = True Then
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            Dim sMessage As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sWorkspace, sFileName, sFormat, bExists, True)
+            If bExists = True Then
                 sErrorMessage = EmbeddedResources.GetString(147667)
             Else
                 ' The argument order here is ID field, weight field, cell size, then cut-off. It

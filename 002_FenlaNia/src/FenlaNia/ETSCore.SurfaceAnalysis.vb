@@ -315,14 +315,14 @@ Line0:
             Dim pFolder As String = String.Empty
             Dim pRasterDatasetName As String = String.Empty
             Dim pExtension As String = String.Empty
-            Dim pIsValidRaster As Boolean = False
-            ' The folder, name and extension outputs are not read further. Only pIsValidRaster
+            Dim bExists As Boolean = False
+            ' The folder, name and extension outputs are not read further. Only bExists
             ' decides whether to go on.
-            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, pIsValidRaster, True)
+            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, bExists, True)
 
             ' A True flag is treated as an existing raster and refused with the same message as an
             ' existing feature class output. A False flag lets the worker create sOutRaster.
-            If (pIsValidRaster) Then
+            If (bExists) Then
                 sErrorMsg = EmbeddedResources.GetString(147667)
                 GoTo Line0
             End If
@@ -407,12 +407,12 @@ Line0:
             Dim pFolder As String = String.Empty
             Dim pRasterDatasetName As String = String.Empty
             Dim pExtension As String = String.Empty
-            Dim pIsValidRaster As Boolean = False
+            Dim bExists As Boolean = False
             ' As in RasterAspect, only the flag is used. True means the name already holds a
             ' raster, and the output is refused.
-            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, pIsValidRaster, True)
+            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, bExists, True)
 
-            If (pIsValidRaster) Then
+            If (bExists) Then
                 sErrorMsg = EmbeddedResources.GetString(147667)
                 GoTo Line0
             End If
@@ -499,12 +499,12 @@ Line0:
             Dim pFolder As String = String.Empty
             Dim pRasterDatasetName As String = String.Empty
             Dim pExtension As String = String.Empty
-            Dim pIsValidRaster As Boolean = False
+            Dim bExists As Boolean = False
             ' As in RasterAspect, only the flag is used. True means the name already holds a
             ' raster, and the output is refused.
-            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, pIsValidRaster, True)
+            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, bExists, True)
 
-            If (pIsValidRaster) Then
+            If (bExists) Then
                 sErrorMsg = EmbeddedResources.GetString(147667)
                 GoTo Line0
             End If
@@ -701,12 +701,12 @@ Line0:
             Dim pFolder As String = String.Empty
             Dim pRasterDatasetName As String = String.Empty
             Dim pExtension As String = String.Empty
-            Dim pIsValidRaster As Boolean = False
+            Dim bExists As Boolean = False
             ' As in RasterAspect, only the flag is used. True means the name already holds a
             ' raster, and the output is refused.
-            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, pIsValidRaster, True)
+            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, bExists, True)
 
-            If (pIsValidRaster) Then
+            If (bExists) Then
                 sErrorMsg = EmbeddedResources.GetString(147667)
                 GoTo Line0
             End If
@@ -804,12 +804,12 @@ Line0:
             Dim pFolder As String = String.Empty
             Dim pRasterDatasetName As String = String.Empty
             Dim pExtension As String = String.Empty
-            Dim pIsValidRaster As Boolean = False
+            Dim bExists As Boolean = False
             ' As in RasterAspect, only the flag is used. True means the name already holds a
             ' raster, and the output is refused.
-            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, pIsValidRaster, True)
+            Call TempRasterManager.ETG_IsValidRasterName(sOutRaster, pFolder, pRasterDatasetName, pExtension, bExists, True)
 
-            If (pIsValidRaster) Then
+            If (bExists) Then
                 sErrorMsg = EmbeddedResources.GetString(147667)
                 GoTo Line0
             End If

@@ -60,15 +60,15 @@ ByVal dCellSize As Double) As IRasterDataset2
                 EsriTinToRaster = Nothing
                 Exit Function
             End If
-            Dim sRasterName As String = String.Empty
-            Dim sFullPath As String = String.Empty
-            Dim sWorkSpace As String = String.Empty
-            Dim bName As Boolean = False
-            ' Of the values passed here, only bName is read afterwards. When bName is True the
+            Dim sPath As String = String.Empty
+            Dim sName As String = String.Empty
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            ' Of the values passed here, only bExists is read afterwards. When bExists is True the
             ' output is treated as already existing, and the raster is not built, so an existing
             ' raster is never overwritten by this call.
-            Dim sTemp As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sRasterName, sFullPath, sWorkSpace, bName, True)
-            If bName = True Then
+            Dim sTemp As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sPath, sName, sFormat, bExists, True)
+            If bExists = True Then
                 sErrMsg = OUTPUT_NAME_EXISTS
             Else
                 ' sErrMsg goes to the conversion so it can carry back a reason for failure. That

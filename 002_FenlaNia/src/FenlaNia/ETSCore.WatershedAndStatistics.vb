@@ -60,14 +60,14 @@ Partial Public Class ETSCore
             '-------------------------------------------------
             'Check to be sure Raster Name is a Valid Raster Name
             '-------------------------------------------------
-            Dim sName As String = String.Empty
-            Dim sType As String = String.Empty
             Dim sPath As String = String.Empty
-            Dim pFound As Boolean = Nothing
-            ' Only the pFound flag decides here. A True value counts as an invalid output name and
+            Dim sName As String = String.Empty
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = Nothing
+            ' Only the bExists flag decides here. A True value counts as an invalid output name and
             ' skips the tool call.
-            Dim sStatusMsg As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sName, sType, sPath, pFound, True)
-            If pFound = True Then
+            Dim sStatusMsg As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sPath, sName, sFormat, bExists, True)
+            If bExists = True Then
                 sMsg = "INVALID_RASTER_NAME"
                 ' Jumping to NextRaster leaves pOutRaster as Nothing. The tool never runs, and the
                 ' failure branch logs the sMsg set just above.
@@ -227,12 +227,12 @@ NextFeatureClassEx:
             '-------------------------------------------------
             'Check to be sure Raster Name is a Valid Raster Name
             '-------------------------------------------------
-            Dim sName As String = String.Empty
-            Dim sType As String = String.Empty
             Dim sPath As String = String.Empty
-            Dim pFound As Boolean = Nothing
-            Dim sStatusMsg As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sName, sType, sPath, pFound, True)
-            If pFound = True Then
+            Dim sName As String = String.Empty
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = Nothing
+            Dim sStatusMsg As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sPath, sName, sFormat, bExists, True)
+            If bExists = True Then
                 sMsg = "INVALID_RASTER_NAME"
                 GoTo NextRaster
             End If
@@ -297,12 +297,12 @@ NextRaster:
             '-------------------------------------------------
             'Check to be sure Raster Name is a Valid Raster Name
             '-------------------------------------------------
-            Dim sName As String = String.Empty
-            Dim sType As String = String.Empty
             Dim sPath As String = String.Empty
-            Dim pFound As Boolean = Nothing
-            Dim sStatusMsg As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sName, sType, sPath, pFound, True)
-            If pFound = True Then
+            Dim sName As String = String.Empty
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = Nothing
+            Dim sStatusMsg As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sPath, sName, sFormat, bExists, True)
+            If bExists = True Then
                 sMsg = "INVALID_RASTER_NAME"
                 GoTo NextRaster
             End If
@@ -539,12 +539,12 @@ NextFeatureClassEx:
             '-------------------------------------------------
             'Check to be sure Raster Name is a Valid Raster Name
             '-------------------------------------------------
-            Dim sName As String = String.Empty
-            Dim sType As String = String.Empty
             Dim sPath As String = String.Empty
-            Dim pFound As Boolean = Nothing
-            Dim sStatusMsg As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sName, sType, sPath, pFound, True)
-            If pFound = True Then
+            Dim sName As String = String.Empty
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = Nothing
+            Dim sStatusMsg As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sPath, sName, sFormat, bExists, True)
+            If bExists = True Then
                 sMsg = "INVALID_RASTER_NAME"
                 GoTo NextRaster
             End If
