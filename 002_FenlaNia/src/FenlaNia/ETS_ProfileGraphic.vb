@@ -61,7 +61,7 @@ Public NotInheritable Class ETS_ProfileGraphic
     ''' Starts True so that OnCreate enables the tool before Enabled has ever been polled; after
     ''' that it holds the last Enabled result.
     ''' </summary>
-    Private gVisible As Boolean = True
+    Private m_bLastEnabled As Boolean = True
     Private gActiveView As IActiveView
     ''' <summary>
     ''' Set in OnClick to the focus map's basic graphics layer.
@@ -126,7 +126,7 @@ Public NotInheritable Class ETS_ProfileGraphic
                     'save the App object
                     ElevationTools.MxApplication = hook
                     ' Reuses the last Enabled result rather than forcing True.
-                    m_enabled = gVisible
+                    m_enabled = m_bLastEnabled
                 Else
                     m_enabled = False
                 End If
@@ -204,8 +204,8 @@ Public NotInheritable Class ETS_ProfileGraphic
             End If
 
             ' Stored so that OnCreate can read the latest state.
-            gVisible = bEnabled
-            Return gVisible
+            m_bLastEnabled = bEnabled
+            Return m_bLastEnabled
         End Get
     End Property
 

@@ -165,8 +165,8 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
     Public ReadOnly Property hWnd() As Integer Implements ESRI.ArcGIS.SystemUI.IToolControl.hWnd
 
         Get
-            Dim ck As Integer
-            ck = (AppGlobals.ProfileOptions.Handle.ToInt32)
+            Dim optionsHandle As Integer
+            optionsHandle = (AppGlobals.ProfileOptions.Handle.ToInt32)
             Return AppGlobals.ProfileOptions.LayerComboBox.Handle.ToInt32
         End Get
 

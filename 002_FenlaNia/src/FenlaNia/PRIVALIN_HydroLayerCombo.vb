@@ -125,13 +125,13 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
     '' this should return the handle of the window held by the control.
     Public ReadOnly Property hWnd() As Integer Implements IToolControl.hWnd
         Get
-            Dim ahwnd1 As Integer
-            Dim lhWnd2 As Integer
-            ahwnd1 = AppGlobals.RasterPicker.Handle.ToInt32
-            lhWnd2 = AppGlobals.RasterPicker.RasterComboBox.Handle.ToInt32
+            Dim pickerHandle As Integer
+            Dim comboHandle As Integer
+            pickerHandle = AppGlobals.RasterPicker.Handle.ToInt32
+            comboHandle = AppGlobals.RasterPicker.RasterComboBox.Handle.ToInt32
             ' ArcMap hosts the returned window on the toolbar, so the combo box handle is returned
             ' rather than the picker form's handle.
-            Return lhWnd2
+            Return comboHandle
         End Get
     End Property
     '
