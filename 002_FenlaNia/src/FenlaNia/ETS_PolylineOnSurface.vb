@@ -203,7 +203,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 	Public Overrides Sub OnKeyDown(ByVal keyCode As Integer, ByVal Shift As Integer)
 		Dim dSampleDistance As Double = AppSettingsModule.Settings.SampleDistance
 		Dim frmSample As frmETS_SampleDistance
-		Dim dResain As Double
+		Dim dNewSampleDistance As Double
 		Try
 			Select Case keyCode
 					' die Taste s setzt die Schrittweite für den Sample
@@ -215,10 +215,10 @@ Public NotInheritable Class ETS_PolylineOnSurface
 					frmSample.ValueTextBox.Text = AppSettingsModule.Settings.SampleDistance.ToString
 					'form laden mit den Standardwerten
 					If frmSample.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-						dResain = CDbl(frmSample.ValueTextBox.Text)
+						dNewSampleDistance = CDbl(frmSample.ValueTextBox.Text)
 						' The setting is written only when the value actually changed.
-						If dResain <> AppSettingsModule.Settings.SampleDistance Then
-							AppSettingsModule.Settings.SampleDistance = dResain
+						If dNewSampleDistance <> AppSettingsModule.Settings.SampleDistance Then
+							AppSettingsModule.Settings.SampleDistance = dNewSampleDistance
 						End If
 					End If
 			End Select

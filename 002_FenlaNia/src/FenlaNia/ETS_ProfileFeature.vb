@@ -318,14 +318,14 @@ Public NotInheritable Class ETS_ProfileFeature
                 Case Else
 
                     Dim pGeoDataset As IGeoDataset
-                    Dim pDataSrc As ISpatialReference
+                    Dim pLayerSpatialRef As ISpatialReference
                     Dim dfQueryPointGeom As IPoint
                     Dim dfQueryEnvelope As IEnvelope
                     Dim pFeatCursor As IFeatureCursor
                     Dim pFeature As IFeature
                     Dim numFeat As Integer
                     Dim pShape As IGeometry
-                    Dim pPolyon As IPolyline
+                    Dim pProfileLine As IPolyline
                     Dim pGeomColl As IGeometryCollection
                     Dim pTopo As ITopologicalOperator2
 
@@ -343,7 +343,7 @@ Public NotInheritable Class ETS_ProfileFeature
 
                             pGeoDataset = pGeoFLayer
 
-                            pDataSrc = pGeoDataset.SpatialReference
+                            pLayerSpatialRef = pGeoDataset.SpatialReference
 
                             pFeatureCls = pGeoFLayer.FeatureClass
 
@@ -357,11 +357,11 @@ Public NotInheritable Class ETS_ProfileFeature
                             dfQueryEnvelope.SpatialReference = m_pMap.SpatialReference
                             ' The box is projected into the layer's spatial reference so the
                             ' spatial query matches the feature class coordinates.
-                            dfQueryEnvelope.Project(pDataSrc)
+                            dfQueryEnvelope.Project(pLayerSpatialRef)
 
                             ' Features are counted first, so a click that hits nothing beeps and
                             ' returns without opening a cursor.
-                            numFeat = ArcGisHelpers.ET_CountFeaturesSpatialy(dfQueryEnvelope, pFeatureCls, pDataSrc, ET_GetString(8341))
+                            numFeat = ArcGisHelpers.ET_CountFeaturesSpatialy(dfQueryEnvelope, pFeatureCls, pLayerSpatialRef, ET_GetString(8341))
 
                             Select Case numFeat
 
@@ -372,7 +372,7 @@ Public NotInheritable Class ETS_ProfileFeature
 
                                 Case Else
 
-                                    pFeatCursor = ArcGisHelpers.ET_FindFeaturesSpatialy(dfQueryEnvelope, pFeatureCls, pDataSrc, ET_GetString(8341))
+                                    pFeatCursor = ArcGisHelpers.ET_FindFeaturesSpatialy(dfQueryEnvelope, pFeatureCls, pLayerSpatialRef, ET_GetString(8341))
 
                                     ' Only the first feature found is used when several fall
                                     ' inside the search box.
@@ -392,9 +392,9 @@ Public NotInheritable Class ETS_ProfileFeature
                                             ' A polygon's boundary is its outline as a polyline; a
                                             ' polygon with a hole or several parts gives more than
                                             ' one path.
-                                            pPolyon = DirectCast(pTopo.Boundary, IPolyline)
+                                            pProfileLine = DirectCast(pTopo.Boundary, IPolyline)
 
-                                            pGeomColl = pPolyon
+                                            pGeomColl = pProfileLine
 
                                             ' Only single-path outlines are profiled; multipart
                                             ' shapes are rejected with a message.
@@ -413,8 +413,8 @@ Public NotInheritable Class ETS_ProfileFeature
 
                                                 Case esriGeometryType.esriGeometryPolyline
 
-                                                    pPolyon = DirectCast(pShape, IPolyline)
-                                                    pGeomColl = DirectCast(pPolyon, IGeometryCollection)
+                                                    pProfileLine = DirectCast(pShape, IPolyline)
+                                                    pGeomColl = DirectCast(pProfileLine, IGeometryCollection)
 
                                                     ' Multipart polylines are rejected in the same way
                                                     ' as multipart polygon outlines.
@@ -440,14 +440,14 @@ Public NotInheritable Class ETS_ProfileFeature
 
                                     ' The outline gets the feature's spatial reference before it
                                     ' is projected into the layer's reference.
-                                    pPolyon.SpatialReference = pFeature.Shape.SpatialReference
-                                    pPolyon.Project(pDataSrc)
+                                    pProfileLine.SpatialReference = pFeature.Shape.SpatialReference
+                                    pProfileLine.Project(pLayerSpatialRef)
 
                                     ' Earlier graphic elements matching this name are removed
                                     ' first, so each click replaces the previous profile graphic.
                                     MapDrawingHelpers.ETS_DeleteGraphicElements(ET_GetString(1276), True, False)
 
-                                    ProfileGenerator.ET_AddProfileElement(pPolyon, ET_GetString(1174))
+                                    ProfileGenerator.ET_AddProfileElement(pProfileLine, ET_GetString(1174))
 
 
                             End Select

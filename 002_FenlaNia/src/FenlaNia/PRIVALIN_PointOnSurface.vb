@@ -177,19 +177,19 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
             Dim p_Point As IPoint
             Dim pInvalidArea As IInvalidArea
             Dim sType As String = LayerQueries.FenlaNiaLayerType(AppGlobals.ProfileName)
-            Dim playr As ILayer
+            Dim pSurfaceLayer As ILayer
             ' Only the three known surface types continue; any other type string ends the click
             ' silently. Each branch also exits when the named layer is not found.
             Select Case sType
                 Case CEtsSFC.RasterSurface
-                    playr = LayerQueries.ET_GetRasterLayer(AppGlobals.ProfileName)
-                    If playr Is Nothing Then Exit Sub
-                    pGeoDataset = CType(playr, IGeoDataset)
+                    pSurfaceLayer = LayerQueries.ET_GetRasterLayer(AppGlobals.ProfileName)
+                    If pSurfaceLayer Is Nothing Then Exit Sub
+                    pGeoDataset = CType(pSurfaceLayer, IGeoDataset)
                     pSpatialRef = pGeoDataset.SpatialReference
                 Case CEtsSFC.TINSurface
-                    playr = CType(LayerQueries.ET_GetTinLayer(AppGlobals.ProfileName), ILayer)
-                    If playr Is Nothing Then Exit Sub
-                    pGeoDataset = CType(playr, IGeoDataset)
+                    pSurfaceLayer = CType(LayerQueries.ET_GetTinLayer(AppGlobals.ProfileName), ILayer)
+                    If pSurfaceLayer Is Nothing Then Exit Sub
+                    pGeoDataset = CType(pSurfaceLayer, IGeoDataset)
                     pSpatialRef = pGeoDataset.SpatialReference
                 Case CEtsSFC.ShapeFileSurface
                     pfeaturelayer = LayerQueries.ET_getLayer(AppGlobals.ProfileName)
@@ -236,11 +236,11 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
             ' is False, so the click labels the point instead of adding a feature.
             If m_blnSuitable = True Then
                 Dim pfeaturClass As IFeatureClass
-                Dim pCurlyr As IEditLayers = CType(m_pEditor, IEditLayers)
+                Dim pEditLayers As IEditLayers = CType(m_pEditor, IEditLayers)
                 ' the suitable checks to see if target layer is work layer....
-                Dim pEnvlop As IEnvelope = p_Point2.Envelope
+                Dim pEnvelope As IEnvelope = p_Point2.Envelope
                 '
-                pfeaturelayer = pCurlyr.CurrentLayer
+                pfeaturelayer = pEditLayers.CurrentLayer
                 pfeaturClass = pfeaturelayer.FeatureClass
                 pGeoDataset = pfeaturClass
                 pSpatialRef = pGeoDataset.SpatialReference
@@ -257,7 +257,7 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
                 ' screen cache.
                 pInvalidArea = New InvalidAreaClass
                 pInvalidArea.Display = m_pEditor.Display
-                pInvalidArea.Add(pEnvlop)
+                pInvalidArea.Add(pEnvelope)
                 ' Wrapping the insert in an edit operation makes it a single undoable step named
                 ' Point On Surface.
                 m_pEditor.StartOperation()
