@@ -81,9 +81,9 @@ Namespace FenlaNia
                 ' The hook is stored before its type is tested, so it is kept even when it is not
                 ' an ArcMap application.
                 RasterTools.ElevationTools.MxApplication = hook
-                Dim pMxAppp As ESRI.ArcGIS.ArcMapUI.IMxApplication = TryCast(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
+                Dim pMxApp As ESRI.ArcGIS.ArcMapUI.IMxApplication = TryCast(hook, ESRI.ArcGIS.ArcMapUI.IMxApplication)
                 ' This acts as an If. The body jumps out on its first pass, so it never loops.
-                While pMxAppp Is Nothing
+                While pMxApp Is Nothing
                     GoTo lEnabled
                 End While
                 m_enabled = True

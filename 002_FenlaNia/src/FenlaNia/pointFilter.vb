@@ -5,10 +5,10 @@ Public Class pointFilter
     Implements IModelFilter
     Public Function Filter(ByVal ModelObject As Object) As Boolean Implements BrightIdeasSoftware.IModelFilter.Filter
 
-        Dim poiSearch As ZalsaZo.graphDefinition = CType(ModelObject, ZalsaZo.graphDefinition)
+        Dim rowDefinition As ZalsaZo.graphDefinition = CType(ModelObject, ZalsaZo.graphDefinition)
 
         ' Only point rows that are not search results are hidden; every other row stays visible.
-        If poiSearch.pField = "Point" And Not poiSearch.pType = "poiSearch" Then
+        If rowDefinition.pField = "Point" And Not rowDefinition.pType = "poiSearch" Then
             Return False
         End If
         
