@@ -133,7 +133,7 @@ Public NotInheritable Class ETS_PointWatershed
         Get
             m_application = CType(ElevationTools.MxApplication, IApplication)
             m_Document = CType(m_application.Document, IMxDocument)
-            m_pActiveView = CType(m_Document.ActiveView, IActiveView)
+            m_pActiveView = m_Document.ActiveView
 
             If TypeOf m_pActiveView Is IMap Then
 

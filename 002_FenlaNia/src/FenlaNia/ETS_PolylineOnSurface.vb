@@ -160,7 +160,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 		Get
 			m_application = CType(ElevationTools.MxApplication, IApplication)
 			m_mxdoc = CType(m_application.Document, IMxDocument)
-			m_pActView = CType(m_mxdoc.ActiveView, IActiveView)
+			m_pActView = m_mxdoc.ActiveView
 			Dim m_Map As IMap = TryCast(m_pActView, IMap)
 			If m_Map IsNot Nothing Then
 				If AppGlobals.ProfileName <> String.Empty Then
@@ -360,7 +360,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 				If m_AreSurfaceInfosAvailable Then
 					Dim pEditor As IEditLayers = CType(m_Editor, IEditLayers)
 					pSurfaceLayer = pEditor.CurrentLayer
-					Dim pfeatureClass As IFeatureClass = CType(pSurfaceLayer.FeatureClass, IFeatureClass)
+					Dim pfeatureClass As IFeatureClass = pSurfaceLayer.FeatureClass
 					pGeoDataset = CType(pfeatureClass, IGeoDataset)
 					SpatRef = pGeoDataset.SpatialReference
 					' The invalid area holds only the new line, so only that part of the display

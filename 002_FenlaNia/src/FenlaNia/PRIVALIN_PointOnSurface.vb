@@ -201,7 +201,7 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
 
             m_application = CType(ElevationTools.MxApplication, IApplication)
             m_mxDocument = CType(m_application.Document, IMxDocument)
-            MyMap = CType(m_mxDocument.FocusMap, IMap)
+            MyMap = m_mxDocument.FocusMap
             p_ActiveView = CType(MyMap, IActiveView)
 
             '************************************************************************************************
