@@ -14,7 +14,7 @@ Partial Public Class ETSCore
         ' Every method in this region runs the same steps in the same order: check the input for
         ' Nothing, check the licence, add the extension, refuse an existing output, then process.
         ' Returning Nothing is the only failure signal callers get.
-        Dim stemp As String = "FlowDirectionDinf"
+        Dim sFxnName As String = "FlowDirectionDinf"
         Dim flowDirDinfDS As IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -24,7 +24,7 @@ Partial Public Class ETSCore
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If demRasterDataset Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -69,13 +69,13 @@ FlowDirectionDinf_Function_Exit:
             If flowDirDinfDS Is Nothing Then
                 ' The error entry is prefixed with the version string and carries whatever message
                 ' the failing step left in sErrorMsg, which may be empty.
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 ' Both branches end with a separator line so that entries from separate runs stay
                 ' apart in the log.
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return flowDirDinfDS
             End If
@@ -83,7 +83,7 @@ FlowDirectionDinf_Function_Exit:
         Catch ex As Exception
             ' Any exception ends the call with Nothing, the same result as a refused or failed
             ' run, and its message is written to the log.
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
@@ -97,7 +97,7 @@ FlowDirectionDinf_Function_Exit:
         ' The validation order and exit handling are the same as in FlowDirectionDinf. Here the
         ' input is a flow direction raster, and the output is produced by the D8 accumulation
         ' call.
-        Dim stemp As String = "FlowAccumulationD8()"
+        Dim sFxnName As String = "FlowAccumulationD8()"
         Dim flowAccumDS As IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -107,7 +107,7 @@ FlowDirectionDinf_Function_Exit:
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If flowDirRasterDataset Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -141,17 +141,17 @@ FlowDirectionDinf_Function_Exit:
 
 FlowAccumulation_Function_Exit:
             If flowAccumDS Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return flowAccumDS
             End If
 
         Catch ex As Exception
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
@@ -166,7 +166,7 @@ FlowAccumulation_Function_Exit:
                                          Optional ByRef d8FlowDirRaster As IRasterDataset2 = Nothing) As IRasterDataset2
         ' iThreshhold and d8FlowDirRaster are optional and are passed to the processing call as
         ' given, 0 and Nothing when omitted. Only the Dinf raster is checked for Nothing here.
-        Dim stemp As String = "FlowAccumulationDinf()"
+        Dim sFxnName As String = "FlowAccumulationDinf()"
         Dim flowAccumDS As IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -176,7 +176,7 @@ FlowAccumulation_Function_Exit:
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If dinfFlowDirRaster Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -211,17 +211,17 @@ FlowAccumulation_Function_Exit:
 
 FlowAccumulation_Function_Exit:
             If flowAccumDS Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return flowAccumDS
             End If
 
         Catch ex As Exception
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
@@ -233,7 +233,7 @@ FlowAccumulation_Function_Exit:
     Public Function ExtractOutlets(ByRef flowDirRasterDataset As IRasterDataset2, sOutFName As String) As IFeatureClass
         ' The output of this method is a feature class rather than a raster, which changes only
         ' the existence check below.
-        Dim stemp As String = "ExtractOutlets"
+        Dim sFxnName As String = "ExtractOutlets"
         Dim outFeatureClass As IFeatureClass = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -243,7 +243,7 @@ FlowAccumulation_Function_Exit:
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If flowDirRasterDataset Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -272,17 +272,17 @@ FlowAccumulation_Function_Exit:
 
 ExtractOutlets_Function_Exit:
             If outFeatureClass Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return outFeatureClass
             End If
 
         Catch ex As Exception
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
@@ -296,7 +296,7 @@ ExtractOutlets_Function_Exit:
                                        dThreshhold As Double) As IRasterDataset2
         ' dThreshhold is not range-checked here, so zero or negative values reach the processing
         ' call unchanged.
-        Dim stemp As String = "CreateStreamRaster"
+        Dim sFxnName As String = "CreateStreamRaster"
         Dim outRasterDataset As IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -306,7 +306,7 @@ ExtractOutlets_Function_Exit:
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If flowAccumRaster Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -341,17 +341,17 @@ ExtractOutlets_Function_Exit:
 
 CreateStreamRaster_Function_Exit:
             If outRasterDataset Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return outRasterDataset
             End If
 
         Catch ex As Exception
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
@@ -365,7 +365,7 @@ CreateStreamRaster_Function_Exit:
         ' Both the stream raster and the D8 flow direction raster are required. Either one being
         ' Nothing is logged with the same message, so the log does not say which input was
         ' missing.
-        Dim stemp As String = "StrahlerStreamOrder"
+        Dim sFxnName As String = "StrahlerStreamOrder"
         Dim outRasterDataset As IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -375,10 +375,10 @@ CreateStreamRaster_Function_Exit:
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If streamRaster Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             ElseIf flowDirD8Raster Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -413,17 +413,17 @@ CreateStreamRaster_Function_Exit:
 
 StrahlerStreamOrder_Function_Exit:
             If outRasterDataset Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return outRasterDataset
             End If
 
         Catch ex As Exception
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
@@ -436,7 +436,7 @@ StrahlerStreamOrder_Function_Exit:
                                sOutRaster As String) As IRasterDataset2
         ' This needs the same pair of inputs as StrahlerStreamOrder, and a missing input is
         ' reported in the same way.
-        Dim stemp As String = "StreamLink"
+        Dim sFxnName As String = "StreamLink"
         Dim outRasterDataset As IRasterDataset2 = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -446,10 +446,10 @@ StrahlerStreamOrder_Function_Exit:
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If streamRaster Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             ElseIf flowDirD8Raster Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -483,17 +483,17 @@ StrahlerStreamOrder_Function_Exit:
 
 StreamLink_Function_Exit:
             If outRasterDataset Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return outRasterDataset
             End If
 
         Catch ex As Exception
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
@@ -508,7 +508,7 @@ StreamLink_Function_Exit:
         As IFeatureClass
         ' The exit label below is named for stream links, but this method's log entries are tagged
         ' with this name.
-        Dim stemp As String = "StreamRasterToFeatures"
+        Dim sFxnName As String = "StreamRasterToFeatures"
         Dim outStreamFC As IFeatureClass = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -518,10 +518,10 @@ StreamLink_Function_Exit:
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If streamRaster Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             ElseIf flowDirD8Raster Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -551,17 +551,17 @@ StreamLink_Function_Exit:
 
 StreamLinkRasterToFeatures_Function_Exit:
             If outStreamFC Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return outStreamFC
             End If
 
         Catch ex As Exception
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
@@ -575,7 +575,7 @@ StreamLinkRasterToFeatures_Function_Exit:
                                    sOutFeature As String, snapOption As String, dDistance As Double) As IFeatureClass
         ' Log entries from this method are tagged with this name, which differs from the method
         ' name.
-        Dim stemp As String = "SnapPourPoints_Core"
+        Dim sFxnName As String = "SnapPourPoints_Core"
         Dim outFeatureClass As IFeatureClass = Nothing
         Dim sErrorMsg As String = String.Empty
 
@@ -585,15 +585,15 @@ StreamLinkRasterToFeatures_Function_Exit:
             ' Validate request and inputs
             'Check the FE and the spatial analyst extension.
             If inFeatureClass Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             ElseIf ArcGisHelpers.ET_GetShapeType(inFeatureClass) <> "Point" Then
                 ' ET_GetShapeType must return exactly "Point". Any other string refuses the run
                 ' before the snapping option is read.
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NOTPOINTCOVERAGE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NOTPOINTCOVERAGE), sFxnName, True)
                 Return Nothing
             ElseIf snapRasterDataset Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.NULLOBJECT_IRASTERDATASET), sFxnName, True)
                 Return Nothing
             End If
 
@@ -615,7 +615,7 @@ StreamLinkRasterToFeatures_Function_Exit:
                 Case Else
                     ' An unrecognised option is logged and refused before the licence and
                     ' extension checks run.
-                    Call LogFile.ET_WriteLogEntry(enumstrings(str.SNAPPINGOPTIONOPTIONERROR), stemp, True)
+                    Call LogFile.ET_WriteLogEntry(enumstrings(str.SNAPPINGOPTIONOPTIONERROR), sFxnName, True)
                     Return Nothing
             End Select
 
@@ -649,17 +649,17 @@ StreamLinkRasterToFeatures_Function_Exit:
 ' feature class counts as success.
 SnapPourPoints_Function_Exit:
             If outFeatureClass Is Nothing Then
-                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, stemp, True)
+                Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & sErrorMsg, sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return Nothing
             Else
-                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), stemp, True)
+                Call LogFile.ET_WriteLogEntry(enumstrings(str.SUCCESSFULL) & enumstrings(str.NEWLINE), sFxnName, True)
                 Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
                 Return outFeatureClass
             End If
 
         Catch ex As Exception
-            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), stemp, True)
+            Call LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & enumstrings(str.ERRORSTR) & ex.ToString(), sFxnName, True)
             Call LogFile.ET_WriteLogEntry(enumstrings(str.SEPARATORLINE), enumstrings(str.NORMAL), False)
             Return Nothing
         End Try
