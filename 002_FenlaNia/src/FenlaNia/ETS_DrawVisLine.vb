@@ -127,15 +127,15 @@ Public NotInheritable Class ETS_DrawVisLine
     ''' </summary>
     Public Overrides ReadOnly Property Enabled() As Boolean
         Get
-            Dim m_pMxApplication As ESRI.ArcGIS.Framework.IApplication
-            Dim m_pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument
-            Dim m_pActiveView As IActiveView
-            m_pMxApplication = ElevationTools.MxApplication
-            m_pMxDoc = m_pMxApplication.Document
-            m_pActiveView = m_pMxDoc.ActiveView
-            Dim m_pMap As IMap = TryCast(m_pActiveView, IMap)
+            Dim pMxApplication As ESRI.ArcGIS.Framework.IApplication
+            Dim pMxDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument
+            Dim pActiveView As IActiveView
+            pMxApplication = ElevationTools.MxApplication
+            pMxDoc = pMxApplication.Document
+            pActiveView = pMxDoc.ActiveView
+            Dim pMap As IMap = TryCast(pActiveView, IMap)
 
-            If Not m_pMap Is Nothing Then
+            If Not pMap Is Nothing Then
                 If AppGlobals.ProfileName <> vbNullString Then
                     If FenlaNiaLayerType(AppGlobals.ProfileName) = c_sETModeSL Then
                         m_bEnabled = False
@@ -163,7 +163,7 @@ Public NotInheritable Class ETS_DrawVisLine
 
             ' Rebinds the event field to the current focus map's graphics layer on every poll, so
             ' it follows a change of focus map.
-            m_pGraphicsContainerEvents = m_pMxDoc.FocusMap.BasicGraphicsLayer
+            m_pGraphicsContainerEvents = pMxDoc.FocusMap.BasicGraphicsLayer
             Return m_bEnabled
         End Get
     End Property
@@ -238,7 +238,7 @@ Public NotInheritable Class ETS_DrawVisLine
 
     Public Overrides Sub OnMouseUp(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
 
-        Dim inArcMap As Double
+        Dim dStartZ As Double
         Dim pPolyline As IPolyline
         Dim p3DpLine As IPolyline
         Try
@@ -249,8 +249,8 @@ Public NotInheritable Class ETS_DrawVisLine
 
             ' Only the start point is tested against the profile surface; the end point may fall
             ' outside it.
-            inArcMap = ET_GetVerticalPosition(AppGlobals.ProfileName, m_3DptStartPoint)
-            If inArcMap = -1000000000.0 Then
+            dStartZ = ET_GetVerticalPosition(AppGlobals.ProfileName, m_3DptStartPoint)
+            If dStartZ = -1000000000.0 Then
                 MsgBox(c_sOutOfSurface, MsgBoxStyle.Critical)
                 Exit Sub
             End If

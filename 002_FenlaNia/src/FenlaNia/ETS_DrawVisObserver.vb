@@ -174,15 +174,15 @@ Public NotInheritable Class ETS_DrawVisObserver
             m_pMap = m_pMxDoc.FocusMap
             m_pActiveView = m_pMap
 
-            Dim m_pPoint As IPoint
-            Dim inArcMap As Double
+            Dim pClickPoint As IPoint
+            Dim dSurfaceZ As Double
             Dim pPolyline As IPolyline
 
             ' The clicked point must lie on the surface named in the options combo box, or nothing
             ' changes.
-            m_pPoint = m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
-            inArcMap = ET_GetVerticalPosition(AppGlobals.ProfileOptions.LayerComboBox.Text, m_pPoint)
-            If inArcMap = -1000000000.0 Then
+            pClickPoint = m_pActiveView.ScreenDisplay.DisplayTransformation.ToMapPoint(X, Y)
+            dSurfaceZ = ET_GetVerticalPosition(AppGlobals.ProfileOptions.LayerComboBox.Text, pClickPoint)
+            If dSurfaceZ = -1000000000.0 Then
                 Dim pr As Microsoft.VisualBasic.MsgBoxResult = MsgBox(c_sOutOfSurface, MsgBoxStyle.Critical)
                 Exit Sub
             End If

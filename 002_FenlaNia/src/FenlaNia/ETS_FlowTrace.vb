@@ -146,11 +146,11 @@ Public NotInheritable Class ETS_FlowTrace
             m_application = ElevationTools.MxApplication
             m_Document = m_application.Document
             m_ActiveView = m_Document.ActiveView
-            Dim m_map As IMap
-            m_map = TryCast(m_ActiveView, IMap)
+            Dim pMap As IMap
+            pMap = TryCast(m_ActiveView, IMap)
 
 
-            If Not m_map Is Nothing Then
+            If Not pMap Is Nothing Then
                 If AppGlobals.ProfileCaption <> String.Empty Then
                     If LayerQueries.FenlaNiaLayerType(AppGlobals.ProfileCaption) <> g_resourcemanager.GetString("fenlaNia62.LayerClassification.SurfaceGrid") Then
                         m_bEnabled = True

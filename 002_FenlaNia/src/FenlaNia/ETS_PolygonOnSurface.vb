@@ -349,7 +349,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
 
             ' Set the spatial reference
             '
-            Dim m_pSpatialReference As ISpatialReference
+            Dim pSurfaceSpatialRef As ISpatialReference
 
             ' Each surface kind resolves its own layer. A missing layer or an unknown type ends
             ' the double-click without drawing anything.
@@ -364,7 +364,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                     End If
 
                     pGeoDataset = CType(pLayerRaster, IGeoDataset)
-                    m_pSpatialReference = pGeoDataset.SpatialReference
+                    pSurfaceSpatialRef = pGeoDataset.SpatialReference
 
                 Case EmbeddedResources.aex(73132)     'for TIN
                     Dim pLayerTin As ILayer
@@ -375,7 +375,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                     End If
 
                     pGeoDataset = CType(pLayerTin, IGeoDataset)
-                    m_pSpatialReference = pGeoDataset.SpatialReference
+                    pSurfaceSpatialRef = pGeoDataset.SpatialReference
 
                 Case EmbeddedResources.aex(73139)     'for Feature Layer
 
@@ -386,7 +386,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                     End If
 
                     pGeoDataset = CType(pLayer, IGeoDataset)
-                    m_pSpatialReference = pGeoDataset.SpatialReference
+                    pSurfaceSpatialRef = pGeoDataset.SpatialReference
 
                 Case Else 'other case shall never happened and should be treated before reaching this stage
                     Exit Sub
@@ -399,7 +399,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
 
             Dim pPolygon As IPolygon
             Dim pPolyline As IPolyline
-            Dim m_Data As ZalsaZo.Profile
+            Dim pSurfaceProfile As ZalsaZo.Profile
 
             'Get the geometry of the area
             Dim pGeometry As IGeometry = m_pFeedBack.Stop
@@ -413,7 +413,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                 ' The sketch is first tagged with the map's spatial reference so that Project has
                 ' a source. It is then projected into the surface's spatial reference, so the
                 ' boundary is sampled in the surface's own coordinates.
-                pPolygon.Project(m_pSpatialReference)  'this line will project the spatial reference on the fly to match it to the surfaces Spatial Reference
+                pPolygon.Project(pSurfaceSpatialRef)  'this line will project the spatial reference on the fly to match it to the surfaces Spatial Reference
                 ' The profile follows the polygon's outline, not its interior, so only the
                 ' boundary polyline is passed on.
                 pPolyline = CType(CType(pPolygon, ITopologicalOperator2).Boundary, IPolyline)
@@ -426,16 +426,16 @@ Public NotInheritable Class ETS_PolygonOnSurface
 
                 'pick The Surface & generate the profile for the specified area
                 '
-                m_Data = ProfileGenerator.hc(AppGlobals.ProfileName, pPolyline)
+                pSurfaceProfile = ProfileGenerator.hc(AppGlobals.ProfileName, pPolyline)
             Else
                 Exit Sub
             End If
 
-            Dim pPolygonContour As IPolygon = MapDrawingHelpers.ETS_ProfileAsPolygon(m_Data, pPolyline)
+            Dim pPolygonContour As IPolygon = MapDrawingHelpers.ETS_ProfileAsPolygon(pSurfaceProfile, pPolyline)
 
             ' The polygon built from the profile is in the surface's spatial reference. It must be
             ' tagged with that before it is projected back into the map's.
-            pPolygonContour.SpatialReference = m_pSpatialReference   'polygon generated from Profile function is in the surface's spatial reference
+            pPolygonContour.SpatialReference = pSurfaceSpatialRef   'polygon generated from Profile function is in the surface's spatial reference
 
             pPolygonContour.Project(m_pMap.SpatialReference)
 
@@ -449,7 +449,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                 pLayer = pEditLayer.CurrentLayer
                 Dim pFeatureClass As IFeatureClass = pLayer.FeatureClass
                 pGeoDataset = CType(pFeatureClass, IGeoDataset)
-                m_pSpatialReference = pGeoDataset.SpatialReference
+                pSurfaceSpatialRef = pGeoDataset.SpatialReference
                 ' The invalid area is filled before the insert and invalidated after it, so every
                 ' screen cache redraws the region of the new shape.
                 pInvalidAreaColor = New InvalidAreaClass
@@ -457,7 +457,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                 pInvalidAreaColor.Add(pPolygonContour)
                 ' Stored features get the current edit layer's spatial reference, which may differ
                 ' from the map's. This is the second projection of the same polygon.
-                pPolygonContour.Project(m_pSpatialReference)
+                pPolygonContour.Project(pSurfaceSpatialRef)
 
                 ' The insert is wrapped in one edit operation so that it can be undone as a single
                 ' step. The text passed to StopOperation names that step.
