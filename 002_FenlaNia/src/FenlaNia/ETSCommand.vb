@@ -258,8 +258,8 @@ Public NotInheritable Class ETSCommandAlternative
         Dim dlg As New WizardLauncherForm
         With dlg
             If Not (dlg Is Nothing) And Not dlg.Disposing Then
-                Dim m_dr As DialogResult
-                m_dr = dlg.ShowDialog()
+                Dim dr As DialogResult
+                dr = dlg.ShowDialog()
                 dlg.Dispose()
 
             End If

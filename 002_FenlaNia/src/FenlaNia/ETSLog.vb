@@ -85,11 +85,11 @@ Public NotInheritable Class ETSLog
 	Public Overrides Sub OnClick()
         ' A new form is created on each click. ShowDialog blocks the host until the form is
         ' closed.
-        Dim g_frmLog As New LogViewerForm
-        If Not g_frmLog Is Nothing And Not g_frmLog.Disposing Then
+        Dim frmLog As New LogViewerForm
+        If Not frmLog Is Nothing And Not frmLog.Disposing Then
             Dim dr As DialogResult
-            dr = g_frmLog.ShowDialog()
-            g_frmLog.Dispose()
+            dr = frmLog.ShowDialog()
+            frmLog.Dispose()
         End If
     End Sub
 

@@ -97,7 +97,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 	Private m_application As IApplication
 	Private m_mxdoc As IMxDocument
 	Private m_Map As IMap
-	Private pEnabled As Boolean = True
+	Private m_bEnabled As Boolean = True
 
 	Private m_SurfaceSuitableForThisCommand As Boolean
 	Private m_AreSurfaceInfosAvailable As Boolean
@@ -134,7 +134,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			If hook IsNot Nothing Then
 				If TypeOf hook Is IMxApplication Then
 					ElevationTools.MxApplication = CType(hook, IMxApplication)
-					Me.m_enabled = pEnabled
+					Me.m_enabled = m_bEnabled
 				Else
 					Me.m_enabled = False
 				End If
@@ -165,17 +165,17 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			If m_Map IsNot Nothing Then
 				If AppGlobals.ProfileName <> String.Empty Then
 					If LayerQueries.FenlaNiaLayerType(AppGlobals.ProfileName) = CEtsSFC.RasterSurface Then
-						pEnabled = False
+						m_bEnabled = False
 					Else
-						pEnabled = True
+						m_bEnabled = True
 					End If
 				Else
-					pEnabled = False
+					m_bEnabled = False
 				End If
-			Else : pEnabled = False
+			Else : m_bEnabled = False
 			End If
 
-			Return pEnabled
+			Return m_bEnabled
 		End Get
 	End Property
 

@@ -90,10 +90,10 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
 
             If hook Is Nothing Then Exit Sub
 
-            Dim MxACmd As IMxApplication
-            MxACmd = TryCast(hook, IMxApplication)
+            Dim pMxApp As IMxApplication
+            pMxApp = TryCast(hook, IMxApplication)
             ' A host that is not ArcMap disables the tool.
-            If MxACmd IsNot Nothing Then
+            If pMxApp IsNot Nothing Then
                 ElevationTools.MxApplication = CType(hook, IMxApplication)
                 Me.m_enabled = enableButton
 
