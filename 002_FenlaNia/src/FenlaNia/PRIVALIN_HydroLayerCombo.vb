@@ -40,7 +40,7 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
     Private m_map As IMap
     Private m_docEvents As IDocumentEvents_Event
     Private m_mapEvents As IMapEvents_Event
-    Private m_view As IActiveViewEvents_Event
+    Private m_activeViewEvents As IActiveViewEvents_Event
 
 
     Public Sub New()
@@ -172,7 +172,7 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
             Dim el As Boolean = LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), "PRIVALIN_CommonSurface_App", False)
         End Try
     End Sub
-    Private Sub Acti_view_Evet_layer_deleted()
+    Private Sub Active_View_Events_ContentsChanged()
         Try
             Dim PopHydLayers As Boolean
             PopHydLayers = ProfileGenerator.PRIVALIN_PopulateHydroCombo(AppGlobals.RasterPicker)
@@ -181,7 +181,7 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
         End Try
     End Sub
 
-    Private Sub Acti_view_Evet_layer_Added(ByVal obj As Object)
+    Private Sub Active_View_Events_ItemAdded(ByVal obj As Object)
         ' Added, removed and deleted layers all trigger a full refill of the combo rather than an
         ' incremental update.
         Try
@@ -191,7 +191,7 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
             MsgBox(Err.Description & "Populate Hydrologic Combo Added Event Bowel Error")
         End Try
     End Sub
-    Private Sub Acti_view_Evet_layer_removed(ByVal obj As Object)
+    Private Sub Active_View_Events_ItemDeleted(ByVal obj As Object)
         Try
             Dim PopHydLayers As Boolean
             PopHydLayers = ProfileGenerator.PRIVALIN_PopulateHydroCombo(AppGlobals.RasterPicker)
@@ -244,18 +244,18 @@ Partial Public NotInheritable Class PRIVALIN_HydroLayerCombo
 
     ' The focus map's events, moved from the map that had the focus to the one that has it now.
     Private Sub PRIVALIN_RegisterMapEvents()
-        If m_view IsNot Nothing Then
-            RemoveHandler m_view.ItemAdded, AddressOf Acti_view_Evet_layer_Added
-            RemoveHandler m_view.ItemDeleted, AddressOf Acti_view_Evet_layer_removed
-            RemoveHandler m_view.ContentsChanged, AddressOf Acti_view_Evet_layer_deleted
-            RemoveHandler m_view.FocusMapChanged, AddressOf Active_View_Events_FocusMapChanged
+        If m_activeViewEvents IsNot Nothing Then
+            RemoveHandler m_activeViewEvents.ItemAdded, AddressOf Active_View_Events_ItemAdded
+            RemoveHandler m_activeViewEvents.ItemDeleted, AddressOf Active_View_Events_ItemDeleted
+            RemoveHandler m_activeViewEvents.ContentsChanged, AddressOf Active_View_Events_ContentsChanged
+            RemoveHandler m_activeViewEvents.FocusMapChanged, AddressOf Active_View_Events_FocusMapChanged
         End If
         m_map = m_mxDocument.FocusMap
-        m_view = CType(m_map, IActiveViewEvents_Event)
-        AddHandler m_view.ItemAdded, AddressOf Acti_view_Evet_layer_Added
-        AddHandler m_view.ItemDeleted, AddressOf Acti_view_Evet_layer_removed
-        AddHandler m_view.ContentsChanged, AddressOf Acti_view_Evet_layer_deleted
-        AddHandler m_view.FocusMapChanged, AddressOf Active_View_Events_FocusMapChanged
+        m_activeViewEvents = CType(m_map, IActiveViewEvents_Event)
+        AddHandler m_activeViewEvents.ItemAdded, AddressOf Active_View_Events_ItemAdded
+        AddHandler m_activeViewEvents.ItemDeleted, AddressOf Active_View_Events_ItemDeleted
+        AddHandler m_activeViewEvents.ContentsChanged, AddressOf Active_View_Events_ContentsChanged
+        AddHandler m_activeViewEvents.FocusMapChanged, AddressOf Active_View_Events_FocusMapChanged
     End Sub
 
 End Class
