@@ -604,13 +604,13 @@ StreamLinkRasterToFeatures_Function_Exit:
             ' constant contains no uppercase letters. The caller's casing of the option does not
             ' matter.
             Select Case LCase(snapOption)
-                Case enumstrings(str.NEXT_SNAPPING)
+                Case enumstrings(str.SNAP_BY_ACCUMULATION)
                     ' The lowercased option, not the caller's original string, is what reaches the
                     ' processing call.
                     sType = LCase(snapOption)
-                Case enumstrings(str.META_SNAPPING)
+                Case enumstrings(str.SNAP_BY_FLOWDIRECTION)
                     sType = LCase(snapOption)
-                Case enumstrings(str.SNAP_INVALIDOPTION)
+                Case enumstrings(str.SNAP_BY_SLOPE)
                     sType = LCase(snapOption)
                 Case Else
                     ' An unrecognised option is logged and refused before the licence and

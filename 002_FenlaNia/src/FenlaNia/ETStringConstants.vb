@@ -14,9 +14,9 @@ Namespace FenlaNia
             NORMAL
             SUCCESSFULL
             NEWLINE
-            NEXT_SNAPPING
-            META_SNAPPING
-            SNAP_INVALIDOPTION
+            SNAP_BY_ACCUMULATION
+            SNAP_BY_FLOWDIRECTION
+            SNAP_BY_SLOPE
             SNAPPINGOPTIONOPTIONERROR
         End Enum
 
@@ -43,11 +43,11 @@ Namespace FenlaNia
                     Return "The function completed successfully."
                 Case str.NEWLINE
                     Return vbNewLine
-                Case str.NEXT_SNAPPING
+                Case str.SNAP_BY_ACCUMULATION
                     Return "based_on_acc"
-                Case str.META_SNAPPING
+                Case str.SNAP_BY_FLOWDIRECTION
                     Return "based_on_fd"
-                Case str.SNAP_INVALIDOPTION
+                Case str.SNAP_BY_SLOPE
                     Return "based_on_slope"
                 Case Else
                     Return "The snapping option is not valid."
