@@ -339,12 +339,12 @@ Partial Public Class ETSCore
 
             Dim strPath As String = String.Empty
             Dim strRasname As String = String.Empty
-            Dim strFilename As String = String.Empty
+            Dim strFormat As String = String.Empty
             Dim bExists As Boolean = False
 
             ' Only bExists decides whether the raster is built. The unchanged sOutRaster, not the
             ' returned name, is what goes to the builder.
-            Dim sValidName As String = ETG_IsValidRasterName(sOutRaster, strPath, strRasname, strFilename, bExists, True)
+            Dim sValidName As String = ETG_IsValidRasterName(sOutRaster, strPath, strRasname, strFormat, bExists, True)
 
             ' An existing raster stops the build, and the failure branch logs the clash.
             If bExists = True Then
@@ -411,10 +411,10 @@ Partial Public Class ETSCore
 
             Dim strPath As String = String.Empty
             Dim strRasname As String = String.Empty
-            Dim strFilename As String = String.Empty
+            Dim strFormat As String = String.Empty
             Dim bExists As Boolean = False
 
-            Dim sValidName As String = ETG_IsValidRasterName(sOutRaster, strPath, strRasname, strFilename, bExists, True)
+            Dim sValidName As String = ETG_IsValidRasterName(sOutRaster, strPath, strRasname, strFormat, bExists, True)
 
             ' An existing raster stops the build, and the failure branch logs the clash.
             If bExists = True Then
@@ -501,10 +501,10 @@ Partial Public Class ETSCore
 
             Dim strPath As String = String.Empty
             Dim strRasname As String = String.Empty
-            Dim strFilename As String = String.Empty
+            Dim strFormat As String = String.Empty
             Dim bExists As Boolean = False
 
-            Dim sValidName As String = ETG_IsValidRasterName(sOutRaster, strPath, strRasname, strFilename, bExists, True)
+            Dim sValidName As String = ETG_IsValidRasterName(sOutRaster, strPath, strRasname, strFormat, bExists, True)
 
             If bExists = True Then
                 sErrorMsg = ET_GetLocaleString(30086)
