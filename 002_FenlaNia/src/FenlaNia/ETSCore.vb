@@ -474,8 +474,7 @@ Partial Public Class ETSCore
             ' ET_ConvertAreaUnits is inverted, so a returned 4 becomes 0.25. A returned 0 is
             ' treated as no conversion and gives 1.0, which also avoids dividing by zero.
             If areaUnits <> String.Empty Then
-                Dim outUnits As String = areaUnits
-                dUnitsFactor = ET_ConvertAreaUnits(inSpatialReference, outUnits)
+                dUnitsFactor = ET_ConvertAreaUnits(inSpatialReference, areaUnits)
                 If dUnitsFactor = 0 Then
                     dUnitsFactor = 1.0
                 Else

@@ -107,10 +107,7 @@ Public NotInheritable Class ETS_ProfileFeature
             Dim mStream As New IO.MemoryStream(ImageResources.cursorSelect)
             m_cursor = New System.Windows.Forms.Cursor(mStream)
         Catch ex As Exception
-            Dim message = ex.Message & ArcGisHelpers.ET_GetVerString()
-            Dim details = ET_GetString(1412)
-            Dim type = False
-            Dim success As Boolean = LogFile.ET_WriteLogEntry(message, details, type)
+            Dim success As Boolean = LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), ET_GetString(1412), False)
         End Try
 
     End Sub
@@ -153,10 +150,7 @@ Public NotInheritable Class ETS_ProfileFeature
             End If
 
         Catch ex As Exception
-            Dim message = ex.Message & ArcGisHelpers.ET_GetVerString()
-            Dim details = ET_GetString(1421)
-            Dim type = False
-            Dim success As Boolean = LogFile.ET_WriteLogEntry(message, details, type)
+            Dim success As Boolean = LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), ET_GetString(1421), False)
         End Try
 
     End Sub
@@ -285,10 +279,7 @@ Public NotInheritable Class ETS_ProfileFeature
 
             MsgBox(ET_GetString(1408) & ex.Message)
 
-            Dim message As String = ex.Message & ArcGisHelpers.ET_GetVerString()
-            Dim details As String = ET_GetString(1513)
-            Dim type As Boolean = False
-            Dim success As Boolean = LogFile.ET_WriteLogEntry(message, details, type)
+            Dim success As Boolean = LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), ET_GetString(1513), False)
         Finally
 
             ' Runs whether or not the steps above threw.
@@ -462,10 +453,7 @@ Public NotInheritable Class ETS_ProfileFeature
         Catch ex As Exception
             MsgBox(ET_GetString(1408) & ex.Message)
 
-            Dim message As String = ex.Message & ArcGisHelpers.ET_GetVerString()
-            Dim details As String = ET_GetString(1428)
-            Dim type As Boolean = False
-            Dim success As Boolean = LogFile.ET_WriteLogEntry(message, details, type)
+            Dim success As Boolean = LogFile.ET_WriteLogEntry(ex.Message & ArcGisHelpers.ET_GetVerString(), ET_GetString(1428), False)
         Finally
 
             ' Runs whether or not the lookup and drawing above threw.
