@@ -161,8 +161,8 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			m_application = CType(ElevationTools.MxApplication, IApplication)
 			m_mxdoc = CType(m_application.Document, IMxDocument)
 			m_pActView = m_mxdoc.ActiveView
-			Dim m_Map As IMap = TryCast(m_pActView, IMap)
-			If m_Map IsNot Nothing Then
+			Dim pMap As IMap = TryCast(m_pActView, IMap)
+			If pMap IsNot Nothing Then
 				If AppGlobals.ProfileName <> String.Empty Then
 					If LayerQueries.FenlaNiaLayerType(AppGlobals.ProfileName) = CEtsSFC.RasterSurface Then
 						m_bEnabled = False
@@ -254,17 +254,17 @@ Public NotInheritable Class ETS_PolylineOnSurface
 
 	Public Overrides Sub OnMouseMove(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
 		Try
-			Dim pSnapped As Boolean
+			Dim bUseSnapping As Boolean
 			' Snapping and the snap agent are used only in edit state 1. In any other state the
 			' raw mouse point is used.
 			Select Case m_Editor.EditState
 				Case Is = 1
-					pSnapped = True
+					bUseSnapping = True
 				Case Else
-					pSnapped = False
+					bUseSnapping = False
 			End Select
 
-			If pSnapped Then
+			If bUseSnapping Then
 				' InvertAgent draws by inverting, so drawing at the old point again erases it.
 				' pointAdded prevents an erase before the first agent has been drawn.
 				If pointAdded = True Then
@@ -277,8 +277,8 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			' Converts the mouse position from screen pixels into map coordinates.
 			m_pCurPoint = m_pScreenDisplayTransform.ToMapPoint(X, Y)
 
-			If pSnapped Then
-				Dim pSnap As Boolean = m_pSnapEnvironment.SnapPoint(m_pCurPoint)
+			If bUseSnapping Then
+				Dim bSnapped As Boolean = m_pSnapEnvironment.SnapPoint(m_pCurPoint)
 				m_Editor.InvertAgent(m_pCurPoint, 0)
 			End If
 			If m_pCurFeedBack IsNot Nothing Then
@@ -358,8 +358,8 @@ Public NotInheritable Class ETS_PolylineOnSurface
 				' This flag is set only by the start editing event. When no editing is active, the
 				' line becomes a graphic instead of a feature.
 				If m_AreSurfaceInfosAvailable Then
-					Dim pEditor As IEditLayers = CType(m_Editor, IEditLayers)
-					pSurfaceLayer = pEditor.CurrentLayer
+					Dim pEditLayers As IEditLayers = CType(m_Editor, IEditLayers)
+					pSurfaceLayer = pEditLayers.CurrentLayer
 					Dim pfeatureClass As IFeatureClass = pSurfaceLayer.FeatureClass
 					pGeoDataset = CType(pfeatureClass, IGeoDataset)
 					SpatRef = pGeoDataset.SpatialReference

@@ -166,12 +166,12 @@ Public NotInheritable Class ETS_ProfileFeature
             m_pActiveView = m_pMxDocument.ActiveView
 
             Dim pColl As New Collection
-            Dim hypsoMap As IMap
+            Dim pMap As IMap
 
             ' The active view only casts to IMap in data view; otherwise, such as in layout view,
             ' the tool is disabled.
-            hypsoMap = TryCast(m_pActiveView, IMap)
-            If hypsoMap Is Nothing Then
+            pMap = TryCast(m_pActiveView, IMap)
+            If pMap Is Nothing Then
 
                 m_isEnabled = False
                 Return m_isEnabled
