@@ -258,7 +258,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			' Snapping and the snap agent are used only in edit state 1. In any other state the
 			' raw mouse point is used.
 			Select Case m_Editor.EditState
-				Case Is = 1
+				Case esriEditState.esriStateEditing
 					bUseSnapping = True
 				Case Else
 					bUseSnapping = False
