@@ -263,15 +263,15 @@ Public NotInheritable Class ETS_PointWatershed
             Dim OutRasterName As String = TempRasterManager.ETG_GetHydroRasterName(EmbeddedResources.ET_Language_String(67400), "")
             Dim OutRasterComplete As String = PathName & EmbeddedResources.ET_Language_String(3202) & OutRasterName
 
-            Dim pNewFlowAccDS As IRasterDataset2 = Nothing
+            Dim pWatershedDS As IRasterDataset2 = Nothing
             ' A Nothing result means delineation failed. In that case no layer is added and only
             ' the failure message is logged.
-            pNewFlowAccDS = ModuleFlags2.Raster_WatershedByPoint(pRasterDS, testPt, OutRasterComplete, fileName)
+            pWatershedDS = ModuleFlags2.Raster_WatershedByPoint(pRasterDS, testPt, OutRasterComplete, fileName)
 
-            If Not pNewFlowAccDS Is Nothing Then
+            If Not pWatershedDS Is Nothing Then
 
                 ' The new layer takes the generated raster name, not the full path.
-                TempRasterManager.ET_AddRasterLayerToMap(OutRasterName, pNewFlowAccDS, m_pMap)
+                TempRasterManager.ET_AddRasterLayerToMap(OutRasterName, pWatershedDS, m_pMap)
 
                 msg_body = EmbeddedResources.ET_Language_String(67427)
                 msg_header = EmbeddedResources.ET_Language_String(68522)
