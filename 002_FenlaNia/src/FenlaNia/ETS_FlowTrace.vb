@@ -222,9 +222,7 @@ Public NotInheritable Class ETS_FlowTrace
             ' Only a dataset that is not D8 produces a message. It names the dataset so the user
             ' can tell which layer was rejected.
             If GridHelpers.ETG_IsFlowDirD8(pRasterDataset) = False Then
-                Dim sRes As String
-                sRes = pRasterDataset.CompleteName
-                MsgBox(sRes & g_resourcemanager.GetString("fenlaNia62.generalstrings.NotFlowDirectionError"))
+                MsgBox(pRasterDataset.CompleteName & g_resourcemanager.GetString("fenlaNia62.generalstrings.NotFlowDirectionError"))
                 Exit Sub
             End If
 
