@@ -49,13 +49,13 @@ Public NotInheritable Class ETSHelpMenu
 	Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
 		' The GUID is wrapped in braces, e.g. "{6bb4de29-2fc4-47c2-b596-34efab6219e3}", which is
 		' the form passed to the category registration.
-		Dim MxCommandBarFlag As String = String.Format("{{{0}}}", registerType.GUID)
-		MxCommandBars.Register(MxCommandBarFlag)
+		Dim regKey As String = String.Format("{{{0}}}", registerType.GUID)
+		MxCommandBars.Register(regKey)
 	End Sub
 
 	Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-		Dim MxCommandBarFlag As String = String.Format("{{{0}}}", registerType.GUID)
-		MxCommandBars.Unregister(MxCommandBarFlag)
+		Dim regKey As String = String.Format("{{{0}}}", registerType.GUID)
+		MxCommandBars.Unregister(regKey)
 	End Sub
 
 	''' <summary>

@@ -44,13 +44,13 @@ Public NotInheritable Class ETSHydrologyToolbar
 
 	Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
 		' Braced GUID form, as in the help menu: "{f66d1c90-5843-4d47-a087-59bfc4c56190}".
-		Dim MxCommandBarFlag As String = String.Format("{{{0}}}", registerType.GUID)
-		MxCommandBars.Register(MxCommandBarFlag)
+		Dim regKey As String = String.Format("{{{0}}}", registerType.GUID)
+		MxCommandBars.Register(regKey)
 	End Sub
 
 	Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-		Dim MxCommandBarFlag As String = String.Format("{{{0}}}", registerType.GUID)
-		MxCommandBars.Unregister(MxCommandBarFlag)
+		Dim regKey As String = String.Format("{{{0}}}", registerType.GUID)
+		MxCommandBars.Unregister(regKey)
 	End Sub
 
 	''' <summary>

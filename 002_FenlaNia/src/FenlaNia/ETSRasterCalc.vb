@@ -38,13 +38,13 @@ Public NotInheritable Class ETSRasterCalc
 	End Sub
 
 	Private Shared Sub ArcGISCategoryRegistration(ByVal registerType As Type)
-		Dim MxCommandFlag As String = String.Format("{{{0}}}", registerType.GUID)
-		MxCommands.Register(MxCommandFlag)
+		Dim regKey As String = String.Format("{{{0}}}", registerType.GUID)
+		MxCommands.Register(regKey)
 	End Sub
 
 	Private Shared Sub ArcGISCategoryUnregistration(ByVal registerType As Type)
-		Dim MxCommandFlag As String = String.Format("{{{0}}}", registerType.GUID)
-		MxCommands.Unregister(MxCommandFlag)
+		Dim regKey As String = String.Format("{{{0}}}", registerType.GUID)
+		MxCommands.Unregister(regKey)
 	End Sub
 
 #End Region
