@@ -78,10 +78,10 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
 			' fileExists starts as False, so the operation runs unless this call sets it to True.
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 
 			' An existing output is never overwritten. The operation is skipped, the result stays
 			' Nothing and the failure branch logs the file-exists message.
@@ -169,9 +169,9 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 
 			If fileExists = True Then
 				sRetError = m_Translator.GetString("error_save_surface_file_exists")
@@ -249,9 +249,9 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 			If fileExists = True Then
 				sRetError = m_Translator.GetString("error_save_surface_file_exists")
 			Else
@@ -324,9 +324,9 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 			If fileExists = True Then
 				sRetError = m_Translator.GetString("error_save_surface_file_exists")
 			Else
@@ -388,9 +388,9 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 
 			If fileExists = True Then
 				sRetError = m_Translator.GetString("error_save_surface_file_exists")
@@ -461,9 +461,9 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 
 			If fileExists = True Then
 				sRetError = m_Translator.GetString("error_save_surface_file_exists")
@@ -527,9 +527,9 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 
 			If fileExists = True Then
 				sRetError = m_Translator.GetString("error_save_surface_file_exists")
@@ -590,9 +590,9 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 
 			If fileExists = True Then
 				sRetError = m_Translator.GetString("error_save_surface_file_exists")
@@ -652,9 +652,9 @@ Partial Public Class ETSCore
 				Return Nothing
 			End If
 
-			Dim sOutWS As String, sOutName As String, sScratchPath As String, fileExists As Boolean
-			sOutWS = String.Empty : sOutName = String.Empty : sScratchPath = String.Empty : fileExists = False
-			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sScratchPath, fileExists, True)
+			Dim sOutWS As String, sOutName As String, sOutFormat As String, fileExists As Boolean
+			sOutWS = String.Empty : sOutName = String.Empty : sOutFormat = String.Empty : fileExists = False
+			Dim sReturn As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sOutWS, sOutName, sOutFormat, fileExists, True)
 
 			If fileExists = True Then
 				sRetError = m_Translator.GetString("error_save_surface_file_exists")

@@ -654,15 +654,15 @@ Partial Public Class ETSCore
             End If
 
             ' 7. Call worker function
-            Dim lpath As String = String.Empty
-            Dim rName As String = String.Empty
-            Dim eName As String = String.Empty
-            Dim rExists As Boolean = False
-            ' Existence is decided by ETG_IsValidRasterName through rExists, not by the file test
-            ' the feature methods use. Of its outputs, only rExists is read below.
-            Dim sValidName As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, lpath, rName, eName, _
-                                                                rExists, True)
-            If rExists Then
+            Dim sPath As String = String.Empty
+            Dim sName As String = String.Empty
+            Dim sFormat As String = String.Empty
+            Dim bExists As Boolean = False
+            ' Existence is decided by ETG_IsValidRasterName through bExists, not by the file test
+            ' the feature methods use. Of its outputs, only bExists is read below.
+            Dim sValidName As String = TempRasterManager.ETG_IsValidRasterName(sOutRaster, sPath, sName, sFormat, _
+                                                                bExists, True)
+            If bExists Then
                 sErrMsg = EmbeddedResources.GetString(147667) ' Output Raster file already exists
             Else
                 ' The worker is given sOutRaster as the caller passed it, along with the optional
