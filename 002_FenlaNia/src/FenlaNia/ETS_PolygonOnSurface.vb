@@ -349,7 +349,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
 
             ' Set the spatial reference
             '
-            Dim pSurfaceSpatialRef As ISpatialReference
+            Dim pSpatialRef As ISpatialReference
 
             ' Each surface kind resolves its own layer. A missing layer or an unknown type ends
             ' the double-click without drawing anything.
@@ -364,7 +364,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                     End If
 
                     pGeoDataset = CType(pLayerRaster, IGeoDataset)
-                    pSurfaceSpatialRef = pGeoDataset.SpatialReference
+                    pSpatialRef = pGeoDataset.SpatialReference
 
                 Case EmbeddedResources.aex(73132)     'for TIN
                     Dim pLayerTin As ILayer
@@ -375,7 +375,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                     End If
 
                     pGeoDataset = CType(pLayerTin, IGeoDataset)
-                    pSurfaceSpatialRef = pGeoDataset.SpatialReference
+                    pSpatialRef = pGeoDataset.SpatialReference
 
                 Case EmbeddedResources.aex(73139)     'for Feature Layer
 
@@ -386,7 +386,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                     End If
 
                     pGeoDataset = CType(pLayer, IGeoDataset)
-                    pSurfaceSpatialRef = pGeoDataset.SpatialReference
+                    pSpatialRef = pGeoDataset.SpatialReference
 
                 Case Else 'other case shall never happened and should be treated before reaching this stage
                     Exit Sub
@@ -413,7 +413,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                 ' The sketch is first tagged with the map's spatial reference so that Project has
                 ' a source. It is then projected into the surface's spatial reference, so the
                 ' boundary is sampled in the surface's own coordinates.
-                pPolygon.Project(pSurfaceSpatialRef)  'this line will project the spatial reference on the fly to match it to the surfaces Spatial Reference
+                pPolygon.Project(pSpatialRef)  'this line will project the spatial reference on the fly to match it to the surfaces Spatial Reference
                 ' The profile follows the polygon's outline, not its interior, so only the
                 ' boundary polyline is passed on.
                 pPolyline = CType(CType(pPolygon, ITopologicalOperator2).Boundary, IPolyline)
@@ -435,7 +435,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
 
             ' The polygon built from the profile is in the surface's spatial reference. It must be
             ' tagged with that before it is projected back into the map's.
-            pPolygonContour.SpatialReference = pSurfaceSpatialRef   'polygon generated from Profile function is in the surface's spatial reference
+            pPolygonContour.SpatialReference = pSpatialRef   'polygon generated from Profile function is in the surface's spatial reference
 
             pPolygonContour.Project(m_pMap.SpatialReference)
 
@@ -449,7 +449,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                 pLayer = pEditLayer.CurrentLayer
                 Dim pFeatureClass As IFeatureClass = pLayer.FeatureClass
                 pGeoDataset = CType(pFeatureClass, IGeoDataset)
-                pSurfaceSpatialRef = pGeoDataset.SpatialReference
+                pSpatialRef = pGeoDataset.SpatialReference
                 ' The invalid area is filled before the insert and invalidated after it, so every
                 ' screen cache redraws the region of the new shape.
                 pInvalidAreaColor = New InvalidAreaClass
@@ -457,7 +457,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
                 pInvalidAreaColor.Add(pPolygonContour)
                 ' Stored features get the current edit layer's spatial reference, which may differ
                 ' from the map's. This is the second projection of the same polygon.
-                pPolygonContour.Project(pSurfaceSpatialRef)
+                pPolygonContour.Project(pSpatialRef)
 
                 ' The insert is wrapped in one edit operation so that it can be undone as a single
                 ' step. The text passed to StopOperation names that step.
@@ -560,7 +560,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
     ''' <summary>
     ''' Stopping a session clears both flags, so later polygons are drawn as graphics.
     ''' </summary>
-    Private Sub ET_On_SessionStop(ByVal bBak As Boolean)
+    Private Sub ET_On_SessionStop(ByVal bSave As Boolean)
         Try
             m_bEditSession = False
             m_bProfileFeature = False
