@@ -155,7 +155,7 @@ Public NotInheritable Class ETSAbout
         End If
 
         ' Shown modally. The dialog result is not used.
-        Dim ck1 As DialogResult = frmETS_About.ShowDialog()
+        Dim dr As DialogResult = frmETS_About.ShowDialog()
         frmETS_About.Dispose()
 
     End Sub

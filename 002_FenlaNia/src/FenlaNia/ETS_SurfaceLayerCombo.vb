@@ -190,7 +190,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
     Private Sub ETS_SurfaceLayerCombo_Load()
         Try
 
-            Dim ck As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
+            Dim bPopulated As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
 
         Catch ex As System.Exception
             MsgBox(My.Resources.str67979 + ex.Message)
@@ -208,7 +208,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
 
         Try
 
-            Dim ck As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
+            Dim bPopulated As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
 
             Dim aApp As ESRI.ArcGIS.Framework.IApplication = CType(ElevationTools.MxApplication, ESRI.ArcGIS.Framework.IApplication)
             Dim pMxDoc As IMxDocument
@@ -404,7 +404,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
     Private Sub ETS_SurfaceLayerCombo_Load_AfterItemAdded(ByVal Artifact As Object)
         Try
 
-            Dim ck As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
+            Dim bPopulated As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
 
         Catch ex As System.Exception
             MsgBox(My.Resources.str67979 + ex.Message)
@@ -419,7 +419,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
     ''' </summary>
     Private Sub ETS_SurfaceLayerCombo_Load_AfterlayerDeleted(ByVal Artifact As Object)
         Try
-            Dim ck As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
+            Dim bPopulated As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
             If TypeOf (Artifact) Is ILayer Then
                 If AppGlobals.ProfileForm IsNot Nothing AndAlso AppGlobals.ProfileForm.IsDisposed = False Then
 
@@ -445,7 +445,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
     Private Sub ETS_SurfaceLayerCombo_Activate_AfterItemDeleted()
         Try
 
-            Dim ck As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
+            Dim bPopulated As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
 
             ETS_RefreshProfilePanel()
 
@@ -459,7 +459,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
     Private Sub ETS_SurfaceLayerCombo_ContentsChanged()
         Try
 
-            Dim ck As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
+            Dim bPopulated As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
 
             ETS_RefreshProfilePanel()
 
@@ -477,7 +477,7 @@ Partial Public NotInheritable Class ETS_SurfaceLayerCombo
     Private Sub ETS_SurfaceLayerCombo_FocusMapChanged()
         Try
 
-            Dim ck As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
+            Dim bPopulated As Boolean = ProfileGenerator.ETS_PopulateSurfaceLayersCombo(AppGlobals.ProfileOptions)
 
             ETS_RefreshProfilePanel()
 
