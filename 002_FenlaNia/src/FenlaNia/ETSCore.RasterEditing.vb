@@ -37,17 +37,17 @@ Partial Public Class ETSCore
 		' ModuleFlags fills this on failure, and its text goes into the failure log entry after
 		' the version string.
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			' pParent labels every log entry of this call. It is set before the input check so
+			' sFxnName labels every log entry of this call. It is set before the input check so
 			' that even a missing raster is logged under this tool's name.
-			pParent = m_Translator.GetString("CleanBoundaries")
+			sFxnName = m_Translator.GetString("CleanBoundaries")
 
 			If inRasterDataset Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -94,18 +94,18 @@ Partial Public Class ETSCore
 			' Both branches write the same second entry with False. Only the first entry differs
 			' between success and failure.
 			If CleanBoundaries Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			Else
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			End If
 
 			Return CleanBoundaries
 
 		Catch ex As Exception
 			' An exception is written to the log and returns Nothing.
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			Return Nothing
 		End Try
 	End Function
@@ -119,15 +119,15 @@ Partial Public Class ETSCore
 
 		ChangeRasterType = Nothing
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 		Dim sDataType As String
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			pParent = m_Translator.GetString("chg_rstr_type")
+			sFxnName = m_Translator.GetString("chg_rstr_type")
 
 			If inRasterDataset Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), sFxnName, True)
 				Return Nothing
 			End If
 			Select Case LCase(sType)
@@ -147,7 +147,7 @@ Partial Public Class ETSCore
 				' sDataType is assigned on every matched path, so it is always set when the
 				' conversion runs.
 				Case Else
-					LogFile.ET_WriteLogEntry(m_Translator.GetString("unknown_rstr_type"), pParent, True)
+					LogFile.ET_WriteLogEntry(m_Translator.GetString("unknown_rstr_type"), sFxnName, True)
 					ChangeRasterType = Nothing
 					Exit Function
 			End Select
@@ -180,17 +180,17 @@ Partial Public Class ETSCore
 			End If
 
 			If ChangeRasterType Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			Else
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			End If
 
 			Return ChangeRasterType
 
 		Catch ex As Exception
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			Return Nothing
 		End Try
 	End Function
@@ -212,14 +212,14 @@ Partial Public Class ETSCore
 
 		CreateConstantRaster = Nothing
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			pParent = m_Translator.GetString("Create_Const_Raster")
+			sFxnName = m_Translator.GetString("Create_Const_Raster")
 
 			If spatialReference Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("unknown_proj"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("unknown_proj"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -228,7 +228,7 @@ Partial Public Class ETSCore
 			' capitals never matches the lowercased input.
 			If LCase(sDataType) <> m_Translator.GetString("glb_Single") And _
 				LCase(sDataType) <> m_Translator.GetString("glb_Integer") Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("Unknown_raster_type"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("Unknown_raster_type"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -261,11 +261,11 @@ Partial Public Class ETSCore
 			End If
 
 			If CreateConstantRaster Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			Else
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			End If
 
 			' Exit Function returns whatever the function name holds: the new dataset on success,
@@ -273,7 +273,7 @@ Partial Public Class ETSCore
 			Exit Function
 
 		Catch ex As Exception
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			CreateConstantRaster = Nothing
 		End Try
 	End Function
@@ -296,14 +296,14 @@ Partial Public Class ETSCore
 
 		CreateRandomRaster = Nothing
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			pParent = m_Translator.GetString("CreateRandomRast")
+			sFxnName = m_Translator.GetString("CreateRandomRast")
 
 			If spatialReference Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("unknown_proj"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("unknown_proj"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -336,11 +336,11 @@ Partial Public Class ETSCore
 			End If
 
 			If CreateRandomRaster Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			Else
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			End If
 
 			' As in CreateConstantRaster, this returns the dataset held in the function name, or
@@ -348,7 +348,7 @@ Partial Public Class ETSCore
 			Exit Function
 
 		Catch ex As Exception
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			CreateRandomRaster = Nothing
 		End Try
 	End Function
@@ -359,15 +359,15 @@ Partial Public Class ETSCore
 
 		InvertRaster = Nothing
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			pParent = m_Translator.GetString("Invert_raster")
+			sFxnName = m_Translator.GetString("Invert_raster")
 
 			If inRasterDataset Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -399,17 +399,17 @@ Partial Public Class ETSCore
 			End If
 
 			If InvertRaster Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			Else
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			End If
 
 			Return InvertRaster
 
 		Catch ex As Exception
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			InvertRaster = Nothing
 		End Try
 	End Function
@@ -424,23 +424,23 @@ Partial Public Class ETSCore
 
 		ResampleRaster = Nothing
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 
 		Dim pRasterDataset As IRasterDataset2 = Nothing
 
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			pParent = m_Translator.GetString("Resample_raster")
+			sFxnName = m_Translator.GetString("Resample_raster")
 
 			If inRasterDataset Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), sFxnName, True)
 				Return Nothing
 			End If
 			' Zero and negative cell sizes are rejected before the requirements and licence
 			' checks. For example, 0 and -5 fail while 0.5 passes.
 			If dCellsize <= 0 Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("err_cellsize"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("err_cellsize"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -476,19 +476,19 @@ Partial Public Class ETSCore
 			' This branch also catches the file-exists case, because pRasterDataset keeps its
 			' initial Nothing when the operation is skipped.
 			If pRasterDataset Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 
 				Return Nothing
 			End If
 
-			LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-			LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+			LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+			LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 
 			Return pRasterDataset
 
 		Catch ex As Exception
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			Return Nothing
 		End Try
 	End Function
@@ -499,14 +499,14 @@ Partial Public Class ETSCore
 
 		NoFlowAreas = Nothing
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			pParent = m_Translator.GetString("No_flow_areas")
+			sFxnName = m_Translator.GetString("No_flow_areas")
 
 			If demRasterDataset Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -538,17 +538,17 @@ Partial Public Class ETSCore
 			End If
 
 			If NoFlowAreas Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			Else
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			End If
 
 			Return NoFlowAreas
 
 		Catch ex As Exception
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			NoFlowAreas = Nothing
 		End Try
 	End Function
@@ -561,15 +561,15 @@ Partial Public Class ETSCore
 
 		FillDepressions = Nothing
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			pParent = m_Translator.GetString("FillDepressions")
+			sFxnName = m_Translator.GetString("FillDepressions")
 
 			If demRasterDataset Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -601,17 +601,17 @@ Partial Public Class ETSCore
 			End If
 
 			If FillDepressions Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			Else
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			End If
 
 			Return FillDepressions
 
 		Catch ex As Exception
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			Return Nothing
 		End Try
 	End Function
@@ -622,15 +622,15 @@ Partial Public Class ETSCore
 
 		FlowDirectionD8 = Nothing
 		Dim sRetError As String = String.Empty
-		Dim pParent As String
+		Dim sFxnName As String
 
 		Try
 			' Clear the log file
 			ArcGisHelpers.ET_ResetErrLog()
-			pParent = m_Translator.GetString("flow_direction_D8")
+			sFxnName = m_Translator.GetString("flow_direction_D8")
 
 			If demRasterDataset Is Nothing Then
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), pParent, True)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("void_param") & m_Translator.GetString("enum_Raster_1"), sFxnName, True)
 				Return Nothing
 			End If
 
@@ -663,25 +663,25 @@ Partial Public Class ETSCore
 			End If
 
 			If FlowDirectionD8 Is Nothing Then
-				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & sRetError, sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			Else
-				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), pParent, True)
-				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), pParent, False)
+				LogFile.ET_WriteLogEntry(m_Translator.GetString("file_created"), sFxnName, True)
+				LogFile.ET_WriteLogEntry(cTabs & m_Translator.GetString("error_Concatenator2"), sFxnName, False)
 			End If
 
 			Return FlowDirectionD8
 
 		Catch ex As Exception
-			LogSurfaceTaskException(ex, pParent)
+			LogSurfaceTaskException(ex, sFxnName)
 			Return Nothing
 		End Try
 	End Function
 
-	Private Sub LogSurfaceTaskException(ex As Exception, pParent As String)
+	Private Sub LogSurfaceTaskException(ex As Exception, sFxnName As String)
 		' Writes the exception text to the log; a failing log write must not escape to the caller.
 		Try
-			LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & ex.Message, pParent, True)
+			LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & cTabs & ex.Message, sFxnName, True)
 		Catch
 		End Try
 	End Sub
