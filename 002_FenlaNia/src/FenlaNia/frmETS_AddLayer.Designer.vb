@@ -29,14 +29,14 @@ Partial Class frmETS_AddLayer
         Me.SurfaceLabel = New System.Windows.Forms.Label
         Me.cmbSurface = New System.Windows.Forms.ComboBox
         Me.FieldLabel = New System.Windows.Forms.Label
-        Me.gko = New System.Windows.Forms.ComboBox
+        Me.NameFieldCombo = New System.Windows.Forms.ComboBox
         Me.ElevationLabel = New System.Windows.Forms.Label
-        Me.gkc = New System.Windows.Forms.ComboBox
+        Me.ElevationFieldCombo = New System.Windows.Forms.ComboBox
         Me.BufferLabel = New System.Windows.Forms.Label
-        Me.gkr = New System.Windows.Forms.TextBox
+        Me.BufferTextBox = New System.Windows.Forms.TextBox
         Me.GraphTypeLabel = New System.Windows.Forms.Label
         Me.GraphTypeCombo = New System.Windows.Forms.ComboBox
-        Me.gkp = New System.Windows.Forms.CheckBox
+        Me.StackedCheckBox = New System.Windows.Forms.CheckBox
         Me.AddButton = New System.Windows.Forms.Button
         Me.AddCancelButton = New System.Windows.Forms.Button
         Me.SuspendLayout()
@@ -80,14 +80,14 @@ Partial Class frmETS_AddLayer
         Me.FieldLabel.Name = "FieldLabel"
         Me.FieldLabel.Text = "Name field:"
         '
-        'gko
+        'NameFieldCombo
         '
-        Me.gko.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.gko.FormattingEnabled = True
-        Me.gko.Location = New System.Drawing.Point(130, 66)
-        Me.gko.Name = "gko"
-        Me.gko.Size = New System.Drawing.Size(180, 21)
-        Me.gko.TabIndex = 2
+        Me.NameFieldCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.NameFieldCombo.FormattingEnabled = True
+        Me.NameFieldCombo.Location = New System.Drawing.Point(130, 66)
+        Me.NameFieldCombo.Name = "gko"
+        Me.NameFieldCombo.Size = New System.Drawing.Size(180, 21)
+        Me.NameFieldCombo.TabIndex = 2
         '
         'ElevationLabel
         '
@@ -96,14 +96,14 @@ Partial Class frmETS_AddLayer
         Me.ElevationLabel.Name = "ElevationLabel"
         Me.ElevationLabel.Text = "Elevation field:"
         '
-        'gkc
+        'ElevationFieldCombo
         '
-        Me.gkc.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.gkc.FormattingEnabled = True
-        Me.gkc.Location = New System.Drawing.Point(130, 93)
-        Me.gkc.Name = "gkc"
-        Me.gkc.Size = New System.Drawing.Size(180, 21)
-        Me.gkc.TabIndex = 3
+        Me.ElevationFieldCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.ElevationFieldCombo.FormattingEnabled = True
+        Me.ElevationFieldCombo.Location = New System.Drawing.Point(130, 93)
+        Me.ElevationFieldCombo.Name = "gkc"
+        Me.ElevationFieldCombo.Size = New System.Drawing.Size(180, 21)
+        Me.ElevationFieldCombo.TabIndex = 3
         '
         'BufferLabel
         '
@@ -112,13 +112,13 @@ Partial Class frmETS_AddLayer
         Me.BufferLabel.Name = "BufferLabel"
         Me.BufferLabel.Text = "Buffer distance:"
         '
-        'gkr
+        'BufferTextBox
         '
-        Me.gkr.Location = New System.Drawing.Point(130, 120)
-        Me.gkr.Name = "gkr"
-        Me.gkr.Size = New System.Drawing.Size(80, 20)
-        Me.gkr.TabIndex = 4
-        Me.gkr.Text = "0"
+        Me.BufferTextBox.Location = New System.Drawing.Point(130, 120)
+        Me.BufferTextBox.Name = "gkr"
+        Me.BufferTextBox.Size = New System.Drawing.Size(80, 20)
+        Me.BufferTextBox.TabIndex = 4
+        Me.BufferTextBox.Text = "0"
         '
         'GraphTypeLabel
         '
@@ -137,13 +137,13 @@ Partial Class frmETS_AddLayer
         Me.GraphTypeCombo.Size = New System.Drawing.Size(80, 21)
         Me.GraphTypeCombo.TabIndex = 5
         '
-        'gkp
+        'StackedCheckBox
         '
-        Me.gkp.AutoSize = True
-        Me.gkp.Location = New System.Drawing.Point(130, 176)
-        Me.gkp.Name = "gkp"
-        Me.gkp.TabIndex = 6
-        Me.gkp.Text = "Stacked on the surface"
+        Me.StackedCheckBox.AutoSize = True
+        Me.StackedCheckBox.Location = New System.Drawing.Point(130, 176)
+        Me.StackedCheckBox.Name = "gkp"
+        Me.StackedCheckBox.TabIndex = 6
+        Me.StackedCheckBox.Text = "Stacked on the surface"
         '
         'AddButton
         '
@@ -172,14 +172,14 @@ Partial Class frmETS_AddLayer
         Me.Text = "Add Layer Profile"
         Me.Controls.Add(Me.AddCancelButton)
         Me.Controls.Add(Me.AddButton)
-        Me.Controls.Add(Me.gkp)
+        Me.Controls.Add(Me.StackedCheckBox)
         Me.Controls.Add(Me.GraphTypeCombo)
         Me.Controls.Add(Me.GraphTypeLabel)
-        Me.Controls.Add(Me.gkr)
+        Me.Controls.Add(Me.BufferTextBox)
         Me.Controls.Add(Me.BufferLabel)
-        Me.Controls.Add(Me.gkc)
+        Me.Controls.Add(Me.ElevationFieldCombo)
         Me.Controls.Add(Me.ElevationLabel)
-        Me.Controls.Add(Me.gko)
+        Me.Controls.Add(Me.NameFieldCombo)
         Me.Controls.Add(Me.FieldLabel)
         Me.Controls.Add(Me.cmbSurface)
         Me.Controls.Add(Me.SurfaceLabel)
@@ -198,14 +198,14 @@ Partial Class frmETS_AddLayer
     Friend WithEvents SurfaceLabel As System.Windows.Forms.Label
     Friend WithEvents cmbSurface As System.Windows.Forms.ComboBox
     Friend WithEvents FieldLabel As System.Windows.Forms.Label
-    Friend WithEvents gko As System.Windows.Forms.ComboBox
+    Friend WithEvents NameFieldCombo As System.Windows.Forms.ComboBox
     Friend WithEvents ElevationLabel As System.Windows.Forms.Label
-    Friend WithEvents gkc As System.Windows.Forms.ComboBox
+    Friend WithEvents ElevationFieldCombo As System.Windows.Forms.ComboBox
     Friend WithEvents BufferLabel As System.Windows.Forms.Label
-    Friend WithEvents gkr As System.Windows.Forms.TextBox
+    Friend WithEvents BufferTextBox As System.Windows.Forms.TextBox
     Friend WithEvents GraphTypeLabel As System.Windows.Forms.Label
     Friend WithEvents GraphTypeCombo As System.Windows.Forms.ComboBox
-    Friend WithEvents gkp As System.Windows.Forms.CheckBox
+    Friend WithEvents StackedCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents AddButton As System.Windows.Forms.Button
     Friend WithEvents AddCancelButton As System.Windows.Forms.Button
 End Class

@@ -31,21 +31,21 @@ Public Class frmETS_AddLayer
 
     ' Lists the layer's fields; the point options apply to point layers only.
     Private Sub cmbLay_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbLay.SelectedIndexChanged
-        gko.Items.Clear()
-        gkc.Items.Clear()
-        gkc.Items.Add(String.Empty)
+        NameFieldCombo.Items.Clear()
+        ElevationFieldCombo.Items.Clear()
+        ElevationFieldCombo.Items.Add(String.Empty)
         Dim pFC As IFeatureClass = Nothing
         Dim pFL As ESRI.ArcGIS.Carto.IFeatureLayer = LayerQueries.ET_getLayer(cmbLay.Text)
         If pFL IsNot Nothing Then pFC = pFL.FeatureClass
         If pFC Is Nothing Then Exit Sub
         For i As Integer = 0 To pFC.Fields.FieldCount - 1
-            gko.Items.Add(pFC.Fields.Field(i).Name)
-            gkc.Items.Add(pFC.Fields.Field(i).Name)
+            NameFieldCombo.Items.Add(pFC.Fields.Field(i).Name)
+            ElevationFieldCombo.Items.Add(pFC.Fields.Field(i).Name)
         Next
         Dim bPoint As Boolean = (pFC.ShapeType = esriGeometryType.esriGeometryPoint)
-        gkc.Enabled = bPoint
-        gkr.Enabled = bPoint
-        gkp.Enabled = bPoint
+        ElevationFieldCombo.Enabled = bPoint
+        BufferTextBox.Enabled = bPoint
+        StackedCheckBox.Enabled = bPoint
         GraphTypeCombo.Enabled = bPoint
     End Sub
 
@@ -67,12 +67,12 @@ Public Class frmETS_AddLayer
         End If
         defList = New List(Of ZalsaZo.graphDefinition)
         If pFC.ShapeType = esriGeometryType.esriGeometryPoint Then
-            If Not IsNumeric(gkr.Text) Then
+            If Not IsNumeric(BufferTextBox.Text) Then
                 MsgBox("Please enter a numeric buffer distance.")
                 Exit Sub
             End If
             Dim iFld As Integer = -1
-            If gko.Text <> String.Empty Then iFld = pFC.FindField(gko.Text)
+            If NameFieldCombo.Text <> String.Empty Then iFld = pFC.FindField(NameFieldCombo.Text)
             If iFld >= 0 Then
                 Dim pCur As IFeatureCursor = pFC.Search(Nothing, False)
                 Dim pF As IFeature = pCur.NextFeature

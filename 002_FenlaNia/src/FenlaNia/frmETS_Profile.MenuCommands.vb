@@ -166,12 +166,12 @@ Handles AddLayerProfileMenuItem.Click
 
           LayerName = pForm.cmbLay.Text
           surfaceName = pForm.cmbSurface.Text
-          HField = pForm.gko.Text
+          HField = pForm.NameFieldCombo.Text
           DisplayType = pForm.displayType
-          elevationType = pForm.gkc.Text
+          elevationType = pForm.ElevationFieldCombo.Text
           ' The text is converted implicitly. Non-numeric input throws and is only logged.
-          bufferSize = pForm.gkr.Text
-          bStack = pForm.gkp.Checked
+          bufferSize = pForm.BufferTextBox.Text
+          bStack = pForm.StackedCheckBox.Checked
           pDef = pForm.defList
 
           Dim pFLayer As IFeatureLayer = LayerQueries.ET_getLayer(LayerName)
