@@ -67,7 +67,7 @@ Public Class HydrologyWorkerTests
     <Test>
     Public Sub PitsAreFlaggedAndFilled()
         Dim pDem As IRasterDataset2 = Dem(Function(x, y) If(x = 2 And y = 2, 50, 100 - x))
-        Assert.AreEqual(2, Cells(ModuleFlags2.adp(pDem, Out("noflow.tif"), sMsg))(14), "pit")
+        Assert.AreEqual(2, Cells(ModuleFlags2.NoFlowAreas(pDem, Out("noflow.tif"), sMsg))(14), "pit")
         Assert.AreEqual(97, Cells(ModuleFlags2.FillDepressions(pDem, Out("fill.tif"), sMsg))(14), 0.001, "raised to the spill over its east neighbour")
     End Sub
 

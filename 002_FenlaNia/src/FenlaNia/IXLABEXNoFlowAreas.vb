@@ -366,7 +366,7 @@ Public Class IXLABEXNoFlowAreas
             ' as well.
             LogFile.ET_WriteLogEntry(LogName, IGPFunction_DisplayName, True)
 
-            Dim outputDataset As IRasterDataset2 = ModuleFlags2.adp(pRD2, OutputName, DRFname)
+            Dim outputDataset As IRasterDataset2 = ModuleFlags2.NoFlowAreas(pRD2, OutputName, DRFname)
             ' Nothing means the output was not created. The version and name are logged, the
             ' closing entry is written, and the run stops without building pyramids.
             If outputDataset Is Nothing Then

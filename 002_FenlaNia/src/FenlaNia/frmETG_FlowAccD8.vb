@@ -199,7 +199,7 @@ Public Class frmETG_FlowAccD8
 
          ' A Nothing result counts as failure. A non-empty sFormat then carries the reason for the
          ' log and the dialog.
-         pOutRasterDS = ModuleFlags2.adt(pInRasterDS, sSource, sFormat)
+         pOutRasterDS = ModuleFlags2.AppFlowAccumulationD8(pInRasterDS, sSource, sFormat)
          If pOutRasterDS Is Nothing Then
             'something went wrong, show and log the reason
             If sFormat = String.Empty Then

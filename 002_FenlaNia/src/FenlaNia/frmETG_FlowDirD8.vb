@@ -143,7 +143,7 @@ Public Class frmETG_FlowDirD8
 
       ' Nothing means the derivation failed; any message about the failure comes back in
       ' strStatusFile.
-      pNewRasterDS2 = ModuleFlags2.adr(pRaster, strResult, strStatusFile)
+      pNewRasterDS2 = ModuleFlags2.FlowDirectionD8(pRaster, strResult, strStatusFile)
 
       If Not (pNewRasterDS2 Is Nothing) Then
         '

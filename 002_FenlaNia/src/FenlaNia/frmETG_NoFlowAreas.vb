@@ -174,7 +174,7 @@ Public Class frmETG_NoFlowAreas
 
             ' On failure this returns Nothing and may leave a message in statusText. If it leaves
             ' none, a generic message is shown instead.
-            resultDataset = ModuleFlags2.adp(sourceDataset, resultName, statusText)
+            resultDataset = ModuleFlags2.NoFlowAreas(sourceDataset, resultName, statusText)
 
             If resultDataset Is Nothing = False Then
 

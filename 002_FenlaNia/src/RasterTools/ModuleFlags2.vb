@@ -87,10 +87,6 @@ Partial Friend Module ModuleFlags2
         Return GridStep("noflow", sOut, DataType.GDT_Int16, Int16.MinValue, 0, Nothing, Nothing, sMsg, pDem)
     End Function
 
-    Friend Function adp(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return NoFlowAreas(pDem, sOut, sMsg)
-    End Function
-
     ' The DEM with its depressions filled up to their spill height (giFillDepressions).
     Friend Function FillDepressions(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
         Return GridStep("fill", sOut, DataType.GDT_Float32, Single.MinValue, 0, Nothing, Nothing, sMsg, pDem)
@@ -107,10 +103,6 @@ Partial Friend Module ModuleFlags2
     ' D8 flow directions of a DEM (giFlowDirD8).
     Friend Function FlowDirectionD8(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
         Return GridStep("dird8", sOut, DataType.GDT_Int32, Int32.MinValue, 0, Nothing, Nothing, sMsg, pDem)
-    End Function
-
-    Friend Function adr(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return FlowDirectionD8(pDem, sOut, sMsg)
     End Function
 
     Friend Function CreateOutputRaster(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
@@ -133,10 +125,6 @@ Partial Friend Module ModuleFlags2
     ' D8 flow accumulation from D8 directions (giFlowAccD8).
     Friend Function AppFlowAccumulationD8(ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
         Return GridStep("accd8", sOut, DataType.GDT_Float32, Single.MinValue, 0, Nothing, Nothing, sMsg, pDir)
-    End Function
-
-    Friend Function adt(ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return AppFlowAccumulationD8(pDir, sOut, sMsg)
     End Function
 
     Friend Function ETS_stpExecuteFlowAccum(ByVal pDir As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
