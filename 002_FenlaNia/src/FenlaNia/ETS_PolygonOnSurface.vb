@@ -426,7 +426,7 @@ Public NotInheritable Class ETS_PolygonOnSurface
 
                 'pick The Surface & generate the profile for the specified area
                 '
-                pSurfaceProfile = ProfileGenerator.hc(AppGlobals.ProfileName, pPolyline)
+                pSurfaceProfile = ProfileGenerator.getSurfaceProfile(AppGlobals.ProfileName, pPolyline)
             Else
                 Exit Sub
             End If

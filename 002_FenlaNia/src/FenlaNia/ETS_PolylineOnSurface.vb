@@ -164,7 +164,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			Dim pMap As IMap = TryCast(m_pActView, IMap)
 			If pMap IsNot Nothing Then
 				If AppGlobals.ProfileName <> String.Empty Then
-					If LayerQueries.FenlaNiaLayerType(AppGlobals.ProfileName) = CEtsSFC.RasterSurface Then
+					If LayerQueries.FenlaNiaLayerType(AppGlobals.ProfileName) = EtsSurfaceKinds.RasterSurface Then
 						m_bEnabled = False
 					Else
 						m_bEnabled = True
@@ -309,7 +309,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 			End If
 			Dim SpatRef As ISpatialReference
 			Select Case LayerQueries.FenlaNiaLayerType(AppGlobals.ProfileName)
-				Case CEtsSFC.RasterSurface
+				Case EtsSurfaceKinds.RasterSurface
 					Dim pLayer As ILayer = LayerQueries.ET_GetRasterLayer(AppGlobals.ProfileName)
 					If pLayer Is Nothing Then
 						Exit Sub
@@ -318,7 +318,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 						SpatRef = pGeoDataset.SpatialReference
 					End If
 
-				Case CEtsSFC.TINSurface
+				Case EtsSurfaceKinds.TINSurface
 					Dim pLayer As ILayer = LayerQueries.ET_GetTinLayer(AppGlobals.ProfileName)
 					If pLayer Is Nothing Then
 						Exit Sub
@@ -326,7 +326,7 @@ Public NotInheritable Class ETS_PolylineOnSurface
 					pGeoDataset = CType(pLayer, IGeoDataset)
 					SpatRef = pGeoDataset.SpatialReference
 
-				Case CEtsSFC.ShapeFileSurface
+				Case EtsSurfaceKinds.ShapeFileSurface
 					pSurfaceLayer = LayerQueries.ET_getLayer(AppGlobals.ProfileName)
 					If pSurfaceLayer Is Nothing Then
 						Exit Sub

@@ -224,12 +224,12 @@ Public Class IXLABEXAspectFromEsriTIN : Implements IGPFunction, IGPToolBackgroun
               Dim i As Long
               ' FindField returns -1 when the field is absent, and only then is AspectDegrees
               ' added, so it is never added twice.
-              i = fldsEdit.FindField(Cols.AspectDegrees)
+              i = fldsEdit.FindField(AspectFieldNames.AspectDegrees)
               If (Not i = (-1)) Then
                 'Col exists
               Else
                 newField = New Field
-                newField.Name = Cols.AspectDegrees
+                newField.Name = AspectFieldNames.AspectDegrees
                 newField.Type = esriFieldType.esriFieldTypeString
                 fldsEdit.AddField(newField)
               End If

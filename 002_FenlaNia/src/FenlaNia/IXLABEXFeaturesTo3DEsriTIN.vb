@@ -47,7 +47,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
 
     Private ReadOnly Property FullName() As IName Implements IGPFunction.FullName
         Get
-            Return CType(NameFactory.qy(&H1B), IName)
+            Return CType(NameFactory.GetFullName(&H1B), IName)
         End Get
     End Property
 
@@ -188,7 +188,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
                             ' Text with the layer-list marker is rewritten before the value is
                             ' decoded.
                             If sTemp.Contains(EmbeddedResources.aex(49799)) Then   '"<layers><Layer name="
-                                sTemp = WorkspaceTypeResolver.sv(sTemp)
+                                sTemp = WorkspaceTypeResolver.ET_PlainPath(sTemp)
                                 m_gpParameter.SetAsText(sTemp)
                             End If
                             m_gpUtilities.DecodeFeatureLayer(m_gpParameter, pFeatLayer, qf)
@@ -200,7 +200,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
                             Dim thisMessage As IGPMessage
                             sDatasetName = m_gpParameter.GetAsText
                             If sDatasetName.Contains(EmbeddedResources.aex(49799)) Then   '"<layers><Layer name="
-                                sDatasetName = WorkspaceTypeResolver.sv(sDatasetName)
+                                sDatasetName = WorkspaceTypeResolver.ET_PlainPath(sDatasetName)
                                 thisMessage = m_gpParameter.SetAsText(sDatasetName)
                             End If
                             ' Only the two TIN type names pass. Exit Select ends this parameter's
@@ -218,11 +218,11 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
                         ' yet; its schema is described from the input.
                         Dim sOutFeatureClass As String = m_gpParameter.GetAsText
                         If sOutFeatureClass.Contains(EmbeddedResources.aex(49799)) Then   '"<layers><Layer name="
-                            sOutFeatureClass = WorkspaceTypeResolver.sv(sOutFeatureClass)
+                            sOutFeatureClass = WorkspaceTypeResolver.ET_PlainPath(sOutFeatureClass)
                         End If
                         ' An empty result means no schema is derived and the value is left as
                         ' entered.
-                        Dim sFlag As String = WorkspaceTypeResolver.st(sOutFeatureClass)
+                        Dim sFlag As String = WorkspaceTypeResolver.GetWorkspaceType(sOutFeatureClass)
                         If sFlag <> String.Empty Then
                             ' This needs the input at index 0 to decode. While it is empty the
                             ' output value is left as entered.
@@ -245,7 +245,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
 
                                     ' Reject only when the check returns True and clears
                                     ' isregextect.
-                                    If FieldConverter.gc(sOutFeatureClass, isregextect) = True Then
+                                    If FieldConverter.CheckOutputName(sOutFeatureClass, isregextect) = True Then
                                         If Not isregextect Then
                                             msgs.ReplaceError(xx, 2, param.DisplayName & EmbeddedResources.aex(51285))  '" contains the non supported or invalid characters for a file name." & vbLf & "These are any of the following characters:!@#$`""|/\?<>{}[]+~=:., and space."
                                             ' Returning here skips validation of the remaining
@@ -312,7 +312,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
             'Get the input features
             Dim m_paramvalues As IArray = paramvalues
 
-            ArcGisHelpers.ajn()
+            ArcGisHelpers.StartTool()
 
             gpParam = CType(m_paramvalues.Element(0), IGPParameter)
             m_gpParameter = gpParam.Value
@@ -389,7 +389,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
             ' The cast throws if the value is not a boolean, and the Catch below reports it.
             b2d = CType(m_gpParameter, IGPBoolean)
             bBJP = b2d.Value
-            ArcGisHelpers.ajn()
+            ArcGisHelpers.StartTool()
             If Not (2 * LookupTables.SecondaryIndexes(5) + LookupTables.SecondaryIndexes(2) + LookupTables.SecondaryIndexes(9) = 10) Then
                 ArcGisHelpers.ajl(EmbeddedResources.aex(137))
                 Exit Sub
@@ -405,7 +405,7 @@ Public Class IXLABEXFeaturesTo3DEsriTIN
             LogFile.ET_WriteLogEntry(EmbeddedResources.aex(50647), DisplayName, True) '"Start: "
             ' A Nothing result is the only failure signal checked here, and sTopic is appended to
             ' the failure messages.
-            pFC = ConversionFlags.fq(pFeatLayer, pTin, sFC, bBJP, sTopic)
+            pFC = ConversionFlags.Utils_FeaturesTo3DEsriTIN(pFeatLayer, pTin, sFC, bBJP, sTopic)
             If pFC Is Nothing Then
                 message.AddError(2, EmbeddedResources.aex(50660) & DisplayName & sTopic) '"Failure: " & " " & sTopic
                 LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() & EmbeddedResources.aex(50695) & sTopic, DisplayName, True) '" " & "Failure: " & " " & sTopic

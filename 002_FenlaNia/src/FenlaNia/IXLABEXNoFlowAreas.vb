@@ -48,7 +48,7 @@ Public Class IXLABEXNoFlowAreas
     ' The full name of this GP tool.
     Private ReadOnly Property IGPFunction_FullName As IName Implements IGPFunction.FullName
         Get
-            Return DirectCast(NameFactory.qy(80), IName)
+            Return DirectCast(NameFactory.GetFullName(80), IName)
         End Get
     End Property
 
@@ -188,7 +188,7 @@ Public Class IXLABEXNoFlowAreas
                             If (m_gpUtilities.Exists(RasterValue)) Then
                                 ' check the Raster
                                 If optFilename.Contains(EmbeddedResources.aex(49799)) Then
-                                    optFilename = WorkspaceTypeResolver.sv(optFilename)
+                                    optFilename = WorkspaceTypeResolver.ET_PlainPath(optFilename)
                                     pGPMessage = RasterValue.SetAsText(optFilename)
                                 End If
                                 ' Any other type name leaves pRaster2 as Nothing, so reading its
@@ -233,7 +233,7 @@ Public Class IXLABEXNoFlowAreas
                             'the filename needs to be trimmed of the no touch char if it is there
                             Dim tempName As String = RasterValue.GetAsText
                             If tempName.Contains(EmbeddedResources.aex(49799)) Then
-                                tempName = WorkspaceTypeResolver.sv(tempName)
+                                tempName = WorkspaceTypeResolver.ET_PlainPath(tempName)
                                 pGPMessage = RasterValue.SetAsText(tempName)
                             End If
 
@@ -295,7 +295,7 @@ Public Class IXLABEXNoFlowAreas
 
         Try
             Dim m_paramvalues As IArray = paramvalues
-            ArcGisHelpers.ajn()
+            ArcGisHelpers.StartTool()
 
             'get the raster 
             pParam = m_paramvalues.Element(0)
@@ -380,7 +380,7 @@ Public Class IXLABEXNoFlowAreas
             End If
             ' The first two characters of this helper's string decide whether the IRasterPyramid2
             ' or the IRasterPyramid interface is used.
-            If Left(ArcGisHelpers.ajg(), 2) = EmbeddedResources.aex(51486) Then
+            If Left(ArcGisHelpers.ET_GetArcGisVersion(), 2) = EmbeddedResources.aex(51486) Then
                 Dim pPyramid As IRasterPyramid2 = outputDataset
                 ' Pyramids are built only when none are present, so existing ones are kept.
                 If (Not pPyramid.Present) Then

@@ -53,7 +53,7 @@ Public Class IXLABEXRasterVolume
   End Property
   Private ReadOnly Property IGPFunction_FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
     Get
-      Return NameFactory.GetFullNam(53)
+      Return NameFactory.GetFullName(53)
     End Get
   End Property
   Private ReadOnly Property IGPFunction_HelpContext() As Integer Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpContext

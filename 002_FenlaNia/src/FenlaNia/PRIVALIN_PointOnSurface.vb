@@ -181,17 +181,17 @@ Public NotInheritable Class PRIVALIN_PointOnSurface
             ' Only the three known surface types continue; any other type string ends the click
             ' silently. Each branch also exits when the named layer is not found.
             Select Case sType
-                Case CEtsSFC.RasterSurface
+                Case EtsSurfaceKinds.RasterSurface
                     pSurfaceLayer = LayerQueries.ET_GetRasterLayer(AppGlobals.ProfileName)
                     If pSurfaceLayer Is Nothing Then Exit Sub
                     pGeoDataset = CType(pSurfaceLayer, IGeoDataset)
                     pSpatialRef = pGeoDataset.SpatialReference
-                Case CEtsSFC.TINSurface
+                Case EtsSurfaceKinds.TINSurface
                     pSurfaceLayer = CType(LayerQueries.ET_GetTinLayer(AppGlobals.ProfileName), ILayer)
                     If pSurfaceLayer Is Nothing Then Exit Sub
                     pGeoDataset = CType(pSurfaceLayer, IGeoDataset)
                     pSpatialRef = pGeoDataset.SpatialReference
-                Case CEtsSFC.ShapeFileSurface
+                Case EtsSurfaceKinds.ShapeFileSurface
                     pfeaturelayer = LayerQueries.ET_getLayer(AppGlobals.ProfileName)
                     If pfeaturelayer Is Nothing Then Exit Sub
                     pGeoDataset = CType(pfeaturelayer, IGeoDataset)

@@ -32,13 +32,13 @@ Public Class frmETG_CleanSpikes
         LayersList = LayerQueries.ET_GetZFeatureLayers(ET_CSID_LAYER_NODE_SURFACES, False)
 
         If LayersList Is Nothing Then
-            Dim Response As MsgBoxResult = MsgBox(cmsg.CMSG_NEED_RASTER_DATA, MsgBoxStyle.OkOnly, cmsg.CMSG_CLEANSPIKES_TITLE)
+            Dim Response As MsgBoxResult = MsgBox(CleanSpikesMessages.CMSG_NEED_RASTER_DATA, MsgBoxStyle.OkOnly, CleanSpikesMessages.CMSG_CLEANSPIKES_TITLE)
             AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
 
         If LayersList.Count = 0 Then
-            Dim Response As MsgBoxResult = MsgBox(cmsg.CMSG_NEED_RASTER_DATA, MsgBoxStyle.OkOnly, cmsg.CMSG_CLEANSPIKES_TITLE)
+            Dim Response As MsgBoxResult = MsgBox(CleanSpikesMessages.CMSG_NEED_RASTER_DATA, MsgBoxStyle.OkOnly, CleanSpikesMessages.CMSG_CLEANSPIKES_TITLE)
             AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
@@ -64,7 +64,7 @@ Public Class frmETG_CleanSpikes
     End Sub
     Private Sub MainWizard_CancelClick() Handles MainWizard.CancelClick
 
-        Dim Response As MsgBoxResult = MsgBox(cmsg.CMSG_CANCEL_PROCESSING, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, cmsg.CMSG_CANCEL_PROCESSING_TITLE)
+        Dim Response As MsgBoxResult = MsgBox(CleanSpikesMessages.CMSG_CANCEL_PROCESSING, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, CleanSpikesMessages.CMSG_CANCEL_PROCESSING_TITLE)
         If Response = MsgBoxResult.Yes Then Me.Close() : Exit Sub
 
     End Sub
@@ -196,7 +196,7 @@ Public Class frmETG_CleanSpikes
     Private Sub cmdResultShape_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdResultShape.Click
 
         If cmbLay.SelectedIndex < 0 Then
-            Dim Response As MsgBoxResult = MsgBox(cmsg.CMSG_YOU_NEED_A_LAYER, MsgBoxStyle.OkOnly, cmsg.CMSG_CLEANSPIKES_TITLE)
+            Dim Response As MsgBoxResult = MsgBox(CleanSpikesMessages.CMSG_YOU_NEED_A_LAYER, MsgBoxStyle.OkOnly, CleanSpikesMessages.CMSG_CLEANSPIKES_TITLE)
             Exit Sub
         End If
 

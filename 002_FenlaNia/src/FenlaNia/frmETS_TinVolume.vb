@@ -29,14 +29,14 @@ Partial Public Class frmETS_TinVolume
         
         ' A Nothing collection and an empty one are treated alike: the user is told there is no
         ' surface layer and the form closes.
-        layerCollection = LayerQueries.ET_GfenlaNiaLayers(gT.SurfaceLayer, False, 0)
+        layerCollection = LayerQueries.ET_GfenlaNiaLayers(TinVolumeNames.SurfaceLayer, False, 0)
         If layerCollection Is Nothing Then
-            MsgBox(gT.noSurfaceLayer, MsgBoxStyle.OkOnly, gT.errTitle)
+            MsgBox(TinVolumeNames.noSurfaceLayer, MsgBoxStyle.OkOnly, TinVolumeNames.errTitle)
             Me.Close()
             Exit Sub
         End If
         If layerCollection.Count = 0 Then
-            MsgBox(gT.noSurfaceLayer, MsgBoxStyle.OkOnly, gT.errTitle)
+            MsgBox(TinVolumeNames.noSurfaceLayer, MsgBoxStyle.OkOnly, TinVolumeNames.errTitle)
             Me.Close()
             Exit Sub
         End If
@@ -47,9 +47,9 @@ Partial Public Class frmETS_TinVolume
         Next
 
 
-        Me.Text = gT.etVolumeInTinTitle
-        SurfaceWizard.HelpTitle = gT.etVolumeInTinTitle
-        ResultPage.HelpText = gT.etVolumeInTinHelp
+        Me.Text = TinVolumeNames.etVolumeInTinTitle
+        SurfaceWizard.HelpTitle = TinVolumeNames.etVolumeInTinTitle
+        ResultPage.HelpText = TinVolumeNames.etVolumeInTinHelp
     End Sub
     Private Sub frmETS_TinVolume_KeyDown(ByVal Sender As Object, ByVal ev As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Select Case ev.KeyCode
@@ -63,7 +63,7 @@ Partial Public Class frmETS_TinVolume
     End Sub
     Private Sub Wizard1_CancelClick() Handles SurfaceWizard.CancelClick
         Dim statusbox As MsgBoxResult
-        statusbox = MsgBox(gT.wizardCancel, MsgBoxStyle.Question + MsgBoxStyle.YesNo, gT.closeCancel)
+        statusbox = MsgBox(TinVolumeNames.wizardCancel, MsgBoxStyle.Question + MsgBoxStyle.YesNo, TinVolumeNames.closeCancel)
         Select Case statusbox
             Case MsgBoxResult.Yes
                 Me.Close()
@@ -174,15 +174,15 @@ Partial Public Class frmETS_TinVolume
                         sw.Close()
                     End Using
                 End If
-                f.ResultLabel.Text = gT.finished
-                LogFile.ET_WriteLogEntry(gT.finished, myItem, True)
+                f.ResultLabel.Text = TinVolumeNames.finished
+                LogFile.ET_WriteLogEntry(TinVolumeNames.finished, myItem, True)
                 LogFile.ET_WriteLogEntry(ETtypes.LOG_action, "", False)
 
             Else
                 ' An empty MessageStr means no message was produced, so the generic no-volume text
                 ' is shown instead.
                 If MessageStr = String.Empty Then
-                    f.ResultLabel.Text = gT.noVolume
+                    f.ResultLabel.Text = TinVolumeNames.noVolume
                 Else
                     f.ResultLabel.Text = MessageStr
                 End If
@@ -202,7 +202,7 @@ Partial Public Class frmETS_TinVolume
             Me.Finalize()
 
         Catch exc As Exception
-            MsgBox(exc.Message, MsgBoxStyle.OkOnly, gT.errTitle)
+            MsgBox(exc.Message, MsgBoxStyle.OkOnly, TinVolumeNames.errTitle)
             LogFile.ET_WriteLogEntry(exc.Message, myItem, True)
         Finally
             ' This runs on every exit from the Try, including the early Exit Sub paths.
@@ -224,7 +224,7 @@ Partial Public Class frmETS_TinVolume
     End Sub
     Private Sub cmdResultShape_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdResultShape.Click
         If Me.cmbLay.SelectedIndex < 0 Then
-            MsgBox(gT.noLayer, MsgBoxStyle.OkOnly, gT.errTitle)
+            MsgBox(TinVolumeNames.noLayer, MsgBoxStyle.OkOnly, TinVolumeNames.errTitle)
             Exit Sub
         End If
         ' txtResult is disabled, so this button is the only way to set the result filename.

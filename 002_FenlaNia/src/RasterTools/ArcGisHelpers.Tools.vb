@@ -84,10 +84,6 @@ Namespace RasterTools
 #End Region
 
 #Region "Start of a run"
-        Public Sub ajn()
-            ET_ToolStart()
-        End Sub
-
         Public Sub BeginSubOperation()
             ET_ToolStart()
         End Sub
@@ -669,10 +665,6 @@ Namespace RasterTools
 #End Region
 
 #Region "Version text (the tools pick the pyramid interface from its first two characters)"
-        Public Function ajg() As String
-            Return ET_GetArcGisVersion()
-        End Function
-
         Public Function ET_GetIniValue() As String
             Return ET_GetArcGisVersion()
         End Function

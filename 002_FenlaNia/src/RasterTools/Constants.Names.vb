@@ -118,7 +118,7 @@ Namespace RasterTools
     End Module
 
     ' Messages of the remove-spikes wizard (frmETG_CleanSpikes names some qualified, some not).
-    Friend Module cmsg
+    Friend Module CleanSpikesMessages
         Public Const CMSG_NEED_RASTER_DATA As String = "There is no Z-aware line layer in the map.", CMSG_YOU_NEED_A_LAYER As String = "Please select an input layer first."
         Public Const CMSG_CLEANSPIKES_TITLE As String = "Remove Spikes", CMSG_CANCEL_PROCESSING As String = "Do you want to close the wizard?", CMSG_CANCEL_PROCESSING_TITLE As String = "Cancel"
         Public Const CMSG_CANNOT_DELETE_FC_FIRST As String = "The existing output cannot be deleted:", CMSG_VERIFY_NOT_IN_MAP As String = ". Check that it is not loaded in the map."
@@ -126,12 +126,12 @@ Namespace RasterTools
     End Module
 
     ' Surface kinds of LayerQueries.FenlaNiaLayerType.
-    Friend NotInheritable Class CEtsSFC
+    Friend NotInheritable Class EtsSurfaceKinds
         Public Const RasterSurface As String = "Einzelsurface", TINSurface As String = "Tin", ShapeFileSurface As String = "Surface_Feature"
     End Class
 
     ' Output field names of the aspect tools.
-    Friend NotInheritable Class Cols
+    Friend NotInheritable Class AspectFieldNames
         Public Const AspectDegrees As String = "ASPECT"
     End Class
 

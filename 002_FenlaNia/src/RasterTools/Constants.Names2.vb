@@ -195,7 +195,7 @@ Namespace RasterTools
 
         ' frmETS_TinVolume: TIN kinds of FenlaNiaLayerType.
         Public Const STRING_TIN_LAYER As String = "Tin", STRING_TIN_Surface As String = "Surface_Feature"
-        Friend NotInheritable Class gT
+        Friend NotInheritable Class TinVolumeNames
             Public Const SurfaceLayer As String = "Tin", errTitle As String = "Error", noSurfaceLayer As String = "There is no TIN layer in the map."
             Public Const noLayer As String = "Please select the TIN layer first.", noVolume As String = "The volume could not be calculated."
             Public Const etVolumeInTinTitle As String = "Volume of TIN", etVolumeInTinHelp As String = "Select the TIN layer and the output file, then press Finish to calculate the volume."

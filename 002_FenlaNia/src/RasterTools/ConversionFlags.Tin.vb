@@ -635,7 +635,7 @@ Partial Module ConversionFlags
     End Function
 
     ' bBreaklines: heights also where the features cross the TIN's edges.
-    Friend Function fq(ByVal pFC As IFeatureClass, ByVal pTin As ITin, ByVal sOut As String, ByVal bBreaklines As Boolean, ByRef sMsg As String) As IFeatureClass
+    Friend Function Utils_FeaturesTo3DEsriTIN(ByVal pFC As IFeatureClass, ByVal pTin As ITin, ByVal sOut As String, ByVal bBreaklines As Boolean, ByRef sMsg As String) As IFeatureClass
         Return ETG_AddFeaturesTo3DTin(pFC, pTin, sOut, Not bBreaklines, sMsg)
     End Function
 

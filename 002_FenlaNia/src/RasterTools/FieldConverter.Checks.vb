@@ -37,9 +37,6 @@ Partial Module FieldConverter
     Public Function ValidateName(ByVal sPath As String, ByRef bValid As Boolean) As Boolean
         Return NameCheck(sPath, bValid)
     End Function
-    Public Function gc(ByVal sPath As String, ByRef bValid As Boolean) As Boolean
-        Return NameCheck(sPath, bValid)
-    End Function
     Public Function CheckValue(ByVal sPath As String, ByRef bValid As Boolean) As Boolean
         Return NameCheck(sPath, bValid)
     End Function

@@ -137,10 +137,6 @@ Namespace RasterTools
             Return GPNameOf(iIndex)
         End Function
 
-        Friend Function GetFullNam(ByVal iIndex As Integer) As IName
-            Return GPNameOf(iIndex)
-        End Function
-
         Friend Function GetFullName(ByVal iIndex As Integer) As IName
             Return GPNameOf(iIndex)
         End Function
@@ -226,10 +222,6 @@ Namespace RasterTools
         End Function
 
         Friend Function get_ToolboxGPFullName(ByVal iIndex As Integer) As IName
-            Return GPNameOf(iIndex)
-        End Function
-
-        Friend Function qy(ByVal iIndex As Integer) As IName
             Return GPNameOf(iIndex)
         End Function
 

@@ -108,7 +108,7 @@ Partial Module ProfileGenerator
     Public Function ET_GzalsaZoFromLayerName(ByVal sName As String, ByVal pPl As IPolyline) As Profile
         Return SurfaceProfile(sName, pPl)
     End Function
-    Public Function hc(ByVal sName As String, ByVal pPl As IPolyline) As Profile
+    Public Function getSurfaceProfile(ByVal sName As String, ByVal pPl As IPolyline) As Profile
         Return SurfaceProfile(sName, pPl)
     End Function
 

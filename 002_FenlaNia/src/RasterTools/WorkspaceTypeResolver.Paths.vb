@@ -498,9 +498,6 @@ Partial Module WorkspaceTypeResolver
     Public Function ShapeFileName(ByVal sPath As String) As String
         Return ET_PlainPath(sPath)
     End Function
-    Public Function sv(ByVal sPath As String) As String
-        Return ET_PlainPath(sPath)
-    End Function
     Public Function ET_GetWsString(ByVal sPath As String) As String
         Return ET_PlainPath(sPath)
     End Function
@@ -653,9 +650,6 @@ Partial Module WorkspaceTypeResolver
         Return GetWorkspaceType(sPath)
     End Function
     Public Function CheckFilename(ByVal sPath As String) As String
-        Return GetWorkspaceType(sPath)
-    End Function
-    Public Function st(ByVal sPath As String) As String
         Return GetWorkspaceType(sPath)
     End Function
     Public Function ET_PathKindToken(ByVal sPath As String) As String
