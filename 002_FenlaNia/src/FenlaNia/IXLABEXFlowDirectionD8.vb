@@ -471,7 +471,7 @@ Public Class IXLABEXFlowDirectionD8
 
                 ' The output pixel type comes from the resource string above and not from the
                 ' input's pixel type.
-                LAV_OUT_Raster_Dataset = ModuleFlags2.CreateOutputRaster(LAV_IN_Raster_Dataset, LAV_Design_Surface, LAV_Pixel_Type)
+                LAV_OUT_Raster_Dataset = ModuleFlags2.FlowDirectionD8(LAV_IN_Raster_Dataset, LAV_Design_Surface, LAV_Pixel_Type)
 
                 ' A Nothing result adds an error, logs the pixel type that was asked for, writes
                 ' the final entry, and ends before the pyramid step.

@@ -176,7 +176,7 @@ Public Class frmETG_FlowDirDinf
                     Dim pOutRasterDS As IRasterDataset2
                     ' The typed result text is passed as the output name, and any failure text
                     ' comes back in sError.
-                    pOutRasterDS = ModuleFlags2.ET_ConvertRasterRTFormats(pInRasterDS, sInputSurface, sError)
+                    pOutRasterDS = ModuleFlags2.AppFlowDirectionDinf(pInRasterDS, sInputSurface, sError)
 
                     If Not pOutRasterDS Is Nothing Then
                         Dim pRLayer As IRasterLayer

@@ -105,20 +105,12 @@ Partial Friend Module ModuleFlags2
         Return GridStep("dird8", sOut, DataType.GDT_Int32, Int32.MinValue, 0, Nothing, Nothing, sMsg, pDem)
     End Function
 
-    Friend Function CreateOutputRaster(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return FlowDirectionD8(pDem, sOut, sMsg)
-    End Function
-
     ' D-infinity flow directions of a DEM, on its grid, type and nodata (giFlowDirDinf).
     Friend Function AppFlowDirectionDinf(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
         Return GridStep("dirdinf", sOut, DataType.GDT_Unknown, 0, 0, Nothing, Nothing, sMsg, pDem)
     End Function
 
     Friend Function CalculateFlowDirection(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
-        Return AppFlowDirectionDinf(pDem, sOut, sMsg)
-    End Function
-
-    Friend Function ET_ConvertRasterRTFormats(ByVal pDem As IRasterDataset2, ByVal sOut As String, ByRef sMsg As String) As IRasterDataset2
         Return AppFlowDirectionDinf(pDem, sOut, sMsg)
     End Function
 
