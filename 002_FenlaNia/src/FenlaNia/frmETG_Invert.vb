@@ -59,9 +59,9 @@ Partial Public Class frmETG_Invert
     'Load combo for raster format selection
     cmbFormat.Items.Clear()
     Dim it_Renamed As Integer
-    it_Renamed = cmbFormat.Items.Add(ET100) 'GRID
-    it_Renamed = cmbFormat.Items.Add(ET101) 'IMAGINE Image
-    it_Renamed = cmbFormat.Items.Add(ET102) 'TIFF
+    it_Renamed = cmbFormat.Items.Add(ResourcesString.strGRID) 'GRID
+    it_Renamed = cmbFormat.Items.Add(ResourcesString.strIMG) 'IMAGINE Image
+    it_Renamed = cmbFormat.Items.Add(ResourcesString.strTIF) 'TIFF
 
     Me.Text = ET704     'Invert shape values
 
@@ -263,23 +263,23 @@ Partial Public Class frmETG_Invert
       Exit Sub
     End If
 
-    ' Grid and ET83 workspaces allow only one format, so the list is reduced to that single entry.
-    If outWorkspace = ET80 Then 'Output is a Grid File
+    ' Grid and FGDB_GRID workspaces allow only one format, so the list is reduced to that single entry.
+    If outWorkspace = ResourcesString.strGRID Then 'Output is a Grid File
       txtResult.Text = name_Renamed
       cmbFormat.Items.Clear()
-      Dim itm As Integer = cmbFormat.Items.Add(ET97)
-      cmbFormat.Text = ET97
-    ElseIf outWorkspace = ET83 Then
+      Dim itm As Integer = cmbFormat.Items.Add(ResourcesString.strGRID)
+      cmbFormat.Text = ResourcesString.strGRID
+    ElseIf outWorkspace = g_oMsg.FORMAT_FG Then
       txtResult.Text = name_Renamed
       cmbFormat.Items.Clear()
-      Dim itm As Integer = cmbFormat.Items.Add(ET99)
-      cmbFormat.Text = ET99
+      Dim itm As Integer = cmbFormat.Items.Add(g_oMsg.FORMAT_FG)
+      cmbFormat.Text = g_oMsg.FORMAT_FG
     Else
       cmbFormat.Items.Clear()
       Dim it_Renamed As Integer
-      it_Renamed = cmbFormat.Items.Add(ET100) 'GRID
-      it_Renamed = cmbFormat.Items.Add(ET101) 'IMAGINE Image
-      it_Renamed = cmbFormat.Items.Add(ET102) 'TIFF
+      it_Renamed = cmbFormat.Items.Add(ResourcesString.strGRID) 'GRID
+      it_Renamed = cmbFormat.Items.Add(ResourcesString.strIMG) 'IMAGINE Image
+      it_Renamed = cmbFormat.Items.Add(ResourcesString.strTIF) 'TIFF
       Dim strResultType As String
       ' Takes the last four characters to look for an extension. "dem.tif" gives ".tif" and keeps
       ' the name, while "mydem" gives "ydem" and is converted to GRID. A name shorter than four
@@ -287,9 +287,9 @@ Partial Public Class frmETG_Invert
       strResultType = Strings.Right(name_Renamed, 4)
       If InStr(strResultType, ".") = 0 Then
         Dim outName As String
-        outName = ETG_ChangeRasterFormat(name_Renamed, ET100)
+        outName = ETG_ChangeRasterFormat(name_Renamed, ResourcesString.strGRID)
         txtResult.Text = outName
-        cmbFormat.Text = ET100 'GRID
+        cmbFormat.Text = ResourcesString.strGRID 'GRID
       Else
         cmbFormat.Text = outWorkspace
         txtResult.Text = name_Renamed

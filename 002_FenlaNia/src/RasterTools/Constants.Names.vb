@@ -8,8 +8,6 @@ Namespace RasterTools
         Public Const c_OK As String = "OK", ET_False As String = "OK", ET393 As String = "OK"
 
         ' Raster format names as TempRasterManager hands them out and ETG_ChangeRasterFormat reads them.
-        Public Const ET100 As String = "GRID", ET101 As String = "IMAGINE Image", ET102 As String = "TIFF"
-        Public Const ET80 As String = "GRID", ET97 As String = "GRID", ET83 As String = "FGDB_GRID", ET99 As String = "FGDB_GRID"
         Public Const ET_GridName As String = "GRID", ET_AscRasterName As String = "ASCII", ET_AscName As String = "."
         Public Const cTIFF As String = "TIFF", cGIF As String = "GIF", cBMP As String = "BMP", cESRIGRID As String = "GRID", cESRIBINARYFLOATINGPOINT As String = "FLOAT"
         Public Const cTIFFExtension As String = ".tif", DOT_TIF As String = ".tif"
