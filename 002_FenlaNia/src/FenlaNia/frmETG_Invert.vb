@@ -32,7 +32,7 @@ Partial Public Class frmETG_Invert
     rasTable = ETG_GetRasterLayers(False, numLayers)
     If rasTable Is Nothing Then
       Dim r As MsgBoxResult
-      r = MsgBox(ET95, MsgBoxStyle.OkOnly, ET5) 'There is no layer of this type
+      r = MsgBox(ET95, MsgBoxStyle.OkOnly, cMessageTitle) 'There is no layer of this type
       AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
       Exit Sub
     End If
@@ -40,12 +40,12 @@ Partial Public Class frmETG_Invert
     ' This only warns; the empty-collection check below decides whether the form closes.
     If numLayers < 1 Then
       Dim r As MsgBoxResult
-      r = MsgBox(ET696, , )                    'This layer type is not currently supported in ArcGIS
+      r = MsgBox(cUnsupportedRastersMsg, , )                    'This layer type is not currently supported in ArcGIS
     End If
 
     If (rasTable.Count = 0) Then
       Dim r As MsgBoxResult
-      r = MsgBox(ET95, MsgBoxStyle.OkOnly, ET5) 'There is no layer of this type
+      r = MsgBox(ET95, MsgBoxStyle.OkOnly, cMessageTitle) 'There is no layer of this type
       AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
       Exit Sub
     End If
@@ -63,12 +63,12 @@ Partial Public Class frmETG_Invert
     it_Renamed = cmbFormat.Items.Add(ResourcesString.strIMG) 'IMAGINE Image
     it_Renamed = cmbFormat.Items.Add(ResourcesString.strTIF) 'TIFF
 
-    Me.Text = ET704     'Invert shape values
+    Me.Text = cInvertValuesTitle     'Invert shape values
 
     'Load help captions
-    MainWizard.HelpTitle = ET704
+    MainWizard.HelpTitle = cInvertValuesTitle
 
-    SettingsPage.HelpText = ET736    'Help on the Invert Values tool
+    SettingsPage.HelpText = cInvertValuesHelp    'Help on the Invert Values tool
 
   End Sub
   Private Sub frmETG_Invert_KeyDown(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -88,7 +88,7 @@ Partial Public Class frmETG_Invert
   End Sub
   Private Sub MainWizard_CancelClick() Handles MainWizard.CancelClick
     Dim rspToQuit As MsgBoxResult
-    rspToQuit = MsgBox(ET506, MsgBoxStyle.Question + MsgBoxStyle.YesNo, ET604)
+    rspToQuit = MsgBox(ET506, MsgBoxStyle.Question + MsgBoxStyle.YesNo, cCancelTitle)
     If rspToQuit = MsgBoxResult.Yes Then Me.Close()
   End Sub
   Private Sub MainWizard_FinishClick() Handles MainWizard.FinishClick
@@ -245,11 +245,11 @@ Partial Public Class frmETG_Invert
 
     If layerIndex < 0 Then
       Dim r As MsgBoxResult
-      r = MsgBox(ET9, MsgBoxStyle.OkOnly, ET5)   'There is no layer of that type!
+      r = MsgBox(ET9, MsgBoxStyle.OkOnly, cMessageTitle)   'There is no layer of that type!
       Exit Sub
     End If
 
-    name_Renamed = ETG_GetUserRasterName(ET37, userPath, userWorkspace, outWorkspace, accept, grdPath, Me) 'Save file
+    name_Renamed = ETG_GetUserRasterName(cInvertSaveTitle, userPath, userWorkspace, outWorkspace, accept, grdPath, Me) 'Save file
     ' grdPath returns the workspace status. Any value other than ET393 clears the result name so
     ' Finish stays disabled.
     If grdPath <> ET393 Then    'the workspace has an error
