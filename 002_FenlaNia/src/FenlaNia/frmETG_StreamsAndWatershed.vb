@@ -42,7 +42,7 @@ Public Class frmETG_StreamsAndWatershed
         ' an empty collection both end with the same message and close the dialog.
         colLayers = LayerQueries.ETG_GetRasterLayers(False, layerCount, EmbeddedResources.GetString(50059))
         If colLayers Is Nothing Then
-            MsgBox(EmbeddedResources.GetString(109736), MsgBoxStyle.OkOnly, MSG4)
+            MsgBox(EmbeddedResources.GetString(109736), MsgBoxStyle.OkOnly, cError)
             AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
@@ -54,7 +54,7 @@ Public Class frmETG_StreamsAndWatershed
         End If
 
         If colLayers.Count = 0 Then
-            MsgBox(EmbeddedResources.GetString(109736), MsgBoxStyle.OkOnly, MSG4)
+            MsgBox(EmbeddedResources.GetString(109736), MsgBoxStyle.OkOnly, cError)
             AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
@@ -100,7 +100,7 @@ Public Class frmETG_StreamsAndWatershed
 
     Private Sub frmETG_StreamsAndWatershed_CancelClick() Handles MainWizard.CancelClick
         Dim eResp As MsgBoxResult
-        eResp = MsgBox(MSG93, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, MSG94)
+        eResp = MsgBox(cCancel, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, cCancelTitle)
         If eResp = MsgBoxResult.Yes Then
             Me.Close()
         Else
@@ -187,7 +187,7 @@ Public Class frmETG_StreamsAndWatershed
                 ' The existing stream class is removed before the run only when the user chose to
                 ' replace it. If the delete fails, the box is cleared and nothing runs.
                 If Not (ElevationTools.ET_DeleteFC(fpdStream.locationPath, fpdStream.baseName, fpdStream.locationCategory)) Then
-                    MainWizard.labDescription.Text = EmbeddedResources.GetString(120742) & fpdStream.fullName & MSG64
+                    MainWizard.labDescription.Text = EmbeddedResources.GetString(120742) & fpdStream.fullName & CANNOT_BE_REPLACED
                     MainWizard.labDescription.ForeColor = System.Drawing.Color.Red
                     txtStream.Text = ""
                     Exit Sub
@@ -197,7 +197,7 @@ Public Class frmETG_StreamsAndWatershed
 
             If fpdNode.classReplace = True Then
                 If (ElevationTools.ET_DeleteFC(fpdNode.locationPath, fpdNode.baseName, fpdNode.locationCategory)) = False Then
-                    MainWizard.labDescription.Text = EmbeddedResources.GetString(120742) & fpdNode.fullName & MSG64
+                    MainWizard.labDescription.Text = EmbeddedResources.GetString(120742) & fpdNode.fullName & CANNOT_BE_REPLACED
                     MainWizard.labDescription.ForeColor = System.Drawing.Color.Red
                     txtNode.Text = ""
                     Exit Sub
@@ -227,7 +227,7 @@ Public Class frmETG_StreamsAndWatershed
 
             ' The start entry is written before the basin runs, so a failed run also leaves a
             ' header in the log.
-            Dim strHydLogEntry As String = MSG125
+            Dim strHydLogEntry As String = STREAMS_LOG_START
             Dim boolAddToLogOnly As Boolean
             boolAddToLogOnly = True
             LogFile.ET_WriteLogEntry(strHydLogEntry, aoTitle, boolAddToLogOnly)
@@ -363,7 +363,7 @@ leave:      frmChangeName.StartPosition = System.Windows.Forms.FormStartPosition
     Private Sub cmdStream_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdStream.Click
 
         If cmbLay.SelectedIndex < 0 Then
-            Dim eResp As MsgBoxResult = MsgBox(MSG35, MsgBoxStyle.OkOnly, MSG4)
+            Dim eResp As MsgBoxResult = MsgBox(SELECT_FLOWDIR_FIRST, MsgBoxStyle.OkOnly, cError)
             Exit Sub
         End If
 
@@ -382,7 +382,7 @@ leave:      frmChangeName.StartPosition = System.Windows.Forms.FormStartPosition
     Private Sub cmdNode_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNode.Click
 
         If cmbLay.SelectedIndex < 0 Then
-            Dim eResp As MsgBoxResult = MsgBox(MSG35, MsgBoxStyle.OkOnly, MSG4)
+            Dim eResp As MsgBoxResult = MsgBox(SELECT_FLOWDIR_FIRST, MsgBoxStyle.OkOnly, cError)
             Exit Sub
         End If
 
@@ -407,12 +407,12 @@ leave:      frmChangeName.StartPosition = System.Windows.Forms.FormStartPosition
         Dim strFormat As String = String.Empty
 
         If cmbLay.SelectedIndex < 0 Then
-            Dim eResp As MsgBoxResult = MsgBox(MSG35, MsgBoxStyle.OkOnly, MSG4)
+            Dim eResp As MsgBoxResult = MsgBox(SELECT_FLOWDIR_FIRST, MsgBoxStyle.OkOnly, cError)
             Exit Sub
         End If
 
         'Set Label and hints for GetUserName Raster Function
-        Dim aoTitle As String = MSG233
+        Dim aoTitle As String = SAVE_DIALOG_WATERSHED
 
         Dim strGetRasterResult As String = TempRasterManager.ETG_GetUserRasterName(aoTitle, directOutput, nameOut, strFormat, boolIsSmartName, strSmartRaster, Me)
 

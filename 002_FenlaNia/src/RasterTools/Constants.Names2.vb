@@ -150,9 +150,9 @@ Namespace RasterTools
         Public Const INFINITY As String = "DINF", NewLine As String = vbNewLine
         Public Const NORMAL_TERMINATION As String = "The function completed successfully."
         Public Const SAVE_DIALOG_STREAM As String = "Save the output feature class"
-        Public Const MSG4 As String = "Error", MSG35 As String = "Please select the flow direction raster first."
-        Public Const MSG64 As String = " cannot be replaced.", MSG93 As String = "Do you want to close the wizard?", MSG94 As String = "Cancel"
-        Public Const MSG125 As String = "Streams and watershed started", MSG233 As String = "Select the output watershed raster"
+        Public Const SELECT_FLOWDIR_FIRST As String = "Please select the flow direction raster first."
+        Public Const CANNOT_BE_REPLACED As String = " cannot be replaced."
+        Public Const STREAMS_LOG_START As String = "Streams and watershed started", SAVE_DIALOG_WATERSHED As String = "Select the output watershed raster"
 
         ' frmETG_StreamLink: the "OK" of the name checks and the raster formats.
         Public Const pAnnot11 As String = "OK", pAnnot19 As String = "TIFF", pAnnot14 As String = "TIFF", pAnnot18 As String = "IMAGINE Image", pAnnot15 As String = "IMAGINE Image"
