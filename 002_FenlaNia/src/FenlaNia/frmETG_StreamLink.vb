@@ -63,13 +63,13 @@ Public Class frmETG_StreamLink
         ' This three-format list is rebuilt in the same order in the Case Else branch of
         ' cmdResultshape_Click.
         cmbFormat.Items.Clear()
-        cmbFormat.Items.Add(pAnnot20)
+        cmbFormat.Items.Add(ResourcesString.strGRID)
 
         Dim pI1 As Integer
         Dim pI2 As Integer
 
-        pI1 = cmbFormat.Items.Add(pAnnot21)
-        pI2 = cmbFormat.Items.Add(pAnnot22)
+        pI1 = cmbFormat.Items.Add(ResourcesString.strIMG)
+        pI2 = cmbFormat.Items.Add(ResourcesString.strTIF)
 
         Me.Text = pETG00
         Me.MainWizard.HelpTitle = pETG00
@@ -134,9 +134,9 @@ Public Class frmETG_StreamLink
         sResult = ETG_IsValidRasterName(sOutRasterName, sOutRasterFullPath, sOutRasterFile, sOutRasterWorkspace, bOverwrite, True)
 
         Try
-            ' pAnnot11 is the only result that counts as a valid name. The same sentinel is
+            ' ETG_VALID_RASTER is the only result that counts as a valid name. The same sentinel is
             ' checked against sValid in cmdResultshape_Click.
-            If sResult <> pAnnot11 Then
+            If sResult <> ETG_VALID_RASTER Then
                 MsgBox(sResult)
                 Exit Sub
             End If
@@ -310,47 +310,47 @@ Public Class frmETG_StreamLink
 
         sTip = ETG_GetUserRasterName(LayerAnnotation.pSTREAMLINKS, sWorkspacePath, sLayerName, sLayerExtension, bOverwrite, sValid, Me)
 
-        If sValid <> pAnnot11 Then
+        If sValid <> ETG_VALID_RASTER Then
             txtResult.Text = String.Empty
         ElseIf sTip = String.Empty Then
             txtResult.Text = String.Empty
         Else
             Select Case sLayerExtension
-                Case pAnnot19
+                Case ResourcesString.strTIF
                     ' txtResult is set before cmbFormat.Text, so the format handler reformats the
                     ' new name rather than the old one.
                     txtResult.Text = sTip
-                    ' A pAnnot19 extension allows only the pAnnot14 format. Likewise, pAnnot18
-                    ' allows only pAnnot15.
+                    ' A TIFF extension allows only the TIFF format. Likewise, IMAGINE Image
+                    ' allows only IMAGINE Image.
                     cmbFormat.Items.Clear()
-                    cmbFormat.Items.Add(pAnnot14)
-                    cmbFormat.Text = pAnnot14
-                Case pAnnot18
+                    cmbFormat.Items.Add(ResourcesString.strTIF)
+                    cmbFormat.Text = ResourcesString.strTIF
+                Case ResourcesString.strIMG
                     txtResult.Text = sTip
                     cmbFormat.Items.Clear()
-                    cmbFormat.Items.Add(pAnnot15)
-                    cmbFormat.Text = pAnnot15
+                    cmbFormat.Items.Add(ResourcesString.strIMG)
+                    cmbFormat.Text = ResourcesString.strIMG
                 Case Else
                     'Probably came from shapefile
                     cmbFormat.Items.Clear()
                     'No options but to write to grid
                     'Force change of dropdown
                     Dim iidx As Integer
-                    iidx = cmbFormat.Items.Add(pAnnot20)
-                    iidx = cmbFormat.Items.Add(pAnnot21)
-                    iidx = cmbFormat.Items.Add(pAnnot22)
+                    iidx = cmbFormat.Items.Add(ResourcesString.strGRID)
+                    iidx = cmbFormat.Items.Add(ResourcesString.strIMG)
+                    iidx = cmbFormat.Items.Add(ResourcesString.strTIF)
 
                     'Get last 4 characters
                     Dim bstr As String
                     ' This looks for an extension in the last 4 characters. For example,
                     ' "rivers.tif" gives ".tif", which has a dot, so it is kept. "rivers" gives
-                    ' "vers", so it is converted to the pAnnot20 format.
+                    ' "vers", so it is converted to the GRID format.
                     bstr = VB.Right(sTip, 4)
                     If InStr(bstr, ".") = 0 Then
                         Dim sCheckName As String
-                        sCheckName = ETG_ChangeRasterFormat(sTip, pAnnot20)
+                        sCheckName = ETG_ChangeRasterFormat(sTip, ResourcesString.strGRID)
                         txtResult.Text = sCheckName
-                        cmbFormat.Text = pAnnot20
+                        cmbFormat.Text = ResourcesString.strGRID
                     Else
                         cmbFormat.Text = sLayerExtension
                         txtResult.Text = sTip

@@ -154,9 +154,7 @@ Namespace RasterTools
         Public Const CANNOT_BE_REPLACED As String = " cannot be replaced."
         Public Const STREAMS_LOG_START As String = "Streams and watershed started", SAVE_DIALOG_WATERSHED As String = "Select the output watershed raster"
 
-        ' frmETG_StreamLink: the "OK" of the name checks and the raster formats.
-        Public Const pAnnot11 As String = "OK", pAnnot19 As String = "TIFF", pAnnot14 As String = "TIFF", pAnnot18 As String = "IMAGINE Image", pAnnot15 As String = "IMAGINE Image"
-        Public Const pAnnot20 As String = "GRID", pAnnot21 As String = "IMAGINE Image", pAnnot22 As String = "TIFF"
+        ' frmETG_StreamLink: its title, help, messages and log entries.
         Public Const pETG00 As String = "Stream Link", pETG01 As String = "Select the flow direction raster, the stream raster and the output raster, then press Finish to create the stream links."
         Public Const pETG27 As String = " The function terminated with errors: ", pETG69 As String = " is not a D8 flow direction raster."
         Public Const pMsg029 As String = "Error", pMsg065 As String = "Do you want to close the wizard?", pGETL21 As String = "Cancel"
