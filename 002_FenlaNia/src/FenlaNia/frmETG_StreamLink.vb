@@ -40,7 +40,7 @@ Public Class frmETG_StreamLink
         pRasterLayers = ETG_GetRasterLayers(False, iNumLayers, LayerAnnotation.pDIRD8)
 
         If pRasterLayers Is Nothing Then
-            MsgBox(LayerAnnotation.pMsg071, , pMsg029)
+            MsgBox(LayerAnnotation.pMsg071, , cError)
             AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         ElseIf iNumLayers >= 1 Then
@@ -51,7 +51,7 @@ Public Class frmETG_StreamLink
 
         'Check to see if any layers
         If pRasterLayers.Count = 0 Then
-            MsgBox(LayerAnnotation.pMsg071, , pMsg029)
+            MsgBox(LayerAnnotation.pMsg071, , cError)
             AddHandler Me.Load, AddressOf ToolHelpers.CloseOnLoad
             Exit Sub
         End If
@@ -71,9 +71,9 @@ Public Class frmETG_StreamLink
         pI1 = cmbFormat.Items.Add(ResourcesString.strIMG)
         pI2 = cmbFormat.Items.Add(ResourcesString.strTIF)
 
-        Me.Text = pETG00
-        Me.MainWizard.HelpTitle = pETG00
-        Me.LayerPage.HelpText = pETG01
+        Me.Text = g_msgCreateStreamLinkTitle
+        Me.MainWizard.HelpTitle = g_msgCreateStreamLinkTitle
+        Me.LayerPage.HelpText = pStreamLinkHelp
     End Sub
     ''' <summary>
     ''' This handler receives F1 from any child control because KeyPreview is true.
@@ -90,7 +90,7 @@ Public Class frmETG_StreamLink
     End Sub
     Private Sub MainWizard_CancelClick() Handles MainWizard.CancelClick
         Dim response As MsgBoxResult
-        response = MsgBox(pMsg065, MsgBoxStyle.Question + MsgBoxStyle.YesNo, pGETL21)
+        response = MsgBox(cCancel, MsgBoxStyle.Question + MsgBoxStyle.YesNo, cCancelTitle)
 
         Select Case response
             Case MsgBoxResult.No
@@ -170,7 +170,7 @@ Public Class frmETG_StreamLink
             If Not ETG_IsFlowDirD8(pFlowdirD8) Then
                 Dim pMgsBoxRes As MsgBoxResult
 
-                pMgsBoxRes = MsgBox(LayerComboBox.Text & pETG69)
+                pMgsBoxRes = MsgBox(LayerComboBox.Text & g_msgInvalidFlowDir)
                 Exit Sub
             End If
 
@@ -198,7 +198,7 @@ Public Class frmETG_StreamLink
             End If
 
             Dim bRet As Boolean
-            bRet = ET_WriteLogEntry(pLogOp34, sWizName, True)
+            bRet = ET_WriteLogEntry(g_msgCreatingStreamLink, sWizName, True)
 
             Dim pStreamLinkR As IRasterDataset2
             pStreamLinkR = Nothing
@@ -208,19 +208,19 @@ Public Class frmETG_StreamLink
 
             If pStreamLinkR IsNot Nothing Then
                 ET_AddRasterLayerToMap(sOutRasterFile, pStreamLinkR, pMap)
-                frmProg.ResultLabel.Text = pMsg067
+                frmProg.ResultLabel.Text = cComplete
                 'Write final message to log file
-                bRet = ET_WriteLogEntry(pLogOp09, sWizName, True)
-                bRet = ET_WriteLogEntry(pBLANK76, "", False)
+                bRet = ET_WriteLogEntry(cComplete, sWizName, True)
+                bRet = ET_WriteLogEntry(pBlankLogEntry, "", False)
             Else
-                ' If tempDBF is empty, pBLANK77 is shown as the generic failure text.
+                ' If tempDBF is empty, pFunctionFailed is shown as the generic failure text.
                 If tempDBF = String.Empty Then
-                    frmProg.ResultLabel.Text = pBLANK77
+                    frmProg.ResultLabel.Text = pFunctionFailed
                 Else
                     frmProg.ResultLabel.Text = tempDBF
                 End If
-                bRet = ET_WriteLogEntry(ET_GetVerString() & pETG27 & tempDBF, sWizName, True)
-                bRet = ET_WriteLogEntry(pBLANK76, "", False)
+                bRet = ET_WriteLogEntry(ET_GetVerString() & ResourcesString.strErrTerminatedWithErrors & tempDBF, sWizName, True)
+                bRet = ET_WriteLogEntry(pBlankLogEntry, "", False)
             End If
 
             frmProg.StartPosition = FormStartPosition.Manual
@@ -304,7 +304,7 @@ Public Class frmETG_StreamLink
 
         ' A flow direction layer must be chosen before an output name can be picked.
         If LayerComboBox.SelectedIndex < 0 Then
-            MsgBox(pMsg168, , pMsg029)
+            MsgBox(pSelectFlowDirFirst, , cError)
             Exit Sub
         End If
 

@@ -154,13 +154,10 @@ Namespace RasterTools
         Public Const CANNOT_BE_REPLACED As String = " cannot be replaced."
         Public Const STREAMS_LOG_START As String = "Streams and watershed started", SAVE_DIALOG_WATERSHED As String = "Select the output watershed raster"
 
-        ' frmETG_StreamLink: its title, help, messages and log entries.
-        Public Const pETG00 As String = "Stream Link", pETG01 As String = "Select the flow direction raster, the stream raster and the output raster, then press Finish to create the stream links."
-        Public Const pETG27 As String = " The function terminated with errors: ", pETG69 As String = " is not a D8 flow direction raster."
-        Public Const pMsg029 As String = "Error", pMsg065 As String = "Do you want to close the wizard?", pGETL21 As String = "Cancel"
-        Public Const pMsg067 As String = "The function completed successfully.", pMsg168 As String = "Please select the flow direction raster first."
-        Public Const pLogOp34 As String = "Stream link started", pLogOp09 As String = "The function completed successfully."
-        Public Const pBLANK76 As String = " ", pBLANK77 As String = "The function terminated with errors."
+        ' frmETG_StreamLink: its help text, messages and the blank closing log entry.
+        Public Const pStreamLinkHelp As String = "Select the flow direction raster, the stream raster and the output raster, then press Finish to create the stream links."
+        Public Const pSelectFlowDirFirst As String = "Please select the flow direction raster first."
+        Public Const pBlankLogEntry As String = " ", pFunctionFailed As String = "The function terminated with errors."
 
         ' IXLABEXGeneralCurvature. Its Name must be the factory's key, so the prefix is empty.
         Public Const pToolRefAddress As String = "", pETSDisplayName As String = "General Curvature", pETS_GeneralCurvature As String = "General curvature"
