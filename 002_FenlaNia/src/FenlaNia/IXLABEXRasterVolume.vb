@@ -101,10 +101,10 @@ Public Class IXLABEXRasterVolume
 
         inValueParam.Value = New DERasterDatasetClass
         inValueParam.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-        inValueParam.DisplayName = pcnCOA
+        inValueParam.DisplayName = pcnInputRaster
 
         inValueParam.Enabled = True
-        inValueParam.Name = pcnCOA
+        inValueParam.Name = pcnInputRaster
 
         inValueParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
         [paramArray].Add(inValueParam)
@@ -113,10 +113,10 @@ Public Class IXLABEXRasterVolume
         inValueParam.DataType = New DERasterDatasetTypeClass
         inValueParam.Value = New DERasterDatasetClass
         inValueParam.Direction = esriGPParameterDirection.esriGPParameterDirectionOutput
-        inValueParam.DisplayName = pcnSolid
+        inValueParam.DisplayName = pcnOutputRaster
 
         inValueParam.Enabled = True
-        inValueParam.Name = pcnSolid
+        inValueParam.Name = pcnOutputRaster
 
         inValueParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
         [paramArray].Add(inValueParam)
@@ -126,9 +126,9 @@ Public Class IXLABEXRasterVolume
         inValueParam.DataType = New GPDoubleTypeClass
         inValueParam.Value = New GPDoubleClass
         inValueParam.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-        inValueParam.DisplayName = pcnRsize
+        inValueParam.DisplayName = pcnCellSize
         inValueParam.Enabled = True
-        inValueParam.Name = pcnRsize
+        inValueParam.Name = pcnCellSize
         inValueParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
         [paramArray].Add(inValueParam)
 
@@ -136,9 +136,9 @@ Public Class IXLABEXRasterVolume
         inValueParam.DataType = New GPStringTypeClass
         inValueParam.Value = New GPStringClass
         inValueParam.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-        inValueParam.DisplayName = pcnMeth
+        inValueParam.DisplayName = pcnResamplingMethod
         inValueParam.Enabled = True
-        inValueParam.Name = pcnMeth
+        inValueParam.Name = pcnResamplingMethod
         inValueParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
 
 
@@ -438,7 +438,7 @@ Public Class IXLABEXRasterVolume
       LogFile.ET_WriteLogEntry(pName, ElevTools, False)
 
     Catch ex As Exception
-      message.AddError(2, IGPFunction_DisplayName + pcnUnECoa + Err.Description)
+      message.AddError(2, IGPFunction_DisplayName + pcnTerminated + Err.Description)
     End Try
   End Sub
 

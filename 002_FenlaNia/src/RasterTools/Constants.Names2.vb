@@ -122,7 +122,7 @@ Namespace RasterTools
         Public Const trueSource As String = "true", validFileSeparator As String = "\"
 
         ' IXLABEXRasterVolume. The method names are compared in lower case.
-        Public Const pcnCOA As String = "Input_Raster", pcnSolid As String = "Output_Raster", pcnRsize As String = "Cell_Size", pcnMeth As String = "Resampling_Method"
+        Public Const pcnInputRaster As String = "Input_Raster", pcnOutputRaster As String = "Output_Raster", pcnCellSize As String = "Cell_Size", pcnResamplingMethod As String = "Resampling_Method"
         Public Const pcnBilinear As String = "bilinear", pcnBiinterp As String = "bilinear interpolation", pcnNeighbor As String = "nearest neighbor"
         Public Const pcnFileType As String = """", pcnOK As String = "OK", pcnGrid As String = "10", pcnNONE As String = ""
         Public Const pcnNotSuppoted As String = ": the pixel type of the raster is not supported.", pcnNotSupp As String = " is not a raster input."
@@ -131,7 +131,7 @@ Namespace RasterTools
         Public Const pcnExVal As String = "Unable to validate: ", pcnRest As String = "."
         Public Const pcnResampleChk As String = "Unable to create the output raster of ", pcnOutput As String = " Resampling failed: "
         Public Const pcnSuccess As String = "The function completed successfully.", pcnApis As String = "Done", pcnSpace As String = " "
-        Public Const pcnUnECoa As String = " terminated: "
+        Public Const pcnTerminated As String = " terminated: "
 
         ' ETSCore: function names of the log entries, licence and failure messages.
         Public Const PRODUCT_NAME As String = "FenlaNia", PERCENT As String = "PERCENT"
