@@ -48,7 +48,7 @@ Public Class frmETG_CleanSpikes
             cmbLay.Items.Add(LayersList.Item(Idex))
         Next
 
-        DetailsPage.HelpText = c091
+        DetailsPage.HelpText = c_CleanSpikesHelp
 
     End Sub
     Private Sub frmETG_CleanSpikes_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

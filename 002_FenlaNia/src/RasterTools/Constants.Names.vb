@@ -90,7 +90,7 @@ Namespace RasterTools
         Public Const cUnsupportedRastersMsg As String = "Some raster layers are not supported and are not listed."
         Public Const cInvertValuesHelp As String = "Select the raster layer and the output raster, then press Finish to invert the raster values."
         Public Const c_FillDepressionsHelp As String = "Select the elevation raster and the output raster, then press Finish to fill the depressions."
-        Public Const c091 As String = "Select the Z-aware line layer, the slope tolerance and the output, then press Finish to remove the spikes."
+        Public Const c_CleanSpikesHelp As String = "Select the Z-aware line layer, the slope tolerance and the output, then press Finish to remove the spikes."
         Public Const c_sOutOfSurface As String = "The point is outside the surface."
         Public Const cFieldNotFound As String = "The elevation field was not found.", cETSPQuery As String = "Writing the point file", cETLimitedVersion As String = "Limited version"
         Public Const CF_TE_TIN_IS_REQUIRED As String = "A TIN is required as input.", CF_TE_INVALID_RASTER_TIN_OBJECT As String = "The input raster or TIN is not valid."
