@@ -50,7 +50,7 @@ Public Class frmETS_SaveData
 
         Catch ex As Exception
             Dim sError As String = cstError & ex.Message & ET_GetVerString()
-            Dim sSource As String = Me.Name & cstSr10
+            Dim sSource As String = Me.Name & cstExportClickSource
             Dim bRes As Boolean = ET_WriteLogEntry(sError, sSource, False)
         End Try
     End Sub
@@ -149,7 +149,7 @@ Public Class frmETS_SaveData
 
         Catch ex As Exception
             Dim sError As String = cstError & ex.Message & ET_GetVerString()
-            Dim sSource As String = Me.Name & cstSr11
+            Dim sSource As String = Me.Name & cstSurfaceChangedSource
             Dim bRes As Boolean = ET_WriteLogEntry(sError, sSource, False)
         End Try
     End Sub
@@ -181,7 +181,7 @@ Public Class frmETS_SaveData
             Return True
         Catch ex As Exception
             Dim sError As String = cstError & ex.Message & ET_GetVerString()
-            Dim sSource As String = Me.Name & cstSr12
+            Dim sSource As String = Me.Name & cstSaveDataSource
             Dim bRes As Boolean = ET_WriteLogEntry(sError, sSource, False)
             Return False
         End Try

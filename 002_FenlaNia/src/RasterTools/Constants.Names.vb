@@ -46,7 +46,7 @@ Namespace RasterTools
         ' Separators and prefixes of log entries and messages.
         Public Const cTabs As String = vbTab, cstSpace As String = " ", cstNone As String = "<All>", cETofMsg As String = " of ", cETFeaturesMsg As String = " features"
         Public Const cCompletedTriangle As String = " triangles", ETExceptionString As String = " Error: ", cstError As String = "Error: ", ERR_MESSAGE As String = "Error: "
-        Public Const cstSr10 As String = ".btnExport_Click", cstSr11 As String = ".SurfaceComboBox_SelectedIndexChanged", cstSr12 As String = ".SaveData"
+        Public Const cstExportClickSource As String = ".btnExport_Click", cstSurfaceChangedSource As String = ".SurfaceComboBox_SelectedIndexChanged", cstSaveDataSource As String = ".SaveData"
 
         ' Help files and topics.
         Public Const ETHelpFile As String = "\Help\ETS_Tool_Documentation.chm", ETGPCutFillEsriTin_HelpFile As String = "\Help\ETS_Tool_Documentation.chm"
