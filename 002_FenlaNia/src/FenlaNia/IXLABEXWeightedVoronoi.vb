@@ -28,9 +28,9 @@ Namespace FenlaNia
 Public Class IXLABEXWeightedVoronoi
     Implements IGPFunction, IGPToolBackground
 
-    Private bci As IGPValue
-    Private bcj As IArray
-    Private bck As IGPUtilities = New GPUtilities
+    Private pCurrentValue As IGPValue
+    Private pParameters As IArray
+    Private pGPUtilities As IGPUtilities = New GPUtilities
 
     Public Property CanRunInBackground As Boolean Implements IGPToolBackground.CanRunInBackground
         Get
@@ -233,47 +233,47 @@ Public Class IXLABEXWeightedVoronoi
         pInputFeatureClass = Nothing
 
         Try
-            ' The parameter definitions are built once and cached in bcj.
-            If bcj Is Nothing Then bcj = ParameterInfo
+            ' The parameter definitions are built once and cached in pParameters.
+            If pParameters Is Nothing Then pParameters = ParameterInfo
             ' The standard checks run first. The loop below only replaces the message of a
             ' parameter whose custom check fails.
-            pGPMessages = bck.InternalValidate(bcj, paramvalues, updateValues, True, envMgr)
+            pGPMessages = pGPUtilities.InternalValidate(pParameters, paramvalues, updateValues, True, envMgr)
             Dim idx As Integer
 
-            ' bcj, paramvalues and the messages are matched by position, so the six parameters
+            ' pParameters, paramvalues and the messages are matched by position, so the six parameters
             ' must keep the order built in ParameterInfo.
-            For idx = 0 To bcj.Count - 1
-                pGPParameter = bcj.Element(idx)
+            For idx = 0 To pParameters.Count - 1
+                pGPParameter = pParameters.Element(idx)
                 Dim inputpGPParameter As IGPParameter
                 inputpGPParameter = paramvalues.Element(idx)
-                bci = bck.UnpackGPValue(inputpGPParameter)
+                pCurrentValue = pGPUtilities.UnpackGPValue(inputpGPParameter)
                 Dim m_CurrentMessage = pGPMessages.GetMessage(idx)
                 ' Empty values get no custom check, so only the standard messages apply to them.
-                If Not bci.IsEmpty Then
+                If Not pCurrentValue.IsEmpty Then
                     Select Case idx
                         Case Is = 0
                             ' Parameter 1 reads pEnvelope and pSpatialReference set here, so the
                             ' input points must stay at index 0, ahead of the output. If parameter
                             ' 0 is empty, both stay Nothing and the output schema gets no extent
                             ' or spatial reference.
-                            If bck.Exists(bci) Then
+                            If pGPUtilities.Exists(pCurrentValue) Then
                                 Dim lyrName As String
-                                lyrName = bci.GetAsText
+                                lyrName = pCurrentValue.GetAsText
                                 ' A bare name without a path separator is expanded and written
                                 ' back into the value, so later checks and Execute get the full
                                 ' path.
                                 If Not lyrName.Contains("\") Then
                                     lyrName = WorkspaceTypeResolver.MakeFileNameComplete(lyrName)
-                                    Dim SetAsTextGPMessage As IGPMessage = bci.SetAsText(lyrName)
+                                    Dim SetAsTextGPMessage As IGPMessage = pCurrentValue.SetAsText(lyrName)
                                 End If
-                                bck.DecodeFeatureLayer(bci, pInputFeatureClass, Nothing)
+                                pGPUtilities.DecodeFeatureLayer(pCurrentValue, pInputFeatureClass, Nothing)
                                 pGeoDataset = CType(pInputFeatureClass, IGeoDataset)
                                 pEnvelope = pGeoDataset.Extent
                                 pSpatialReference = pGeoDataset.SpatialReference
                             Else
                                 ' A value that does not exist yet is read as a data element, using
                                 ' the extent and spatial reference in its schema.
-                                psde = CType(bci, IDEGeoDataset)
+                                psde = CType(pCurrentValue, IDEGeoDataset)
                                 pEnvelope = psde.Extent
                                 pSpatialReference = psde.SpatialReference
                             End If
@@ -282,10 +282,10 @@ Public Class IXLABEXWeightedVoronoi
                             Dim strBitDepth As String = String.Empty
                             Dim strStatsType As String = String.Empty
                             Dim boolIsFloat As Boolean = False
-                            Dim rasterName As String = bci.GetAsText()
+                            Dim rasterName As String = pCurrentValue.GetAsText()
                             If Not rasterName.Contains("\") Then
                                 rasterName = WorkspaceTypeResolver.MakeFileNameComplete(rasterName)
-                                Dim SetAsTextGPMessage As IGPMessage = bci.SetAsText(rasterName)
+                                Dim SetAsTextGPMessage As IGPMessage = pCurrentValue.SetAsText(rasterName)
                             End If
                             Dim boolIsValid As Boolean = True
                             ' Only the success text passes. Any other returned text is
@@ -312,7 +312,7 @@ Public Class IXLABEXWeightedVoronoi
                             ' reference and one band, then packed back into the parameter. Later
                             ' tools in a model then see a single-band raster schema before the
                             ' tool runs.
-                            Dim pClone As IClone = CType(bci, IClone)
+                            Dim pClone As IClone = CType(pCurrentValue, IClone)
                             psde = CType(pClone.Clone, IDEGeoDataset)
                             psde.Extent = pEnvelope
                             psde.SpatialReference = pSpatialReference
@@ -320,16 +320,16 @@ Public Class IXLABEXWeightedVoronoi
                             pDERasterDataset.BandCount = 1
                             Dim pDataElement As IDataElement = CType(pDERasterDataset, IDataElement)
                             pGPValue = CType(pDataElement, IGPValue)
-                            bck.PackGPValue(pGPValue, inputpGPParameter)
+                            pGPUtilities.PackGPValue(pGPValue, inputpGPParameter)
                         Case 2, 3
                         Case 4
                             ' IsNumeric follows the current culture, like the implicit conversion
                             ' used in Execute.
-                            If Not IsNumeric(bci.GetAsText) Then
+                            If Not IsNumeric(pCurrentValue.GetAsText) Then
                                 pGPMessages.ReplaceError(idx, 2, pGPParameter.Name & ": Value must be of 'Double' data type.")
                             End If
                         Case 5
-                            If Not IsNumeric(bci.GetAsText) Then
+                            If Not IsNumeric(pCurrentValue.GetAsText) Then
                                 pGPMessages.ReplaceError(idx, 2, pGPParameter.Name & ": Value must be of 'Double' data type.")
                             End If
                     End Select
@@ -353,76 +353,76 @@ SkipAll:
         Try
             ' A local holds the run values, so indexes 0 to 5 below follow the same order as
             ' ParameterInfo.
-            Dim bcj As IArray = paramvalues
+            Dim pParameters As IArray = paramvalues
             ArcGisHelpers.InitializeTool()
 
             Dim pGPParam As IGPParameter
-            pGPParam = CType(bcj.Element(0), IGPParameter)
-            bci = pGPParam.Value
+            pGPParam = CType(pParameters.Element(0), IGPParameter)
+            pCurrentValue = pGPParam.Value
             Dim inputVariable As IGPVariable
-            inputVariable = TryCast(bci, IGPVariable)
+            inputVariable = TryCast(pCurrentValue, IGPVariable)
             ' Model variables wrap their value. Only then is it unpacked, and the label just skips
             ' the unpack.
             If inputVariable Is Nothing Then GoTo 00001
-            bci = bck.UnpackGPValue(bci)
-00001:      bck.DecodeFeatureLayer(bci, pInputFeatureClass, Nothing)
+            pCurrentValue = pGPUtilities.UnpackGPValue(pCurrentValue)
+00001:      pGPUtilities.DecodeFeatureLayer(pCurrentValue, pInputFeatureClass, Nothing)
 
-            pGPParam = CType(bcj.Element(1), IGPParameter)
-            bci = pGPParam.Value
-            inputVariable = TryCast(bci, IGPVariable)
+            pGPParam = CType(pParameters.Element(1), IGPParameter)
+            pCurrentValue = pGPParam.Value
+            inputVariable = TryCast(pCurrentValue, IGPVariable)
             If inputVariable Is Nothing Then GoTo 00002
-            bci = bck.UnpackGPValue(bci)
+            pCurrentValue = pGPUtilities.UnpackGPValue(pCurrentValue)
 00002:      Dim strOutput_Surface_Raster As String
-            strOutput_Surface_Raster = bci.GetAsText
+            strOutput_Surface_Raster = pCurrentValue.GetAsText
 
             Dim pSettings As IGeoProcessorSettings
             pSettings = CType(envMgr, IGeoProcessorSettings)
             'Check that the output doesn't exist already and whether overwrite is enabled.
-            If bck.Exists(bci) Then
+            If pGPUtilities.Exists(pCurrentValue) Then
                 If pSettings.OverwriteOutput Then
                     message.AddWarning(strOutput_Surface_Raster + " already exists. Deleting.")
-                    bck.Delete(bci)
+                    pGPUtilities.Delete(pCurrentValue)
                 Else
                     message.AddError(2, strOutput_Surface_Raster + " exists and overwrite is not enabled.")
                     Return
                 End If
             End If
 
-            pGPParam = CType(bcj.Element(2), IGPParameter)
-            bci = pGPParam.Value
-            inputVariable = TryCast(bci, IGPVariable)
+            pGPParam = CType(pParameters.Element(2), IGPParameter)
+            pCurrentValue = pGPParam.Value
+            inputVariable = TryCast(pCurrentValue, IGPVariable)
             If inputVariable Is Nothing Then GoTo 00003
-            bci = bck.UnpackGPValue(bci)
+            pCurrentValue = pGPUtilities.UnpackGPValue(pCurrentValue)
 00003:      Dim strInCostPointsField As String
-            strInCostPointsField = bci.GetAsText
+            strInCostPointsField = pCurrentValue.GetAsText
 
-            pGPParam = CType(bcj.Element(3), IGPParameter)
-            bci = pGPParam.Value
+            pGPParam = CType(pParameters.Element(3), IGPParameter)
+            pCurrentValue = pGPParam.Value
             Dim strInWeightsField As String
             ' This is the same unwrap as for the other parameters, written as a type test.
-            If TypeOf bci Is IGPVariable Then bci = bck.UnpackGPValue(bci)
-            strInWeightsField = bci.GetAsText
+            If TypeOf pCurrentValue Is IGPVariable Then pCurrentValue = pGPUtilities.UnpackGPValue(pCurrentValue)
+            strInWeightsField = pCurrentValue.GetAsText
 
-            pGPParam = CType(bcj.Element(4), IGPParameter)
-            bci = pGPParam.Value
-            inputVariable = TryCast(bci, IGPVariable)
+            pGPParam = CType(pParameters.Element(4), IGPParameter)
+            pCurrentValue = pGPParam.Value
+            inputVariable = TryCast(pCurrentValue, IGPVariable)
             If inputVariable Is Nothing Then GoTo 00004
-            bci = bck.UnpackGPValue(bci)
+            pCurrentValue = pGPUtilities.UnpackGPValue(pCurrentValue)
 00004:      Dim dblCell_X As Double
             ' The text is converted to Double implicitly. Text that cannot convert throws and is
             ' reported by the Catch below.
-            dblCell_X = bci.GetAsText
+            dblCell_X = pCurrentValue.GetAsText
 
-            pGPParam = CType(bcj.Element(5), IGPParameter)
-            bci = pGPParam.Value
-            inputVariable = TryCast(bci, IGPVariable)
+            pGPParam = CType(pParameters.Element(5), IGPParameter)
+            pCurrentValue = pGPParam.Value
+            inputVariable = TryCast(pCurrentValue, IGPVariable)
             If inputVariable Is Nothing Then GoTo 00005
-            bci = bck.UnpackGPValue(bci)
+            pCurrentValue = pGPUtilities.UnpackGPValue(pCurrentValue)
 00005:      Dim dblCell_Y As Double
             ' An empty or non-numeric Y becomes 0. For example, a blank Y with X = 25 runs with 25
             ' and 0.
-            If IsNumeric(bci.GetAsText) Then
-                dblCell_Y = bci.GetAsText
+            If IsNumeric(pCurrentValue.GetAsText) Then
+                dblCell_Y = pCurrentValue.GetAsText
             Else
                 dblCell_Y = 0
             End If
