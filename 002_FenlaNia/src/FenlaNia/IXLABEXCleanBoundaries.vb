@@ -20,9 +20,9 @@ Public Class IXLABEXCleanBoundaries
     Implements ESRI.ArcGIS.Geoprocessing.IGPFunction
     Implements ESRI.ArcGIS.Geoprocessing.IGPToolBackground
 
-    Private ary As IGPValue
-    Private arz As IArray
-    Private asa As Geoprocessing.GPUtilities = New Geoprocessing.GPUtilitiesClass()
+    Private pGPValue As IGPValue
+    Private pParameters As IArray
+    Private m_gpUtilities As Geoprocessing.GPUtilities = New Geoprocessing.GPUtilitiesClass()
 
     Public Property CanRunInBackground() As Boolean Implements Geoprocessing.IGPToolBackground.CanRunInBackground
         Get
@@ -147,11 +147,11 @@ Public Class IXLABEXCleanBoundaries
         Try
 
 
-            ' The definitions are rebuilt on every call, because Execute replaces arz with the
+            ' The definitions are rebuilt on every call, because Execute replaces pParameters with the
             ' parameter values.
-            arz = ParameterInfo
+            pParameters = ParameterInfo
 
-            valReturn = DirectCast(asa, Geoprocessing.IGPUtilities).InternalValidate(arz, paramvalues, updateValues, True, envMgr)
+            valReturn = DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).InternalValidate(pParameters, paramvalues, updateValues, True, envMgr)
 
             Dim pRaster As IRaster = Nothing
             Dim pRasterDataset As IRasterDataset2 = Nothing
@@ -164,21 +164,21 @@ Public Class IXLABEXCleanBoundaries
 
             ' Message, definition and value arrays share one index. Case 0 sets pEnv and pSpRef,
             ' which Case 1 then copies, so the input must come before the output.
-            For intInputGPMsgIndex = 0 To arz.Count - 1
+            For intInputGPMsgIndex = 0 To pParameters.Count - 1
 
-                Dim pInputGPParam As IGPParameter = DirectCast(arz.Element(intInputGPMsgIndex), IGPParameter)
+                Dim pInputGPParam As IGPParameter = DirectCast(pParameters.Element(intInputGPMsgIndex), IGPParameter)
                 Dim pOutputGPParam As IGPParameter = DirectCast(paramvalues.Element(intInputGPMsgIndex), IGPParameter)
-                ary = (DirectCast(asa, Geoprocessing.IGPUtilities)).UnpackGPValue(pOutputGPParam)
+                pGPValue = (DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities)).UnpackGPValue(pOutputGPParam)
                 Dim pOutputGPMsg As IGPMessage = valReturn.GetMessage(intInputGPMsgIndex)
                 Dim tmpOutputGPValue As IDEGeoDataset
 
                 ' Empty values are skipped. If the input is empty, pEnv and pSpRef stay Nothing
                 ' and the output gets no extent.
-                If Not (ary.IsEmpty) Then ' Begin if statement checking for Empty value
+                If Not (pGPValue.IsEmpty) Then ' Begin if statement checking for Empty value
                     Select Case intInputGPMsgIndex
                         Case 0
 
-                            Dim strInputRaster As String = ary.GetAsText
+                            Dim strInputRaster As String = pGPValue.GetAsText
 
                             Dim tmpInputRaster As IDEGeoDataset
 
@@ -186,23 +186,23 @@ Public Class IXLABEXCleanBoundaries
 
 
                             '-1; parameter 0 Must be a raster input
-                            If DirectCast(asa, Geoprocessing.IGPUtilities).Exists(ary) Then
+                            If DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).Exists(pGPValue) Then
                                 ' Paths containing cImports are rewritten and stored back into the
                                 ' value, so the later Exists and OpenDataset calls see the
                                 ' rewritten text.
                                 If strInputRaster.Contains(cImports) Then
                                     strInputRaster = WorkspaceTypeResolver.FS_CheckGPUnits(strInputRaster)
-                                    ary.SetAsText(strInputRaster)
+                                    pGPValue.SetAsText(strInputRaster)
 
                                 End If
 
-                                Select Case ary.DataType.Name
+                                Select Case pGPValue.DataType.Name
                                     Case cDERasterLayer
-                                        pRasterLayer = DirectCast(DirectCast(asa, Geoprocessing.IGPUtilities).OpenDataset(ary), IRasterLayer)
+                                        pRasterLayer = DirectCast(DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).OpenDataset(pGPValue), IRasterLayer)
                                         pRaster = RasterOperations.ETG_OpenRasterFromLayer(pRasterLayer)
 
                                     Case cDERasterDataset
-                                        pRasterDataset = CType((DirectCast(asa, Geoprocessing.IGPUtilities).OpenDataset(ary)), IRasterDataset2)
+                                        pRasterDataset = CType((DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).OpenDataset(pGPValue)), IRasterDataset2)
                                         pRaster = pRasterDataset.CreateFullRaster
                                 End Select
 
@@ -223,7 +223,7 @@ Public Class IXLABEXCleanBoundaries
                             Else
 
                                 '-1; parameter 0 Must be a raster input
-                                tmpInputRaster = DirectCast(ary, IDEGeoDataset)
+                                tmpInputRaster = DirectCast(pGPValue, IDEGeoDataset)
                                 pEnv = tmpInputRaster.Extent
                                 pSpRef = tmpInputRaster.SpatialReference
 
@@ -236,11 +236,11 @@ Public Class IXLABEXCleanBoundaries
                             Dim strOutputName As String = String.Empty
                             Dim bIsWorkspace As Boolean = False
 
-                            Dim strOutputRaster As String = ary.GetAsText
+                            Dim strOutputRaster As String = pGPValue.GetAsText
 
                             If strOutputRaster.Contains(cImports) Then
                                 strOutputRaster = WorkspaceTypeResolver.FS_CheckGPUnits(strOutputRaster)
-                                Dim temp As IGPMessage = ary.SetAsText(strOutputRaster)
+                                Dim temp As IGPMessage = pGPValue.SetAsText(strOutputRaster)
                             End If
 
                             Dim IsASCII As Boolean = True
@@ -260,7 +260,7 @@ Public Class IXLABEXCleanBoundaries
                                 End If
                             End If
                             '-1;Parameter is valid but a new DE Raster object must be instantiated
-                            Dim pID As IClone = CType(ary, IClone)
+                            Dim pID As IClone = CType(pGPValue, IClone)
                             tmpOutputGPValue = DirectCast(pID.Clone, IDEGeoDataset)
                             tmpOutputGPValue.Extent = pEnv
                             tmpOutputGPValue.SpatialReference = pSpRef
@@ -271,7 +271,7 @@ Public Class IXLABEXCleanBoundaries
                             Dim ga As IGPValue = CType(obj, IGPValue)
                             ' Packing returns the described output to ArcGIS so later tools can
                             ' see its schema.
-                            Call DirectCast(asa, Geoprocessing.IGPUtilities).PackGPValue(ga, pOutputGPParam)
+                            Call DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).PackGPValue(ga, pOutputGPParam)
 
                     End Select
                 End If ' End if statement checking for Empty value
@@ -304,31 +304,31 @@ Public Class IXLABEXCleanBoundaries
             Dim pRasterDataset As IRasterDataset2 = Nothing
             Dim pRaster As IRaster = Nothing
 
-            ' From here on arz holds the run-time values, not the definitions built by
+            ' From here on pParameters holds the run-time values, not the definitions built by
             ' ParameterInfo.
-            arz = paramvalues ' Set arz variable to array of parameter values
+            pParameters = paramvalues ' Set pParameters variable to array of parameter values
 
             ArcGisHelpers.InvokeET()
 
             '9.	 Get the input values from the paramvalues array
 
             ' Unpack input value to be validated
-            pParam = CType(arz.Element(0), IGPParameter)    ' Input Raster
-            ary = pParam.Value
+            pParam = CType(pParameters.Element(0), IGPParameter)    ' Input Raster
+            pGPValue = pParam.Value
             ' Values passed through model variables must be unpacked before their data type can be
             ' read.
-            If TypeOf ary Is IGPVariable Then
-                ary = DirectCast(asa, Geoprocessing.IGPUtilities).UnpackGPValue(ary)  ' This is meant to unpack inputs if necessary
+            If TypeOf pGPValue Is IGPVariable Then
+                pGPValue = DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).UnpackGPValue(pGPValue)  ' This is meant to unpack inputs if necessary
             End If
-            Select Case ary.DataType.Name
+            Select Case pGPValue.DataType.Name
                 Case cDERasterLayer
-                    ip_Raster = CType(DirectCast(asa, Geoprocessing.IGPUtilities).OpenDataset(ary), IRasterLayer)
+                    ip_Raster = CType(DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).OpenDataset(pGPValue), IRasterLayer)
                     ' A layer also yields its dataset, because the cleaning routine takes a
                     ' dataset rather than a raster.
                     pRasterDataset = RasterOperations.ETG_RasterDatasetFromLayer(ip_Raster)
                     pRaster = RasterOperations.ETG_OpenRasterFromLayer(ip_Raster)
                 Case cDERasterDataset
-                    pRasterDataset = CType((DirectCast(asa, Geoprocessing.IGPUtilities).OpenDataset(ary)), IRasterDataset2)
+                    pRasterDataset = CType((DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).OpenDataset(pGPValue)), IRasterDataset2)
                     pRaster = pRasterDataset.CreateFullRaster
                 Case Else
                     message.AddError(2, pParam.Name & cNotsupportedRTypeErr)
@@ -338,22 +338,22 @@ Public Class IXLABEXCleanBoundaries
             Dim strOutputDataset As String
 
             '  Parameter(1); Output Raster Dataset
-            pParam = CType(arz.Element(1), IGPParameter)
-            ary = pParam.Value
-            If TypeOf ary Is IGPVariable Then
-                ary = DirectCast(asa, Geoprocessing.IGPUtilities).UnpackGPValue(ary)
+            pParam = CType(pParameters.Element(1), IGPParameter)
+            pGPValue = pParam.Value
+            If TypeOf pGPValue Is IGPVariable Then
+                pGPValue = DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).UnpackGPValue(pGPValue)
             End If
 
-            strOutputDataset = ary.GetAsText
+            strOutputDataset = pGPValue.GetAsText
             Dim environmentManager As Geoprocessing.IGeoProcessorSettings
             environmentManager = CType(envMgr, Geoprocessing.IGeoProcessorSettings)
 
             ' With overwrite enabled, the existing output is deleted so the cleaning routine can
             ' create it under the same name.
-            If (DirectCast(asa, Geoprocessing.IGPUtilities).Exists(ary)) Then
+            If (DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).Exists(pGPValue)) Then
                 If (environmentManager.OverwriteOutput) Then
                     message.AddWarning(strOutputDataset & cExistingDataWarn)
-                    Call DirectCast(asa, Geoprocessing.IGPUtilities).Delete(ary)
+                    Call DirectCast(m_gpUtilities, Geoprocessing.IGPUtilities).Delete(pGPValue)
                 Else
                     message.AddError(2, strOutputDataset & cExistErr) ' Dataset already exists 
                     Exit Sub

@@ -27,14 +27,14 @@ Public Class IXLABEXFlowDirectionD8
     ''' This is the current parameter value. Validate and Execute both overwrite it, so it carries
     ''' no state between calls.
     ''' </summary>
-    Private avz As IGPValue
+    Private pGPValue As IGPValue
     ''' <summary>
     ''' Validate fills this with the parameter definitions only when it is Nothing.
     ''' </summary>
-    Private awa As IArray
-    Private awb As GPUtilities
+    Private pParameters As IArray
+    Private m_gpUtilities As GPUtilities
     Public Sub New()
-        awb = New GPUtilities
+        m_gpUtilities = New GPUtilities
     End Sub
     ''' <summary>
     ''' The answer comes from a shared helper setting. Execute refreshes that setting before it
@@ -200,39 +200,39 @@ Public Class IXLABEXFlowDirectionD8
         Try
 
             ' The definitions are built once and reused on later validations.
-            If awa Is Nothing Then
+            If pParameters Is Nothing Then
 
-                awa = CType(ParameterInfo, IArray)
+                pParameters = CType(ParameterInfo, IArray)
 
             End If
 
             ' One message per parameter comes back, in parameter order, so GetMessage below can
             ' use the same index.
-            LAV_Messages = awb.InternalValidate(awa, paramvalues, updateValues, True, envMgr)
+            LAV_Messages = m_gpUtilities.InternalValidate(pParameters, paramvalues, updateValues, True, envMgr)
 
-            For LAV_Parameter_ID = 0 To awa.Count - 1
+            For LAV_Parameter_ID = 0 To pParameters.Count - 1
 
-                LAV_Parameter = CType(awa.Element(LAV_Parameter_ID), IGPParameter)
+                LAV_Parameter = CType(pParameters.Element(LAV_Parameter_ID), IGPParameter)
                 LAV_ObjectParam = CType(paramvalues.Element(LAV_Parameter_ID), IGPParameter)
 
-                avz = awb.UnpackGPValue(LAV_ObjectParam)
+                pGPValue = m_gpUtilities.UnpackGPValue(LAV_ObjectParam)
 
                 LAV_Message = LAV_Messages.GetMessage(LAV_Parameter_ID)
 
                 ' Empty values are skipped and keep whatever message the base check gave them.
-                If Not avz.IsEmpty Then
+                If Not pGPValue.IsEmpty Then
 
                     Select Case LAV_Parameter_ID
 
                         Case 0
 
-                            LAV_IN_Raster_Name = avz.GetAsText
+                            LAV_IN_Raster_Name = pGPValue.GetAsText
 
                             ' An input that exists is opened to read its real extent, spatial
                             ' reference and pixel type. An input that does not exist yet, such as
                             ' a ModelBuilder output not yet created, gives only the extent and
                             ' spatial reference held on the data element.
-                            If awb.Exists(avz) Then
+                            If m_gpUtilities.Exists(pGPValue) Then
 
                                 ' Quotes are stripped and written back into the value, so later
                                 ' text reads and the opening of the dataset see the cleaned path.
@@ -240,20 +240,20 @@ Public Class IXLABEXFlowDirectionD8
 
                                     LAV_IN_Raster_Name = WorkspaceTypeResolver.RemoveQuotes(LAV_IN_Raster_Name)
 
-                                    Dim LAV_Extra_Message As IGPMessage = avz.SetAsText(LAV_IN_Raster_Name)
+                                    Dim LAV_Extra_Message As IGPMessage = pGPValue.SetAsText(LAV_IN_Raster_Name)
 
                                 End If
 
-                                Select Case avz.DataType.Name
+                                Select Case pGPValue.DataType.Name
 
                                     Case EmbeddedResources.GetString(51975)
 
-                                        LAV_IN_RasterLayer = awb.OpenDataset(avz)
+                                        LAV_IN_RasterLayer = m_gpUtilities.OpenDataset(pGPValue)
                                         LAV_IN_Raster = RasterOperations.ETG_OpenRasterFromLayer(LAV_IN_RasterLayer)
 
                                     Case EmbeddedResources.GetString(52002)
 
-                                        LAV_IN_RasterDatasets = awb.OpenDataset(avz)
+                                        LAV_IN_RasterDatasets = m_gpUtilities.OpenDataset(pGPValue)
                                         LAV_IN_Raster = LAV_IN_RasterDatasets.CreateFullRaster
 
                                 End Select
@@ -276,7 +276,7 @@ Public Class IXLABEXFlowDirectionD8
 
                             Else
 
-                                LAV_IN_DEDataset = CType(avz, IDEGeoDataset)
+                                LAV_IN_DEDataset = CType(pGPValue, IDEGeoDataset)
 
                                 LAV_IN_Extent = LAV_IN_DEDataset.Extent
                                 LAV_SpatialReference = LAV_IN_DEDataset.SpatialReference
@@ -293,12 +293,12 @@ Public Class IXLABEXFlowDirectionD8
                             LAV_Workspace_Type = String.Empty
                             LAB_Valid_File_Name = False
 
-                            LAV_Path_Name = avz.GetAsText
+                            LAV_Path_Name = pGPValue.GetAsText
 
                             If LAV_Path_Name.Contains(EmbeddedResources.GetString(49799)) Then
 
                                 LAV_Path_Name = WorkspaceTypeResolver.RemoveQuotes(LAV_Path_Name)
-                                Dim LAV_Extra_Message As IGPMessage = avz.SetAsText(LAV_Path_Name)
+                                Dim LAV_Extra_Message As IGPMessage = pGPValue.SetAsText(LAV_Path_Name)
 
                             End If
 
@@ -327,7 +327,7 @@ Public Class IXLABEXFlowDirectionD8
                             End If
 
                             '   Set Output Dataset for ArcCatalog and ModelBuilder
-                            LAV_Clone = CType(avz, ESRI.ArcGIS.esriSystem.IClone)
+                            LAV_Clone = CType(pGPValue, ESRI.ArcGIS.esriSystem.IClone)
                             ' The clone receives the input extent and spatial reference and one
                             ' band before being packed back. This gives downstream tools the
                             ' expected output schema without changing the value that was read.
@@ -339,7 +339,7 @@ Public Class IXLABEXFlowDirectionD8
                             LAV_OUT_DERasterDataset.BandCount = 1
                             LAV_OUT_DataElement = CType(LAV_OUT_DERasterDataset, IDataElement)
                             LAV_OUT_GPValue = CType(LAV_OUT_DataElement, IGPValue)
-                            awb.PackGPValue(LAV_OUT_GPValue, LAV_ObjectParam)
+                            m_gpUtilities.PackGPValue(LAV_OUT_GPValue, LAV_ObjectParam)
 
                     End Select
                 End If
@@ -374,32 +374,32 @@ Public Class IXLABEXFlowDirectionD8
 
             ' From here on a local holds the run's values, so the field keeps the definitions
             ' that Validate uses.
-            Dim awa As IArray = paramvalues
+            Dim pParameters As IArray = paramvalues
             '    Surface 
             ArcGisHelpers.RefreshRunInBackground()
 
-            LAV_Parameter = CType(awa.Element(0), IGPParameter)
-            avz = LAV_Parameter.Value
+            LAV_Parameter = CType(pParameters.Element(0), IGPParameter)
+            pGPValue = LAV_Parameter.Value
 
-            If TypeOf avz Is IGPVariable Then
+            If TypeOf pGPValue Is IGPVariable Then
 
                 '   An IGPVariable is defined as a parameter that has been chained
                 '   to the output of a previously executed tool in ModelBuilder
-                avz = awb.UnpackGPValue(avz)
+                pGPValue = m_gpUtilities.UnpackGPValue(pGPValue)
 
             End If
 
             ' Any data type other than a layer or a dataset adds an error and ends the run.
-            Select Case avz.DataType.Name
+            Select Case pGPValue.DataType.Name
 
                 Case EmbeddedResources.GetString(51975)
 
-                    LAV_Layer = awb.OpenDataset(avz)
+                    LAV_Layer = m_gpUtilities.OpenDataset(pGPValue)
                     LAV_IN_Raster_Dataset = RasterOperations.ETG_RasterDatasetFromLayer(LAV_Layer)
 
                 Case EmbeddedResources.GetString(52002)
 
-                    LAV_IN_Raster_Dataset = awb.OpenDataset(avz)
+                    LAV_IN_Raster_Dataset = m_gpUtilities.OpenDataset(pGPValue)
 
                 Case Else
 
@@ -409,32 +409,32 @@ Public Class IXLABEXFlowDirectionD8
             End Select
 
             '   Design Surface
-            LAV_Parameter = CType(awa.Element(1), IGPParameter)
-            avz = LAV_Parameter.Value
+            LAV_Parameter = CType(pParameters.Element(1), IGPParameter)
+            pGPValue = LAV_Parameter.Value
 
             Dim LAV_GPVariable As IGPVariable
-            LAV_GPVariable = TryCast(avz, IGPVariable)
+            LAV_GPVariable = TryCast(pGPValue, IGPVariable)
 
             If LAV_GPVariable IsNot Nothing Then
 
                 '   An IGPVariable is defined as a parameter that has been chained
                 '   to the output of a previously executed tool in ModelBuilder
-                avz = awb.UnpackGPValue(avz)
+                pGPValue = m_gpUtilities.UnpackGPValue(pGPValue)
 
             End If
-            Dim LAV_Design_Surface As String = avz.GetAsText
+            Dim LAV_Design_Surface As String = pGPValue.GetAsText
 
             Dim LAV_GeoProc_Settings As IGeoProcessorSettings
             LAV_GeoProc_Settings = CType(envMgr, IGeoProcessorSettings)
 
             ' An existing output is deleted only when the environment allows overwrite, and a
             ' warning is written first. Otherwise an error is added.
-            If awb.Exists(avz) Then
+            If m_gpUtilities.Exists(pGPValue) Then
 
                 If LAV_GeoProc_Settings.OverwriteOutput Then
 
                     message.AddWarning(LAV_Design_Surface & EmbeddedResources.GetString(50343))
-                    awb.Delete(avz)
+                    m_gpUtilities.Delete(pGPValue)
 
                 Else
                     message.AddError(2, LAV_Design_Surface & EmbeddedResources.GetString(50406))
