@@ -88,13 +88,13 @@ Public Class IXLABEXCostDistanceSource
     Private ReadOnly Property IGPFunction_ParameterInfo() As ESRI.ArcGIS.esriSystem.IArray Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.ParameterInfo
         Get
             Dim parameterArray As IArray
-            Dim pU As UID = New UIDClass
+            Dim pUID As UID = New UIDClass
             Dim paramVar As IGPParameterEdit
             Dim lineFCDomain As IGPFeatureClassDomain
 
             Try
 
-                pU.Value = EmbeddedResources.GetString(52145)
+                pUID.Value = EmbeddedResources.GetString(52145)
 
                 ' A new GPParameterClass is created for each parameter before it is added. Reusing
                 ' one instance would add the same object to the array more than once.
@@ -148,9 +148,9 @@ Public Class IXLABEXCostDistanceSource
                 paramVar.AddDependency(EmbeddedResources.GetString(50876))
                 paramVar.Name = EmbeddedResources.GetString(59802)
                 paramVar.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
-                ' The value field uses the control identified by pU instead of the default field
+                ' The value field uses the control identified by pUID instead of the default field
                 ' picker.
-                paramVar.ControlCLSID = pU
+                paramVar.ControlCLSID = pUID
 
                 parameterArray.Add(paramVar)
 

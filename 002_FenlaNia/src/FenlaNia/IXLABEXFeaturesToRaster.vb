@@ -266,9 +266,9 @@ Public Class IXLABEXFeaturesToRaster
                             ' The extent and spatial reference captured here are applied to the
                             ' output description in case 1. This depends on index 0 being
                             ' processed before index 1 in the same pass.
-                            Dim gd As IGeoDataset = CType(fc, IGeoDataset)
-                            geoEnvelope = gd.Extent
-                            spatialRef = gd.SpatialReference
+                            Dim pGeoDataset As IGeoDataset = CType(fc, IGeoDataset)
+                            geoEnvelope = pGeoDataset.Extent
+                            spatialRef = pGeoDataset.SpatialReference
                         Else
                             ' When the input does not exist yet, for example a model intermediate,
                             ' its extent and spatial reference come from the data element

@@ -166,7 +166,7 @@ Public Class IXLABEXModifyESRITIN
     End Property
     Private Function Validate(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal updateValues As Boolean, ByVal envMgr As ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager) As ESRI.ArcGIS.Geodatabase.IGPMessages Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Validate
 
-        Dim ag As ESRI.ArcGIS.Geodatabase.IGPMessages = New ESRI.ArcGIS.Geodatabase.GPMessagesClass
+        Dim pGPMessages As ESRI.ArcGIS.Geodatabase.IGPMessages = New ESRI.ArcGIS.Geodatabase.GPMessagesClass
         Dim pFCParam As ESRI.ArcGIS.Geoprocessing.IGPParameter
         Dim pTinParam As ESRI.ArcGIS.Geoprocessing.IGPParameter
         Dim strPath As String = String.Empty
@@ -180,14 +180,14 @@ Public Class IXLABEXModifyESRITIN
             End If
             ' Base validation runs first so that there is one message per parameter.
             ' ReplaceError(i, ...) below then overwrites the message at parameter index i.
-            ag = m_gpUtilities.InternalValidate(m_parameterInfos, paramvalues, updateValues, True, envMgr)
+            pGPMessages = m_gpUtilities.InternalValidate(m_parameterInfos, paramvalues, updateValues, True, envMgr)
             For i As Integer = 0 To m_parameterInfos.Count - 1
                 Dim pGPParameter As ESRI.ArcGIS.Geoprocessing.IGPParameter = m_parameterInfos.Element(i)
                 Dim uGPParam As ESRI.ArcGIS.Geoprocessing.IGPParameter = paramvalues.Element(i)
                 ' m_InputTIN is reused for every parameter in turn. After the loop it holds the
                 ' last parameter's value, not the input surface.
                 m_InputTIN = m_gpUtilities.UnpackGPValue(uGPParam)
-                Dim pMessage As ESRI.ArcGIS.Geodatabase.IGPMessage = ag.GetMessage(i)
+                Dim pMessage As ESRI.ArcGIS.Geodatabase.IGPMessage = pGPMessages.GetMessage(i)
                 ' Empty parameters are skipped here. Required-value checks are left to
                 ' InternalValidate.
                 If Not m_InputTIN.IsEmpty Then
@@ -204,7 +204,7 @@ Public Class IXLABEXModifyESRITIN
                                 ' Execute that know how to open the surface, a layer or a dataset.
                                 If m_InputTIN.DataType.Name = EmbeddedResources.GetString(50099) Or m_InputTIN.DataType.Name = EmbeddedResources.GetString(50120) Then
                                 Else
-                                    ag.ReplaceError(i, 2, pGPParameter.Name & EmbeddedResources.GetString(50131))
+                                    pGPMessages.ReplaceError(i, 2, pGPParameter.Name & EmbeddedResources.GetString(50131))
                                 End If
                             End If
                         Case 1 ' Input Layer
@@ -248,12 +248,12 @@ Public Class IXLABEXModifyESRITIN
                     End Select
                 End If
             Next
-            Return ag
+            Return pGPMessages
         Catch ex As Exception
             ' Any exception during validation is turned into one error message. The messages
             ' gathered before the failure are still returned.
-            ag.AddError(2, EmbeddedResources.GetString(50258) & Err.Description & EmbeddedResources.GetString(50265))
-            Return ag
+            pGPMessages.AddError(2, EmbeddedResources.GetString(50258) & Err.Description & EmbeddedResources.GetString(50265))
+            Return pGPMessages
         End Try
     End Function
     ''' <summary>
@@ -288,9 +288,9 @@ Public Class IXLABEXModifyESRITIN
             Select Case m_InputTIN.DataType.Name
                 Case EmbeddedResources.GetString(50120)
                     If m_gpUtilities.Exists(m_InputTIN) Then
-                        Dim blah As ESRI.ArcGIS.Geodatabase.IDataset = m_gpUtilities.OpenDataset(m_InputTIN)
-                        itin = blah
-                        tintinName = blah.BrowseName
+                        Dim pTinDataset As ESRI.ArcGIS.Geodatabase.IDataset = m_gpUtilities.OpenDataset(m_InputTIN)
+                        itin = pTinDataset
+                        tintinName = pTinDataset.BrowseName
                         pInputDs = itin
                         pSR = pInputDs.SpatialReference
                     End If

@@ -306,7 +306,7 @@ Public Class IXLABEXOffsetZs
                     Exit Sub
                 End If
             End If
-            Dim offss As Double
+            Dim dOffset As Double
             pParam = CType(argArray.Element(2), IGPParameter)
             inputFLayer = pParam.Value 'as selected by the user
             If TypeOf (inputFLayer) Is IGPVariable Then
@@ -314,7 +314,7 @@ Public Class IXLABEXOffsetZs
             End If
             ' CDbl parses with the current culture; text that doesn't parse throws and is reported
             ' by the Catch below.
-            offss = CDbl(inputFLayer.GetAsText)
+            dOffset = CDbl(inputFLayer.GetAsText)
 
             ' The licence path depends on 2 × SecondaryIndexes(5) + SecondaryIndexes(2) +
             ' SecondaryIndexes(9); for example 2 × 3 + 2 + 2 = 10. Only a sum of exactly 10 lets
@@ -339,7 +339,7 @@ Public Class IXLABEXOffsetZs
             LogFile.ET_WriteLogEntry(partString, Me.IGPFunction_DisplayName, True)
             ' A Nothing result counts as failure: an error is added and the failure and closing
             ' entries are written before returning.
-            zFC = ZValueProcessing.ETS_MultiplyOffsetZs(tmpFC, outString, EmbeddedResources.GetString(59039), offss)
+            zFC = ZValueProcessing.ETS_MultiplyOffsetZs(tmpFC, outString, EmbeddedResources.GetString(59039), dOffset)
             If zFC Is Nothing Then
                 message.AddError(2, EmbeddedResources.GetString(50660) & Me.IGPFunction_DisplayName & processString)
                 LogFile.ET_WriteLogEntry(ArcGisHelpers.ET_GetVerString() + EmbeddedResources.GetString(50695) + processString, Me.IGPFunction_DisplayName, True)

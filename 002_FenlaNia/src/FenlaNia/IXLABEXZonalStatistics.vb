@@ -100,7 +100,7 @@ Public Class IXLABEXZonalStatistics
     ReadOnly Property ParameterInfo() As IArray Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.ParameterInfo
         Get
             Try
-                Dim ar As IArray = New ESRI.ArcGIS.esriSystem.Array
+                Dim parameterArray As IArray = New ESRI.ArcGIS.esriSystem.Array
                 Dim ck As IGPParameterEdit = New GPParameterClass
                 Dim d As IGPFeatureClassDomain = New GPFeatureClassDomainClass
                 ' Only polygon feature layers are accepted as zones.
@@ -114,7 +114,7 @@ Public Class IXLABEXZonalStatistics
                 ck.Name = ETTranslations.ETS_ZSInFC()
                 ck.Enabled = True
                 ck.ParameterType = ESRI.ArcGIS.Geoprocessing.esriGPParameterType.esriGPParameterTypeRequired
-                ar.Add(ck)
+                parameterArray.Add(ck)
 
                 ck = New GPParameterClass
 
@@ -128,7 +128,7 @@ Public Class IXLABEXZonalStatistics
                 ck.Enabled = True
                 ck.Name = ETTranslations.ETS_ZSInRaster()
                 ck.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
-                ar.Add(ck)
+                parameterArray.Add(ck)
 
                 ck = New GPParameterClass
                 ck.DataType = New DEFeatureClassType
@@ -139,7 +139,7 @@ Public Class IXLABEXZonalStatistics
                 ck.Enabled = True
                 ck.Name = ETTranslations.ETS_ZSOutFC()
                 ck.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
-                ar.Add(ck)
+                parameterArray.Add(ck)
                 ck = New GPParameterClass
                 ck.DataType = New GPStringType
                 Dim inner As IGPString = New GPStringClass
@@ -150,8 +150,8 @@ Public Class IXLABEXZonalStatistics
                 ck.Name = ETTranslations.ETS_SInField()
                 ' Optional; when empty, the statistic fields carry no prefix.
                 ck.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
-                ar.Add(ck)
-                Return ar
+                parameterArray.Add(ck)
+                Return parameterArray
 
             Catch
                 Return Nothing
@@ -408,9 +408,9 @@ Public Class IXLABEXZonalStatistics
                             ' later steps see the output schema before Execute runs.
                             icl = DirectCast(paraValue, IClone)
                             Dim eic As IGPValue = DirectCast(icl.Clone(), IGPValue)
-                            Dim idf As IDEFeatureClass = eic
-                            idf.ShapeType = mgeoclass.ShapeType
-                            ttable = idf
+                            Dim pDEFeatureClass As IDEFeatureClass = eic
+                            pDEFeatureClass.ShapeType = mgeoclass.ShapeType
+                            ttable = pDEFeatureClass
                             ttable.Fields = infields
                             eic = ttable
                             gp.PackGPValue(eic, pp)
@@ -486,11 +486,11 @@ Public Class IXLABEXZonalStatistics
                 paraValue = gp.UnpackGPValue(paraValue)
             End If
             Dim outname As String = paraValue.GetAsText
-            Dim set100 As IGeoProcessorSettings = envMgr
+            Dim pGPSettings As IGeoProcessorSettings = envMgr
             ' An existing output is deleted only when overwriting is enabled; otherwise an error
             ' is recorded.
             If gp.Exists(paraValue) Then
-                If set100.OverwriteOutput = True Then
+                If pGPSettings.OverwriteOutput = True Then
                     message.AddWarning(outname & " will be overwritten")
                     gp.Delete(paraValue)
                 Else
