@@ -23,7 +23,7 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
     ''' This value is shared. Each loop pass in Validate and each step in Execute overwrites it, so
     ''' it only holds the value currently being handled.
     ''' </summary>
-    Private gva As IGPValue
+    Private pGPValue As IGPValue
     ''' <summary>
     ''' Validate fills this from ParameterInfo on first use.
     ''' </summary>
@@ -168,34 +168,34 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
             For i = 0 To gaParameters.Count - 1
                 Dim Param As IGPParameter = CType(gaParameters.Element(i), IGPParameter)
                 Dim Paramvar As IGPParameter = CType(paramvalues.Element(i), IGPParameter)
-                gva = g_pGPUtils.UnpackGPValue(Paramvar)
+                pGPValue = g_pGPUtils.UnpackGPValue(Paramvar)
                 pMSG = pMsgs.GetMessage(i)
                 ' Validation for value available only
-                If Not gva.IsEmpty Then
+                If Not pGPValue.IsEmpty Then
                     Select Case i
                         Case 0
                             ''''''''-- Validate the polygons --''''''''''''
-                            If (g_pGPUtils.Exists(gva)) Then
-                                sText = gva.GetAsText()
+                            If (g_pGPUtils.Exists(pGPValue)) Then
+                                sText = pGPValue.GetAsText()
                                 ' The unquoted path is written back into the value so later steps
                                 ' in this pass see it without quotes.
                                 If sText.Contains(EmbeddedResources.GetString(49799)) Then
                                     sText = WorkspaceTypeResolver.RemoveQuotesSB(sText)
-                                    Dim setText As IGPMessage = gva.SetAsText(sText)
+                                    Dim setText As IGPMessage = pGPValue.SetAsText(sText)
                                 End If
-                                g_pGPUtils.DecodeFeatureLayer(gva, Display, Nothing)
+                                g_pGPUtils.DecodeFeatureLayer(pGPValue, Display, Nothing)
                             End If
                         Case 1
                             ''''''''-- VAlidate the tin ----''''''''''''''
-                            If (g_pGPUtils.Exists(gva)) Then
-                                sText = gva.GetAsText()
+                            If (g_pGPUtils.Exists(pGPValue)) Then
+                                sText = pGPValue.GetAsText()
                                 If sText.Contains(EmbeddedResources.GetString(49799)) Then
                                     sText = WorkspaceTypeResolver.RemoveQuotesSB(sText)
-                                    Dim setText As IGPMessage = gva.SetAsText(sText)
+                                    Dim setText As IGPMessage = pGPValue.SetAsText(sText)
                                 End If
                                 ' Only these two data type names count as a TIN. Execute branches
                                 ' on the same two names, so both places must change together.
-                                If gva.DataType.Name = EmbeddedResources.GetString(50099) Or gva.DataType.Name = EmbeddedResources.GetString(50120) Then
+                                If pGPValue.DataType.Name = EmbeddedResources.GetString(50099) Or pGPValue.DataType.Name = EmbeddedResources.GetString(50120) Then
 
                                 Else
                                     pMsgs.ReplaceError(i, 2, Param.Name & EmbeddedResources.GetString(50131))
@@ -203,7 +203,7 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
                             End If
                         Case 2
                             '''''''-- CheckFull Path ----''''''''''
-                            sText = gva.GetAsText
+                            sText = pGPValue.GetAsText
                             If (sText.Contains(EmbeddedResources.GetString(49799))) Then
                                 sText = WorkspaceTypeResolver.RemoveQuotesSB(sText)
                             End If
@@ -302,7 +302,7 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
                                 End If
 
                                 'Set the Field. 
-                                CloneFields = gva
+                                CloneFields = pGPValue
                                 ' The output value is cloned, given polygon shape type and the new
                                 ' fields, and packed back into parameter 2. This lets the output
                                 ' show the predicted schema before the tool runs.
@@ -344,32 +344,32 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
             ArcGisHelpers.CheckOutExtension()
 
             Dim Param As IGPParameter = CType(gaParameters.Element(0), IGPParameter)
-            gva = Param.Value
+            pGPValue = Param.Value
             ' Values arriving as variables, for instance from a model, must be unpacked before
             ' they can be decoded.
-            Dim gpvar As IGPVariable = TryCast(gva, IGPVariable)
+            Dim gpvar As IGPVariable = TryCast(pGPValue, IGPVariable)
             If gpvar IsNot Nothing Then
-                gva = g_pGPUtils.UnpackGPValue(gva)
+                pGPValue = g_pGPUtils.UnpackGPValue(pGPValue)
             End If
-            g_pGPUtils.DecodeFeatureLayer(gva, Display, Nothing)
+            g_pGPUtils.DecodeFeatureLayer(pGPValue, Display, Nothing)
             Param = CType(gaParameters.Element(1), IGPParameter)
-            gva = Param.Value
-            Dim gpvar2 As IGPVariable = TryCast(gva, IGPVariable)
+            pGPValue = Param.Value
+            Dim gpvar2 As IGPVariable = TryCast(pGPValue, IGPVariable)
             If gpvar2 IsNot Nothing Then
-                gva = g_pGPUtils.UnpackGPValue(gva)
+                pGPValue = g_pGPUtils.UnpackGPValue(pGPValue)
             End If
             ' A dataset name is opened only if it exists, while a layer is decoded and its dataset
             ' taken. A dataset that does not exist adds an error and ends the run.
-            If gva.DataType.Name = EmbeddedResources.GetString(50120) Then
-                If (g_pGPUtils.Exists(gva)) Then
-                    Dim ds As IDataset = g_pGPUtils.OpenDataset(gva)
+            If pGPValue.DataType.Name = EmbeddedResources.GetString(50120) Then
+                If (g_pGPUtils.Exists(pGPValue)) Then
+                    Dim ds As IDataset = g_pGPUtils.OpenDataset(pGPValue)
                     TinLayer = CType(ds, ITin)
                 Else
                     message.AddError(2, Param.Name & EmbeddedResources.GetString(50284))
                     Exit Sub
                 End If
-            ElseIf gva.DataType.Name = EmbeddedResources.GetString(50099) Then
-                Dim ds2 As ITinLayer = CType(g_pGPUtils.DecodeLayer(gva), ITinLayer)
+            ElseIf pGPValue.DataType.Name = EmbeddedResources.GetString(50099) Then
+                Dim ds2 As ITinLayer = CType(g_pGPUtils.DecodeLayer(pGPValue), ITinLayer)
                 TinLayer = CType(ds2.Dataset, ITin)
             Else
                 ' Any other type adds an error and ends the run.
@@ -377,18 +377,18 @@ Public Class IXLABEXPolygon3dCharsEsriTIN
                 Exit Sub
             End If
             Param = CType(gaParameters.Element(2), IGPParameter)
-            gva = Param.Value
-            If (TypeOf gva Is IGPVariable) Then
-                gva = g_pGPUtils.UnpackGPValue(gva)
+            pGPValue = Param.Value
+            If (TypeOf pGPValue Is IGPVariable) Then
+                pGPValue = g_pGPUtils.UnpackGPValue(pGPValue)
             End If
-            Dim sText As String = gva.GetAsText()
+            Dim sText As String = pGPValue.GetAsText()
             Dim geo As IGeoProcessorSettings = CType(envMgr, IGeoProcessorSettings)
             ' An existing output is deleted only when overwrite is enabled in the environment.
             ' Otherwise an error is added and the run ends.
-            If (g_pGPUtils.Exists(gva)) Then
+            If (g_pGPUtils.Exists(pGPValue)) Then
                 If geo.OverwriteOutput Then
                     message.AddWarning(sText & EmbeddedResources.GetString(50343))
-                    g_pGPUtils.Delete(gva)
+                    g_pGPUtils.Delete(pGPValue)
                 Else
                     message.AddError(2, sText & EmbeddedResources.GetString(50406))
                     Exit Sub
