@@ -311,7 +311,7 @@ Shutdown:
     Public Sub Execute(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal trackcancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal envMgr As ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager, ByVal message As ESRI.ArcGIS.Geodatabase.IGPMessages) Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Execute
 
         Try
-            Dim TT239 As String = String.Empty
+            Dim sLogSource As String = String.Empty
             Dim pInExtractBR As IRasterDataset2 = Nothing
             Dim pGPParam As IGPParameter
             Dim pInputFeatureClass As IFeatureClass = Nothing
@@ -383,31 +383,31 @@ Shutdown:
                 ArcGisHelpers.ShowMessage(EmbeddedResources.GetString(137))
                 Return
             End If
-            Dim pTT239 As String = EmbeddedResources.GetString(50592)
-            Dim pTT240 As String = EmbeddedResources.GetString(50647)
-            TT239 = DisplayName
+            Dim sErrorText As String = EmbeddedResources.GetString(50592)
+            Dim sLogMessage As String = EmbeddedResources.GetString(50647)
+            sLogSource = DisplayName
             Dim pWriteSuc As Boolean = True
 
             ' This opening log entry comes before the run. Both the failure path and the success
             ' path close it with a final entry that passes False.
-            LogFile.ET_WriteLogEntry(pTT240, TT239, pWriteSuc)
+            LogFile.ET_WriteLogEntry(sLogMessage, sLogSource, pWriteSuc)
 
-            pInExtractBR = ModuleFlags.ETS_ContourToRaster(pInputFeatureClass, pOutRefe, pClassName, pClassNum, pTT239)
+            pInExtractBR = ModuleFlags.ETS_ContourToRaster(pInputFeatureClass, pOutRefe, pClassName, pClassNum, sErrorText)
 
             ' Nothing means no raster was produced. The failure is logged and the run ends without
             ' building pyramids.
             If pInExtractBR Is Nothing Then
-                message.AddError(2, EmbeddedResources.GetString(50660) & DisplayName & pTT239)
-                pTT240 = ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & pTT239
-                TT239 = DisplayName
+                message.AddError(2, EmbeddedResources.GetString(50660) & DisplayName & sErrorText)
+                sLogMessage = ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & sErrorText
+                sLogSource = DisplayName
                 pWriteSuc = True
 
-                LogFile.ET_WriteLogEntry(pTT240, TT239, pWriteSuc)
-                pTT240 = EmbeddedResources.GetString(50712)
-                TT239 = EmbeddedResources.GetString(3394)
+                LogFile.ET_WriteLogEntry(sLogMessage, sLogSource, pWriteSuc)
+                sLogMessage = EmbeddedResources.GetString(50712)
+                sLogSource = EmbeddedResources.GetString(3394)
                 pWriteSuc = False
 
-                LogFile.ET_WriteLogEntry(pTT240, TT239, pWriteSuc)
+                LogFile.ET_WriteLogEntry(sLogMessage, sLogSource, pWriteSuc)
                 Return
 
             End If
@@ -427,16 +427,16 @@ Shutdown:
                     pPyramid.Create()
                 End If
             End If
-            pTT240 = EmbeddedResources.GetString(50781)
-            TT239 = DisplayName
+            sLogMessage = EmbeddedResources.GetString(50781)
+            sLogSource = DisplayName
             pWriteSuc = True
 
-            LogFile.ET_WriteLogEntry(pTT240, TT239, pWriteSuc)
-            pTT240 = EmbeddedResources.GetString(50712)
-            TT239 = EmbeddedResources.GetString(3394)
+            LogFile.ET_WriteLogEntry(sLogMessage, sLogSource, pWriteSuc)
+            sLogMessage = EmbeddedResources.GetString(50712)
+            sLogSource = EmbeddedResources.GetString(3394)
             pWriteSuc = False
 
-            LogFile.ET_WriteLogEntry(pTT240, TT239, pWriteSuc)
+            LogFile.ET_WriteLogEntry(sLogMessage, sLogSource, pWriteSuc)
         Catch ex As Exception
             ' Any exception, including a failed conversion or pyramid build, is reported as a tool
             ' error and is not rethrown.

@@ -340,10 +340,10 @@ Public Class IXLABEXMultiplyZs
             End If
 
             Dim errmsg As String = EmbeddedResources.GetString(50592)
-            Dim subnm As String = EmbeddedResources.GetString(50647)
+            Dim sLogMessage As String = EmbeddedResources.GetString(50647)
             ' A start entry is logged before processing, and both the failure and success paths
             ' write a closing entry.
-            Dim DidIt2 As Boolean = LogFile.ET_WriteLogEntry(subnm, Me.IGPFunction_DisplayName, True)
+            Dim DidIt2 As Boolean = LogFile.ET_WriteLogEntry(sLogMessage, Me.IGPFunction_DisplayName, True)
 
             OutGPFeatureClass = ZValueProcessing.ETS_MultiplyOffsetZs(GPFeatureLayer, txtStr, EmbeddedResources.GetString(10879), MULTZ)
 
@@ -352,19 +352,19 @@ Public Class IXLABEXMultiplyZs
             If OutGPFeatureClass Is Nothing Then
                 message.AddError(2, EmbeddedResources.GetString(50660) & IGPFunction_DisplayName & errmsg)
 
-                subnm = ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & errmsg
-                DidIt2 = LogFile.ET_WriteLogEntry(subnm, IGPFunction_DisplayName, True)
+                sLogMessage = ArcGisHelpers.ET_GetVerString() & EmbeddedResources.GetString(50695) & errmsg
+                DidIt2 = LogFile.ET_WriteLogEntry(sLogMessage, IGPFunction_DisplayName, True)
 
-                subnm = EmbeddedResources.GetString(50712)
-                DidIt2 = LogFile.ET_WriteLogEntry(subnm, EmbeddedResources.GetString(3394), False)
+                sLogMessage = EmbeddedResources.GetString(50712)
+                DidIt2 = LogFile.ET_WriteLogEntry(sLogMessage, EmbeddedResources.GetString(3394), False)
                 Exit Sub
             End If
 
-            subnm = EmbeddedResources.GetString(50781)
-            DidIt2 = LogFile.ET_WriteLogEntry(subnm, Me.IGPFunction_DisplayName, True)
+            sLogMessage = EmbeddedResources.GetString(50781)
+            DidIt2 = LogFile.ET_WriteLogEntry(sLogMessage, Me.IGPFunction_DisplayName, True)
 
-            subnm = EmbeddedResources.GetString(50712)
-            DidIt2 = LogFile.ET_WriteLogEntry(subnm, EmbeddedResources.GetString(3394), False)
+            sLogMessage = EmbeddedResources.GetString(50712)
+            DidIt2 = LogFile.ET_WriteLogEntry(sLogMessage, EmbeddedResources.GetString(3394), False)
 
         Catch
             message.AddError(2, IGPFunction_DisplayName & EmbeddedResources.GetString(51713) & Err.Description)

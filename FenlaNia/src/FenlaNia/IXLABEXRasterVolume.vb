@@ -261,7 +261,7 @@ Public Class IXLABEXRasterVolume
               Dim pname As String = pOutputWSpace.GetAsText
               If pname.Contains(pcnFileType) = True Then
                 pname = WorkspaceTypeResolver.GPGetDBPath(pname)
-                Dim lgp1 As IGPMessage = pOutputWSpace.SetAsText(pname)
+                Dim setText As IGPMessage = pOutputWSpace.SetAsText(pname)
               End If
               Dim ifExist As Boolean = True
               ' odiName, odiPath, odiExt, cstat and ifExist are filled by the call. A non-OK
