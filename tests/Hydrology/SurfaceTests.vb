@@ -37,12 +37,12 @@ Public Class SurfaceTests
     ' Runs a worker from input values to a Float32 output (nodata Single.MinValue, as gi* makes it
     ' for these jobs), returning the output cells.
     Private Function Run(ByVal dem() As Single, ByVal job As Func(Of clsRaster, clsRaster, Boolean), _
-                         Optional ByVal bSameType As Boolean = False) As Single()
-        Dim oIn As clsRaster = FloatRaster(Path.Combine(sDir, "in.tif"), N, N, dem, 10)
+                         Optional ByVal bSameType As Boolean = False, Optional ByVal dNoData As Double = -9999) As Single()
+        Dim oIn As clsRaster = FloatRaster(Path.Combine(sDir, "in.tif"), N, N, dem, 10, dNoData)
         Dim sOut As String = Path.Combine(sDir, "out.tif")
         ' createFromRasterEmpty (smooth, clean boundaries) and the extent overload of
         ' createFromRaster (invert) keep the input's type and nodata.
-        Dim oOut As clsRaster = OutputLike(sOut, oIn, DataType.GDT_Float32, If(bSameType, -9999, Single.MinValue))
+        Dim oOut As clsRaster = OutputLike(sOut, oIn, DataType.GDT_Float32, If(bSameType, dNoData, Single.MinValue))
         Assert.IsTrue(job(oIn, oOut))
         oOut.CloseDataset()
         oIn.CloseDataset()
@@ -179,13 +179,16 @@ Public Class SurfaceTests
 
     <Test>
     Public Sub CleanBoundariesTakesTheMajority()
-        ' Zone 1 on the left three columns, zone 2 on the right; one stray 2 inside zone 1.
+        ' Zone 1 on the left three columns, zone 2 on the right; one stray 2 inside zone 1. The
+        ' majority is the same whether nodata is below the values or above them (255).
         Dim zones() As Single = Surface(Function(c, r) If(c < 3, 1, 2))
         zones(1 + 2 * N) = 2
-        Dim result() As Single = Run(zones, Function(i, o) RasterOperations.ETR_RasterCleanBoundaries(i, o, Nothing), True)
-        Assert.AreEqual(1, result(1 + 2 * N), "stray cell")
-        For k As Integer = 0 To zones.Length - 1
-            If k <> 1 + 2 * N Then Assert.AreEqual(zones(k), result(k), "cell " & k)
+        For Each dNoData As Double In {-9999, 255}
+            Dim result() As Single = Run(zones, Function(i, o) RasterOperations.ETR_RasterCleanBoundaries(i, o, Nothing), True, dNoData)
+            Assert.AreEqual(1, result(1 + 2 * N), "stray cell")
+            For k As Integer = 0 To zones.Length - 1
+                If k <> 1 + 2 * N Then Assert.AreEqual(zones(k), result(k), "cell " & k & ", nodata " & dNoData)
+            Next
         Next
     End Sub
 

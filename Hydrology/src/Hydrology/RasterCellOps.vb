@@ -640,7 +640,7 @@ Partial Module RasterCellOps
 
                     Array.Sort(valueArray)
 
-                    Dim maxValue As Single = inNodata
+                    Dim maxValue As Single = 0
 
                     valueCount = 1
                     majorityValue = valueArray(0)
