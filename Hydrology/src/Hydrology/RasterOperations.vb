@@ -1994,8 +1994,8 @@ doneSlow:
 #Region "Compute volumes between two rasters"
     '' function ETR_RasterVolume
     '' computes the volume between two rasters
-    Public Function ETR_RasterVolume(ByRef inRaster As clsRaster, ByRef outRaster As clsRaster,
-                                     ByVal sRasterOut As String, ByRef afterRaster As clsRaster, ByVal sOption As String,
+    Public Function ETR_RasterVolume(ByVal inRaster As clsRaster, ByRef outRaster As clsRaster,
+                                     ByVal sRasterOut As String, ByVal afterRaster As clsRaster, ByVal sOption As String,
                                      ByVal dLevel As Double, ByRef frmProg As frmRun) As Boolean
         ' Computes cut/fill volumes. The difference is inRaster minus afterRaster, or inRaster
         ' minus the level dLevel when afterRaster is Nothing. Its positive or negative areas are
@@ -2058,8 +2058,8 @@ doneSlow:
                     If Not bRes Then GoTo CleanUp
                     bRes = RasterResampler.ETR_ResampleRaster(inRaster, tempRaster4, CONST_DEFSAMP, frmProg)
                     If Not bRes Then GoTo CleanUp
-                    ' inRaster is ByRef, so from here the caller's variable also refers to the
-                    ' resampled temporary raster. The same holds for afterRaster below.
+                    ' From here inRaster refers to the resampled temporary raster. Both are taken
+                    ' ByVal, so the caller's variables keep the rasters that it opened and closes.
                     inRaster = tempRaster4
                     sTempFile = RasterFileTools.ETR_GetTempRasterName("va", "")
                     sTempPath = tempPath & "\" & sTempFile
