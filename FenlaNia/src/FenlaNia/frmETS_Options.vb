@@ -491,7 +491,7 @@ Public Class frmETS_Options
             nIndex = HatchComboBox.Items.Add(gcbDiagonalCross)
             ' gradient style items
             nIndex = GradientComboBox.Items.Add(gcbBackwardDiagonal)
-            nIndex = GradientComboBox.Items.Add(gcbCross)
+            nIndex = GradientComboBox.Items.Add(gcbForwardDiagonal)
             nIndex = GradientComboBox.Items.Add(gcbHorizontal)
             nIndex = GradientComboBox.Items.Add(gcbVertical)
             ' line style for the chart line
@@ -514,7 +514,7 @@ Public Class frmETS_Options
             nIndex = ChartHatchComboBox.Items.Add(gcbDiagonalCross)
             ' chart gradient style items
             nIndex = ChartGradientComboBox.Items.Add(gcbBackwardDiagonal)
-            nIndex = ChartGradientComboBox.Items.Add(gcbCross)
+            nIndex = ChartGradientComboBox.Items.Add(gcbForwardDiagonal)
             nIndex = ChartGradientComboBox.Items.Add(gcbHorizontal)
             nIndex = ChartGradientComboBox.Items.Add(gcbVertical)
             ' major X grid line style

@@ -38,8 +38,7 @@ Public Class frmETS_ProfileOptions
             'General Line Information
             LineTypeCombo.Text = pProfileSym.line.style.ToString
             LineColorButton.BackColor = pProfileSym.line.color
-            ' A width outside 1 to 10 selects nothing here, and Apply then fails reading the empty
-            ' selection.
+            ' A width outside 1 to 10 selects nothing here, and Apply then keeps the stored width.
             LineThicknessCombo.SelectedItem = pProfileSym.line.width.ToString
             'Fill Information
             FillTypeCombo.Text = pProfileSym.fill.pType.ToString
@@ -209,10 +208,10 @@ Public Class frmETS_ProfileOptions
                     TransparencyCombo.Visible = True
                     ' HatchCombo and GradientCombo, and their labels, occupy the same spot in the
                     ' Fill group, so each case shows at most one of each pair.
-                    HatchLabel.Visible = True
-                    HatchCombo.Visible = True
-                    GradientLabel.Visible = False
-                    GradientCombo.Visible = False
+                    HatchLabel.Visible = False
+                    HatchCombo.Visible = False
+                    GradientLabel.Visible = True
+                    GradientCombo.Visible = True
                     Exit Select
                 Case MyApp.ETS_FillSymbol.hatched
                     FillColorLabel.Visible = True
@@ -223,10 +222,10 @@ Public Class frmETS_ProfileOptions
                     FillColor2Button.Visible = True
                     TransparencyLabel.Visible = True
                     TransparencyCombo.Visible = True
-                    HatchLabel.Visible = False
-                    HatchCombo.Visible = False
-                    GradientLabel.Visible = True
-                    GradientCombo.Visible = True
+                    HatchLabel.Visible = True
+                    HatchCombo.Visible = True
+                    GradientLabel.Visible = False
+                    GradientCombo.Visible = False
                     Exit Select
             End Select
         Catch ex As Exception
@@ -447,8 +446,8 @@ Public Class frmETS_ProfileOptions
             HatchCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_forwardDiagonal)
             HatchCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_horizontal)
             HatchCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_vertical)
-            GradientCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_cross)
-            GradientCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_diagonalCross)
+            GradientCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_horizontal)
+            GradientCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_vertical)
             GradientCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_backwardDiagonal)
             GradientCombo.Items.Add(MyApp.ETS_Lang.propertyFillStyle_forwardDiagonal)
 
