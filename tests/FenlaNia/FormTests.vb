@@ -234,6 +234,56 @@ Public Class FormTests : Inherits MapFixture
         Assert.IsTrue(IO.File.Exists(Out("outlets.shp")))
     End Sub
 
+    <Test>
+    Public Sub TinToPolygonZKeepsTheOutputToReplaceWhenTheSunIsNoNumber()
+        ' frmETG_EsriTinToPolygonZWizard: an azimuth of a lone "-" keeps Finish off; Finish, if reached, stops on the
+        ' text before the existing output that it was to replace is deleted.
+        WriteShape(Out("hill.shp"), wkbGeometryType.wkbPolygon, {MakePolygon(1010, 1990, 1150, 1990, 1150, 1850)}, "V", FieldType.OFTReal, {1.0})
+        Dim d As New ElevationTools.FCdetails
+        d.locationPath = sDir
+        d.baseName = "hill"
+        d.locationCategory = "Folder"
+        d.fullName = Out("hill.shp")
+        d.classReplace = True
+        Using f As New FenlaNia.frmETG_EsriTinToPolygonZWizard
+            f.Show()
+            GetType(FenlaNia.frmETG_EsriTinToPolygonZWizard).GetField("m_resultfcDetails", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, d)
+            f.cmbLay.SelectedItem = "tin"
+            f.AzimuthTextBox.Text = "-"
+            Assert.IsFalse(f.WizardControl.CurrentPage.FinishEnabled)
+            Assert.Throws(Of TargetInvocationException)(Sub() GetType(FenlaNia.frmETG_EsriTinToPolygonZWizard).GetMethod("Wizard1_FinishClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, Nothing))
+        End Using
+        Assert.IsTrue(IO.File.Exists(Out("hill.shp")))
+    End Sub
+
+    <Test>
+    Public Sub ProfileOptionsShowTheListOfTheFillType()
+        ' frmETS_ProfileOptions on a profile with a vertical gradient fill: the gradient list shows, set to Vertical; a
+        ' hatched fill shows the hatch list instead. The chart options list the gradient modes too.
+        Using profile As New FenlaNia.frmETS_Profile
+            profile.cControl.addProfile(New FenlaNia.ZalsaZo.Profile("p"))
+            Dim pSym As FenlaNia.ZalsaZo.profileSymbology = profile.cControl.ColSymbology("p")
+            pSym.fill.pType = FenlaNia.ZalsaZo.fillType.Gradient
+            pSym.fill.pGradientMode = System.Drawing.Drawing2D.LinearGradientMode.Vertical
+            Using f As New FenlaNia.frmETS_ProfileOptions(profile)
+                f.Show()
+                f.initProfileProperties(pSym)
+                Assert.AreEqual({True, False}, {f.GradientCombo.Visible, f.HatchCombo.Visible}, "gradient")
+                Assert.AreEqual("Vertical", f.GradientCombo.Text)
+                f.FillTypeCombo.SelectedItem = "Hatch"
+                Assert.AreEqual({False, True}, {f.GradientCombo.Visible, f.HatchCombo.Visible}, "hatch")
+            End Using
+            ' frmETS_Options offers the four gradient modes for the chart's panes.
+            Dim sKept As String = AppSettingsModule.Settings.ControlFillGradientStyle
+            AppSettingsModule.Settings.ControlFillGradientStyle = "ForwardDiagonal"
+            Using f As New FenlaNia.frmETS_Options(profile)
+                f.initChartProperties()
+                Assert.AreEqual("ForwardDiagonal", f.GradientComboBox.Text, "the chart options")
+            End Using
+            AppSettingsModule.Settings.ControlFillGradientStyle = sKept
+        End Using
+    End Sub
+
     Private Shared Function Hill(ByVal iCol As Integer, ByVal iRow As Integer) As Double
         Return 100 + iCol + iRow
     End Function

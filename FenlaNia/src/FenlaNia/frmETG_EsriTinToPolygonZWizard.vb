@@ -146,8 +146,9 @@ Public Class frmETG_EsriTinToPolygonZWizard
             Exit Sub
         End If
 
-        ' Only emptiness is checked here; the text is parsed only at Finish.
-        If (AzimuthTextBox.Text = String.Empty) = True Or (AltitudeTextBox.Text = String.Empty) = True Then
+        ' Empty text, or text that is no number yet (a lone sign or separator), keeps Finish off;
+        ' the text is parsed only at Finish.
+        If Not IsNumeric(AzimuthTextBox.Text) Or Not IsNumeric(AltitudeTextBox.Text) Then
             WizardControl.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
@@ -208,6 +209,14 @@ Public Class frmETG_EsriTinToPolygonZWizard
             SDspatialReference = pGeoDataset.SpatialReference
         End If
 
+        Dim azimuth As Double
+        ' Parsed with the current culture, e.g. the default "315" becomes 315.0. Both are parsed
+        ' before an existing class is deleted, so text that is no number leaves it in place.
+        azimuth = Convert.ToDouble(AzimuthTextBox.Text)
+
+        Dim altitude As Double
+        altitude = Convert.ToDouble(AltitudeTextBox.Text)
+
         '####################################################################################################################
         'Delete the existing feature class if it is to be replaced
         resultgridname = m_resultfcDetails.fullName
@@ -224,13 +233,6 @@ Public Class frmETG_EsriTinToPolygonZWizard
 
 
         End If
-
-        Dim azimuth As Double
-        ' Parsed with the current culture, e.g. the default "315" becomes 315.0.
-        azimuth = Convert.ToDouble(AzimuthTextBox.Text)
-
-        Dim altitude As Double
-        altitude = Convert.ToDouble(AltitudeTextBox.Text)
 
         '####################################################################################################################
         'get tool data
