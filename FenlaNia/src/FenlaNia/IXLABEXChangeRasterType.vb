@@ -65,7 +65,7 @@ Public Class IXLABEXChangeRasterType
 
     Private ReadOnly Property IGPFunction_Name() As String Implements IGPFunction.Name
         Get
-            Return "ETS_DefineProjection"
+            Return "ETS_ChangeRasterType"
         End Get
     End Property
 
